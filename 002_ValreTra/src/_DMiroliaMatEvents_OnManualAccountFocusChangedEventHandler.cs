@@ -1,0 +1,9 @@
+using System.Runtime.InteropServices;
+namespace ValreTra
+{
+    /// <summary>
+    /// Used only for .NET event wiring and never exposed to COM.
+    /// </summary>
+    [ComVisible(false)]
+    public delegate void _DMiroliaMatEvents_OnManualAccountFocusChangedEventHandler([MarshalAs(UnmanagedType.BStr)] string Symbol);
+}

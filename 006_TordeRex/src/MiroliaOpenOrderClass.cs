@@ -1,0 +1,10 @@
+namespace TordeRex {
+	/// <summary>
+	/// COM class for one working order; ShowChangeOrderDlg opens the native dialog for changing it.
+	/// </summary>
+	[System.Runtime.InteropServices.ComImport, System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None), System.Runtime.InteropServices.Guid("93454591-EE41-4FF3-9190-33361AF304C4")]
+	public class MiroliaOpenOrderClass : IMiroliaOpenOrder, MiroliaOpenOrder {
+		[System.Runtime.InteropServices.DispId(1), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
+		public virtual extern void ShowChangeOrderDlg();
+	}
+}

@@ -1,0 +1,4 @@
+Partial Class frmDirectX
+    Inherits VTBase80.frmBase
+
+End Class

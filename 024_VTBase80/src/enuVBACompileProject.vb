@@ -1,0 +1,25 @@
+<Global.System.Runtime.InteropServices.Guid("5D384C21-8066-454B-AADF-7B4ED7B0DDB2")> Public Enum enuVBACompileProject
+    ''' <summary>
+    ''' enuCompileInvalid is 0. The group members run from 1 to 8, and the single-project members
+    ''' from 9 to 18.
+    ''' </summary>
+    enuCompileInvalid
+    enuCompileAll
+    enuCompileAllUserDefined
+    enuCompileAllUserDefinedGlobal
+    enuCompileAllLists
+    enuCompileAllStrategies
+    enuCompileAllColorCharts
+    enuCompileAllTradePlans
+    enuCompileAllSetups
+    enuCompileGlobal
+    enuCompileOuterloop
+    enuCompileUserDefined
+    enuCompileLists
+    enuCompileStrategies
+    enuCompileColorCharts
+    enuCompileTradePlans
+    enuCompileSetups
+    enuCompileOptionTargets
+    enuCompileTradeScopes
+End Enum

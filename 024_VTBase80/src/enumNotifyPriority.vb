@@ -1,0 +1,10 @@
+<Global.System.Runtime.InteropServices.Guid("50382089-C34D-421F-956F-B0AAD5A12684")> Public Enum enumNotifyPriority
+    ''' <summary>
+    ''' Declared order gives enuHighest2 the value 2 and enuHighest1 the value 3, so enuHighest1 is
+    ''' numerically highest.
+    ''' </summary>
+    enuLowest
+    enuMedium
+    enuHighest2
+    enuHighest1
+End Enum

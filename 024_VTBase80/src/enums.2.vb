@@ -1,0 +1,31 @@
+<Global.System.Runtime.InteropServices.Guid("223B65EC-7235-4E97-969E-28C9EBADA8B3")> Public Enum enuSymbolType
+    ''' <summary>
+    ''' Stock starts at 1, so 0 is unassigned and a zero-initialised field matches no symbol type.
+    ''' </summary>
+    enuSymbolTypeInvalid = -1
+    enuSymbolTypeStock = 1
+    enuSymbolTypeGroup
+    enuSymbolTypeIndex
+    enuSymbolTypeStockSpread
+    enuSymbolTypeCommodity
+    enuSymbolTypeFuture
+    enuSymbolTypeFutureSpread
+    enuSymbolTypeFund
+    enuSymbolTypeComposite
+    enuSymbolTypeOption
+    enuSymbolTypeForex
+    enuSymbolTypeForexBase
+    enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptionableEquityV2
+End Enum
+
+
+<Global.System.Runtime.InteropServices.Guid("06441BDB-1F68-4326-A869-78DF878C7B9E")> Public Enum enuTargetMode
+    ''' <summary>
+    ''' enuNone is 0, the value of a zero-initialised field.
+    ''' </summary>
+    enuNone
+    enuLong
+    enuShort
+    enuAuto
+End Enum

@@ -1,0 +1,6 @@
+Option Strict Off
+Option Explicit On
+
+Partial Public Class CSymbolListManager
+
+End Class

@@ -1,0 +1,51 @@
+Imports System.Runtime.InteropServices
+
+Public Module modConstants
+
+    Public Const PRODUCT As String = "VelmeVik"
+    Public Const PRODUCT_NAME_FULL_SHORT As String = "VCheck"
+    ''' <summary>
+    ''' A relative path with no leading backslash, so combining it with a base folder keeps the
+    ''' base.
+    ''' </summary>
+    Public Const CLEAN_INI As String = "Database\vtcln.ini"
+    Public Const CLEAN_LOG As String = "vtclnlog.txt"
+
+    Public Const SECT_GENERAL As String = "GENERAL"
+
+    Public Const ERROR_LOG As String = "Logs\VCheck.log"
+    Public Const LIMITLOGSIZE As Integer = 30000
+
+    ''' <summary>
+    ''' The trailing backslash lets an executable's file name be appended directly to form its
+    ''' subkey path.
+    ''' </summary>
+    Public Const REG_APP_PATH As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\"
+
+    Public Const INI_SECT_PROD As String = "VTDIR"
+    Public Const INI_SECT_PRODDLLS As String = "VTDIRDlls"
+    Public Const INI_SECT_PLUGINS As String = "PLUGINS"
+    Public Const INI_SECT_SYS As String = "WINSYSDIR"
+    Public Const INI_SECT_ADO As String = "MSADO"
+    Public Const INI_SECT_DAO As String = "MSDAO"
+    Public Const INI_SECT_WIN As String = "WINDIR"
+    Public Const INI_SECT_TEMP As String = "TEMPDIR"
+    Public Const INI_SECT_ROOT As String = "ROOTDIR"
+    Public Const INI_SECT_SYSADO As String = "SYSADO"
+    Public Const INI_SECT_REG As String = "REG"
+    Public Const INI_SECT_REGVER As String = "REGVER"
+
+    ''' <summary>
+    ''' The GUID fixes this enum's identity for COM. Changing it breaks anything already bound
+    ''' to it.
+    ''' </summary>
+    <Guid("32F68F0C-1362-4F6E-8988-FBA758FF112F")>
+    Public Enum enuLineStyle As Integer
+        enuLineStyleSolid = 0
+        enuLineStyleDash = 1
+        enuLineStyleDot = 2
+        enuLineStyleDashDot = 3
+        enuLineStyleDashDotDot = 4
+    End Enum
+
+End Module

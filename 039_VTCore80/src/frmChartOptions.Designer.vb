@@ -1,0 +1,64 @@
+Partial Class frmChartOptions
+    Inherits VTBase80.frmBase
+
+    Friend WithEvents chkDisplayGrid As System.Windows.Forms.CheckBox
+    Friend WithEvents chkPriceScalePosition As System.Windows.Forms.CheckBox
+    Friend WithEvents chkMarkBacktest As System.Windows.Forms.CheckBox
+    Friend WithEvents cmdFont As System.Windows.Forms.Button
+    Friend WithEvents lblFontDisplay As System.Windows.Forms.Label
+    Friend WithEvents lblFont As System.Windows.Forms.Label
+    Friend WithEvents FontDialog1 As System.Windows.Forms.FontDialog
+    Friend WithEvents cmdColorVolumeDown As System.Windows.Forms.Button
+    Friend WithEvents lblColorVolumeDown As System.Windows.Forms.Label
+    Friend WithEvents lblVolumeDown As System.Windows.Forms.Label
+    Friend WithEvents cmdColorBarEdgeDown As System.Windows.Forms.Button
+    Friend WithEvents lblColorBarEdgeDown As System.Windows.Forms.Label
+    Friend WithEvents lblBarEdgeDown As System.Windows.Forms.Label
+    Friend WithEvents cmdColorBTMarks As System.Windows.Forms.Button
+    Friend WithEvents cmdColorDivider As System.Windows.Forms.Button
+    Friend WithEvents cmdColorGrid As System.Windows.Forms.Button
+    Friend WithEvents cmdColorVolumeUp As System.Windows.Forms.Button
+    Friend WithEvents cmdColorBarEdgeUp As System.Windows.Forms.Button
+    Friend WithEvents cmdColorPriceDownBar As System.Windows.Forms.Button
+    Friend WithEvents cmdColorPriceUpBar As System.Windows.Forms.Button
+    Friend WithEvents cmdColorDataValuesText As System.Windows.Forms.Button
+    Friend WithEvents cmdColorRTStatsText As System.Windows.Forms.Button
+    Friend WithEvents cmdColorText As System.Windows.Forms.Button
+    Friend WithEvents cmdColorDataValuesBackground As System.Windows.Forms.Button
+    Friend WithEvents lblColorBTMarks As System.Windows.Forms.Label
+    Friend WithEvents lblColorDivider As System.Windows.Forms.Label
+    Friend WithEvents lblColorGrid As System.Windows.Forms.Label
+    Friend WithEvents lblColorVolumeUp As System.Windows.Forms.Label
+    Friend WithEvents lblColorBarEdgeUp As System.Windows.Forms.Label
+    Friend WithEvents lblColorPriceDownBar As System.Windows.Forms.Label
+    Friend WithEvents lblColorPriceUpBar As System.Windows.Forms.Label
+    Friend WithEvents lblColorDataValuesText As System.Windows.Forms.Label
+    Friend WithEvents lblColorRTStatsText As System.Windows.Forms.Label
+    Friend WithEvents lblColorDataValuesBackground As System.Windows.Forms.Label
+    Friend WithEvents lblColorText As System.Windows.Forms.Label
+    Friend WithEvents lblDataValuesBackground As System.Windows.Forms.Label
+    Friend WithEvents lblText As System.Windows.Forms.Label
+    Friend WithEvents lblRTStatsText As System.Windows.Forms.Label
+    Friend WithEvents lblDataValuesText As System.Windows.Forms.Label
+    Friend WithEvents lblPriceUpBar As System.Windows.Forms.Label
+    Friend WithEvents lblPriceDownBar As System.Windows.Forms.Label
+    Friend WithEvents lblBarEdgeUp As System.Windows.Forms.Label
+    Friend WithEvents lblVolumeUp As System.Windows.Forms.Label
+    Friend WithEvents lblGrid As System.Windows.Forms.Label
+    Friend WithEvents lblBTMarks As System.Windows.Forms.Label
+    Friend WithEvents lblDivider As System.Windows.Forms.Label
+    Friend WithEvents cmdColorBackgroundStatistics As System.Windows.Forms.Button
+    Friend WithEvents lblColorBackgroundStatistics As System.Windows.Forms.Label
+    Friend WithEvents lblBackgroundStatistics As System.Windows.Forms.Label
+    Friend WithEvents cmdColorBackground As System.Windows.Forms.Button
+    Friend WithEvents lblColorBackground As System.Windows.Forms.Label
+    Friend WithEvents lblBackground As System.Windows.Forms.Label
+    Friend WithEvents fraColors As System.Windows.Forms.GroupBox
+    Friend WithEvents tabChart As System.Windows.Forms.TabPage
+    Friend WithEvents tabColors As System.Windows.Forms.TabPage
+    Friend WithEvents cmdEditStop As System.Windows.Forms.Button
+    Friend WithEvents fraStopLineStyles As System.Windows.Forms.GroupBox
+    Friend WithEvents tdbStops As C1.Win.C1TrueDBGrid.C1TrueDBGrid
+    Friend WithEvents cmdAllIndicatorsOff As System.Windows.Forms.Button
+
+End Class
