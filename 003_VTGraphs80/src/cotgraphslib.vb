@@ -20,7 +20,7 @@ Public Class COTGraphsLib
 
             Call modOTError.InitError(sPath, sLogFileName)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoAndStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoAndStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfoAndStack, False)
         End Try
 
@@ -38,7 +38,7 @@ Public Class COTGraphsLib
 
             bErrorOccurred = modOTError.ErrorOccurred()
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoAndStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoAndStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfoAndStack, False)
         End Try
 
@@ -58,7 +58,7 @@ Public Class COTGraphsLib
 
             Call modOTError.ResetError()
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoAndStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoAndStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfoAndStack, False)
         End Try
 
@@ -76,7 +76,7 @@ Public Class COTGraphsLib
             ' shows which case ran.
             Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), "COTGraphsLib.TestErrorHandling", "Testing error handling")
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfoAndStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfoAndStack)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfoAndStack, False)
         End Try
 

@@ -18,7 +18,7 @@ Friend Module modGraphMain
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEx)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEx)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEx, True)
 

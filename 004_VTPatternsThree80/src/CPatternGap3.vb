@@ -45,7 +45,7 @@ Public Class CPatternGap3
                 sErrorDescription = "Not all parameters are set!"
                 ValidParameters = False
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -68,7 +68,7 @@ Public Class CPatternGap3
             End Select
 
             PatternDescriptionFromCode = sDescription
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -78,7 +78,7 @@ Public Class CPatternGap3
 
         Try
             GetAllPatternCodes = New String() {"B", "M", "E", "C"}
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -93,7 +93,7 @@ Public Class CPatternGap3
             ' discarded.
             Call ParseThePatternKey(sKey, sSignType, sCode, lStartRec, lEndRec)
             GetPatternCodeFromKey = sCode
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -114,7 +114,7 @@ Public Class CPatternGap3
                 Next
 
                 NumUserParms = lCount
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
             End Try
         End Get
@@ -223,7 +223,7 @@ Public Class CPatternGap3
             ReDim Preserve atptrResult(nNumPatterns - 1)
 
             FindPatterns = atptrResult
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -311,7 +311,7 @@ Public Class CPatternGap3
             ReDim Preserve atPatternData(nNumPatterns - 1)
 
             FindAllPatterns = atPatternData
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -345,7 +345,7 @@ Public Class CPatternGap3
                 Call oPlot.PlotPriceEngulfRect(atPatternData(nIndex).nStartRec, atPatternData(nIndex).nEndRec, sPeakValue, sTroughValue, manLineColor(nDir), manLineStyle(nDir), manLineWidth(nDir))
 
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Sub
@@ -365,7 +365,7 @@ Public Class CPatternGap3
             nDir = IIf(tResult.nDirection = CPatternBase.enuSignalSign.Bullish, 1, 0)
             Call GetExtremes(oDP, nStartRec, nEndRec, sTroughValue, sPeakValue, sTroughIndex, lPeakIndex)
             Call oPlot.PlotPriceEngulfRect(nStartRec, nEndRec, sPeakValue, sTroughValue, manLineColor(nDir), manLineStyle(nDir), manLineWidth(nDir))
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Sub
@@ -647,7 +647,7 @@ Public Class CPatternGap3
                 End If
 
                 ParameterEditable = mabParmIsEditable(nIndex)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
             End Try
         End Get
@@ -661,7 +661,7 @@ Public Class CPatternGap3
         Try
             ' This pattern supplies no system measurements; callers get Nothing.
             CalculateSystemMeasurements = Nothing
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
         End Try
     End Function
@@ -672,7 +672,7 @@ Public Class CPatternGap3
 
             Try
                 UsesTerm = False
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrorInfo, False)
             End Try
         End Get

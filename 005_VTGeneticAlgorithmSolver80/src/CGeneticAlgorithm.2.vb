@@ -350,7 +350,7 @@ Partial Public Class CGeneticAlgorithm
                 End With
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sBugInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sBugInfo, False)
         End Try
     End Sub
@@ -521,7 +521,7 @@ Partial Public Class CGeneticAlgorithm
             End If
 
             mnRulesFound = nRules
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sBugInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sBugInfo, False)
         End Try
         ' This returns 0 when there are no stored rules. After a logged exception it returns
@@ -584,7 +584,7 @@ Partial Public Class CGeneticAlgorithm
             ' afBins receives the same grid array, not a copy.
             afBins = afGrid
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sBugInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sBugInfo, False)
         End Try
     End Sub
@@ -748,7 +748,7 @@ Partial Public Class CGeneticAlgorithm
                             TL("or decreasing the number of genes or discretization intervals.")), MsgBoxStyle.Exclamation, TL("Insufficient memory"))
                 Throw New CException(Err.Number, Err.Description, ex)
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sBugInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sBugInfo, False)
         End Try
     End Function
@@ -807,7 +807,7 @@ Partial Public Class CGeneticAlgorithm
             Call DeleteInfoTable(True)
             Call DeleteInfoTable(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sBugInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sBugInfo, False)
         End Try
     End Sub

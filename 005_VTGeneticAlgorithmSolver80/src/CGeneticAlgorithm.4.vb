@@ -76,7 +76,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Dispose()
             oCN = Nothing
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -154,7 +154,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Dispose()
             oCN = Nothing
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -257,7 +257,7 @@ Partial Public Class CGeneticAlgorithm
                 If Not bLong Then sDataInfo = vbCrLf & vbCrLf & vbCrLf & vbCrLf & vbCrLf & sDataInfo
             End If
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -280,7 +280,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Close()
             oCN.Dispose()
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -369,7 +369,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Close()
             oCN.Dispose()
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -412,7 +412,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Dispose()
             oCN = Nothing
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -455,7 +455,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Dispose()
             oCN = Nothing
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Sub
@@ -498,7 +498,7 @@ Partial Public Class CGeneticAlgorithm
 
             Return nCount
 
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Function
@@ -541,7 +541,7 @@ Partial Public Class CGeneticAlgorithm
             oCN.Close()
             oCN.Dispose()
             oCN = Nothing
-         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Function

@@ -63,7 +63,7 @@ Partial Public Class CGeneticAlgorithm
                 ReDim afAvgFitnessShort(-1)
                 ReDim anNumRulesShort(-1)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero,
          sNativeHandlerErrors)
             ' This handler runs only when FilterNativeException returns True; otherwise the
             ' exception propagates to the caller. GetExceptionPointers is called inside the When
@@ -166,7 +166,7 @@ Partial Public Class CGeneticAlgorithm
             ' If a caught exception ends the function early, it returns Nothing, not "".
             Return sRetVal
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero,
          sNativeHandlerErrors)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
              "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeHandlerErrors, False)
@@ -352,7 +352,7 @@ Partial Public Class CGeneticAlgorithm
             cDBM.Dispose()
             cDBM = Nothing
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero,
          sNativeHandlerErrors)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
              "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeHandlerErrors, False)
@@ -451,7 +451,7 @@ Partial Public Class CGeneticAlgorithm
             cDBM.Dispose()
             cDBM = Nothing
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero,
          sNativeHandlerErrors)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
              "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeHandlerErrors, False)
@@ -646,7 +646,7 @@ Partial Public Class CGeneticAlgorithm
             cDBM.Close()
             cDBM.Dispose()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero,
          sNativeHandlerErrors)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
              "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeHandlerErrors, False)
@@ -737,7 +737,7 @@ Partial Public Class CGeneticAlgorithm
 
             Return nRecordCount
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(),
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero,
          sNativeHandlerErrors)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
              "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeHandlerErrors, False)

@@ -67,7 +67,7 @@ Partial Public Class CGeneticAlgorithm
             db.Close()
             db.Dispose()
             db = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -144,7 +144,7 @@ Partial Public Class CGeneticAlgorithm
 
             db.Close()
             db.Dispose()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -211,7 +211,7 @@ Partial Public Class CGeneticAlgorithm
             End If
 
             db.Dispose()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -377,7 +377,7 @@ Partial Public Class CGeneticAlgorithm
                     "CBlockGASignals.ValidateTables", _
                     "The strategy database has an incorrect schema, and cannot be loaded!")
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -392,7 +392,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sName As String = Nothing
             Try
                 sName = msName
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
             Return sName
@@ -408,7 +408,7 @@ Partial Public Class CGeneticAlgorithm
             Dim nGenes As Short
             Try
                 nGenes = mnNumGenes
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
             Return nGenes

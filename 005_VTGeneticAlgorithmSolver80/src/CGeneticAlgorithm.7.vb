@@ -37,7 +37,7 @@ Partial Public Class CGeneticAlgorithm
 				' Assigning to the property name sets the Get's return value. If anything throws
 				' before this line, the getter returns 0.
 				NoOfRules = mnNoOfRules
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				' Inside a Catch, VB sets Err from ex, so Err.Number and Err.Description describe
 				' this same exception. After logging, nothing is rethrown and the getter returns
 				' its type's default value. Every getter below follows this pattern.
@@ -59,7 +59,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				Discretization = mnDiscretization
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -80,7 +80,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				Manual = mbManual
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -102,7 +102,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				PopulationSize = mnPopulationSize
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -124,7 +124,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				Iterations = mnIterations
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -144,7 +144,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				Reinitialize = mnReinitialize
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -165,7 +165,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				Path = msPath
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -187,7 +187,7 @@ Partial Public Class CGeneticAlgorithm
             Try
 
                 RunFor = mnRunFor
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
             End Try
         End Get
@@ -204,7 +204,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				DontCare = mbDontCare
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -224,7 +224,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				Automatic = mbAutomatic
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -244,7 +244,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				DataPeriod = mbDataPeriod
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -264,7 +264,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				BarsPriorTo = mnBarsPriorTo
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -285,7 +285,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				LastDate = mdLastDate
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -306,7 +306,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				MutationRate = mnMutationRate
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -331,7 +331,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinProfit = mfConstraintMinProfit
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -349,7 +349,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinProfitEnabled = mbConstraintMinProfitEnabled
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -366,7 +366,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinAPR = mfConstraintMinAPR
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -387,7 +387,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinHRProfit = mfConstraintMinHRProfit
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -404,7 +404,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinAPREnabled = mbConstraintMinAPREnabled
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 		End Get
@@ -425,7 +425,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinRewardRisk = mfConstraintMinRewardRisk
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -447,7 +447,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinHits = mnConstraintMinHits
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -465,7 +465,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinHitsEnabled = mbConstraintMinHitsEnabled
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -487,7 +487,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinHitRate = mfConstraintMinHitRate
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -505,7 +505,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinHitRateEnabled = mbConstraintMinHitRateEnabled
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -526,7 +526,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMaxExcursion = mfConstraintMaxExcursion
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -544,7 +544,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMaxExcursionEnabled = mbConstraintMaxExcursionEnabled
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -565,7 +565,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				ConstraintMinNumActiveGenes = mnConstraintMinNumActiveGenes
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -590,7 +590,7 @@ Partial Public Class CGeneticAlgorithm
 
                 FitnessType = mnFitnessType
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
             End Try
         End Get
@@ -612,7 +612,7 @@ Partial Public Class CGeneticAlgorithm
 
                 ReRun = mbRerun
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
             End Try
         End Get
@@ -629,7 +629,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				FilterProfit = mfFilterProfit
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -647,7 +647,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				FilterProfitEnabled = mbFilterProfitEnabled
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 
@@ -669,7 +669,7 @@ Partial Public Class CGeneticAlgorithm
 			Try
 
 				FilterAPR = mfFilterAPR
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), NativeException)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, NativeException)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & NativeException, False)
 			End Try
 

@@ -57,7 +57,7 @@ Partial Public Class CGeneticAlgorithm
                 ' skipped and the exception goes on to the caller without being logged here.
                 Try
                     Return Me.fMinPPT
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     ' Once the filter accepts the exception, it is logged and the getter
                     ' reaches End Get without a Return. The caller then gets the type's
                     ' default value: 0 for the Single and Integer limits, and False for the
@@ -73,7 +73,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMinAPR
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -84,7 +84,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.nMinHits
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -95,7 +95,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMinHitRate
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -106,7 +106,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMaxDeviation
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -117,7 +117,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.nMinNumActiveGenes
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -128,7 +128,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMaxBarsInTrade
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -139,7 +139,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMinSNR
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -150,7 +150,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMinExcursion
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -161,7 +161,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.fMinWildersRisk
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -172,7 +172,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.bMinPPT
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -183,7 +183,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.bMinAPR
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -194,7 +194,7 @@ Partial Public Class CGeneticAlgorithm
                 Dim sFunctionName As String = String.Empty
                 Try
                     Return Me.bMinHits
-                Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+                Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                     modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
                 End Try
             End Get
@@ -212,7 +212,7 @@ Partial Public Class CGeneticAlgorithm
                 ' The class getters use the same guard as the structure's getters. When a
                 ' fault is logged here, the result is likewise False or 0.
                 Return mbFilterAPREnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -230,7 +230,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mfFilterStdDev
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -244,7 +244,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterStdDevEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -259,7 +259,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mnFilterHits
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -273,7 +273,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterHitsEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -287,7 +287,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mfFilterHitRate
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -301,7 +301,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterHitRateEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -315,7 +315,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mnFilterRuleNumber
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -329,7 +329,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterRuleNumberEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -343,7 +343,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mnFilterMinNumActiveGenes
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -357,7 +357,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterMinNumActiveGenesEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -371,7 +371,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mfFilterMinSNR
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -385,7 +385,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterMinSNREnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -399,7 +399,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mfFilterMinExcursion
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -413,7 +413,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterMinExcursionEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -427,7 +427,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mfFilterMinWildersRisk
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -441,7 +441,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterMinWildersRiskEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get
@@ -467,7 +467,7 @@ Partial Public Class CGeneticAlgorithm
             Dim sFunctionName As String = String.Empty
             Try
                 Return mbFilterMaxBarsInTradeEnabled
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFunctionName)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sFunctionName)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFunctionName, False)
             End Try
         End Get

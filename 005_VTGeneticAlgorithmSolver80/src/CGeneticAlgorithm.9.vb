@@ -53,7 +53,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMinHitRate = bMinHitRate
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -68,7 +68,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMaxDeviation = bMaxDeviation
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -84,7 +84,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMinNumActiveGenes = bMinNumActiveGenes
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -99,7 +99,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMaxBarsInTrade = bMaxBarsInTrade
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -114,7 +114,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMinSNR = bMinSNR
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -129,7 +129,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMinWildersRisk = bMinWildersRisk
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -144,7 +144,7 @@ Partial Public Class CGeneticAlgorithm
 
                 Try
                     benableMinExcursion = bMinExcursion
-                Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+                Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                     LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
                 End Try
 
@@ -167,7 +167,7 @@ Public Class CGeneticAlgorithmLib
 
         Try
             VTBase80.modOTError.InitError(sPath, sLogFileName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -183,7 +183,7 @@ Public Class CGeneticAlgorithmLib
 
         Try
             bErrorOccurred = VTBase80.modOTError.ErrorOccurred()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -195,7 +195,7 @@ Public Class CGeneticAlgorithmLib
 
         Try
             VTBase80.modOTError.ResetError()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -210,7 +210,7 @@ Public Class CGeneticAlgorithmLib
 
         Try
             Err.Raise(IIf(bErrorHasBeenSolved, -1, -2), "CVotingEngineLib.TestErrorHandling", "Testing error handling")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -221,7 +221,7 @@ Public Class CGeneticAlgorithmLib
 
         Try
             VTBase80.modOTError.AddFilterException(sExceptionTypeName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -236,7 +236,7 @@ Public Class CGeneticAlgorithmLib
 
         Try
             VTBase80.modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 

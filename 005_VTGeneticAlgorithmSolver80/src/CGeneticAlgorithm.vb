@@ -318,7 +318,7 @@ Partial Public Class CGeneticAlgorithm
 
 			End If
 
-		Catch Except As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace) 'Firm up error handling with CA Code Analysis'
+		Catch Except As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace) 'Firm up error handling with CA Code Analysis'
 
 			LogError(Except, Err.Number, Err.Description, Except.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStackTrace, False)
 
@@ -402,7 +402,7 @@ Partial Public Class CGeneticAlgorithm
 
 			Next
 
-		Catch Except As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace) 'Firm up error handling with CA Code Analysis'
+		Catch Except As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace) 'Firm up error handling with CA Code Analysis'
 
 			LogError(Except, Err.Number, Err.Description, Except.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStackTrace, False)
 
@@ -498,7 +498,7 @@ Partial Public Class CGeneticAlgorithm
 				manTypeShort(n) = CType(nValue, enuGeneType)
 			End If
 
-		Catch Except As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace) 'Firm up error handling with CA Code Analysis'
+		Catch Except As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace) 'Firm up error handling with CA Code Analysis'
 
 			LogError(Except, Err.Number, Err.Description, Except.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStackTrace, False)
 
@@ -631,7 +631,7 @@ Partial Public Class CGeneticAlgorithm
 			'***************************************'
 			CheckRedundancies(bLong, nGenes)
 
-		Catch Except As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace) 'Firm up error handling with CA Code Analysis'
+		Catch Except As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackTrace) 'Firm up error handling with CA Code Analysis'
 
 			LogError(Except, Err.Number, Err.Description, Except.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStackTrace, False)
 

@@ -29,7 +29,7 @@ Imports VTBase80
 				matPatternInfo(nCount).nStrength = enuPatternPower.PatternError
 				matPatternInfo(nCount).dDate = #1/1/1970#
 			Next nCount
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			' Only exceptions the native filter accepts reach this log call; any other exception
 			' propagates to the caller.
 			Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -44,7 +44,7 @@ Imports VTBase80
 				' Arrays are reference types, so callers get the live array and their edits change
 				' this object's entries.
 				GetPatternCollection = matPatternInfo
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -59,7 +59,7 @@ Imports VTBase80
 			Dim sNativeStack As String = String.Empty
 			Try
 				FinalPattern = matPatternInfo(nStrength).sPattern
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -73,7 +73,7 @@ Imports VTBase80
 			Dim sNativeStack As String = String.Empty
 			Try
 				FinalShortName = matPatternInfo(nStrength).sShortName
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -87,7 +87,7 @@ Imports VTBase80
 			Dim sNativeStack As String = String.Empty
 			Try
 				FinalDirection = matPatternInfo(nStrength).nDirection
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -101,7 +101,7 @@ Imports VTBase80
 			Dim sNativeStack As String = String.Empty
 			Try
 				FinalStrength = matPatternInfo(nStrength).nStrength
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -115,7 +115,7 @@ Imports VTBase80
 			Dim sNativeStack As String = String.Empty
 			Try
 				FinalDate = matPatternInfo(nStrength).dDate
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get

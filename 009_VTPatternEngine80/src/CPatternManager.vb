@@ -90,7 +90,7 @@ Public Class CPatternManager
             Me.fWDD = fWDD
           End If
         Next
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Sub
@@ -154,7 +154,7 @@ Public Class CPatternManager
         modMain.goPatternMgr = Nothing
       End If
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -226,7 +226,7 @@ Public Class CPatternManager
 
       Return True
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Function
@@ -338,7 +338,7 @@ Public Class CPatternManager
       End SyncLock
       Me.GetFinalPatterns(oDP, oPatternInfo)
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -445,7 +445,7 @@ Public Class CPatternManager
 
       Exit Sub
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -515,7 +515,7 @@ Public Class CPatternManager
 
       Exit Sub
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -583,7 +583,7 @@ Public Class CPatternManager
         Next
       Next
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -593,7 +593,7 @@ Public Class CPatternManager
 
     Try
       Me.GetFinalPatterns(oDP, oPatternInfo, oDP.NumRec - 1)
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -675,7 +675,7 @@ Public Class CPatternManager
       oIni.SaveData("Patterns", "SettingsDate", Me.mdSettingsDate)
 
       oIni.Dispose()
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
 
@@ -687,7 +687,7 @@ Public Class CPatternManager
     Try
       Me.moResults.DeleteSymbolStat(sSymbol, sCountry, sExchange, nSymbolType)
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
 
@@ -705,7 +705,7 @@ Public Class CPatternManager
         Me.moResults.DeleteSymbolStat(sSymbol, sCountry, sExchange, nSymbolType)
       End If
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -764,7 +764,7 @@ Public Class CPatternManager
       'Reset Cache
       Me.moResults.ResetCache()
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
 
@@ -777,7 +777,7 @@ Public Class CPatternManager
       If Me.moResults IsNot Nothing Then
         Me.moResults.ResetCache()
       End If
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
 
@@ -998,7 +998,7 @@ FinishUp:
       goMouse.Done()
       Exit Sub
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -1026,7 +1026,7 @@ FinishUp:
       GetPatternExamples = Me.moResults.LoadResults(sPatternDesc, nStrength, CPatternBase.enuPatternType.COMPLETE, nPeriodicity, nCompression, asSymbol, asCountry, asExchange, anSymbolType, adStartDate, adEndDate, asKeys, rLastAnalysis)
 
       Exit Function
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Function
@@ -1041,7 +1041,7 @@ FinishUp:
 
       Return rLastAnalysis
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Function
@@ -1066,7 +1066,7 @@ FinishUp:
 
       Exit Function
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Function
@@ -1199,7 +1199,7 @@ FinishUp:
         Case Else
           Return False
       End Select
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Function
@@ -1466,7 +1466,7 @@ FinishUp:
 
       oRecordset.Close()
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub
@@ -1556,7 +1556,7 @@ FinishUp:
 
       Try
         Return Me.mbMemoryDatabase
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Get
@@ -1577,7 +1577,7 @@ FinishUp:
           ' Counts registered detectors, not enabled ones. Returns 0 before Initialize.
           Return gcolPatterns.Count
         End If
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Get
@@ -1590,7 +1590,7 @@ FinishUp:
       Try
         Return Me.mnNumPatternsEnabled > 0
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Get
@@ -1608,7 +1608,7 @@ FinishUp:
           ' Returns an empty string for an index past the end.
           Return ""
         End If
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Get
@@ -1622,7 +1622,7 @@ FinishUp:
 
         Return Me.mnRightEdge
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Get
@@ -1634,7 +1634,7 @@ FinishUp:
 
       Try
         Return mnPatternVisibility
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
 
@@ -1648,7 +1648,7 @@ FinishUp:
       Try
         Return Me.mdSettingsDate
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
     End Get
@@ -1660,7 +1660,7 @@ FinishUp:
 
       Try
         Return Me.mnMaxBars
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
       End Try
 
@@ -1683,7 +1683,7 @@ FinishUp:
         colAllPatterns.Add(oPattern.UniqueID, gcolPatterns.GetKey(nIndex))
       Next nIndex
 
-    Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNative)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
     End Try
   End Sub

@@ -160,7 +160,7 @@ Public Class CPatternSettings
 
             CompareTo = 0
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sComp)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sComp)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sComp, False)
             Exit Function
         End Try
@@ -190,7 +190,7 @@ Public Class CPatternSettings
 
             Clone = oClone
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
             Exit Function
         End Try
@@ -203,7 +203,7 @@ Public Class CPatternSettings
                 ' Fails if the plottable is not a CPatternBase. In that case the filtered handler
                 ' logs it and the property returns Nothing.
                 Pattern = CType(oPlotInfo.Plottable, CPatternBase)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
                 Exit Property
             End Try

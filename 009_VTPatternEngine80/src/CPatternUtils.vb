@@ -80,7 +80,7 @@ Public Class CPatternUtils
                 End If
             Next oPattern
             PatternShortName = "Not found"
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
             Exit Function
         End Try
@@ -101,7 +101,7 @@ Public Class CPatternUtils
                 End If
             Next oPattern
             PatternName = "Not found"
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNative, False)
             Exit Function
         End Try

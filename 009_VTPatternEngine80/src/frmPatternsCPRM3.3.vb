@@ -61,7 +61,7 @@ Partial Friend Class frmPatternsCPRM3
 
       DisplayPatternStatistics()
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -242,7 +242,7 @@ Partial Friend Class frmPatternsCPRM3
       DisplayPatternStatistics()
 
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -293,7 +293,7 @@ Partial Friend Class frmPatternsCPRM3
 
       DisplayPatternStatistics()
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -371,7 +371,7 @@ Partial Friend Class frmPatternsCPRM3
       dsReport.Dispose()
 
       goMouse.Done()
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -392,7 +392,7 @@ Partial Friend Class frmPatternsCPRM3
         lblAssistantTextColor.BackColor = dlgColor.Color
       End If
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -412,7 +412,7 @@ Partial Friend Class frmPatternsCPRM3
         chkPivotsLT.Checked = False
       End If
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -428,7 +428,7 @@ Partial Friend Class frmPatternsCPRM3
         chkPivotsLT.Checked = False
       End If
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -445,7 +445,7 @@ Partial Friend Class frmPatternsCPRM3
       End If
 
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -459,7 +459,7 @@ Partial Friend Class frmPatternsCPRM3
 
       Me.Close()
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -499,7 +499,7 @@ Partial Friend Class frmPatternsCPRM3
       oIni.SaveFormPosition(Me)
       oIni.Dispose()
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -511,7 +511,7 @@ Partial Friend Class frmPatternsCPRM3
 
       UpdatePatternsTab()
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -524,7 +524,7 @@ Partial Friend Class frmPatternsCPRM3
 
       UpdateSubPatterns()
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub
@@ -555,7 +555,7 @@ Partial Friend Class frmPatternsCPRM3
         DisplayPatternStatsDataInGrid("")
       End If
 
-    Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sHoldSTACK)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHoldSTACK)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHoldSTACK, True)
     End Try
   End Sub

@@ -54,7 +54,7 @@ Partial Friend Class frmPatternsCPRM3
                 Call DisplayPatternStatsDataInGrid(CStr(mdtSubPatterns.Rows.Item(nRow).Item("Pattern")))
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -70,7 +70,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -82,7 +82,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -94,7 +94,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -106,7 +106,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -118,7 +118,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -130,7 +130,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -142,7 +142,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -154,7 +154,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call EnableRightEdge()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -169,7 +169,7 @@ Partial Friend Class frmPatternsCPRM3
             ' the selection handler therefore does not write the value back into the row. When
             ' Click runs, Checked already holds the new state.
             Call UpdateCheckboxInRow("Enabled", chkEnabled.Checked)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -181,7 +181,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call UpdateCheckboxInRow("FL", chkFL.Checked)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -193,7 +193,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call UpdateCheckboxInRow("Short", chkShort.Checked)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -205,7 +205,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call UpdateCheckboxInRow("Medium", chkMedium.Checked)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 
@@ -217,7 +217,7 @@ Partial Friend Class frmPatternsCPRM3
 
         Try
             Call UpdateCheckboxInRow("Long", chkLong.Checked)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeError)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeError, True)
         End Try
 

@@ -31,7 +31,7 @@ Partial Friend Class frmPatternsCPRM3
 			
 			EditStrength ()  ' edit the strength of the patterns
 			
-		Catch exc As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers, lsMessageString)
+		Catch exc As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, lsMessageString)
 			' Puts the managed stack trace ahead of the native details that the filter collected.
 			lsMessageString = exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
 			"NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & lsMessageString
@@ -48,7 +48,7 @@ Partial Friend Class frmPatternsCPRM3
 		Try 
 			EditPattern ()  'edit a selected pattern
 		
-		Catch exc As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers, lsMessageString)
+		Catch exc As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, lsMessageString)
 			lsMessageString = exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
 			"NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & lsMessageString
 			
@@ -68,7 +68,7 @@ Partial Friend Class frmPatternsCPRM3
 			'edit the selected pattern
 			If tdbPatterns.Splits(0).DisplayColumns.Item(tdbPatterns.Col).Name.CompareTo ("Pattern") = 0 then EditPattern ()
 
-        Catch exc As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers, lsMessageString)
+        Catch exc As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, lsMessageString)
             lsMessageString = exc.StackTrace & ControlChars.CrLf & ControlChars.CrLf &
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & lsMessageString
 

@@ -129,7 +129,7 @@ Partial Public Class CGDIPlus
 			mnGraphMode = enuPCDGraphMode.Preview
 
 			Resize()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -147,7 +147,7 @@ Partial Public Class CGDIPlus
 			' The graphs are dropped here without calling Terminate on them. DeleteGraph with
 			' Nothing does terminate them.
 			mcolGraphs = New SortedList
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -162,7 +162,7 @@ Partial Public Class CGDIPlus
 
 			Try
 				Return moGraphics
-			Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+			Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 				modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 			End Try
 		End Get
@@ -197,7 +197,7 @@ Partial Public Class CGDIPlus
 
 			' Existing buffers are not redrawn here. The next Render repaints at the new size.
 			matScales(nScale).bUsed = True
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -229,7 +229,7 @@ Partial Public Class CGDIPlus
 			If bNeedRefresh Then
 				Render()
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 
@@ -250,7 +250,7 @@ Partial Public Class CGDIPlus
 					Return True
 				End If
 			Next oGraph
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function
@@ -279,7 +279,7 @@ Partial Public Class CGDIPlus
 			End If
 
 			Return bHandled
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function
@@ -308,7 +308,7 @@ Partial Public Class CGDIPlus
 			End If
 
 			Return bHandled
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function
@@ -337,7 +337,7 @@ Partial Public Class CGDIPlus
 			End If
 
 			Return bHandled
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function
@@ -347,7 +347,7 @@ Partial Public Class CGDIPlus
 
 		Try
 			RenderEx(True)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -437,7 +437,7 @@ Partial Public Class CGDIPlus
 			End Try
 
 			RaiseEvent RenderComplete()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -457,7 +457,7 @@ Partial Public Class CGDIPlus
 			DrawPrimitiveEllipses(nBuffer, moGraphics)
 			DrawPrimitiveArcs(nBuffer, moGraphics)
 			DrawClippedText(nBuffer, moGraphics)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -990,7 +990,7 @@ Partial Public Class CGDIPlus
 			' The alpha byte is put back unchanged. Callers OR in &HFF000000 when they need an
 			' opaque colour.
 			Return (nBlue * 65536 + nGreen * 256 + nRed) Or nTrans
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function
@@ -1000,7 +1000,7 @@ Partial Public Class CGDIPlus
 
 		Try
 			matScales(nScale).bLogScale = bLogScale
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Sub
@@ -1655,7 +1655,7 @@ Partial Public Class CGDIPlus
 
 			Try
 				Return moSurface
-			Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+			Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 				modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 			End Try
 		End Get
@@ -1910,7 +1910,7 @@ Partial Public Class CGDIPlus
 		Dim sStack As String = String.Empty
 		Try
 			Throw (New NotImplementedException("CGDIPlus does not support IOTPicture.SetChartAreaUserScaleFrom"))
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function
@@ -2143,7 +2143,7 @@ Partial Public Class CGDIPlus
 		Dim sStack As String = String.Empty
 		Try
 			Throw (New NotImplementedException("CGDIPlus does not support IOTPicture.Clip"))
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStack)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
 		End Try
 	End Function

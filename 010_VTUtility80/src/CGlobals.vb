@@ -108,7 +108,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 ALL_ANALYZED_LIST_ID = "1"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -119,7 +119,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 STATIC_SYMBOLS_LIST_ID = "0"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -130,7 +130,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 POSITIONS_LIST_ID = "2"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -145,7 +145,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 Mode = mnMode
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -187,7 +187,7 @@ Public Class CGlobals
                 ' it.
                 GetDataSourceFormat = ""
             End If
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
 
@@ -214,7 +214,7 @@ Public Class CGlobals
                 ' Metastock, CSI and any unknown vendor get an empty folder name here.
                 GetDataSourcePath = ""
             End If
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
 
@@ -240,7 +240,7 @@ Public Class CGlobals
                 ' argument, if the filter accepts the exception, also returns 0.
                 GetDataSourceID = 0
             End If
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
 
@@ -255,7 +255,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LimitBarsDaily = mnLimitBarsDaily
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -269,7 +269,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 ChartSpeed = mnChartSpeed
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -286,7 +286,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabModeBegin = mbLabModeBegin
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -300,7 +300,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 EazyViewEnabled = mbEazyViewEnabled
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -314,7 +314,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 SetupColumnPresent = mbSetupColumnPresent
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -328,7 +328,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LeadingIndicatorColumnPresent = mbLeadingIndiColumnPresent
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -342,7 +342,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 AllSessions = mbAllSessions
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -359,7 +359,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 OmniDataSplitAdjustment = mbOmniDataSplitsAdjustment
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -373,7 +373,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 OmniDataDividendsAdjustment = mbOmniDataDividendsAdjustment
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -387,7 +387,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 OmniDataDistributionsAdjustment = mbOmniDataDistributionsAdjustment
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -401,7 +401,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 BadTicksFilter = mnBadTicksFilter
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -419,7 +419,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 GameMarketDate = mdGameMarketDate
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -437,7 +437,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabMarketDate = mdLabMarketDate
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -451,7 +451,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 ConfigDatabasePath = msConfigDatabase
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -470,7 +470,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 gdbProfile = mdbProfile
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -489,7 +489,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 gdbConfig = mdbConfig
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -503,7 +503,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 GroupTrader = mbGroupTrader
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -520,7 +520,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 gbExit = mbExit
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -534,7 +534,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 ExitStarted = mbExitStarted
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -548,7 +548,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabShowPatterns = mbLabShowPatterns
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -562,7 +562,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabmodeDump = mbLabmodeDump
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -576,7 +576,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabModeStartDate = mdLabModeStartDate
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -590,7 +590,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabModeEndDataDate = mdLabModeEndDataDate
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -604,7 +604,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 LabModePatternStats = mbLabModePatternStats
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -618,7 +618,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 OmniScans = mbOmniScans
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -632,7 +632,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 OnDemand = mbOnDemand
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -650,7 +650,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 MainPeriodicity = mnMainPeriodicity
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -668,7 +668,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 MainCompression = mnMainCompression
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -682,7 +682,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 SymbolDir = msSymbolDir
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -701,7 +701,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 gdbSymbols = mdbSymbols
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -719,7 +719,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 gcolProfiles = mcolProfiles
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -737,7 +737,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goMouseVB6 = VTD80.goMouse
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -762,7 +762,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goIni = moIni
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -781,7 +781,7 @@ Public Class CGlobals
                 ' moIni is typed CIni, so the INSINI view returned here and goIni share the same
                 ' single object.
                 goIniVB6 = moIni
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -798,7 +798,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goSeasonalityModule = moSeasonality
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -812,7 +812,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goMoneyZoneModule = moMoneyZone
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -826,7 +826,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goPairTraderModule = moPairTrader
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -844,7 +844,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goOmniDataDownload = modUtilityMain.goOmniDataDownload
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -861,7 +861,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goOmniDataBatchDownload = modUtilityMain.goOmniDataBatchDownload
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -878,7 +878,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goOptionsDataManager = modUtilityMain.goOptionsDataManager
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -892,7 +892,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 TraceData = mbTraceData
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -906,7 +906,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 BypassDataFilter = mbBypassDataFilter
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -924,7 +924,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 DebugStats = mbDebugStats
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -943,7 +943,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 NumRunsSignals = mnNumRunsSignals
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -960,7 +960,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 TotalTimeSignals = mdTotalTimeSignals
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -974,7 +974,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 NumRunsPatterns = mnNumRunsPatterns
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -988,7 +988,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 TotalTimePatterns = mdTotalTimePatterns
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1002,7 +1002,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 NumUpdatesFL = mnNumUpdatesFL
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1016,7 +1016,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 TotalTimeUpdateFL = mdTotalTimeUpdateFL
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1030,7 +1030,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 NumUpdatesPS = mnNumUpdatesPS
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1044,7 +1044,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 TotalTimeUpdatePS = mdTotalTimeUpdatePS
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1058,7 +1058,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 NumAnalysis = mnNumAnalysis
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1072,7 +1072,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 TotalTimeAnalysis = mdTotalTimeAnalysis
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1094,7 +1094,7 @@ Public Class CGlobals
                 Else
                     BatchDownload = mbBatchDownload
                 End If
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1111,7 +1111,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 DownloadFLSymbolsOnly = mbDownloadFLSymbolsOnly
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1125,7 +1125,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 GeometryServer = mbGeometryServer
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1142,7 +1142,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goLoadSave = moLoadSave
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1156,7 +1156,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goLSNSData = moLSNSData
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1170,7 +1170,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goLSCSVData = moLSCSVData
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1188,7 +1188,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 DISPLAY_VER = "8.0"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1199,7 +1199,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 PRODUCT_MAJOR = "8"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1213,7 +1213,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 PRODUCT_DRIVE = "U:"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1224,7 +1224,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 PRODUCT_VERSION_RELEASE = "3"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1238,7 +1238,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 PRODUCT_DISPLAY_VER = "80"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1249,7 +1249,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 REVISION_LETTER = "H"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1262,7 +1262,7 @@ Public Class CGlobals
                 ' The string "53" is converted to Integer implicitly because Option Strict is Off.
                 ' A non-numeric literal would throw at run time, not at compile time.
                 BUILD_NUMBER = "53"
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1277,7 +1277,7 @@ Public Class CGlobals
                 ' from BUILD_NUMBER, so changing one does not change the other. A release value
                 ' that is not numeric makes CInt throw.
                 REVISION = CInt(PRODUCT_VERSION_RELEASE) * 1000 + CInt("53")
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1291,7 +1291,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 BUILD_OFFSET = 0
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1305,7 +1305,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 RELEASE_TYPE = VTBase80.enuReleaseType.RELEASE_PRODUCTION
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1316,7 +1316,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 GraphMode = mnGraphMode
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1330,7 +1330,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 ChartTemplate = msChartTemplate
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1349,7 +1349,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 AutoTesting = VTD80.gbAutoTesting
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1366,7 +1366,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 InternetTimeOut = VTD80.gnInternetTimeOut
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1384,7 +1384,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 Utility = moUtility
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1403,7 +1403,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goBrokerManager = modUtilityMain.goBrokerManager
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1421,7 +1421,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goAlertManager = modUtilityMain.goAlertManager
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1439,7 +1439,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 goMainWindow = modUtilityMain.goMainWindow
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1462,7 +1462,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 EasySetupsManagerVB6 = modUtilityMain.goEasySetupManager
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1482,7 +1482,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 SWLiveInstalled = mbSWLiveInstalled
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1502,7 +1502,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 SWLivePath = msSWLivePath
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1520,7 +1520,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 OptionChainUpdateInterval = mnOptionChainUpdateInterval
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1543,7 +1543,7 @@ Public Class CGlobals
             Dim sNativeExceptionInfo As String = String.Empty
             Try
                 ModelingDataUpdate = mnModelingDataUpdate
-            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+            Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
                 VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
             End Try
         End Get
@@ -1631,7 +1631,7 @@ Public Class CGlobals
                     ' case with no fixed profile date.
                     OT_Now = VB.Now
             End Select
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
 
@@ -1664,7 +1664,7 @@ Public Class CGlobals
                     ' environment behaves like a live run.
                     UseLastBarOfData = True
             End Select
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             VTBase80.modOTError.LogError(ex, VB.Err.Number, VB.Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeExceptionInfo, False)
         End Try
 

@@ -95,7 +95,7 @@ Public Class CGrid
 
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             ' Reached only when FilterNativeException returned True; any other exception leaves
             ' the method uncaught. sEventStack holds what the filter collected.
@@ -128,7 +128,7 @@ Public Class CGrid
                 End With
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -156,7 +156,7 @@ Public Class CGrid
                 End With
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -194,7 +194,7 @@ Public Class CGrid
                 Next
             End With
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -216,7 +216,7 @@ Public Class CGrid
                 oIni.SaveData(oGrid.Name & "_Width", oColumn.Name, oColumn.Width)
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -249,7 +249,7 @@ Public Class CGrid
                 Next
             End With
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -297,7 +297,7 @@ Public Class CGrid
             End If
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -352,7 +352,7 @@ Public Class CGrid
                 End If
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -404,7 +404,7 @@ Public Class CGrid
                 End If
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -430,7 +430,7 @@ Public Class CGrid
             End With
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -457,7 +457,7 @@ Public Class CGrid
                 .Splits(0).DisplayColumns(sColumn).HeadingStyle.ForeColor = oGrid.ForeColor
             End With
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -491,7 +491,7 @@ Public Class CGrid
                 End While
             End With
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -528,7 +528,7 @@ Public Class CGrid
             sSort = Replace(sSort, "]", "")
             oGrid.Splits(0).DisplayColumns(sSort).DataColumn.SortDirection = eSortDir
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -558,7 +558,7 @@ Public Class CGrid
                 If Not mcolNoSelectCols.Contains(nCol) Then mcolNoSelectCols.Add(nCol)
             End SyncLock
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -578,7 +578,7 @@ Public Class CGrid
                 If mcolNoSelectCols.Contains(nCol) Then mcolNoSelectCols.Remove(nCol)
             End SyncLock
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -613,7 +613,7 @@ Public Class CGrid
             End SyncLock
             UpdateRowSelections(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -641,7 +641,7 @@ Public Class CGrid
             End SyncLock
             UpdateRowSelections(False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -688,7 +688,7 @@ Public Class CGrid
                 SetMultiRowSelection(True, moGrid.FirstRow, True)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -778,7 +778,7 @@ Public Class CGrid
                 UpdateRowSelections(False)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -840,7 +840,7 @@ Public Class CGrid
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -871,7 +871,7 @@ Public Class CGrid
                 moGrid.AllowSort = mbAllowSort
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -936,7 +936,7 @@ Public Class CGrid
 
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -969,7 +969,7 @@ Public Class CGrid
             End If
             Return bSelected
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -1144,7 +1144,7 @@ Public Class CGrid
                 End SyncLock
             End SyncLock
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -1185,7 +1185,7 @@ Public Class CGrid
                 UpdateRowSelections(False)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -1213,7 +1213,7 @@ Public Class CGrid
                 mcolSelection.Clear()
             End SyncLock
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -1244,7 +1244,7 @@ Public Class CGrid
                 End If
             End SyncLock
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -1300,7 +1300,7 @@ Public Class CGrid
                 RaiseEvent SelectionChanged()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
             Dim nErrNumber As Integer = Err.Number
             Dim sErrDescription As String = Err.Description
@@ -1326,7 +1326,7 @@ Public Class CGrid
 
                 Return mbPageOneRow
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEventStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEventStack)
 
                 Dim nErrNumber As Integer = Err.Number
                 Dim sErrDescription As String = Err.Description

@@ -31,7 +31,7 @@ Partial Public Class CPeriod
 
             Return ComparePC(oX.Periodicity, oX.Compression, oY.Periodicity, oY.Compression)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' The When filter runs before the stack unwinds, while
             ' Marshal.GetExceptionPointers still describes this exception. Exceptions the
             ' filter rejects propagate to the caller. After logging, the function falls off
@@ -129,7 +129,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return Compare(x, y)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -141,7 +141,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return Compare(Me, obj)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -153,7 +153,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return GetDescription(oPeriod.Periodicity, oPeriod.Compression, nFormat)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -302,7 +302,7 @@ Partial Public Class CPeriod
                 Case Else
                     Return "UNKNOWN"
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -351,7 +351,7 @@ Partial Public Class CPeriod
                 ' back to Undefined.
                 Case StrComp(GetDescription(enuPeriodicity.Undefined, nCompression, nFormat), sDescription, CompareMethod.Text) = 0 : nPeriodicity = enuPeriodicity.Undefined
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -365,7 +365,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return IsIntradayPeriodicity(mnPeriodicity)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -376,7 +376,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return IsTimeBased(mnPeriodicity)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -387,7 +387,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return IsCalculated(mnPeriodicity)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -403,7 +403,7 @@ Partial Public Class CPeriod
         Try
             ' Intraday means Minute or Tick only, so Shares and Range do not count.
             Return nPeriodicity = enuPeriodicity.Minute Or nPeriodicity = enuPeriodicity.Tick
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -421,7 +421,7 @@ Partial Public Class CPeriod
             Return nPeriodicity = enuPeriodicity.Minute Or nPeriodicity = enuPeriodicity.Daily _
                 Or nPeriodicity = enuPeriodicity.Weekly Or nPeriodicity = enuPeriodicity.Monthly Or nPeriodicity = enuPeriodicity.Quarterly _
                 Or nPeriodicity = enuPeriodicity.Yearly
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -433,7 +433,7 @@ Partial Public Class CPeriod
             ' is non-time-based but not calculated.
             Return nPeriodicity = enuPeriodicity.Candle Or nPeriodicity = enuPeriodicity.MonthlyDW Or nPeriodicity = enuPeriodicity.Point _
                 Or nPeriodicity = enuPeriodicity.Renko Or nPeriodicity = enuPeriodicity.Shares Or nPeriodicity = enuPeriodicity.Range
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -445,7 +445,7 @@ Partial Public Class CPeriod
             ' Parameters string.
             Return nPeriodicity = enuPeriodicity.MonthlyDW Or nPeriodicity = enuPeriodicity.Renko Or nPeriodicity = enuPeriodicity.Range _
                     Or nPeriodicity = enuPeriodicity.Shares Or nPeriodicity = enuPeriodicity.Point
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -462,7 +462,7 @@ Partial Public Class CPeriod
             Return nPeriodicity = enuPeriodicity.Tick Or nPeriodicity = enuPeriodicity.Shares Or nPeriodicity = enuPeriodicity.Range _
                 Or nPeriodicity = enuPeriodicity.MonthlyDW Or nPeriodicity = enuPeriodicity.Point Or nPeriodicity = enuPeriodicity.Renko _
                 Or nPeriodicity = enuPeriodicity.Candle
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -476,7 +476,7 @@ Partial Public Class CPeriod
             mnCompression = nCompression
             mnBasePeriodicity = nPeriodicity
             mnBaseCompression = nCompression
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -503,7 +503,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mbAnalyzeStrategies
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -521,7 +521,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mbAnalyzePatterns
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -537,7 +537,7 @@ Partial Public Class CPeriod
                 ' True when either flag is set. The setter writes both flags, so setting False
                 ' clears strategy and pattern analysis together.
                 Return mbAnalyzeStrategies Or mbAnalyzePatterns
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -558,7 +558,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mnLastBars
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -577,7 +577,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mnMinRecs
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -595,7 +595,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mnPeriodicity
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -616,7 +616,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mnCompression
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -636,7 +636,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mnBasePeriodicity
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -655,7 +655,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return mnBaseCompression
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -703,7 +703,7 @@ Partial Public Class CPeriod
                 ' The text is stored as given. BuildPeriodParamsString and ParsePeriodParams
                 ' share its "value|unit|ATR periods|user param" layout.
                 Return msParameters
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -721,7 +721,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuRegular)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -738,7 +738,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuRegularTL)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -751,7 +751,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuNiceCase)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -764,7 +764,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuNiceCaseTL)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -777,7 +777,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuShort)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -790,7 +790,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuShortTL)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -803,7 +803,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuXShort)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -816,7 +816,7 @@ Partial Public Class CPeriod
             Dim sNativeInfo As String = String.Empty
             Try
                 Return GetDescription(mnPeriodicity, mnCompression, enuCPeriodDescription.enuXShortTL)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -830,7 +830,7 @@ Partial Public Class CPeriod
         Try
             ' The text depends on TL and, for Range, on the current culture.
             Return ShortDescriptionTL
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -868,7 +868,7 @@ Partial Public Class CPeriod
             mnCompression = nCompression
             mnBasePeriodicity = nPeriodicity
             mnBaseCompression = nCompression
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -913,7 +913,7 @@ Partial Public Class CPeriod
             mnCompression = nCompression
             mnBasePeriodicity = nPeriodicity
             mnBaseCompression = nCompression
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -930,7 +930,7 @@ Partial Public Class CPeriod
             ' width (1000 gives four digits, negatives a minus sign), so keys line up as
             ' fixed-width text only within that range.
             Return Format(CInt(mnPeriodicity), "000") & "_" & Format(CInt(mnCompression), "000")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -947,7 +947,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return FieldPrefix(nPeriodicity, nCompression)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -960,7 +960,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return FieldPrefix(mnPeriodicity, mnCompression)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1003,7 +1003,7 @@ Partial Public Class CPeriod
 
             Return sPrefix
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1020,7 +1020,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return CPeriod.DeductPrefix(sFieldName, nPeriodicity, nCompression, sCleanFieldName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1100,7 +1100,7 @@ Partial Public Class CPeriod
 
             Return bRes
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1125,7 +1125,7 @@ Partial Public Class CPeriod
             CInt(nUnit) & "|" & _
             NumericToUS(nATRPeriods) & "|" & _
             NumericToUS(fUserParam1)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1138,7 +1138,7 @@ Partial Public Class CPeriod
             ' 8217. CShort rounds the value to the nearest tenth. The sum must fit a Short, so
             ' only units 0 to 3 fit, and 8192 tenths or more spill into the unit bits.
             Return CShort((CInt(nParamUnit) << 13) + CShort(fParamValue / 0.1))
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1155,7 +1155,7 @@ Partial Public Class CPeriod
             ' Returns True on every completed decode. False comes back only when an exception
             ' was accepted by the filter and logged.
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1194,7 +1194,7 @@ Partial Public Class CPeriod
                     fUserParam1 = CSng(StringToDecimalUS(oTokens(3)))
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -1210,7 +1210,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return IsNonTimeBased(nPeriodicity)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1225,7 +1225,7 @@ Partial Public Class CPeriod
         Dim sNativeInfo As String = String.Empty
         Try
             Return IsIntradayPeriodicity(nPeriodicity)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -1256,7 +1256,7 @@ Partial Public Class CPeriod
             TestPC(enuPeriodicity.Yearly, nNumTests, nNumFailed)
 
             TestPC(enuPeriodicity.AllData, nNumTests, nNumFailed)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub

@@ -28,7 +28,7 @@ Public Class CProfitData
 				Return mnCurrencyIndicator
 
 #If CATCHEXCEPTIONS Then
-			Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+			Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 				Err.Clear()
 			End Try
@@ -83,7 +83,7 @@ Public Class CProfitData
 				Return mdLeverage
 
 #If CATCHEXCEPTIONS Then
-			Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+			Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 				Err.Clear()
 			End Try
@@ -166,7 +166,7 @@ Public Class CProfitData
 			GetProfitData = oPI
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -199,7 +199,7 @@ Public Class CProfitData
 			Return True
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -331,7 +331,7 @@ Public Class CProfitData
 		End If
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -349,7 +349,7 @@ Public Class CProfitData
 			mdCurrentExchangeRate = dExchangeRate
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -369,7 +369,7 @@ Public Class CProfitData
 			SetExchangeRate(nExchangeRateRecord, dExchangeRatePrice)
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -386,7 +386,7 @@ Public Class CProfitData
 			Return SetMarginInternal(nRecord, Nothing, dExchangeRate)
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -403,7 +403,7 @@ Public Class CProfitData
 			Return SetMarginInternal(-1, dDate, dExchangeRate)
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -420,7 +420,7 @@ Public Class CProfitData
 			Return SetExchangeRateInternal(nRecord, Nothing, dExchangeRate)
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -437,7 +437,7 @@ Public Class CProfitData
 			Return SetExchangeRateInternal(-1, dDate, dExchangeRate)
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -470,7 +470,7 @@ Public Class CProfitData
 			mdPriceFactor = mdPriceFactor * mfPriceAdjustment
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -515,7 +515,7 @@ Public Class CProfitData
 			CalculatePriceAdjustment = CSng(Math.Round(dResult, 5))
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try
@@ -734,7 +734,7 @@ Public Class CProfitData
 			CompareTo = 0
 
 #If CATCHEXCEPTIONS Then
-		Catch oEx As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+		Catch oEx As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
 			Err.Clear()
 		End Try

@@ -16,7 +16,7 @@ Public Class CAIResults
             Dim sNativeInfo As String = String.Empty
             Try
                 Item = CType(List(nIndex), CAIResult)
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -33,7 +33,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             Return (List.Add(oValue))
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -42,7 +42,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             Add(New CAIResult(bSystem, fValue))
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -50,7 +50,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             Add(New CAIResult(bSystem, fValue, bCondition))
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -58,7 +58,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             Return List.IndexOf(oValue)
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -67,7 +67,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             List.Insert(nIndex, oValue)
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -77,7 +77,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             List.Remove(oValue)
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -87,7 +87,7 @@ Public Class CAIResults
         Dim sNativeInfo As String = String.Empty
         Try
             Return (List.Contains(oValue))
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -149,7 +149,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 AIResults = moAIResults
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -159,7 +159,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 Rule = mnRule
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -172,7 +172,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 Rec = mnRec
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -185,7 +185,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 RuleReqBin = manRuleReqBin
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -198,7 +198,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 HitRate = mfHitRate
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -211,7 +211,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 Fitness = mfFitness
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -224,7 +224,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 StdDev = mfStdDev
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -237,7 +237,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 APR = mfAPR
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -255,7 +255,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 Hits = mnHits
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -269,7 +269,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 ProfitPerTrade = mfProfitPerTrade
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -283,7 +283,7 @@ Public Class CAIProbe
             Dim sNativeInfo As String = String.Empty
             Try
                 LongSig = mbLongSig
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -307,7 +307,7 @@ Public Class CAIResult
             Dim sNativeInfo As String = String.Empty
             Try
                 SystemBased = mbSystem
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -320,7 +320,7 @@ Public Class CAIResult
             Dim sNativeInfo As String = String.Empty
             Try
                 Value = mfValue
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -333,7 +333,7 @@ Public Class CAIResult
             Dim sNativeInfo As String = String.Empty
             Try
                 ConditionResult = mbCondition
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -346,7 +346,7 @@ Public Class CAIResult
             Dim sNativeInfo As String = String.Empty
             Try
                 Bins = mafBins
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -359,7 +359,7 @@ Public Class CAIResult
             Dim sNativeInfo As String = String.Empty
             Try
                 Bin = mnBin
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -372,7 +372,7 @@ Public Class CAIResult
             Dim sNativeInfo As String = String.Empty
             Try
                 BoolOperator = mbBoolOperator
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -391,7 +391,7 @@ End Class
             Dim sNativeInfo As String = String.Empty
             Try
                 DataTable = moDataTable
-            Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -425,7 +425,7 @@ End Class
             Dim oBF As New BinaryFormatter()
             oBF.Binder = New CDeserializationBinder
             Return (CType(oBF.Deserialize(oStream), CBinaryDataTable))
-        Catch oEx As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function

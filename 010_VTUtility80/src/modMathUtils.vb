@@ -39,7 +39,7 @@ Public Module modMathUtils
 
         Try
             ComparePrices = CompareSingles(fPrice1, fPrice2, PRICE_EPSILON)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -60,7 +60,7 @@ Public Module modMathUtils
 
         Try
             CompareDoubleToSingle = CompareDoubles(dDouble, fSingle, dPrecision)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -78,7 +78,7 @@ Public Module modMathUtils
 
         Try
             CompareSingleToDouble = CompareDoubles(fSingle, dDouble, dPrecision)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -108,7 +108,7 @@ Public Module modMathUtils
                 CompareSingles = 1
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -135,7 +135,7 @@ Public Module modMathUtils
                 CompareDoubles = 1
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -169,7 +169,7 @@ Public Module modMathUtils
                 Case Else
                     GetDPPricePrecission = Math.Max(2, iDiff)
             End Select
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -183,7 +183,7 @@ Public Module modMathUtils
 
         Try
             MakePercent = (fValue - 1) * 100.0F
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -214,7 +214,7 @@ Public Module modMathUtils
                 CompareSinglesPct = 1
                 Exit Function
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -230,7 +230,7 @@ Public Module modMathUtils
         Try
             If val > max Then val = max
             If val < min Then val = min
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -253,7 +253,7 @@ Public Module modMathUtils
             Next
 
             Factorial = dFactorial
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -269,7 +269,7 @@ Public Module modMathUtils
         Try
             IsBool = StrComp(Boolean.FalseString, sData, CompareMethod.Text) = 0 Or
              StrComp(Boolean.TrueString, sData, CompareMethod.Text) = 0
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try
@@ -290,7 +290,7 @@ Public Module modMathUtils
                 i = i + 1
             Loop
             NumDecimals = i
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             Call LogError(ex, Err.Number, Err.Description,
              ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, False)
         End Try

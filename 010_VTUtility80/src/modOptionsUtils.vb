@@ -33,7 +33,7 @@ Partial Public Module modOptionsUtils
 			Else
 				Return ParseOptionSymbolDalriza(sSymbol, bCall, sUnderlyingSymbol, dExpirationDate, fStrikePrice)
 			End If
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			' The When clause runs before the stack unwinds; exceptions it rejects propagate to
 			' the caller. After logging, the function returns its type's default, here False, as
 			' do the other handlers in this module.
@@ -53,7 +53,7 @@ Partial Public Module modOptionsUtils
 			Dim fStrikePrice As Single = Nothing
 			Return ParseOptionSymbolDalriza(sSymbol, bCall, sUnderlyingSymbol, dExpirationDate, fStrikePrice)
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -105,7 +105,7 @@ Partial Public Module modOptionsUtils
 			Else
 				Return True
 			End If
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -121,7 +121,7 @@ Partial Public Module modOptionsUtils
 		Dim sNativeErrorInfo As String = String.Empty
 		Try
 			Return String.Format("{0:S}/{1:00}{2:00}{3:00}{4}{5}", sUnderlyingSymbol.ToUpper, dExpirationDate.Month, dExpirationDate.Day, dExpirationDate.Year - 2000, CStr(IIf(bCall, "C", "P")), fStrikePrice)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -139,7 +139,7 @@ Partial Public Module modOptionsUtils
 			Dim bWeekly As Boolean = IsWeeklyOptionFromExpirationDate(dExpirationDate)
 			'1st - underlying symbol, 2nd Expiration month, 3rd Expiration date or year(if monthly), 4th strike, 5th - call/put
 			Return String.Format("{0:S} {1:MMM} {2:00} {3} {4}", sUnderlyingSymbol.ToUpper, dExpirationDate, CInt(IIf(bWeekly, dExpirationDate.Day, dExpirationDate.Year)), fStrikePrice, CStr(IIf(bCall, "Call", "Put")))
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -166,7 +166,7 @@ Partial Public Module modOptionsUtils
 			'which is 7.500.
 			'MSFT 050101C00025000 ---example
 			Return String.Format("{0:S}{1:00}{2:00}{3:00}{4}{5:00000000}", sUnderlyingSymbol.Replace(".", "").Replace("$", "").PadRight(6, CChar(" ")), dExpirationDate.Year - 2000, dExpirationDate.Month, dExpirationDate.Day, CStr(IIf(bCall, "C", "P")), fStrikePrice * 1000)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -185,7 +185,7 @@ Partial Public Module modOptionsUtils
 			If dExpirationDate.DayOfWeek = System.DayOfWeek.Friday Then Return enuOptionType.Weekly
 			If dExpirationDate.DayOfWeek = System.DayOfWeek.Wednesday Then Return enuOptionType.Monthly
 			Return enuOptionType.NONE
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -212,7 +212,7 @@ Partial Public Module modOptionsUtils
 				dCurrentDate = dCurrentDate.AddDays(1)
 			Loop
 			Return dCurrentDate.AddDays(1)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -239,7 +239,7 @@ Partial Public Module modOptionsUtils
 				dCurrentDate = dCurrentDate.AddDays(-1)
 			Loop Until dCurrentDate.DayOfWeek <> System.DayOfWeek.Saturday AndAlso dCurrentDate.DayOfWeek <> System.DayOfWeek.Sunday
 			Return dCurrentDate
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -255,7 +255,7 @@ Partial Public Module modOptionsUtils
 
 			Return ("ABCDEFGHIJKL").Contains(Char.ToUpper(letter))
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -273,7 +273,7 @@ Partial Public Module modOptionsUtils
 				Return ("MNOPQRSTUVWX")(nCalendarMonth - 1)
 			End If
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -290,7 +290,7 @@ Partial Public Module modOptionsUtils
 				Return ("MNOPQRSTUVWX").IndexOf(Char.ToUpper(expireCode)) + 1
 			End If
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -302,7 +302,7 @@ Partial Public Module modOptionsUtils
 			Dim dDate As Date = New Date(year, ExpirationMonth([call], expireCode), 1)
 			Return MakeMonthThirdSaturday(dDate)
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -325,7 +325,7 @@ Partial Public Module modOptionsUtils
 				Return False
 			End If
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -369,7 +369,7 @@ Partial Public Module modOptionsUtils
 			End If
 			oContract.Contract = BuildHistoricalContract(bCall, fStrike, dExpirationDateHistoricalContract, sUnderlerSymbol)
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -431,7 +431,7 @@ Partial Public Module modOptionsUtils
 				dExpDate = MakeMonthThirdSaturday(dExpDate.AddMonths(1))
 			Loop
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Sub
@@ -622,7 +622,7 @@ Partial Public Module modOptionsUtils
 				dExpirationDateHistoricalContract = MakeMonthThirdSaturday(dExpirationDateHistoricalContract.AddMonths(-1))
 				nNewMonthIncrement += 1
 			Loop
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -644,7 +644,7 @@ Partial Public Module modOptionsUtils
 				sShort = TIIf(bIncludeUnderlyingSymbol, sUnderlying & " ", "") & TIIf(bCall, "C", "P") & " " & fStrike.ToString() & "  " & TIIf(bWeekly, dExpDate.ToString("MMM dd"), GetOptionExpDateInMonthYear(dExpDate))
 			End If
 			Return sShort
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -661,7 +661,7 @@ Partial Public Module modOptionsUtils
 		Dim sNativeErrorInfo As String = String.Empty
 		Try
 			Return PositionValueToPrice(fTargetPositionValue, colPositions, oDailyDP, nDailyRec, fPZero, bExact, fPrice, Nothing)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -822,7 +822,7 @@ Partial Public Module modOptionsUtils
 			bDirection = (fPriceOfHighValue > fPriceOfLowValue)
 			Return True
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -888,7 +888,7 @@ Partial Public Module modOptionsUtils
 		Try
 			Dim nDaystoExp As Integer = CInt((dExpiration.Date - dStartDate.Date).TotalDays)
 			Return OptionCalculateParameterD1(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nDaystoExp, d1)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -913,7 +913,7 @@ Partial Public Module modOptionsUtils
 			fTime = nNumDaysToExp / 360 ' Expressed in years
 			d1 = (Math.Log(fStockPrice / fStrikePrice) + (fInterestRate + 0.5 * fVolatility * fVolatility) * fTime) / (fVolatility * Math.Sqrt(fTime))
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -930,7 +930,7 @@ Partial Public Module modOptionsUtils
 		Try
 			Dim nDaystoExp As Integer = CInt(dExpirationDate.Date.Subtract(dStartDate.Date()).TotalDays)
 			Return CalculateOptionValue(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nDaystoExp, fOptionValue)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -948,7 +948,7 @@ Partial Public Module modOptionsUtils
 		Dim sNativeErrorInfo As String = String.Empty
 		Try
 			Return CalculateOptionValueYearsToExp(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nNumDaystoExp / 360.0F, fOptionValue)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1014,7 +1014,7 @@ Partial Public Module modOptionsUtils
 
 			Return True
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1038,7 +1038,7 @@ Partial Public Module modOptionsUtils
 
 			Return True
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1055,7 +1055,7 @@ Partial Public Module modOptionsUtils
 		Try
 			Dim nDaystoExp As Integer = CInt(dExpirationDate.Date.Subtract(dStartDate.Date()).TotalDays)
 			Return OptionCalculateDelta(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nDaystoExp, dDelta)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1086,7 +1086,7 @@ Partial Public Module modOptionsUtils
 			End If
 
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1103,7 +1103,7 @@ Partial Public Module modOptionsUtils
 		Try
 			Dim nDaystoExp As Integer = CInt(dExpirationDate.Date.Subtract(dStartDate.Date()).TotalDays)
 			Return OptionCalculateVega(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nDaystoExp, fVega)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1129,7 +1129,7 @@ Partial Public Module modOptionsUtils
 			If Not OptionCalculateParameterD1(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nNumDaysToExp, d1) Then Return False
 			fVega = CSng(fStockPrice * Math.Sqrt(fTime) * Math.Exp(-0.5 * d1 * d1) * ONEOVERTWOPI)
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1146,7 +1146,7 @@ Partial Public Module modOptionsUtils
 		Try
 			Dim nDaystoExp As Integer = CInt(dExpirationDate.Date.Subtract(dStartDate.Date()).TotalDays)
 			Return OptionCalculateTheta(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nDaystoExp, fTheta)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1183,7 +1183,7 @@ Partial Public Module modOptionsUtils
 			End If
 			fTheta = fTheta / 360
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1203,7 +1203,7 @@ Partial Public Module modOptionsUtils
 			' .Days truncates, which equals rounding here because both values are date-only.
 			Dim nDaystoExp As Integer = (dEndDate.Date - dStartDate.Date).Days
 			Return OptionCalculateDeltaGammaTheta(bCall, fStockPrice, fStrikePrice, fInterestRate, fVolatility, nDaystoExp, fDelta, fGamma, fTheta)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1246,7 +1246,7 @@ Partial Public Module modOptionsUtils
 			fGamma = CSng(Math.Exp(-0.5 * d1 * d1) / (fStockPrice * fVolatility * SQRT2Pi * Math.Sqrt(fTime)))
 			fTheta = fTheta / 360
 			Return True
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1282,7 +1282,7 @@ Partial Public Module modOptionsUtils
 			fGamma = CSng(Math.Exp(-0.5 * d1 * d1) / (fStockPrice * fVol * SQRT2Pi * Math.Sqrt(fTime)))
 			Return True
 
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1299,7 +1299,7 @@ Partial Public Module modOptionsUtils
 		Try
 			Dim nNumDaysToExp As Integer = CInt((dExpDate.Date - dStartDate.Date).TotalDays)
 			Return OptionCalculateGamma(bCall, fStockPrice, fStrikePrice, fInterestRate, fVol, nNumDaysToExp, fGamma)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1316,7 +1316,7 @@ Partial Public Module modOptionsUtils
 			s = masMonths(dExpDate.Month - 1) & " " & dExpDate.Year.ToString.Substring(2)
 
 			Return s
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1374,7 +1374,7 @@ Partial Public Module modOptionsUtils
 			Dim fIVT As Double = fTime * fIVAvg
 			fIVT += (1 - fTime) * fIV
 			Return CSng(fIVT)
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1502,7 +1502,7 @@ Partial Public Module modOptionsUtils
 				Next
 			End With
 			Return False
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function
@@ -1571,7 +1571,7 @@ Partial Public Module modOptionsUtils
 
 			End If
 			Return nITM
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			Call LogError(ex, Err.Number, Err.Description, (ex.StackTrace & (vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf) & sNativeErrorInfo), False)
 		End Try
 	End Function

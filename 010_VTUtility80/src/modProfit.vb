@@ -42,7 +42,7 @@ Public Module modProfit
                 'special for forex
                 CalculateCommissions = CalculateForexCommissions(oProfitData, fEntryValue)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
         End Try
     End Function
@@ -90,7 +90,7 @@ Public Module modProfit
             ' The cost is per unit and scaled by the absolute quantity. For example, price 20 with
             ' 0.5% entry and 0.1% slippage at quantity -100 gives (0.1 + 0.02) * 100 = 12.
             CalcTradePlanCommissions = CSng(dRawComm) * Math.Abs(fQuantity)
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
         End Try
     End Function
@@ -116,7 +116,7 @@ Public Module modProfit
             End If
 
             CalculateForexCommissions = dSpread
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
         End Try
     End Function
@@ -140,7 +140,7 @@ Public Module modProfit
                 fPctGross = 0
                 fPctNet = 0
                 fAPRNet = 0
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -219,7 +219,7 @@ Public Module modProfit
                 Else
                     fAPRNet = 0
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -236,7 +236,7 @@ Public Module modProfit
                 Dim nNumBarsInTrade As Integer = alTBO(nBarExit) - alTBO(nBarEntry)
 
                 Calculate(nNumBarsInTrade, nNumBarsPerYear, oProfitData, fCommissions, nSigSign, nBarEntry, fPriceEntry, nBarExit, fPriceExit)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -263,7 +263,7 @@ Public Module modProfit
 
                 Dim dCommissions As Double = CalculateCommissions(tCommissions, oProfitData, oOrder.fEntryValue, oOrder.fExitValue)
                 Calculate(alTBO, nNumBarsPerYear, oProfitData, dCommissions, oOrder)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -284,7 +284,7 @@ Public Module modProfit
                 oOrder.fProfitPctGross = fPctGross
                 oOrder.fProfitPctNet = fPctNet
                 oOrder.fAPR = fAPRNet
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -334,7 +334,7 @@ Public Module modProfit
                 fAvgPerTrade = 0
                 fSignificanceRating = 0
                 nHitRate = 0
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -364,7 +364,7 @@ Public Module modProfit
                         tProfit.Calculate(alTBO, nNumBarsPerYear, oProfitData, tCommisions, aoOrders(lCurIndex))
                     End If
                 Next lCurIndex
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -440,7 +440,7 @@ Public Module modProfit
                 End If
 
                 Call CalculateDerivedStats(nNumBarsPerYear)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -506,7 +506,7 @@ Public Module modProfit
                 End If
 
                 Call CalculateDerivedStats(nNumBarsPerYear)
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Sub
@@ -563,7 +563,7 @@ Public Module modProfit
                 ' The function returns False for an empty window, when no order qualified, and
                 ' when an exception is caught here, since False is the default result.
                 Return bSomethingWasAccumulated
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Function
@@ -688,7 +688,7 @@ Public Module modProfit
                 If dRating = 0 Then dRating = 50
 
                 Return dRating
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStackTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStackTrace)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, False)
             End Try
         End Function

@@ -189,7 +189,7 @@ Public Class CFixConnection
 
             'Signal event to let handler take over writing
             moSendSignal.Set()
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
         End Try
     End Sub
@@ -1022,7 +1022,7 @@ Retry:
                 End Using
             End Using
 
-        Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
         End Try
 
@@ -1038,7 +1038,7 @@ Retry:
 
             Try
                 Return msConnectionID
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1051,7 +1051,7 @@ Retry:
 
             Try
                 Return moSocket
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1072,7 +1072,7 @@ Retry:
                 Finally
                     moFromSocketLock.ExitReadLock()
                 End Try
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1085,7 +1085,7 @@ Retry:
 
             Try
                 Return msRemoteIPAddress
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1106,7 +1106,7 @@ Retry:
 
             Try
                 Return mbConnected
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1122,7 +1122,7 @@ Retry:
 
             Try
                 Return mbLoggedIn
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1137,7 +1137,7 @@ Retry:
 
             Try
                 Return mnReadSeqNumber
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1159,7 +1159,7 @@ Retry:
                     moSendSeqNumberLock.ExitReadLock()
                 End Try
 
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1179,7 +1179,7 @@ Retry:
 
             Try
                 Return mdLastMsgSend
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1197,7 +1197,7 @@ Retry:
                 Finally
                     moLastMsgReceivedLock.ExitReadLock()
                 End Try
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1209,7 +1209,7 @@ Retry:
 
             Try
                 Return msGXTraderUserID
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get
@@ -1224,7 +1224,7 @@ Retry:
 
             Try
                 Return mbSkipSendingMessage
-            Catch ex As Exception When FilterNativeException(GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sError, False)
             End Try
         End Get

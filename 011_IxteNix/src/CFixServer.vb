@@ -199,7 +199,7 @@ Partial Public Class CFixServer
             ' Thread.Start throws if called twice, so ConnectQueue can only be used once per
             ' instance.
             moThreadTransfer.Start()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -209,7 +209,7 @@ Partial Public Class CFixServer
             Dim sLoc As String = String.Empty
             Try
                 Return moRcvdQueue
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -223,7 +223,7 @@ Partial Public Class CFixServer
             Dim sLoc As String = String.Empty
             Try
                 Return moRcvdLock
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -255,7 +255,7 @@ Partial Public Class CFixServer
                 Else
                     Throw New Exception("Connection Property can only be used for DoTypes TCPConnect and TCPListenSignle")
                 End If
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -1263,7 +1263,7 @@ Connect_Exit:
             Connection.RSAPublicKey = Convert.FromBase64String(sData(1))
             Dim SSLKey As String = Connection.GetSSLKey()
             Connection.SendMsg(New CMessageC_EMail(CMessage.enuSendTo.enuConnection, Connection.ConnectionID, "EncryptionKey", Now.ToString, SSLKey, CMessage.enuSendTo.enuNotSet, ""))
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -1273,7 +1273,7 @@ Connect_Exit:
         Try
             Connection.SecureSSL = True
             SendLogonMsg(Connection, sClientComputerName, False)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
 
@@ -1303,7 +1303,7 @@ Connect_Exit:
             Dim sLoc As String = String.Empty
             Try
                 Return msConfigName
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -1314,7 +1314,7 @@ Connect_Exit:
             Dim sLoc As String = String.Empty
             Try
                 Return FIXIP
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -1347,7 +1347,7 @@ Connect_Exit:
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -1386,7 +1386,7 @@ Connect_Exit:
             Else
                 Return "CS"
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Function
@@ -1395,7 +1395,7 @@ Connect_Exit:
         Dim sLoc As String = String.Empty
         Try
             AddMsgToLog(sAccount, sData, bLogAlsoInMainFile, False, "")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -1410,7 +1410,7 @@ Connect_Exit:
                 moLogLock.ExitWriteLock()
             End Try
             moLogSignal.Set()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -1435,7 +1435,7 @@ Connect_Exit:
                 moLogLock.ExitWriteLock()
             End Try
             moLogSignal.Set()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -1596,7 +1596,7 @@ Connect_Exit:
             Dim sLoc As String = String.Empty
             Try
                 Return mnLogType
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -1610,7 +1610,7 @@ Connect_Exit:
             Dim sLoc As String = String.Empty
             Try
                 Return msLogDir
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get
@@ -1623,7 +1623,7 @@ Connect_Exit:
         Dim sLoc As String = String.Empty
         Try
             'no implementation for Server EMail
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
         End Try
     End Sub
@@ -1654,7 +1654,7 @@ Connect_Exit:
             Dim sLoc As String = String.Empty
             Try
                 Return mbSkipSendingMessage
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLoc)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLoc)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLoc, False)
             End Try
         End Get

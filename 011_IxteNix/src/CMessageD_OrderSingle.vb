@@ -19,7 +19,7 @@ Public Class CMessageD_OrderSingle
             Try
                 ' "D" is the FIX MsgType for a new single order.
                 MsgType = "D"
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -30,7 +30,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 Name = "D-OrderSingle"
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -41,7 +41,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 StoreForResend = True
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -52,7 +52,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 ReProcessPossibleDupes = True
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -73,7 +73,7 @@ Public Class CMessageD_OrderSingle
             ' "D-ACC1-XYZ, ABC-123" differs from "D-ACC1-ABC, XYZ-123", so reordered legs give a
             ' different key.
             UniquePossibleDupeKey = MsgType & "-" & Account() & "-" & strSymbols & "-" & Me.OrderID
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -83,7 +83,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 LogInMainAccountFile = True
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -94,7 +94,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 LogForOATS = True
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -104,7 +104,7 @@ Public Class CMessageD_OrderSingle
         Dim strNativeExceptionInfo As String = String.Empty
         Try
             ToString = Me.ToStringBase("Account: " & Me.GetField("1") & "; OrderID: " & Me.GetField("11") & ": " & Me.ToStringConfirm())
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -115,7 +115,7 @@ Public Class CMessageD_OrderSingle
         Try
             ' In verbose mode the order ID is added on its own line after the confirmation text.
             ToStringFixViewer = Me.ToStringBase(Me.ToStringConfirm() & TIIf(bVerbose, vbCrLf & Me.OrderID, ""))
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -174,7 +174,7 @@ Public Class CMessageD_OrderSingle
             End If
             strMsg &= strOrderType & " " & strTIF & " " & Me.OrderRoute
             ToStringConfirm = strMsg
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -184,7 +184,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 OrderID = Me.GetField("11")
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -200,7 +200,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 NumLegs = CInt(Me.GetField("555", "1"))
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -227,7 +227,7 @@ Public Class CMessageD_OrderSingle
                 Else
                     Symbol = strSymbol
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -258,7 +258,7 @@ Public Class CMessageD_OrderSingle
                     mlegSym &= aSymArray.Item(nLeg)
                 Next
                 Return mlegSym
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -276,7 +276,7 @@ Public Class CMessageD_OrderSingle
                     ' A single-leg order reports its own tag 167 value rather than MLEG.
                     MLegSecurityType = Me.SecurityType(0)
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -289,7 +289,7 @@ Public Class CMessageD_OrderSingle
                 ' This is the raw tag 38 value. For multi-leg messages built by CreateMsg it is
                 ' always 1, and per-leg quantities come from Quantity.
                 MLegQuantity = CInt(Me.GetField("38"))
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -307,7 +307,7 @@ Public Class CMessageD_OrderSingle
                 Case "1" : MLegOrderDirection = "BUY"
                 Case Else : MLegOrderDirection = "Unknown_Order_Direction"
             End Select
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -329,7 +329,7 @@ Public Class CMessageD_OrderSingle
                 Else
                     SymbolRaw = Me.GetField("55")
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -342,7 +342,7 @@ Public Class CMessageD_OrderSingle
             ' reads the repeating group at nLeg, and single-leg reads top-level tags and ignores
             ' nLeg.
             IsMultiLeg = (Me.GetField("167").ToUpper = "MLEG")
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -356,7 +356,7 @@ Public Class CMessageD_OrderSingle
                 Else
                     SecurityType = Me.GetField("167")
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -367,7 +367,7 @@ Public Class CMessageD_OrderSingle
             Try
                 'This code assumes there is only one symbol in a Message
                 Country = GetField("9755")
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -379,7 +379,7 @@ Public Class CMessageD_OrderSingle
             Try
                 'This code assumes there is only one symbol in a Message
                 Exchange = GetField("9756")
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -393,7 +393,7 @@ Public Class CMessageD_OrderSingle
 
                 strClrAcct = GetField("440")
                 ClearingAccount = strClrAcct
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -417,7 +417,7 @@ Public Class CMessageD_OrderSingle
 
                     Quantity = CInt(Me.GetField("38"))
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -430,7 +430,7 @@ Public Class CMessageD_OrderSingle
                 ' Only the first character of tag 40 is kept, matching the one-character codes
                 ' that CreateMsg writes.
                 OrderType = CChar(Me.GetField("40"))
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -441,7 +441,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 TIF = CChar(Me.GetField("59"))
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -459,7 +459,7 @@ Public Class CMessageD_OrderSingle
                 Else
                     GoodTillDate = #1/1/1970#
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -477,7 +477,7 @@ Public Class CMessageD_OrderSingle
                     Case Else
                         LimitPrice = 0
                 End Select
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -495,7 +495,7 @@ Public Class CMessageD_OrderSingle
                     Case Else
                         StopPrice = 0
                 End Select
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -506,7 +506,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 OrderRoute = GetField("76")
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -517,7 +517,7 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 UTCTransactionTime = GetField("60")
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -533,7 +533,7 @@ Public Class CMessageD_OrderSingle
                 Else
                     OptCall = (Me.GetField("201") = "1")
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -559,7 +559,7 @@ Public Class CMessageD_OrderSingle
 
                 End Try
                 OptStrikePrice = dStrike
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -581,7 +581,7 @@ Public Class CMessageD_OrderSingle
                     End If
                 End If
                 OptStrikePriceString = sStrike
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -616,7 +616,7 @@ Public Class CMessageD_OrderSingle
                     End Try
                 End If
                 OptFutExpiration = dExpiration
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -638,7 +638,7 @@ Public Class CMessageD_OrderSingle
                     End If
                 End If
                 OptFutExpirationString = sExpiration
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
             End Try
         End Get
@@ -667,7 +667,7 @@ Public Class CMessageD_OrderSingle
                 Case Else : OrderDirection = "Unknown_Order_Direction"
 
             End Select
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -733,7 +733,7 @@ Public Class CMessageD_OrderSingle
                 TIIf(sExecInstructions.Length > 0, "18=" & sExecInstructions & Chr(1), "")}
 
             CreateMsg = String.Concat(params)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function
@@ -819,7 +819,7 @@ Public Class CMessageD_OrderSingle
                 TIIf(sExecInstructions.Length > 0, "18=" & sExecInstructions & Chr(1), "")}
 
             CreateMsg = String.Concat(params)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), strNativeExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, strNativeExceptionInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeExceptionInfo, False)
         End Try
     End Function

@@ -28,7 +28,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return "G"
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -44,7 +44,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return "G-OrderCancelReplace"
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -63,7 +63,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return True
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -80,7 +80,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				'/* when the gateway gets a retransmission of a replace, need to respond to client */
 				Return True
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -99,7 +99,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 			' that rule feeds the key too.
 			Return Me.MsgType & "-" & Me.Account & "-" & Me.Symbol & "-" & Me.OrderID & "-" & Me.OrderIDToCancel
 
-		Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			'/* logs exception with native exception info and stack */
 			LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
@@ -115,7 +115,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				'/* lots of inquiry on why this G's are not in main account log file or even confirm price log file */
 				Return True
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -131,7 +131,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return True
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -180,7 +180,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 			'-----
 			Return ToStringBase("Account: " & GetField("1") & ", OrigOrderID: " & GetField("41") & ": " & Me.ToStringConfirm())
 
-		Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			'/* logs exception with native exception info and stack */
 			LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
@@ -197,7 +197,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 			Return ToStringBase(Me.ToStringConfirm & TIIf(bVerbose, vbNewLine & OrderID, ""))
 
-		Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			'/* logs exception with native exception info and stack */
 			LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
@@ -268,7 +268,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 			' current culture's currency.
 			Return ordDirection & " " & Quantity & " " & sQuantityType & " of " & Me.Symbol & ", " & sOrderType & " " & sTIF & " " & Me.OrderRoute
 
-		Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			'/* logs exception with native exception info and stack */
 			LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
@@ -289,7 +289,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return GetField(cFIXOrigClOrdID)
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -306,7 +306,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return GetField(cFIXClOrdID)
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -331,7 +331,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				End If
 				Return sSymbol
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -348,7 +348,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return GetField(cFIXSecurityType)
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -364,7 +364,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return GetField("9755")
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -380,7 +380,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return GetField("9756")
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -399,7 +399,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return CInt(GetField(cFIXOrderQty))
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -417,7 +417,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return CChar(GetField(cFIXOrdType))
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -435,7 +435,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return CChar(GetField(cFIXTimeInForce))
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -458,7 +458,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 					Return #1/1/1970#
 				End If
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -481,7 +481,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 						Return 0
 				End Select
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -503,7 +503,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 						Return 0
 				End Select
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -520,7 +520,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				Return GetField(cFIXExecBroker)
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -536,7 +536,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				Return GetField(cFIXTransactTime)
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -553,7 +553,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				' A put and a missing put/call tag both give False.
 				Return GetField(cFIXPutOrCall) = cFIXCall
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -574,7 +574,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 					Return 0
 				End If
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -607,7 +607,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 				End If
 
 
-			Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				'/* logs exception with native exception info and stack */
 				LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
@@ -647,7 +647,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 			End Select
 
 
-		Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			'/* logs exception with native exception info and stack */
 			LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
@@ -683,7 +683,7 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 			Return sReplace
 
-		Catch exAny As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch exAny As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			'/* logs exception with native exception info and stack */
 			LogError(exAny, Err.Number, Err.Description, exAny.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try

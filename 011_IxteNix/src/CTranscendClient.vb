@@ -756,7 +756,7 @@ Public Class CTranscendClient
             End If
             Return True
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, False)
         End Try
     End Function
@@ -867,7 +867,7 @@ Public Class CTranscendClient
             sError = VTBase80.modLocalize.TL("Account deletion is not supported in Transcend.")
             Return False
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, False)
         End Try
     End Function
@@ -1226,7 +1226,7 @@ Public Class CTranscendClient
         Dim sNatvError As String = String.Empty
         Try
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, False)
         End Try
     End Sub
@@ -1423,7 +1423,7 @@ Public Class CTranscendClient
             Next oAccount
 
             Exit Sub
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1436,7 +1436,7 @@ Public Class CTranscendClient
                 If Not moNSManager Is Nothing Then moNSManager.ShowError(sLocalError)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1449,7 +1449,7 @@ Public Class CTranscendClient
                 If Not moNSManager Is Nothing Then moNSManager.ShowError(sLocalError)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1476,7 +1476,7 @@ Public Class CTranscendClient
                 If Not moNSManager Is Nothing Then moNSManager.ShowError(sError)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1502,7 +1502,7 @@ Public Class CTranscendClient
             Next oPosition
 
             Exit Sub
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1515,7 +1515,7 @@ Public Class CTranscendClient
                 If Not moNSManager Is Nothing Then moNSManager.ShowError(sLocalError)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1620,7 +1620,7 @@ Public Class CTranscendClient
                 End If
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1645,7 +1645,7 @@ Public Class CTranscendClient
                 End If
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1666,7 +1666,7 @@ Public Class CTranscendClient
             If Not moTimerMonitor Is Nothing Then Exit Sub
             moTimerMonitor = New System.Threading.Timer(AddressOf MonitorConnection, Nothing, 0, 5000)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1683,7 +1683,7 @@ Public Class CTranscendClient
                 mbGatewayResponse_Received = True
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1696,7 +1696,7 @@ Public Class CTranscendClient
             ' as the error.
             msServerError = oMessage.Details
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1739,7 +1739,7 @@ Public Class CTranscendClient
                 Next
             Next
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
 
@@ -1864,7 +1864,7 @@ Public Class CTranscendClient
             Else : mbLoggedIn = True
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1926,7 +1926,7 @@ Public Class CTranscendClient
 
             moOTUtility.SetFLPositionValue(oPosition)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1948,7 +1948,7 @@ Public Class CTranscendClient
                 moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.enuAdded, oaccount)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -1986,7 +1986,7 @@ Public Class CTranscendClient
                 End If
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -2045,7 +2045,7 @@ Public Class CTranscendClient
                 moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuHistoryUpdated, oOrder)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -2082,7 +2082,7 @@ Public Class CTranscendClient
             mcolHistOrders.AddOrder(oOrder.OrderNumber, oOrder)
             moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.enuHistoryUpdated, oOrder)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub
@@ -2111,7 +2111,7 @@ Public Class CTranscendClient
                     ShowWelcomeMessage(oMessage.Data)
             End Select
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatvError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatvError, True)
         End Try
     End Sub

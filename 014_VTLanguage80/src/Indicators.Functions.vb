@@ -54,7 +54,7 @@ Partial Public Module _modIndicators
             ' two lookbacks changes what the plugin receives.
             fData = PluginData("Developing Money Zone", False, fSize, nUnit, nLookbackEOD, nLookbackRT)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             ' The When filter runs before the stack unwinds, which is why GetExceptionPointers is
             ' read in the filter and not in this block. Reaching this line means the filter
             ' accepted the exception. The block then logs and leaves without a Return, so the
@@ -75,7 +75,7 @@ Partial Public Module _modIndicators
             ' after the lookbacks.
             fData = PluginData("Money Zone", True, fSize, nUnit, nLookbackEOD, nLookbackRT, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -90,7 +90,7 @@ Partial Public Module _modIndicators
             ' Same arguments as MoneyZone_Upper except that the flag is False.
             fData = PluginData("Money Zone", False, fSize, nUnit, nLookbackEOD, nLookbackRT, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -109,7 +109,7 @@ Public Function DevelopingVolumeAtPrice(ByVal fSize As Single, ByVal nUnit As VT
 
             fData = PluginData("Developing Volume At Price", True, fSize, nUnit, nLookbackEOD, nLookbackRT)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -127,7 +127,7 @@ Public Function VolumeAtPrice(ByVal fSize As Single, ByVal nUnit As VTBase80.enu
 
             fData = PluginData("Volume At Price", True, fSize, nUnit, nLookbackEOD, nLookbackRT, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -147,7 +147,7 @@ Public Function VolumeAtPrice(ByVal fSize As Single, ByVal nUnit As VTBase80.enu
 
             fData = PluginData("Developing Value Line", True, fSize, nUnit, nLookbackEOD, nLookbackRT)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -167,7 +167,7 @@ Public Function VolumeAtPrice(ByVal fSize As Single, ByVal nUnit As VTBase80.enu
 
             fData = PluginData("Value Line", True, fSize, nUnit, nLookbackEOD, nLookbackRT, nBoundary, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -185,7 +185,7 @@ Public Function VolumeAtPrice(ByVal fSize As Single, ByVal nUnit As VTBase80.enu
 
             fData = PluginData("Developing Money Zone", True, fSize, nUnit, nLookbackEOD, nLookbackRT)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -204,7 +204,7 @@ Public Function DevelopingMoneyZone_Lower2(ByVal fSize As Single, ByVal nUnit As
 
             fData = PluginData("Developing Money Zone", False, fSize, nUnit, nLookbackEOD, nLookbackRT)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -224,7 +224,7 @@ Public Function DevelopingMoneyZone_Lower2(ByVal fSize As Single, ByVal nUnit As
 
             fData = PluginData("Money Zone", True, fSize, nUnit, nLookbackEOD, nLookbackRT, nBoundary, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -241,7 +241,7 @@ Public Function MoneyZone_Lower2(ByVal fSize As Single, ByVal nUnit As VTBase80.
 
             fData = PluginData("Money Zone", False, fSize, nUnit, nLookbackEOD, nLookbackRT, nBoundary, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -259,7 +259,7 @@ Public Function DevelopingVolumeAtPrice2(ByVal fSize As Single, ByVal nUnit As V
 
             fData = PluginData("Developing Volume At Price", True, fSize, nUnit, nLookbackEOD, nLookbackRT)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -277,7 +277,7 @@ Public Function VolumeAtPrice2(ByVal fSize As Single, ByVal nUnit As VTBase80.en
 
             fData = PluginData("Volume At Price", True, fSize, nUnit, nLookbackEOD, nLookbackRT, nBoundary, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -300,7 +300,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
 
             fData = PluginData("VWAP", True, nBoundary, 1)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -318,7 +318,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
 
             fData = PluginData("VWAP", True, nBoundary, nBoundaryPeriods)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -338,7 +338,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
             ' VWAPPivot(b, m, p) sends the same values as VWAPPivot(b, 1, m, p, 1).
             fData = PluginData("VWAP Pivots", True, nBoundary, 1, nMethod, nPeriods, 1, 1, 5)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -356,7 +356,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
 
             fData = PluginData("VWAP Pivots", True, nBoundary, nBoundaryPeriods, nMethod, nPeriods, fDeviationFactor, 1, 5)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -374,7 +374,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
             ' VWAPHighPivot(b, m, p) sends the same values as VWAPHighPivot(b, 1, m, p, 1).
             fData = PluginData("VWAP Pivots", True, nBoundary, 1, nMethod, nPeriods, 1, 3, 5)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -391,7 +391,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
 
             fData = PluginData("VWAP Pivots", True, nBoundary, nBoundaryPeriods, nMethod, nPeriods, fDeviationFactor, 3, 5)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -409,7 +409,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
             ' VWAPLowPivot(b, m, p) sends the same values as VWAPLowPivot(b, 1, m, p, 1).
             fData = PluginData("VWAP Pivots", True, nBoundary, 1, nMethod, nPeriods, 1, 2, 5)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 
@@ -426,7 +426,7 @@ Public Function VolumeWeightedAveragePrice(ByVal nBoundary As Integer) As Single
 
             fData = PluginData("VWAP Pivots", True, nBoundary, nBoundaryPeriods, nMethod, nPeriods, fDeviationFactor, 2, 5)
             Return fData
-        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch exception As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
             VTBase80.modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLastError, False)
         End Try
 

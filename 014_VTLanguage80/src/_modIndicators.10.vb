@@ -58,7 +58,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             ' There is no Return after logging, so the function falls off its end and the caller
             ' receives Nothing rather than an array. An exception the filter rejects is not caught
             ' here and passes straight to the caller.
@@ -92,7 +92,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrClose, _
                     nPeriods1, _
                     nPeriods2)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -144,7 +144,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -174,7 +174,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrClose, _
                     nPeriods, _
                     fPercent)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -227,7 +227,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -256,7 +256,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrClose, _
                     nPeriods, _
                     fRange)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -304,7 +304,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -333,7 +333,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrClose, _
                     nPeriods1, _
                     nPeriods2)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -378,7 +378,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -403,7 +403,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrLow, _
                     SymbolData.ArrClose, _
                     nPeriods)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -448,7 +448,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -475,7 +475,7 @@ Partial Public Module _modIndicators
                 SymbolData.ArrClose, _
                 SymbolData.ArrVolume, _
                 nPeriods)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -525,7 +525,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -552,7 +552,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrVolume, _
                     nPeriods1, _
                     nPeriods2)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -593,7 +593,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -617,7 +617,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrClose, _
                     SymbolData.ArrVolume, _
                     nPeriods)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -657,7 +657,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -680,7 +680,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrHigh, _
                     SymbolData.ArrLow, _
                     SymbolData.ArrClose)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -720,7 +720,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -746,7 +746,7 @@ Partial Public Module _modIndicators
                     SymbolData.ArrLow, _
                     SymbolData.ArrClose, _
                     nPeriods)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)
@@ -790,7 +790,7 @@ Partial Public Module _modIndicators
 
             Return arrNewData
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, strStackTrace)
             LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & _
                     "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strStackTrace, False)

@@ -29,7 +29,7 @@ Partial Public Module _modIndicators
             ' Assigning to the function name returns the result. The call with arguments goes to
             ' the four-array overload, not back into this function.
             WilliamsPercentR = WilliamsPercentR(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             ' The When filter runs before the stack unwinds, which is the only point where
             ' Marshal.GetExceptionPointers can describe the exception in flight. If the filter
             ' returns False, the exception passes on to the caller. After logging, nothing is
@@ -70,7 +70,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afWillR
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -89,7 +89,7 @@ Partial Public Module _modIndicators
         Try
             ' Forwards to the array overload, so the failure handling there applies.
             Return Maximum(SymbolData.ArrClose, nDaysBack)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -124,7 +124,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afMax
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -142,7 +142,7 @@ Partial Public Module _modIndicators
 
         Try
             Return Minimum(SymbolData.ArrClose, nDaysBack)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -175,7 +175,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afMin
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -193,7 +193,7 @@ Partial Public Module _modIndicators
 
         Try
             Return Average(SymbolData.ArrClose, nDaysBack)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -213,7 +213,7 @@ Partial Public Module _modIndicators
             ' No failure flag or zero fill is applied at this level. The result is whatever
             ' MovingAverageSimple returns.
             Return MovingAverageSimple(afData, nDaysBack)
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -250,7 +250,7 @@ Partial Public Module _modIndicators
                 ReDim afValues(SymbolData.ArrHigh.Length - 1)
             End If
             Return afValues
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -290,7 +290,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afValues
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -324,7 +324,7 @@ Partial Public Module _modIndicators
                 ReDim afValues(SymbolData.ArrHigh.Length - 1)
             End If
             Return afValues
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -367,7 +367,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afADLine
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -397,7 +397,7 @@ Partial Public Module _modIndicators
             End If
 
             Return af50ma
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -427,7 +427,7 @@ Partial Public Module _modIndicators
             End If
 
             Return af150ma
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -459,7 +459,7 @@ Partial Public Module _modIndicators
             End If
 
             Return af200ma
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -491,7 +491,7 @@ Partial Public Module _modIndicators
             End If
 
             Return af2WkHL
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -524,7 +524,7 @@ Partial Public Module _modIndicators
             End If
 
             Return af4WkHL
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -563,7 +563,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afTrin
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -595,7 +595,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afBPI
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 

@@ -48,7 +48,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         MB_McClellanOscillator = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -76,7 +76,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         MB_McClellanSummationIndex = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -109,7 +109,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         MB_PutCallRatioEquities = scratch1
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -144,7 +144,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         MB_PutCallRatioIndexes = scratch1
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -177,7 +177,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         MB_PutCallRatioTotal = scratch1
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -205,7 +205,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         MB_VolatilityIndex = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -237,7 +237,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Absolute = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -258,7 +258,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Acosine = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -280,7 +280,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Asine = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -301,7 +301,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Atangent = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -324,7 +324,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Atangent2 = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -345,7 +345,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         CoSine = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -366,7 +366,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         CoSineH = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -384,7 +384,7 @@ Partial Public Module _modIndicators
         ' under the CUMSUM name, and overload resolution picks between them by argument count.
         CumulativeSum = CumulativeSum(SymbolData.ArrClose())
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -405,7 +405,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         CumulativeSum = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -426,7 +426,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Exponential = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -447,7 +447,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Fraction = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -474,7 +474,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         GetInt = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -495,7 +495,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Logarithm = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 
@@ -516,7 +516,7 @@ Partial Public Module _modIndicators
         ' Assign the return value
         Logarithm10 = scratch
 
-    Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
+    Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sStack) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStack, False)
     End Try
     End Function
 

@@ -23,7 +23,7 @@ Partial Public Module _modIndicators
          ' then flagged or logged inside the array overload.
          Return MidPoint(SymbolData.ArrClose, nPeriods)
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          ' When this catch runs, the Return above never completed, so the function returns
          ' Nothing.
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
@@ -68,7 +68,7 @@ Partial Public Module _modIndicators
 
          MidPoint = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          ' Marshal.GetExceptionPointers only has meaning while the filter runs, before the stack
          ' unwinds, so the check has to sit in the When clause and not in the Catch body.
          ' Exceptions the filter rejects go on to the caller. When one is caught, nothing has been
@@ -91,7 +91,7 @@ Partial Public Module _modIndicators
          ' Uses the closing prices of the current symbol. nType is passed through unchanged.
          Return Mode(SymbolData.ArrClose, nPeriods, nType)
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -128,7 +128,7 @@ Partial Public Module _modIndicators
 
          Mode = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -163,7 +163,7 @@ Partial Public Module _modIndicators
 
          Power = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -195,7 +195,7 @@ Partial Public Module _modIndicators
 
          Round = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -226,7 +226,7 @@ Partial Public Module _modIndicators
 
          [Sine] = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -257,7 +257,7 @@ Partial Public Module _modIndicators
 
          [SineH] = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -289,7 +289,7 @@ Partial Public Module _modIndicators
 
          SquareRoot = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -307,7 +307,7 @@ Partial Public Module _modIndicators
          ' Uses the closing prices of the current symbol for the running sum.
          Return Summation(SymbolData.ArrClose, nPeriods)
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -340,7 +340,7 @@ Partial Public Module _modIndicators
 
          Summation = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -371,7 +371,7 @@ Partial Public Module _modIndicators
 
          [Tangent] = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -402,7 +402,7 @@ Partial Public Module _modIndicators
 
          [Tangenth] = adblOutData
 
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -420,7 +420,7 @@ Partial Public Module _modIndicators
          ' Plugin parameters travel as one Single array in the order given here. Integers convert
          ' to Single exactly only up to 16,777,216, so a larger period would arrive rounded.
          Return PluginData("TB Indicator", True, New Single() {nPeriod})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -440,7 +440,7 @@ Partial Public Module _modIndicators
          ' nPoint goes first and nPriceType second. Swapping them would still compile, because
          ' both become Single.
          Return PluginData("Price Retracement", True, New Single() {nPoint, nPriceType})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -459,7 +459,7 @@ Partial Public Module _modIndicators
          ' nTerm goes first and nPoint second. Both are widened to Single, so a wrong order is not
          ' caught at compile time.
          Return PluginData("Retracement", True, New Single() {nTerm, nPoint})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -484,7 +484,7 @@ Partial Public Module _modIndicators
          ' fTILevel is already Single. The three periods are widened to Single alongside it, and
          ' the order must match the parameter list.
          Return PluginData("Tradability Index Filter", True, New Single() {nLookbackPeriod, nShortPeriod, nLongPeriod, fTILevel})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -512,7 +512,7 @@ Partial Public Module _modIndicators
       Try
          ' Six values in this order: nROCPeriod1 to nROCPeriod4, then nSMAPeriod1 and nSMAPeriod2.
          Return PluginData("Know Sure Thing", True, New Single() {nROCPeriod1, nROCPeriod2, nROCPeriod3, nROCPeriod4, nSMAPeriod1, nSMAPeriod2})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -545,7 +545,7 @@ Partial Public Module _modIndicators
          ' Eight values: the six in the same order as KnowSureThing, followed by the two histogram
          ' periods.
          Return PluginData("Know Sure Thing Histogram", True, New Single() {nROCPeriod1, nROCPeriod2, nROCPeriod3, nROCPeriod4, nSMAPeriod1, nSMAPeriod2, nHistPeriod1, nHistPeriod2})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -561,7 +561,7 @@ Partial Public Module _modIndicators
       Try
          ' This plugin takes no parameters, so an empty array is passed rather than Nothing.
          Return PluginData("GAMS Oscillator", True, New Single() {})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -580,7 +580,7 @@ Partial Public Module _modIndicators
       Try
          ' Three periods in order, each widened from Integer to Single.
          Return PluginData("GA Separation", True, New Single() {nPeriod1, nPeriod2, nPeriod3})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -595,7 +595,7 @@ Partial Public Module _modIndicators
 
       Try
          Return PluginData("GMMAD Indicator", True, New Single() {})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function
@@ -611,7 +611,7 @@ Partial Public Module _modIndicators
 
       Try
          Return PluginData("GMMAD Indicator", False, New Single() {})
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sProcName)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sProcName)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, False)
       End Try
    End Function

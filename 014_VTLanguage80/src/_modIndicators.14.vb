@@ -18,7 +18,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("GMMA Oscillator", True, New Single() {nPeriod})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             ' The When filter runs before the stack unwinds, the only point where
             ' Marshal.GetExceptionPointers still describes the fault. If the filter returns False,
             ' the exception passes on to the caller. After logging, execution reaches End Function
@@ -34,7 +34,7 @@ Partial Public Module _modIndicators
         Try
             ' GMMA takes no parameters, so an empty array is passed rather than Nothing.
             Return PluginData("GMMA", True, New Single() {})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -45,7 +45,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("Darvas Box Dalriza", True, New Single() {fWarningLinePercent})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -56,7 +56,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("Darvas Box Classic", True, New Single() {fWarningLinePercent})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -69,7 +69,7 @@ Partial Public Module _modIndicators
             ' VB strings have no escape sequences, so the backslash in this name is a literal
             ' character and must stay exactly as written.
             Return PluginData("Darvas Box Classic Support\Resistance", True, New Single() {fWarningLinePercent})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -80,7 +80,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("Darvas Box Classic Resistance", False, New Single() {fWarningLinePercent})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -91,7 +91,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("Darvas Box Classic Support", False, New Single() {fWarningLinePercent})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -102,7 +102,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("FVE Oscillator", False, New Single() {nPeriods})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -114,7 +114,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("Woodies CCI", False, New Single() {nCCIPeriods, nTrendPeriods, nLSMAPeriods, nTCCIPeriods})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -135,7 +135,7 @@ Partial Public Module _modIndicators
             ' -1 here.
             Return IndicatorData("VTIndi80.CFloorPivot", False, _
                                 New Single() {nLevel, True})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -152,7 +152,7 @@ Partial Public Module _modIndicators
             End If
             Return IndicatorData("VTIndi80.CFloorPivotDaily", False, _
                                     New Single() {nLevel, True})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -166,7 +166,7 @@ Partial Public Module _modIndicators
             ' The three-argument overload has its own filter and logging. A native fault caught
             ' there is logged once, and Nothing comes back through this Return.
             Return CamPivot(nLevel, False, False)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -182,7 +182,7 @@ Partial Public Module _modIndicators
             ' first/second.
             Return PluginData("CamPivot", False, _
                              New Single() {nLevel, bShowCurrent, bShowFirstSecond})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -197,7 +197,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Turtle Trade Long Indicator", False, _
                             New Single() {nEntryPeriods, nExitPeriods, fStopLevel, nATRPeriods})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -216,7 +216,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Turtle Trade Short Indicator", False, _
                             New Single() {nEntryPeriods, nExitPeriods, fStopLevel, nATRPeriods})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -234,7 +234,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginDataSeasonality("Seasonality Direction", nYearStart, nYearEnd, bMarketRelative, sRefSymbol)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -249,7 +249,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginDataSeasonality("Seasonality Monthly", nYearStart, nYearEnd, bMarketRelative, sRefSymbol)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -264,7 +264,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginDataSeasonality("Seasonality Quarterly", nYearStart, nYearEnd, bMarketRelative, sRefSymbol)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -278,7 +278,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginDataSeasonality("Seasonality", nYearStart, nYearEnd, bMarketRelative, sRefSymbol)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -296,7 +296,7 @@ Partial Public Module _modIndicators
         Dim sPosition As String = String.Empty
         Try
             Return PluginData("Seasonal Correlation", True, New Single() {nPeriods, nYearStart, nYearEnd})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -370,7 +370,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Developing Value Line", True, _
                             New Single() {fSize, nUnit, nLookbackEOD, nLookbackRT})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -388,7 +388,7 @@ Partial Public Module _modIndicators
             ' length must match what each plugin reads.
             Return PluginData("Value Line", True, _
                             New Single() {fSize, nUnit, nLookbackEOD, nLookbackRT, 1})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try
@@ -407,7 +407,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Developing Money Zone", True, _
                             New Single() {fSize, nUnit, nLookbackEOD, nLookbackRT})
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sPosition)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sPosition)
             modOTError.LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbNewLine & vbNewLine) _
                     & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sPosition, False)
         End Try

@@ -32,7 +32,7 @@ Partial Public Module _modIndicators
             ' holds whole numbers exactly only up to 16,777,216. Larger values arrive rounded.
             Return PluginData("VWAP Bands", True, New Single() {nBoundary, 1, nMethod, nPeriods, 1, nBand})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             ' This runs only when FilterNativeException returns True. The filter runs before the
             ' stack unwinds, so Marshal.GetExceptionPointers still refers to this fault.
             ' Exceptions the filter rejects are not caught here and pass on to the caller. Visual
@@ -62,7 +62,7 @@ Partial Public Module _modIndicators
 
             Return PluginData("VWAP Bands", True, New Single() {nBoundary, nBoundaryPeriods, nMethod, nPeriods, fDeviationFactor, nBand})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -85,7 +85,7 @@ Partial Public Module _modIndicators
 
             Return PluginData("VWAP Bands", False, New Single() {nBoundary, 1, nMethod, nPeriods, 1, nBand})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -106,7 +106,7 @@ Partial Public Module _modIndicators
 
             Return PluginData("VWAP Bands", False, New Single() {nBoundary, nBoundaryPeriods, nMethod, nPeriods, fDeviationFactor, nBand})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -133,7 +133,7 @@ CProperty.enuLongsShorts.modeLongsOnly)>
             ' The sixth slot is always -1. No parameter feeds it, so the array length stays six.
             Return PluginData("Shifted Moving Average Envelope", True, New Single() {nPeriods, fShift, fOffset, nInterpolationBars, nType, -1})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -156,7 +156,7 @@ CProperty.enuLongsShorts.modeLongsOnly)>
 
             Return PluginData("Shifted Moving Average Envelope", False, New Single() {nPeriods, fShift, fOffset, nInterpolationBars, nType, -1})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -177,7 +177,7 @@ CProperty.enuLongsShorts.modeLongsOnly)>
 
             Return PluginData("Market Timing Indicator", True, Nothing)
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -207,7 +207,7 @@ CProperty.enuLongsShorts.modeLongsOnly)>
 
             Return PluginData("Higher Low Indicator", True, New Single() {fSensitivity, nATRPeriods, fAnchor, nLookback, fMinimumHump})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -234,7 +234,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Higher Low Indicator", False, New Single() {fSensitivity, nATRPeriods, fAnchor, nLookback, fMinimumHump})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -252,7 +252,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
             ' all pass True.
             Return PluginData("R2V Ratio", False, New Single() {nPeriods})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -272,7 +272,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("WaveTrader Last High", True, New Single() {fSensitivity, nATRPeriods, nCount})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -289,7 +289,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("WaveTrader Last Low", True, New Single() {fSensitivity, nATRPeriods, nCount})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -307,7 +307,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("WaveTrader ZigZag", True, New Single() {fSensitivity, nATRPeriods})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -324,7 +324,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Volume Flow Oscillator", True, New Single() {nPeriods, nSmoothing})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -341,7 +341,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
             ' The fourth slot is always 0. No parameter sets it.
             Return PluginData("Volume Heat Indicator", True, New Single() {nPeriods, nSmoothing, fBandwidth, 0})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -357,7 +357,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Volume Weighted Moving Average", True, New Single() {nPeriods})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -373,7 +373,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Volume Weighted MACD", True, New Single() {nShortPeriods, nLongPeriods})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -394,7 +394,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Guppy CBL", True, New Single() {nCount})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -417,7 +417,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
             ' is True and 0 when it is False, not 1 and 0.
             Return PluginData("Call Value", True, New Single() {CInt(bInTheMoney), nStrike, nExpiration, nRoll})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -433,7 +433,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Theoretical Put", True, New Single() {nDaysToExpiration})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -449,7 +449,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Theoretical Call", True, New Single() {nDaysToExpiration})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -468,7 +468,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
             ' bInTheMoney uses the same -1/0 encoding as in CallValue.
             Return PluginData("Put Value", True, New Single() {CInt(bInTheMoney), nStrike, nExpiration, nRoll})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -485,7 +485,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
             ' When there are no parameters, this passes an empty array, not Nothing.
             Return PluginData("Implied Volatility", True, New Single() {})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try
@@ -501,7 +501,7 @@ CProperty.enuLongsShorts.modeShortsOnly)> _
 
             Return PluginData("Historical Volatility", True, New Single() {})
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, ex)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, ex)
             LogError(e, err.Number, err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ex, False)
             Return Nothing
         End Try

@@ -45,7 +45,7 @@ Partial Public Module _modIndicators
 
             Beta = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             ' This is reached only when FilterNativeException accepts the exception. A When filter
             ' runs before the stack unwinds, so Marshal.GetExceptionPointers still describes the
@@ -79,7 +79,7 @@ Partial Public Module _modIndicators
             ' Nothing as well.
             BollingerBandLower = BollingerBandLower(SymbolData.ArrClose, nPeriods, fDeviations)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -117,7 +117,7 @@ Partial Public Module _modIndicators
 
             BollingerBandLower = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -138,7 +138,7 @@ Partial Public Module _modIndicators
             ' in the data overload it calls.
             BollingerBandMiddle = BollingerBandMiddle(SymbolData.ArrClose, nPeriods, fDeviations)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -174,7 +174,7 @@ Partial Public Module _modIndicators
 
             BollingerBandMiddle = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -197,7 +197,7 @@ Partial Public Module _modIndicators
             ' in the data overload it calls.
             BollingerBandUpper = BollingerBandUpper(SymbolData.ArrClose, nPeriods, fDeviations)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -233,7 +233,7 @@ Partial Public Module _modIndicators
 
             BollingerBandUpper = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -255,7 +255,7 @@ Partial Public Module _modIndicators
             ' are not used by this indicator.
             BullPower = BullPower(SymbolData.ArrHigh, SymbolData.ArrClose, nPeriods)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -289,7 +289,7 @@ Partial Public Module _modIndicators
 
             BullPower = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -312,7 +312,7 @@ Partial Public Module _modIndicators
             ' "H,L,C,V" order given in the attribute.
             ChaikinMoneyFlow = ChaikinMoneyFlow(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -347,7 +347,7 @@ Partial Public Module _modIndicators
 
             ChaikinMoneyFlow = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -369,7 +369,7 @@ Partial Public Module _modIndicators
         Try
             ChaikinOscillator = ChaikinOscillator(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -403,7 +403,7 @@ Partial Public Module _modIndicators
 
             ChaikinOscillator = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -425,7 +425,7 @@ Partial Public Module _modIndicators
             ' attribute.
             ChaikinVolatility = ChaikinVolatility(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -459,7 +459,7 @@ Partial Public Module _modIndicators
 
             ChaikinVolatility = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -481,7 +481,7 @@ Partial Public Module _modIndicators
             ' Errors raised while reading them are logged by the handler below.
             ChandeMomentumOscillator = ChandeMomentumOscillator(SymbolData.ArrClose, nPeriods)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -514,7 +514,7 @@ Partial Public Module _modIndicators
 
             ChandeMomentumOscillator = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -536,7 +536,7 @@ Partial Public Module _modIndicators
             ' High, low and close are passed in the order the attribute lists them as "H,L,C".
             Choppiness = Choppiness(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -569,7 +569,7 @@ Partial Public Module _modIndicators
 
             Choppiness = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -590,7 +590,7 @@ Partial Public Module _modIndicators
             ' High, low and close are passed in the order the attribute lists them as "H,L,C".
             CommodityChannelIndex = CommodityChannelIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -623,7 +623,7 @@ Partial Public Module _modIndicators
 
             CommodityChannelIndex = afOut
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)
@@ -648,7 +648,7 @@ Partial Public Module _modIndicators
         Try
             CommoditySelectionIndex = CommoditySelectionIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fCommission)
 
-        Catch Exc As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeErrDescription)
+        Catch Exc As System.Exception When FilterNativeException(IntPtr.Zero, sNativeErrDescription)
 
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbNewLine & vbNewLine & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrDescription, False)

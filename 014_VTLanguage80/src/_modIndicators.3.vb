@@ -83,7 +83,7 @@ Partial Public Module _modIndicators
 			' This exits before End Try, so the function result is the series assigned just above.
 			Exit Function
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			' This runs only when FilterNativeException accepts the exception. The filter is
 			' called with Marshal.GetExceptionPointers() inside the When clause, before the stack
 			' unwinds, while those pointers still describe the fault. sNativeStack is handed to
@@ -115,7 +115,7 @@ Partial Public Module _modIndicators
 			' also covers native faults raised while fetching SymbolData.
 			DetrendedPriceOscillator = DetrendedPriceOscillator(SymbolData.ArrClose, nPeriods)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -151,7 +151,7 @@ Partial Public Module _modIndicators
 			
 			DetrendedPriceOscillator = xData
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -176,7 +176,7 @@ Partial Public Module _modIndicators
 			' expects.
 			DirectionalIndexMinus = DirectionalIndexMinus(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -211,7 +211,7 @@ Partial Public Module _modIndicators
 			
 			DirectionalIndexMinus = xData
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -236,7 +236,7 @@ Partial Public Module _modIndicators
 			' expects.
 			DirectionalIndexPlus = DirectionalIndexPlus(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -270,7 +270,7 @@ Partial Public Module _modIndicators
 			
 			DirectionalIndexPlus = xData
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -295,7 +295,7 @@ Partial Public Module _modIndicators
 		Try
 			DonchianChannelUpper = DonchianChannelUpper(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods, nOffset)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -330,7 +330,7 @@ Partial Public Module _modIndicators
 			
 			DonchianChannelUpper = xUpper
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -344,7 +344,7 @@ Partial Public Module _modIndicators
 		Try
 			DonchianChannelLower = DonchianChannelLower(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods, nOffset)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -377,7 +377,7 @@ Partial Public Module _modIndicators
 			
 			DonchianChannelLower = xLower
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -402,7 +402,7 @@ Partial Public Module _modIndicators
 			' pass close.
 			EaseOfMovement = EaseOfMovement(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrVolume, nPeriods)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -435,7 +435,7 @@ Partial Public Module _modIndicators
 			
 			EaseOfMovement = xData
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -457,7 +457,7 @@ Partial Public Module _modIndicators
 			' Close comes first and volume second, matching the array overload.
 			ForceIndex = ForceIndex(SymbolData.ArrClose, SymbolData.ArrVolume)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -490,7 +490,7 @@ Partial Public Module _modIndicators
 			
 			ForceIndex = xData
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -512,7 +512,7 @@ Partial Public Module _modIndicators
 		Try
 			ForecastOscillator = ForecastOscillator(SymbolData.ArrClose, nPeriods1, nPeriods2)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -545,7 +545,7 @@ Partial Public Module _modIndicators
 			
 			ForecastOscillator = xOsc
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -559,7 +559,7 @@ Partial Public Module _modIndicators
 		Try
 			ForecastOscillatorTrigger = ForecastOscillatorTrigger(SymbolData.ArrClose, nPeriods1, nPeriods2)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -595,7 +595,7 @@ Partial Public Module _modIndicators
 			
 			ForecastOscillatorTrigger = xAvg
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -615,7 +615,7 @@ Partial Public Module _modIndicators
 			' unchanged.
 			GapCounter = GapCounter(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fValue, enuUnits, nATRPeriods)
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function
@@ -657,7 +657,7 @@ Partial Public Module _modIndicators
 			
 			GapCounter = xData
 			
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function

@@ -101,7 +101,7 @@ Partial Public Module _modIndicators
             ' four series passed here.
             GapCounterDown = GapCounterDown(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fValue, enuUnits, nATRPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             ' This runs only when FilterNativeException returns True. A VB exception filter runs
             ' before the stack unwinds, which is why Marshal.GetExceptionPointers still refers to
             ' this exception. The function result is then left as Nothing, so callers must handle
@@ -181,7 +181,7 @@ Partial Public Module _modIndicators
             ' unless an exception skipped this line.
             GapCounterDown = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -210,7 +210,7 @@ Partial Public Module _modIndicators
             ' registered as GAP_UP.
             GapCounterUp = GapCounterUp(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fValue, enuUnits, nATRPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             ' Exceptions that the array overload's own filter lets through reach this filter as
             ' well. Both filters then run for the same exception.
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
@@ -279,7 +279,7 @@ Partial Public Module _modIndicators
 
             GapCounterUp = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -302,7 +302,7 @@ Partial Public Module _modIndicators
             ' in the attribute.
             HighestHigh = HighestHigh(SymbolData.ArrHigh, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -350,7 +350,7 @@ Partial Public Module _modIndicators
 
             HighestHigh = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -375,7 +375,7 @@ Partial Public Module _modIndicators
             ' settings pass through unchanged.
             Inertia = Inertia(SymbolData.ArrHigh, SymbolData.ArrLow, nRVIPeriods, nStdDevs, nMovAvgPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -429,7 +429,7 @@ Partial Public Module _modIndicators
 
             Inertia = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -452,7 +452,7 @@ Partial Public Module _modIndicators
             ' KeltnerChannelUpper reads.
             KeltnerChannelLower = KeltnerChannelLower(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -506,7 +506,7 @@ Partial Public Module _modIndicators
 
             KeltnerChannelLower = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -529,7 +529,7 @@ Partial Public Module _modIndicators
             ' script reading both bands runs the channel calculation twice.
             KeltnerChannelUpper = KeltnerChannelUpper(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -583,7 +583,7 @@ Partial Public Module _modIndicators
 
             KeltnerChannelUpper = arrInTritCopy
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -606,7 +606,7 @@ Partial Public Module _modIndicators
             ' "H,L,C,V" list.
             KlingerOscillator = KlingerOscillator(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -664,7 +664,7 @@ Partial Public Module _modIndicators
 
             KlingerOscillator = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -687,7 +687,7 @@ Partial Public Module _modIndicators
             ' the calculation twice.
             KlingerOscillatorTrigger = KlingerOscillatorTrigger(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -745,7 +745,7 @@ Partial Public Module _modIndicators
 
             KlingerOscillatorTrigger = arrTrigger
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -768,7 +768,7 @@ Partial Public Module _modIndicators
             ' in the attribute.
             LinearRegressionCurve = LinearRegressionCurve(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -816,7 +816,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionCurve = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -839,7 +839,7 @@ Partial Public Module _modIndicators
             ' of the same name.
             LinearRegressionLine = LinearRegressionLine(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -885,7 +885,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionLine = arrOutput
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)
         End Try
 
@@ -908,7 +908,7 @@ Partial Public Module _modIndicators
             ' Its result, Nothing included, is returned unchanged.
             LinearRegressionSlope = LinearRegressionSlope(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strStackTrace)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strStackTrace)
             ' Catches failures reading SymbolData, and exceptions from the array overload that its
             ' own filter let through. In both cases the result stays Nothing.
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + strStackTrace, False)

@@ -56,7 +56,7 @@ Partial Public Module _modIndicators
             ' returns Nothing, not a zero-filled array.
             LinearRegressionSlope = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             ' Only exceptions the filter accepts are logged here. Any other exception goes on to
             ' the caller. GetExceptionPointers is called inside the When clause because exception
             ' pointers only have meaning while the exception is being dispatched, before the Catch
@@ -79,7 +79,7 @@ Partial Public Module _modIndicators
             ' result comes back as Nothing. This outer handler mainly sees exceptions raised while
             ' reading SymbolData, plus any exception the inner filter declined.
             Return LinearRegressionSlopeHistogram(SymbolData.ArrClose, nPeriods, nMAPeriods1, nMAPeriods2)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -111,7 +111,7 @@ Partial Public Module _modIndicators
 
             LinearRegressionSlopeHistogram = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -129,7 +129,7 @@ Partial Public Module _modIndicators
             ' The lowest low is taken over the low series, not the close. This matches the "L" in
             ' the attribute above.
             Return LowestLow(SymbolData.ArrLow, nPeriods)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -163,7 +163,7 @@ Partial Public Module _modIndicators
 
             LowestLow = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -180,7 +180,7 @@ Partial Public Module _modIndicators
 
         Try
             Return MovingAverageConvergenceDivergence(SymbolData.ArrClose, nPeriods1, nPeriods2)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -215,7 +215,7 @@ Partial Public Module _modIndicators
 
             MovingAverageConvergenceDivergence = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -233,7 +233,7 @@ Partial Public Module _modIndicators
 
         Try
             Return MovingAverageConvergenceDivergenceTrigger(SymbolData.ArrClose, nPeriods1, nPeriods2, nPeriods3)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -280,7 +280,7 @@ Partial Public Module _modIndicators
                 Return afRet
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -299,7 +299,7 @@ Partial Public Module _modIndicators
             ' This forwards to MAXoverCount, not to a MACrossOverCount overload. MA_XOCOUNT is
             ' registered on all four of these functions, and they all compute the same result.
             Return MAXoverCount(SymbolData.ArrClose, nPeriods, nLookBack)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -319,7 +319,7 @@ Partial Public Module _modIndicators
             ' This is the same calculation as MAXoverCount on the same data. It adds one more Try
             ' around the call, so a filtered exception is logged by the inner function first.
             Return MAXoverCount(afData, nPeriods, nLookBack)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -337,7 +337,7 @@ Partial Public Module _modIndicators
         Try
             ' The default series is the close, matching the "C" in the attribute.
             Return MAXoverCount(SymbolData.ArrClose, nPeriods, nLookBack)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -374,7 +374,7 @@ Partial Public Module _modIndicators
 
             MAXoverCount = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -393,7 +393,7 @@ Partial Public Module _modIndicators
 
         Try
             Return MovingAverageConvergenceDivergenceHistogram(SymbolData.ArrClose, nPeriods1, nPeriods2, nPeriods3)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -431,7 +431,7 @@ Partial Public Module _modIndicators
 
             MovingAverageConvergenceDivergenceHistogram = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -451,7 +451,7 @@ Partial Public Module _modIndicators
             ' parameters of the overload below, since all three are the same type and a swap would
             ' not be caught by the compiler.
             Return MarketFacilitationIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrVolume)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -491,7 +491,7 @@ Partial Public Module _modIndicators
 
             MarketFacilitationIndex = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -509,7 +509,7 @@ Partial Public Module _modIndicators
 
         Try
             Return MassIndex(SymbolData.ArrHigh, SymbolData.ArrLow, nPeriods1, nPeriods2)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -550,7 +550,7 @@ Partial Public Module _modIndicators
 
             MassIndex = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -569,7 +569,7 @@ Partial Public Module _modIndicators
             ' error, and the median formula in the summary would give the same values either way.
             ' Other wrappers in this module do depend on this order.
             Return MedianPrice(SymbolData.ArrHigh, SymbolData.ArrLow)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -606,7 +606,7 @@ Partial Public Module _modIndicators
 
             MedianPrice = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -624,7 +624,7 @@ Partial Public Module _modIndicators
         Try
             ' Momentum reads the close series by default, which matches the "C" in the attribute.
             Return Momentum(SymbolData.ArrClose, nPeriods)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function
@@ -663,7 +663,7 @@ Partial Public Module _modIndicators
             ' returns Nothing instead of an array.
             Momentum = oRet
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & strNativeStack, False)
         End Try
     End Function

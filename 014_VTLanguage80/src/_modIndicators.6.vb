@@ -28,7 +28,7 @@ Partial Public Module _modIndicators
             ' "H,L,C,V" in the attribute. Any exception the overload filters is already handled
             ' there, so this call can return Nothing.
             MoneyFlowIndex = MoneyFlowIndex(SymbolData.ArrHigh(), SymbolData.ArrLow(), SymbolData.ArrClose(), SymbolData.ArrVolume(), nPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             ' Inside a Catch, Visual Basic fills Err from the caught exception, so Err.Number and
             ' Err.Description describe it. The function result was never assigned on this path, so
             ' the caller gets Nothing, not an array.
@@ -64,7 +64,7 @@ Partial Public Module _modIndicators
                 ReDim afMFI(afHigh.Length - 1)
             End If
             MoneyFlowIndex = afMFI
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -78,7 +78,7 @@ Partial Public Module _modIndicators
         Try
             ' sType is passed through unchanged; the overload is the only place it is checked.
             MovingAverage = MovingAverage(SymbolData.ArrClose(), nPeriods, sType)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -110,7 +110,7 @@ Partial Public Module _modIndicators
                     ReDim afRet(afData.Length - 1)
                     Return afRet
             End Select
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -124,7 +124,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageAdaptive = MovingAverageAdaptive(SymbolData.ArrClose(), nEffPeriods, nFastPeriods, nSlowPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -150,7 +150,7 @@ Partial Public Module _modIndicators
                 ReDim afMovAvgAdaptive(afData.Length - 1)
             End If
             MovingAverageAdaptive = afMovAvgAdaptive
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -165,7 +165,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageEnvelopeLower = MovingAverageEnvelopeLower(SymbolData.ArrHigh(), SymbolData.ArrLow(), nPeriods, nOffset, fPctAbove, fPctBelow)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -190,7 +190,7 @@ Partial Public Module _modIndicators
                 ReDim afEnvUpper(afHigh.Length - 1)
             End If
             MovingAverageEnvelopeLower = afEnvUpper
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -205,7 +205,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageEnvelopeUpper = MovingAverageEnvelopeUpper(SymbolData.ArrHigh(), SymbolData.ArrLow(), nPeriods, nOffset, fPctAbove, fPctBelow)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -230,7 +230,7 @@ Partial Public Module _modIndicators
                 ReDim afEnvLower(afHigh.Length - 1)
             End If
             MovingAverageEnvelopeUpper = afEnvLower
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -244,7 +244,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageExponential = MovingAverageExponential(SymbolData.ArrClose(), nPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -268,7 +268,7 @@ Partial Public Module _modIndicators
                 ReDim afMovAvgExp(afData.Length - 1)
             End If
             MovingAverageExponential = afMovAvgExp
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -281,7 +281,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageSimple = MovingAverageSimple(SymbolData.ArrClose(), nPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -302,7 +302,7 @@ Partial Public Module _modIndicators
                 ReDim afMovAvgSimple(afData.Length - 1)
             End If
             MovingAverageSimple = afMovAvgSimple
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -315,7 +315,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageTriangular = MovingAverageTriangular(SymbolData.ArrClose(), nPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -338,7 +338,7 @@ Partial Public Module _modIndicators
                 ReDim afTriMovAvg(afData.Length - 1)
             End If
             MovingAverageTriangular = afTriMovAvg
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -352,7 +352,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageWeighted = MovingAverageWeighted(SymbolData.ArrClose(), nPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -376,7 +376,7 @@ Partial Public Module _modIndicators
                 ReDim afMovAvgWeighted(afData.Length - 1)
             End If
             MovingAverageWeighted = afMovAvgWeighted
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -391,7 +391,7 @@ Partial Public Module _modIndicators
         Dim DebugInfo As String = String.Empty
         Try
             MovingAverageZeroLagExponential = MovingAverageZeroLagExponential(SymbolData.ArrClose(), nPeriods)
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -414,7 +414,7 @@ Partial Public Module _modIndicators
                 ReDim afMovAvgZLExp(afData.Length - 1)
             End If
             MovingAverageZeroLagExponential = afMovAvgZLExp
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function
@@ -429,7 +429,7 @@ Partial Public Module _modIndicators
             ' Uses the current symbol's close and volume bars, the two series named by "C,V" in
             ' the attribute; keep these in step if either changes.
             NegativeVolumeIndex = NegativeVolumeIndex(SymbolData.ArrClose(), SymbolData.ArrVolume())
-        Catch loDefaultException As Exception When FilterNativeException(Marshal.GetExceptionPointers(), DebugInfo)
+        Catch loDefaultException As Exception When FilterNativeException(IntPtr.Zero, DebugInfo)
             LogError(loDefaultException, Err.Number, Err.Description, loDefaultException.StackTrace + ControlChars.CrLf + ControlChars.CrLf + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.CrLf + DebugInfo, False)
         End Try
     End Function

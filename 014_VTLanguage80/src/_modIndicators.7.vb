@@ -46,7 +46,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             ' The When filter runs before the stack unwinds, so Marshal.GetExceptionPointers still
             ' sees the exception being thrown. FilterNativeException gets sBtTrace, and that text
             ' is appended under the native stack header. If the filter returns False, the
@@ -71,7 +71,7 @@ Partial Public Module _modIndicators
             ' symbol.
             Return OnBalanceVolume(SymbolData.ArrClose, SymbolData.ArrVolume)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -104,7 +104,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -122,7 +122,7 @@ Partial Public Module _modIndicators
             ' overload's parameters.
             Return ParabolicSAR(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, fSARStep, fSARMax)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -156,7 +156,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -172,7 +172,7 @@ Partial Public Module _modIndicators
         Try    
             Return PercentageVolumeOscillator(SymbolData.ArrVolume, nPeriods1, nPeriods2)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -205,7 +205,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -223,7 +223,7 @@ Partial Public Module _modIndicators
             ' wrappers.
             Return PositiveVolumeIndex(SymbolData.ArrClose, SymbolData.ArrVolume)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -255,7 +255,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -272,7 +272,7 @@ Partial Public Module _modIndicators
             ' Uses the current symbol's closes as afData.
             Return PriceOscillator(SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -304,7 +304,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -321,7 +321,7 @@ Partial Public Module _modIndicators
             ' Uses the current symbol's closes as afData.
             Return PriceRateOfChange(SymbolData.ArrClose, nPeriods)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -354,7 +354,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -372,7 +372,7 @@ Partial Public Module _modIndicators
             ' carries ltSHORTS.
             Return RandomWalkHigh(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nLBMin, nLBMax)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -410,7 +410,7 @@ Partial Public Module _modIndicators
 
             Return afResHigh
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -427,7 +427,7 @@ Partial Public Module _modIndicators
             ' Passes the current symbol's high, low and close, like RandomWalkHigh.
             Return RandomWalkLow(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nLBMin, nLBMax)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -464,7 +464,7 @@ Partial Public Module _modIndicators
 
             Return afResLow
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -482,7 +482,7 @@ Partial Public Module _modIndicators
             ' call the overload that takes nUnit.
             Return RelativeStrength(SymbolData.ArrClose, nPeriods, sRefSymbol)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -518,7 +518,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -537,7 +537,7 @@ Partial Public Module _modIndicators
             ' Passes nUnit unchanged to the array overload.
             Return RelativeStrength(SymbolData.ArrClose, nPeriods, sRefSymbol, nUnit)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -570,7 +570,7 @@ Partial Public Module _modIndicators
 
             Return afRes
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function
@@ -587,7 +587,7 @@ Partial Public Module _modIndicators
             ' Applies RSI to the current symbol's closing prices.
             Return RelativeStrengthIndex(SymbolData.ArrClose, nPeriods)
 
-        Catch oException As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sBtTrace)
+        Catch oException As Exception When FilterNativeException(IntPtr.Zero, sBtTrace)
             LogError(oException, Err.Number, Err.Description, oException.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sBtTrace, False)
         End Try
     End Function

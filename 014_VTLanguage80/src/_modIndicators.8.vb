@@ -64,7 +64,7 @@ Partial Public Module _modIndicators
             ' the return value as Nothing.
             RelativeStrengthIndex = afResult
 
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             ' Only exceptions accepted by FilterNativeException land here. Any other exception
             ' propagates to the caller. Logging is the whole of the handling, so the function
             ' returns Nothing.
@@ -86,7 +86,7 @@ Partial Public Module _modIndicators
             ' The array overload has its own handler. This one covers failures while fetching the
             ' close series.
             RelativeVolatilityIndex = RelativeVolatilityIndex(SymbolData.ArrClose(), nPeriods, lStdDevPeriods)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -119,7 +119,7 @@ Partial Public Module _modIndicators
             End If
 
             RelativeVolatilityIndex = afResult
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -135,7 +135,7 @@ Partial Public Module _modIndicators
 
         Try
             RunningAveragePrice = RunningAveragePrice(SymbolData.ArrClose())
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -168,7 +168,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             RunningAveragePrice = afResult
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -186,7 +186,7 @@ CProperty.enuLongsShorts.None)> _
             ' A failure in GetClose for an unknown or unavailable sSymbol surfaces here, before
             ' the array overload runs.
             CorrelationNormalized = CorrelationNormalized(SymbolData.ArrClose(), GetClose(sSymbol), nPeriods)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -221,7 +221,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             CorrelationNormalized = afResult
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -258,7 +258,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             [Correlation] = afResult
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -294,7 +294,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             [CoVariance] = afResult
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -310,7 +310,7 @@ CProperty.enuLongsShorts.None)> _
 
         Try
             StandardDeviation = StandardDeviation(SymbolData.ArrClose(), nPeriods)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -345,7 +345,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             StandardDeviation = afResult
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -364,7 +364,7 @@ CProperty.enuLongsShorts.None)> _
 
         Try
             StandardErrorBandLower = StandardErrorBandLower(SymbolData.ArrClose(), nLRPeriods, nSmoothingPeriods, nOffset)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -412,7 +412,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             StandardErrorBandLower = SebUpper
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -430,7 +430,7 @@ CProperty.enuLongsShorts.None)> _
 
         Try
             StandardErrorBandMid = StandardErrorBandMid(SymbolData.ArrClose(), nLRPeriods, nSmoothingPeriods, nOffset)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -469,7 +469,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
             End If
 
             StandardErrorBandMid = SebMiddle
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -488,7 +488,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
 
         Try
             StandardErrorBandUpper = StandardErrorBandUpper(SymbolData.ArrClose(), nLRPeriods, nSmoothingPeriods, nOffset)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -528,7 +528,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
             End If
 
             StandardErrorBandUpper = SebLower
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -548,7 +548,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
         Try
             ' The three series are fetched before the call. A failure in any fetch is caught here.
             Stochastics = Stochastics(SymbolData.ArrHigh(), SymbolData.ArrLow(), SymbolData.ArrClose(), nPeriodK, nPeriodKslow, nPeriodD)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -596,7 +596,7 @@ CProperty.enuLongsShorts.None)> _
             End If
 
             Stochastics = afStoD
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -616,7 +616,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
         Try
             StochasticDPerc = StochasticDPerc(SymbolData.ArrHigh(), SymbolData.ArrLow(), SymbolData.ArrClose(), lPeriodK, _
                                               lPeriodKslow, lPeriodD)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -663,7 +663,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
             End If
 
             StochasticDPerc = afStoK
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 
@@ -681,7 +681,7 @@ CProperty.enuLongsShorts.None), COTLanguageFunctions()> _
             ' The work and its failure handling happen in the array overload. This handler covers
             ' the close-series fetch.
             TimeSeriesForecast = TimeSeriesForecast(SymbolData.ArrClose(), nPeriods)
-        Catch Caught As Exception When FilterNativeException(GetExceptionPointers, OldName) = True
+        Catch Caught As Exception When FilterNativeException(IntPtr.Zero, OldName) = True
             LogError(Caught, Err.Number, Err.Description, Caught.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & OldName, False)
         End Try
 

@@ -58,7 +58,7 @@ Partial Public Module _modIndicators
 
             Return afTSF
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             ' The When filter runs before the stack unwinds, which is why GetExceptionPointers can
             ' still reach the native exception there. Exceptions for which FilterNativeException
@@ -101,7 +101,7 @@ Partial Public Module _modIndicators
 
             Return afTBL
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             ' After logging, this path also returns Nothing.
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -155,7 +155,7 @@ Partial Public Module _modIndicators
 
             Return afTBL
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -191,7 +191,7 @@ Partial Public Module _modIndicators
 
             Return afTBU
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             ' After logging, this path returns Nothing.
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -243,7 +243,7 @@ Partial Public Module _modIndicators
 
             Return afTBU
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -280,7 +280,7 @@ Partial Public Module _modIndicators
 
             Return afTCI
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -330,7 +330,7 @@ Partial Public Module _modIndicators
 
             Return afTCI
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -360,7 +360,7 @@ Partial Public Module _modIndicators
 
             Return afTR
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -401,7 +401,7 @@ Partial Public Module _modIndicators
 
             Return afTR
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -430,7 +430,7 @@ Partial Public Module _modIndicators
 
             Return afTRC
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -472,7 +472,7 @@ Partial Public Module _modIndicators
 
             Return afTRC
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -510,7 +510,7 @@ Partial Public Module _modIndicators
 
             Return afTII
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -561,7 +561,7 @@ Partial Public Module _modIndicators
 
             Return afTII
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -593,7 +593,7 @@ Partial Public Module _modIndicators
 
             Return afTRIX
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -640,7 +640,7 @@ Partial Public Module _modIndicators
 
             Return afTRIX
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -674,7 +674,7 @@ Partial Public Module _modIndicators
 
             Return afTM
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -722,7 +722,7 @@ Partial Public Module _modIndicators
 
             Return afTM
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -752,7 +752,7 @@ Partial Public Module _modIndicators
 
             Return afTypPrice
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -793,7 +793,7 @@ Partial Public Module _modIndicators
 
             Return afTypPrice
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -825,7 +825,7 @@ Partial Public Module _modIndicators
 
             Return afUO
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -870,7 +870,7 @@ Partial Public Module _modIndicators
 
             Return afUO
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -906,7 +906,7 @@ Partial Public Module _modIndicators
 
             Return afVHF
 
-        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 

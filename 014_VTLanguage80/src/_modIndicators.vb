@@ -34,7 +34,7 @@ Partial Public Module _modIndicators
 
             moIndicators = oIndicators
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             ' The When clause runs before the stack unwinds, which is why
             ' Marshal.GetExceptionPointers is called in the filter rather than here. If the filter
             ' returns False, the exception propagates to the caller without reaching this log
@@ -57,7 +57,7 @@ Partial Public Module _modIndicators
                     Return Nothing
                 End If
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
         End Get
@@ -83,7 +83,7 @@ Partial Public Module _modIndicators
                 ' Before _Initialize has run, this returns Nothing.
                 Return moIndicators
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
             End Try
         End Get
@@ -101,7 +101,7 @@ Partial Public Module _modIndicators
             ' here.
             Return AccumulationDistribution(SymbolData.ArrHigh(), SymbolData.ArrLow(), SymbolData.ArrClose(), SymbolData.ArrVolume())
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -145,7 +145,7 @@ Partial Public Module _modIndicators
 
             Return afValue
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             ' Reaching this handler skips the Return, so the function gives back Nothing rather
             ' than the zero-filled array of the failure branch. Callers can receive either one.
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
@@ -162,7 +162,7 @@ Partial Public Module _modIndicators
 
             Return AccumulationSwingIndex(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fLimitMove)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -203,7 +203,7 @@ Partial Public Module _modIndicators
 
             Return afValue
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -217,7 +217,7 @@ Partial Public Module _modIndicators
 
             Return AverageDirectionalMovementIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -259,7 +259,7 @@ Partial Public Module _modIndicators
 
             Return afValue
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -275,7 +275,7 @@ Partial Public Module _modIndicators
             ' through unchanged.
             Return AverageDirectionalMovementRating(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -321,7 +321,7 @@ Partial Public Module _modIndicators
 
             Return afValue
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -336,7 +336,7 @@ Partial Public Module _modIndicators
             Return AroonDown(SymbolData.ArrClose(), _
                              nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -375,7 +375,7 @@ Partial Public Module _modIndicators
 
             Return afAroonDown
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -392,7 +392,7 @@ Partial Public Module _modIndicators
             Return AroonUp(SymbolData.ArrClose(), _
                            nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -429,7 +429,7 @@ Partial Public Module _modIndicators
 
             Return afAroonUp
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -446,7 +446,7 @@ Partial Public Module _modIndicators
             Return AroonOscillator(SymbolData.ArrClose(), _
                                    nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -482,7 +482,7 @@ Partial Public Module _modIndicators
 
             Return afValue
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -496,7 +496,7 @@ Partial Public Module _modIndicators
 
             Return BalanceOfPower(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -532,7 +532,7 @@ Partial Public Module _modIndicators
 
             Return afValue
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -546,7 +546,7 @@ Partial Public Module _modIndicators
 
             Return BearPower(SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -577,7 +577,7 @@ Partial Public Module _modIndicators
             End If
 
             Return afValue
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function
@@ -593,7 +593,7 @@ Partial Public Module _modIndicators
             ' nPeriods nor sRefSymbol is checked here.
             Return Beta(SymbolData.ArrClose, nPeriods, sRefSymbol)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTrace)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
         End Try
     End Function

@@ -114,7 +114,7 @@ Public Module _modMain
       moListener = oListener
       mcolDataArrays = New System.Collections.Generic.SortedList(Of String, SortedList(Of String, TypeDataArrays))
 
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -131,7 +131,7 @@ Public Module _modMain
       moSig = Nothing
       mcolDataArrays = Nothing
 
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -148,7 +148,7 @@ Public Module _modMain
       PushStackData(oDP, 0, oDP.NumRec - 1, False)
       PushPlotObject(oPlot, oPlotBase)
       Signal.PushSignalObject(nScriptType, oSignals, nSigType, nTradeEntryRec, nTradeExitRec, fTradeEntryValue, anLongScore, anShortScore)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -160,7 +160,7 @@ Public Module _modMain
       PushStackData(oDP, 0, oDP.NumRec - 1, False)
       PushPlotObject(oPlot, Nothing)
       Signal.PushSignalObject(nScriptType, oSignals, nSigType, nTradeEntryRec, nTradeExitRec, fTradeEntryValue, anLongScore, anShortScore)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -172,7 +172,7 @@ Public Module _modMain
       PushStackData(oDP, nStartRec, nEndRec, False)
       PushPlotObject(oPlot, Nothing)
       Signal.PushSignalObject(nScriptType, oSignals, nSigType, nTradeEntryRec, nTradeExitRec, fTradeEntryValue, anLongScore, anShortScore)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -187,7 +187,7 @@ Public Module _modMain
       PushStackData(oDP, 0, oDP.NumRec - 1, False)
       PushPlotObject(Nothing, Nothing)
       Signal.PushSignalObject(nScriptType, Nothing, CType(0, enuSignals), -1, -1, 0, Nothing, Nothing)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -203,7 +203,7 @@ Public Module _modMain
       PopStackData()
       PopPlotObject()
       Signal.PopSignalObject()
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -223,7 +223,7 @@ Public Module _modMain
         moDataLock.ReleaseWriterLock()
       End Try
 
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -235,7 +235,7 @@ Public Module _modMain
       ' When the filter accepts the exception, it is logged and the function falls through and
       ' returns False.
       Return PeekStackData.bFailure
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -312,7 +312,7 @@ Public Module _modMain
         gfrmThreadSynch.BeginInvoke(New DelegateThreadSynchSubString(AddressOf moListener.WriteLine), sMessage)
       End If
 
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Sub
@@ -342,7 +342,7 @@ Public Module _modMain
       Try
         ' A new indicator library instance is created on every access.
         Return New VTIndi80.CIndicatorLib
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -354,7 +354,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return PeekStackData.oDP.Symbol
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -366,7 +366,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return PeekStackData.oDP.Country
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -378,7 +378,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return PeekStackData.oDP.Exchange
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -390,7 +390,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return PeekStackData.oDP.SymbolType
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -402,7 +402,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return PeekStackData.oDP.Periodicity
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -414,7 +414,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return PeekStackData.oDP.Compression
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -427,7 +427,7 @@ Public Module _modMain
       Dim sStack As String = String.Empty
       Try
         Return CType(PeekStackData.oDP.TickSize, Single)
-      Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
         modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
       End Try
     End Get
@@ -439,7 +439,7 @@ Public Module _modMain
     Try
       ' Empty country and exchange are passed through unchanged.
       Return InList(sList, sSymbol, "", "")
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -462,7 +462,7 @@ Public Module _modMain
       End If
       Return afData
 
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -475,7 +475,7 @@ Public Module _modMain
       ' Empty country and exchange strings and symbol type -1 are passed down unchanged to
       ' GetData.
       Return GetOpen(sSymbol, "", "")
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -485,7 +485,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kOpen)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -496,7 +496,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetHigh(sSymbol, "", "")
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -506,7 +506,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kHigh)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -517,7 +517,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetLow(sSymbol, "", "")
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -527,7 +527,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kLow)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -538,7 +538,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetClose(sSymbol, "", "")
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -548,7 +548,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kClose)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -559,7 +559,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetVolume(sSymbol, "", "")
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -569,7 +569,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kvolume)
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -579,7 +579,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return Signal._LongAdvisor()
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function
@@ -589,7 +589,7 @@ Public Module _modMain
     Dim sStack As String = String.Empty
     Try
       Return Signal._ShortAdvisor()
-    Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+    Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
   End Function

@@ -896,7 +896,7 @@ Partial Public Class CPaperClient
                 goProcess.ProcessMajor = "Done."
 
             End Try
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf &
                      "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
         End Try

@@ -144,7 +144,7 @@ Partial Public Class CBlockGASignals
 
             sName = "GA Signals"
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -189,7 +189,7 @@ Partial Public Class CBlockGASignals
 
             Return TL(sDesc)
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -208,7 +208,7 @@ Partial Public Class CBlockGASignals
 
             Return sDesc
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -228,7 +228,7 @@ Partial Public Class CBlockGASignals
 
                 Return s
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -249,7 +249,7 @@ Partial Public Class CBlockGASignals
 
                 Return nValue
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -270,7 +270,7 @@ Partial Public Class CBlockGASignals
 
                 Return bValue
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -291,7 +291,7 @@ Partial Public Class CBlockGASignals
 
                 Return bValue
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -312,7 +312,7 @@ Partial Public Class CBlockGASignals
 
                 Return bValue
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -333,7 +333,7 @@ Partial Public Class CBlockGASignals
 
                 Return bValue
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -366,7 +366,7 @@ Partial Public Class CBlockGASignals
                     End If
                 End If
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -383,7 +383,7 @@ Partial Public Class CBlockGASignals
 
             MyClass.LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -472,7 +472,7 @@ Partial Public Class CBlockGASignals
 
             mbDirty = False
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -583,7 +583,7 @@ Partial Public Class CBlockGASignals
             mbDirty = False
             oIni.Dispose()
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -600,7 +600,7 @@ Partial Public Class CBlockGASignals
 
             bReturn = MyClass.EditSettingsEx(sProfileName, sStrategyPath, Nothing, Nothing)
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -698,7 +698,7 @@ Partial Public Class CBlockGASignals
 
             frmEdit.Dispose()
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -750,7 +750,7 @@ Partial Public Class CBlockGASignals
 
             CStrategyManager.DeleteScriptsOfThisBlock(sBaseName, msVBARootName)
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -774,7 +774,7 @@ Partial Public Class CBlockGASignals
                 mcolTimeframes.Add(oPeriod, oPeriod)
             Next p
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -789,7 +789,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -804,7 +804,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -911,7 +911,7 @@ Partial Public Class CBlockGASignals
                 SaveSettings(sStrategyPath, True)
             End If
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -928,7 +928,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -950,7 +950,7 @@ Partial Public Class CBlockGASignals
                 DoVoteProbe(oDP, oSignals, lRec, nPeriodicity, nCompression, oSymbol)
             End If
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -965,7 +965,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -987,7 +987,7 @@ Partial Public Class CBlockGASignals
             If Not mdtSystemParams Is Nothing Then mdtSystemParams.Dispose()
             If Not mdsData Is Nothing Then mdsData.Dispose()
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -1186,7 +1186,7 @@ Partial Public Class CBlockGASignals
 
             End Select
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -1206,7 +1206,7 @@ Partial Public Class CBlockGASignals
 
                 Return sName
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -1227,7 +1227,7 @@ Partial Public Class CBlockGASignals
 
                 Return nPriority
 
-            Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+            Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
                 ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
             End Try
 
@@ -1243,7 +1243,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -1258,7 +1258,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 
@@ -1273,7 +1273,7 @@ Partial Public Class CBlockGASignals
         Try
 
 
-        Catch ex As Exception When ModOTError.FilterNativeException(Marshal.GetExceptionPointers(), sETxt)
+        Catch ex As Exception When ModOTError.FilterNativeException(IntPtr.Zero, sETxt)
             ModOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sETxt, False)
         End Try
 

@@ -84,7 +84,7 @@ Partial Public Class CBlockStops
                 mcolTimeframes.Add(oPeriod, oPeriod)
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             ' The When filter decides whether this handler runs; if it returns False the exception
             ' goes on to the caller. sMsg is appended to the log as the native stack text.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -160,7 +160,7 @@ Partial Public Class CBlockStops
             Next nRow
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -299,7 +299,7 @@ Partial Public Class CBlockStops
             ResetCachedStops()
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -387,7 +387,7 @@ Partial Public Class CBlockStops
             End If
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -431,7 +431,7 @@ Partial Public Class CBlockStops
             ' not read here.
             AnalyzePC(oPeriod, oDP, lStartRec, lNumRec, oSymbol, oResult, oDP.ProfitData, bOptimize, tSettings, oSignals)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -607,7 +607,7 @@ Partial Public Class CBlockStops
             Next tStop
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -704,7 +704,7 @@ Partial Public Class CBlockStops
                     oStopInfo.AddStop(tStop.oStop)
                 End If
             Next tStop
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -747,7 +747,7 @@ Partial Public Class CBlockStops
         Try
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -794,7 +794,7 @@ Partial Public Class CBlockStops
 			End If
 
 
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
 		End Try
 
@@ -839,7 +839,7 @@ Partial Public Class CBlockStops
                 End If
             Next
             Return True
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sMsg)
             ' When the exception is handled here, the function ends without a Return and so yields
             ' False.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)

@@ -546,7 +546,7 @@ Partial Public Class CBlockStops
                 ' Stops are applied from nRec through the last bar.
                 ApplyStops(oDP, .ArrTBO, .ArrClose, .TradePeriodPC.NumBarsPerYear, tSettings.tCommissions, anLongScore, anShortScore, anSig, Nothing, 1, aoOrders, nRec, oDP.NumRec - 1, True, False, mbMechanicalExits, False)
             End With
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeEx)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeEx)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeEx, False)
         End Try
     End Sub
@@ -611,7 +611,7 @@ Partial Public Class CBlockStops
             End With
         Catch ex As Exception
             Dim sNativeEx As String = String.Empty
-            If modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeEx) Then
+            If modOTError.FilterNativeException(IntPtr.Zero, sNativeEx) Then
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeEx, False)
             End If
         End Try
@@ -627,7 +627,7 @@ Partial Public Class CBlockStops
             With New frmBlockStopsProbe(oDP, oSignals, oPeriod, nRec, mtEntryExecution, mdtEntryParameters, mtExitExecution, mdtStops, mtReEntryExecution, mdtReEntryParameters)
                 .ShowDialog()
             End With
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeEx)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeEx)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeEx, False)
         End Try
     End Sub

@@ -364,7 +364,7 @@ Partial Public Class CBlockStops
 
         Try
             CleanVBAObjs()
-        Catch exception As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sLocalBuffer)
+        Catch exception As Exception When modOTError.FilterNativeException(IntPtr.Zero, sLocalBuffer)
             modOTError.LogError(exception, Err.Number, Err.Description, exception.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sLocalBuffer, False)
         End Try
     End Sub

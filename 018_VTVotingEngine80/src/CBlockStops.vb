@@ -98,7 +98,7 @@ Partial Public Class CBlockStops
         Try
             Name = "Orders"
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -167,7 +167,7 @@ Partial Public Class CBlockStops
             Description = sDescription
 
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -179,7 +179,7 @@ Partial Public Class CBlockStops
 
         Try
             LongDescription = "Evaluates signals and executes orders"
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -190,7 +190,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 Symbol = ""
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -201,7 +201,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 Timeframe = 0
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -212,7 +212,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 AcceptsMultipleConnections = True
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -223,7 +223,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 HasTracks = False
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -234,7 +234,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 HasVote = True
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -245,7 +245,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 HasFilters = False
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -256,7 +256,7 @@ Partial Public Class CBlockStops
             Dim sName As String = String.Empty
             Try
                 AllowedAsLastBlock = True
-            Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+            Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
                 LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -272,7 +272,7 @@ Partial Public Class CBlockStops
             LoadSettings(sStrategyPath, sProfilePath, sResultsPath, sStrategyPassWord, Nothing, Nothing)
 
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -343,7 +343,7 @@ Partial Public Class CBlockStops
             oINI.Dispose()
             mbDirty = False
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -460,7 +460,7 @@ Partial Public Class CBlockStops
             'release the connection
             oConn.Dispose()
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -480,7 +480,7 @@ Partial Public Class CBlockStops
         Try
             Return EditSettingsEx(sProfileName, sStrategyPath, Nothing, delAddBlock)
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -585,7 +585,7 @@ Partial Public Class CBlockStops
             Return bChanged
 
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 
@@ -614,7 +614,7 @@ Partial Public Class CBlockStops
             oConn.Close()
             oConn.Dispose()
 
-        Catch Exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sName)
+        Catch Exc As Exception When FilterNativeException(IntPtr.Zero, sName)
             LogError(Exc, Err.Number, Err.Description, Exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
 

@@ -101,7 +101,7 @@ Partial Public Class CBlockTradePlans
                 If True.Equals(bCopyLong) Then Exit Sub
             Next nSide
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -219,7 +219,7 @@ Partial Public Class CBlockTradePlans
 			' Analyze and Plot read moTemplate, so it must be refreshed from the edited base, or
 			' they would keep using the old values.
 			moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 
@@ -285,7 +285,7 @@ Partial Public Class CBlockTradePlans
                 DeleteSettings(sStategyFilePath)
                 SaveSettings(sStategyFilePath, True)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -421,7 +421,7 @@ Partial Public Class CBlockTradePlans
             oSignals.SetOrders(oPeriod.Periodicity, oPeriod.Compression, nValidOrders, aoOrderStrategy)
             oSignals.TickCount(oPeriod.Periodicity, oPeriod.Compression) += 1
 			TraceTiming(nBegin, "Analyzing Trade Plans: ")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -519,7 +519,7 @@ Partial Public Class CBlockTradePlans
                     oTradePlanData = Nothing
                 End If
             Next oOrderStrategy
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub

@@ -26,7 +26,7 @@ Partial Public Class CBlockTradePlans
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Sub
@@ -42,7 +42,7 @@ Partial Public Class CBlockTradePlans
         Dim sErr As String = String.Empty
 
         Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Sub
@@ -61,7 +61,7 @@ Partial Public Class CBlockTradePlans
             ElseIf nButton = 1 And nShift = 1 Then
                 DoVoteProbe(oDP, oSignals, lRec)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Sub
@@ -91,7 +91,7 @@ Partial Public Class CBlockTradePlans
             End If
 
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Function
@@ -103,7 +103,7 @@ Partial Public Class CBlockTradePlans
             Try
 
                 Return mbOneOrderOnly
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
             End Try
 
@@ -147,7 +147,7 @@ Partial Public Class CBlockTradePlans
             ' The call waits until the assistant window is closed.
             frmAssistant.ShowDialog()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Sub
@@ -156,7 +156,7 @@ Partial Public Class CBlockTradePlans
         Dim sErr As String = String.Empty
 
         Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Sub
@@ -625,7 +625,7 @@ Partial Public Class CBlockTradePlans
                     Next
                 Next
             Next
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sErr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
         End Try
     End Sub

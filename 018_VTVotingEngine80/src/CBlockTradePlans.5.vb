@@ -593,7 +593,7 @@ GoodExit:
 
             Return fProfit
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeLevel)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeLevel)
             ' When the filter accepts the exception, it is logged and the function returns 0.
             ' Otherwise the exception propagates.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
@@ -658,7 +658,7 @@ GoodExit:
             Next
 
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeLevel)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeLevel)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeLevel, False)
         End Try

@@ -290,7 +290,7 @@ PROC_EXIT:
 PROC_ERR:
         ' Native exceptions are logged and the function returns Nothing. Any other error goes
         ' to RaiseError.
-        If FilterNativeException(Marshal.GetExceptionPointers(), sErrMsg) Then
+        If FilterNativeException(IntPtr.Zero, sErrMsg) Then
             ' LOG THE ERROR.
             LogError(Err.GetException(), Err.Number, Err.Description, Err.GetException().StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrMsg, False)
         Else

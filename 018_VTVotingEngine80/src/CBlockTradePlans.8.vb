@@ -65,7 +65,7 @@ Partial Public Class CBlockTradePlans
 
                 VBAScriptNotifyPriority = enumNotifyPriority.Strategy
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr) = True
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
                 'This error handler determines if the error is a native exception and grabs stack trace info for logging purposes.
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
             End Try
@@ -87,7 +87,7 @@ Partial Public Class CBlockTradePlans
                 Me.moTradePlanMgr.UpdateSDKCollections()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
             'This error handler determines if the error is a native exception and grabs stack trace info for logging purposes.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
         End Try
@@ -130,7 +130,7 @@ Partial Public Class CBlockTradePlans
                 End If
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
             'This error handler determines if the error is a native exception and grabs stack trace info for logging purposes.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
         End Try
@@ -141,7 +141,7 @@ Partial Public Class CBlockTradePlans
 
         Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
             'This error handler determines if the error is a native exception and grabs stack trace info for logging purposes.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
         End Try
@@ -170,7 +170,7 @@ Partial Public Class CBlockTradePlans
             End If
 
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
             'This error handler determines if the error is a native exception and grabs stack trace info for logging purposes.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
         End Try
@@ -186,7 +186,7 @@ Partial Public Class CBlockTradePlans
         Try
             Return moTemplate.Target = VTBase80.ITradePlanTemplate.enuTemplateTarget.Opt
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErr) = True
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
             'This error handler determines if the error is a native exception and grabs stack trace info for logging purposes.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErr, False)
         End Try

@@ -39,7 +39,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 ' When the filter accepts the exception it is logged and the getter runs off its
                 ' end, so it returns False. Every member here follows the same pattern and returns
                 ' 0, Nothing or a default Date on failure, which a caller cannot tell apart from a
@@ -67,7 +67,7 @@ Partial Public Class CDP
                     CalculateOHLC()
                 End If
                 Return mbOHLC
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -87,7 +87,7 @@ Partial Public Class CDP
             Dim sName As String = String.Empty
             Try
                 Return msExchange
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -97,7 +97,7 @@ Partial Public Class CDP
         Dim sName As String = String.Empty
         Try
             Return FindDate(madDate, dDate)
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -110,7 +110,7 @@ Partial Public Class CDP
             If moPeriod.TimeBased Then Throw New ApplicationException("FindRecordByCloseDate: Close bar date not valid for time-based timeframes.")
 
             Return FindDate(madCloseDate, dDate)
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -119,7 +119,7 @@ Partial Public Class CDP
         Dim sName As String = String.Empty
         Try
             Return FindTBO(lTBO)
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -147,7 +147,7 @@ Partial Public Class CDP
             Finally
                 moDataLock.ReleaseReaderLock()
             End Try
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -187,7 +187,7 @@ Partial Public Class CDP
             End If
 
             Return oDP
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -284,7 +284,7 @@ Partial Public Class CDP
             Finally
                 moDataLock.ReleaseWriterLock()
             End Try
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -307,7 +307,7 @@ Partial Public Class CDP
             ' Membership is decided by the manager against the list named "VTFocusList"; this
             ' instance adds nothing of its own to the check.
             Return moDPMgr.InList("VTFocusList", sSymbol, sCountry, sExchange, nSymbolType)
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -319,7 +319,7 @@ Partial Public Class CDP
             ' bKeepReference is always False on this path; call GetDPExEx directly to have the
             ' manager keep a reference.
             Return GetDPExEx(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, False)
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -362,7 +362,7 @@ Partial Public Class CDP
             tSymbol.sExchange = msExchange
             tSymbol.nSymbolType = mnSymbolType
             Return moDPMgr.GetDPExEx(sSymbol, sCountry, sExchange, nSymbolType, tSymbol, nPeriodicity, nCompression, bKeepInternalRef, bKeepReference)
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Function
@@ -389,7 +389,7 @@ Partial Public Class CDP
         Try
             InitializeInternal(sSymbol, sCountry, sExchange, nSymbolType, dTickSize, oPeriod, oTradePeriod, oDPMgr, oCOTCmdtyData, oSeasonalityData, bSetTradePeriodDP)
 
-        Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+        Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
             modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
         End Try
     End Sub
@@ -410,7 +410,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -431,7 +431,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -450,7 +450,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -469,7 +469,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -488,7 +488,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -507,7 +507,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -526,7 +526,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -545,7 +545,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -567,7 +567,7 @@ Partial Public Class CDP
                 Finally
                     moDataLock.ReleaseReaderLock()
                 End Try
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
 
@@ -580,7 +580,7 @@ Partial Public Class CDP
 
             Try
                 Return moProfitData
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -596,7 +596,7 @@ Partial Public Class CDP
 
             Try
                 Return moOptionData
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get
@@ -614,7 +614,7 @@ Partial Public Class CDP
                 ' No option data means no option support, not an error.
                 If moOptionData Is Nothing Then Return False
                 Return moOptionData.SupportsOptions
-            Catch exc As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sName)
+            Catch exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sName)
                 modOTError.LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sName, False)
             End Try
         End Get

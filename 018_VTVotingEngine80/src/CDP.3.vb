@@ -25,7 +25,7 @@ Partial Public Class CDP
 
             Try
                 Periodicity = moPeriod.Periodicity
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
@@ -39,7 +39,7 @@ Partial Public Class CDP
 
             Try
                 Period = moPeriod
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
@@ -202,7 +202,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -254,7 +254,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             ' If the filter accepts the exception, it is logged and swallowed, and the function
             ' returns Nothing. Callers must handle a Nothing copy.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
@@ -373,7 +373,7 @@ Partial Public Class CDP
 
             Return oDP
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Function
@@ -457,7 +457,7 @@ Partial Public Class CDP
 
             Return oDP
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Function
@@ -467,7 +467,7 @@ Partial Public Class CDP
 
         Try
             COTCmdtyData = moCOTCmdtyData
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Function
@@ -477,7 +477,7 @@ Partial Public Class CDP
 
         Try
             moCOTCmdtyData = oData
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -495,7 +495,7 @@ Partial Public Class CDP
             Finally
                 moDataLock.ReleaseWriterLock()
             End Try
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -505,7 +505,7 @@ Partial Public Class CDP
 
         Try
             SeasonalityData = moSeasonalityData
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Function
@@ -517,7 +517,7 @@ Partial Public Class CDP
             ' Throws InvalidCastException for an object that is not a CSeasonalityBase. Nothing is
             ' stored as Nothing.
             moSeasonalityData = CType(oData, CSeasonalityBase)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -536,7 +536,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -555,7 +555,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -581,7 +581,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -606,7 +606,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
     End Sub
@@ -641,7 +641,7 @@ Partial Public Class CDP
             Finally
                 moDataLock.ReleaseWriterLock()
             End Try
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
         End Try
 
@@ -657,7 +657,7 @@ Partial Public Class CDP
 
             Try
                 Symbol = msSymbol
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
 
@@ -670,7 +670,7 @@ Partial Public Class CDP
 
             Try
                 SymbolType = mnSymbolType
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
 
@@ -692,7 +692,7 @@ Partial Public Class CDP
                     moDataLock.ReleaseReaderLock()
                 End Try
 
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, False)
             End Try
 

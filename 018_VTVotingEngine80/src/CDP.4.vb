@@ -87,7 +87,7 @@ Partial Public Class CDP
         Call PROCEDURE_ENTRY(sTrace)
 #End If
         Return moTradePeriodPC
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
         Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -139,7 +139,7 @@ Partial Public Class CDP
       Finally
         Call moDataLock.ReleaseWriterLock()
       End Try
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -161,7 +161,7 @@ Partial Public Class CDP
 #End If
 
       Return moDPMgr.GetSymbolObject(Me)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -192,7 +192,7 @@ Partial Public Class CDP
       msCountry = sCountry
       msExchange = sExchange
       mnSymbolType = nSymbolType
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -213,7 +213,7 @@ Partial Public Class CDP
       Call PROCEDURE_ENTRY(sTrace)
 #End If
       Return moDPMgr
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -297,7 +297,7 @@ Partial Public Class CDP
         Call moDataLock.ReleaseWriterLock()
       End Try
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -341,7 +341,7 @@ Partial Public Class CDP
         moDataLock.ReleaseWriterLock()
       End Try
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -401,7 +401,7 @@ Partial Public Class CDP
         moDataLock.ReleaseWriterLock()
       End Try
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -453,7 +453,7 @@ Partial Public Class CDP
         moDataLock.ReleaseWriterLock()
       End Try
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -477,7 +477,7 @@ Partial Public Class CDP
 
       ' Returns False and leaves oChildDP as Nothing when no child exists for this key.
       Return mcolChildDPs.TryGetValue(PCKey(nPeriodicity, nCompression, nOffset), oChildDP)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -500,7 +500,7 @@ Partial Public Class CDP
 #End If
 
       Return mcolChildDPs.ContainsKey(PCKey(nPeriodicity, nCompression, nOffset))
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -537,7 +537,7 @@ Partial Public Class CDP
 
       Return oChild
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -681,7 +681,7 @@ Partial Public Class CDP
       ' The return value is the offset times the compression, not the key; 3 bars of 5 return 15.
       Return nOffsetXCompression
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -805,7 +805,7 @@ Partial Public Class CDP
 
       Return nTempOffset
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -907,7 +907,7 @@ Partial Public Class CDP
 
       Return oChildDP
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region
@@ -1023,7 +1023,7 @@ Partial Public Class CDP
 
       CreateChildDPWeekly = oChildDP
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTrace)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTrace)
 #Region "Error"
       Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTrace, False)
 #End Region

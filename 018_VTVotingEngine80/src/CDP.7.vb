@@ -123,7 +123,7 @@ Partial Public Class CDP
             Try
                 sName = Me.msName
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
             End Try
 
@@ -142,7 +142,7 @@ Partial Public Class CDP
             Try
                 sGroup = Me.msGroup
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
             End Try
 
@@ -206,7 +206,7 @@ Partial Public Class CDP
                 Me.moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Function
@@ -318,7 +318,7 @@ Partial Public Class CDP
                 Me.moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
 
@@ -417,7 +417,7 @@ Partial Public Class CDP
 
             nNumBars = nNewBarNum
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
 
@@ -453,7 +453,7 @@ Partial Public Class CDP
                 Me.moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Sub
@@ -481,7 +481,7 @@ Partial Public Class CDP
 
             Return bAdded
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Function
@@ -493,7 +493,7 @@ Partial Public Class CDP
             ' AdjustData uses this only when the period equals its base period.
             Me.moTradePeriodPC = oTradePeriodPC
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Sub
@@ -538,7 +538,7 @@ Partial Public Class CDP
                 Me.moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Sub
@@ -587,7 +587,7 @@ Partial Public Class CDP
                 'ALWAYS release the data lock
                 Me.moDataLock.ReleaseWriterLock()
             End Try
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Sub
@@ -600,7 +600,7 @@ Partial Public Class CDP
 
         Try
             CreateSpreadDpVB60 = CreateSpreadDP(oDP1, oDP2, sSymbol, nSymbolType, nPeriod, nOperator, fWeight1, fWeight2, oDPMgr)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sAddInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sAddInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sAddInfo, False)
         End Try
     End Function

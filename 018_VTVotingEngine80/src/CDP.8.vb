@@ -304,7 +304,7 @@ Partial Public Class CDP
 
             Return oSpread
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack) 'For catching stack overflows
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack) 'For catching stack overflows
 
             ' Only exceptions the filter accepts are logged here. The function then falls off the
             ' end and returns Nothing, while other exceptions propagate.
@@ -340,7 +340,7 @@ Partial Public Class CDP
                 nMethod, _
                 oDPMgr)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
 
@@ -523,7 +523,7 @@ Partial Public Class CDP
 
             Return oDP
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
 
@@ -538,7 +538,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return mbPairTrader
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -552,7 +552,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return mnSpreadoperator
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -587,7 +587,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return GetSpreadSymbolPriceDate(moDp1, nPriceType, dDate)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -598,7 +598,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return GetSpreadSymbolPriceDate(moDP2, nPriceType, dDate)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -609,7 +609,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return moDp1
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -624,7 +624,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return moDP2
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -647,7 +647,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return mfPairWt1
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -661,7 +661,7 @@ Partial Public Class CDP
             Dim sNativeCallStack As String = String.Empty
             Try
                 Return mfPairWt2
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -688,7 +688,7 @@ Partial Public Class CDP
                 Else
                     Return mfPairWt1
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -714,7 +714,7 @@ Partial Public Class CDP
                 Else
                     Return mfPairWt2
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get
@@ -737,7 +737,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
         End Try
     End Sub
@@ -752,7 +752,7 @@ Partial Public Class CDP
                 Else
                     Return mafRatios(nRec)
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeCallStack, False)
             End Try
         End Get

@@ -130,7 +130,7 @@ Partial Public Class CDP
             mbCOTUpdate = True
             '
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Sub
@@ -216,7 +216,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Sub
@@ -243,7 +243,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseWriterLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Sub
@@ -273,7 +273,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Function
@@ -298,7 +298,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Function
@@ -323,7 +323,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
         End Try
@@ -349,7 +349,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
         End Try
@@ -373,7 +373,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
         End Try
@@ -397,7 +397,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
         End Try
@@ -421,7 +421,7 @@ Partial Public Class CDP
                     moDataLock.ReleaseReaderLock()
                 End Try
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
             End Try
@@ -446,7 +446,7 @@ Partial Public Class CDP
                     moDataLock.ReleaseReaderLock()
                 End Try
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
             End Try
@@ -470,7 +470,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
 
         End Try
@@ -488,7 +488,7 @@ Partial Public Class CDP
                 Dim alParam() As Single = New Single() {14}
                 oCalc = GetDPCalculation(enuDPCalculationType.TMRAverageTrueRange, enuTerm.SHORT, alParam)
                 ATR = oCalc.SingleData(CShort(0), nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -504,7 +504,7 @@ Partial Public Class CDP
                 Dim alParam() As Single = New Single() {14}
                 oCalc = GetDPCalculation(enuDPCalculationType.TMRAverageTrueRange, enuTerm.SHORT, alParam)
                 ArrATR = oCalc.ArraySingleData(CShort(0))
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -522,7 +522,7 @@ Partial Public Class CDP
                 Dim alParam() As Single = New Single() {lPeriods}
                 oCalc = GetDPCalculation(enuDPCalculationType.TMRAverageTrueRange, enuTerm.SHORT, alParam)
                 ATREx = oCalc.SingleData(CShort(0), nRec)
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -542,7 +542,7 @@ Partial Public Class CDP
                 moDataLock.ReleaseReaderLock()
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Function
@@ -558,7 +558,7 @@ Partial Public Class CDP
                 ' conversions.
                 Compression = moPeriod.Compression
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -579,7 +579,7 @@ Partial Public Class CDP
                     TickSize = moTradePeriodPC.TickSize
                 End If
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -594,7 +594,7 @@ Partial Public Class CDP
             Try
                 InitialSize = mnInitialSize
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -634,7 +634,7 @@ Partial Public Class CDP
 
             ConvertDateToTBO = oTradePeriodPC.ConvertDateToTBO(dDate)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Function
@@ -662,7 +662,7 @@ Partial Public Class CDP
 
             ConvertTBOToDate = oTradePeriodPC.ConvertTBOToDate(lTBO)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
         End Try
     End Function
@@ -683,7 +683,7 @@ Partial Public Class CDP
                     End If
                 End With
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get
@@ -697,7 +697,7 @@ Partial Public Class CDP
 
                 Country = msCountry
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sTag)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTag, False)
             End Try
         End Get

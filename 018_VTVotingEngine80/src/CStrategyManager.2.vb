@@ -31,7 +31,7 @@ Partial Public Class CStrategyManager
 
                 Exit Property
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
                 ' Only exceptions accepted by FilterNativeException are logged and swallowed here,
                 ' and the filter fills sCatchDetails first. Any other exception reaches the
                 ' caller. When one is swallowed, the getter returns the default Date.
@@ -84,7 +84,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -100,7 +100,7 @@ Partial Public Class CStrategyManager
             ' filter below catches an exception, since the function then ends without a value.
             Return moResultsMgr.GetResult(msUniqueID, sSymbol, sCountry, sExchange, nSymbolType)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -113,7 +113,7 @@ Partial Public Class CStrategyManager
             'load signals from file
             Return New CVotingSignals(oBinReader)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -213,7 +213,7 @@ Partial Public Class CStrategyManager
                 End If
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -229,7 +229,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -288,7 +288,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -311,7 +311,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -333,7 +333,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -358,7 +358,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -378,7 +378,7 @@ Partial Public Class CStrategyManager
 
             Exit Sub
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Sub
@@ -403,7 +403,7 @@ Partial Public Class CStrategyManager
 
             Exit Function
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -420,7 +420,7 @@ Partial Public Class CStrategyManager
 
                 Exit Property
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
             End Try
         End Get
@@ -449,7 +449,7 @@ Partial Public Class CStrategyManager
             ' connection from the path.
             Return ValidateStrategySystems(sStrategyPath, sStrategyPassWord, False, Nothing, Nothing)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -461,7 +461,7 @@ Partial Public Class CStrategyManager
 
             Return ValidateStrategySystems(sStrategyPath, sStrategyPassWord, bSilent, Nothing, Nothing)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -553,7 +553,7 @@ Partial Public Class CStrategyManager
             ' False, the Boolean default.
             Return bOk
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function
@@ -573,7 +573,7 @@ Partial Public Class CStrategyManager
 
             Exit Function
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCatchDetails)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sCatchDetails)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCatchDetails, False)
         End Try
     End Function

@@ -404,7 +404,7 @@ Partial Public Class CStrategyManager
                 Throw (e)
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -417,7 +417,7 @@ Partial Public Class CStrategyManager
         Try
             CIDE.DeleteProjectScripts(enuVBACompileProject.enuVBACPStrategy, sStrategy)
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -426,7 +426,7 @@ Partial Public Class CStrategyManager
         Dim sNativeStack As String = String.Empty
         Try
             Call InitStrategy(oStrategy, sStrategyPath, Nothing, Nothing)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -480,7 +480,7 @@ Partial Public Class CStrategyManager
                 Call EnableStrategyTimeframes(oStrategy, bAll, nNumTFsSelected, anPeriodicitySelected, anCompressionSelected)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -501,7 +501,7 @@ Partial Public Class CStrategyManager
             nNumTFsSelected = GetAllTimeFrames(sStrategy, bAll, anPeriodicity, anCompression)
             Return nNumTFsSelected
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -601,7 +601,7 @@ Partial Public Class CStrategyManager
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -611,7 +611,7 @@ Partial Public Class CStrategyManager
         Try
             Call goProfileIni.SaveData("TimeFrameEnabled_" & sStrategy, sDescription, bEnable)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -621,7 +621,7 @@ Partial Public Class CStrategyManager
         Try
             Call oIni.SaveData("TimeFrameEnabled_" & sStrategy, sDescription, bEnable)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -661,7 +661,7 @@ Partial Public Class CStrategyManager
         Try
             Return goProfileIni.LoadData("TimeFrameEnabled_" & sStrategy, sDescription, bDefault)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function

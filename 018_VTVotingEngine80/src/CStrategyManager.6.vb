@@ -139,7 +139,7 @@ Partial Public Class CStrategyManager
 
             CurrentOrderDetails = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, Msg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, Msg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & Msg, False)
         End Try
 
@@ -189,7 +189,7 @@ ExitProcedure:
                 oStrategy.ClickVote(nButton, nShift, sStrategyID, sBlockID, oDP, oResult, oSignals, tSettings, oSymbol, nPeriodicity, nCompression, lRec, sStrategyPath)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, Msg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, Msg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & Msg, False)
         End Try
 
@@ -208,7 +208,7 @@ ExitProcedure:
         Dim Msg As String = String.Empty
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, Msg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, Msg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & Msg, False)
         End Try
 
@@ -400,7 +400,7 @@ ExitProcedure:
                 End If
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, Msg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, Msg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & Msg, False)
         End Try
 
@@ -432,7 +432,7 @@ ExitProcedure:
             oInfo.SetParameterData(oOptParams)
             GetSFParameterList = oInfo
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, Msg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, Msg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & Msg, False)
         End Try
 
@@ -446,7 +446,7 @@ ExitProcedure:
             oOptParams = oSFParameters.GetParameterData
             SetParameters(oOptParams)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, Msg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, Msg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & Msg, False)
         End Try
 

@@ -405,7 +405,7 @@ Partial Public Class CStrategyManager
                 Return nADV
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             ' When the filter accepts the exception, it is logged and the function falls through
             ' and returns 0.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
@@ -494,7 +494,7 @@ Partial Public Class CStrategyManager
             Try
                 ' The index is a position in sorted key order, not insertion order.
                 Return CType(mcolPeriods.GetByIndex(nIndex), CPeriod)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, _
                     Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
 
@@ -516,7 +516,7 @@ Partial Public Class CStrategyManager
                     ' Returns Nothing for a timeframe that is not enabled.
                     Return Nothing
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, _
                     Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
 
@@ -533,7 +533,7 @@ Partial Public Class CStrategyManager
         Dim sMsg As String = String.Empty
         Try
             Return mcolPeriods.ContainsKey(New CPeriod(nPeriodicity, nCompression))
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, _
                 Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
         End Try
@@ -557,7 +557,7 @@ Partial Public Class CStrategyManager
                 anCompressions(nIndex) = oPeriod.Compression
                 nIndex = nIndex + 1
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, _
                 Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
         End Try
@@ -570,7 +570,7 @@ Partial Public Class CStrategyManager
         Try
             ' Removes every enabled timeframe. IsTimeframeEnabled is then False for all periods.
             mcolPeriods.Clear()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, _
                 Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
         End Try
@@ -584,7 +584,7 @@ Partial Public Class CStrategyManager
             ' SortedList.Add throws on a duplicate or Nothing key, so the same timeframe is never
             ' stored twice. The throw goes to the logging handler if the filter accepts it.
             mcolPeriods.Add(oPeriod, oPeriod)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, _
                 Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
         End Try
@@ -600,7 +600,7 @@ Partial Public Class CStrategyManager
             Dim sMsg As String = String.Empty
             Try
                 Return mcolPeriods.Count
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, _
                     Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
             End Try
@@ -617,7 +617,7 @@ Partial Public Class CStrategyManager
             ' affect this block's symbols.
             atSymbols = matSymbols
             Return mnNumSymbols
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, _
                 Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
         End Try
@@ -629,7 +629,7 @@ Partial Public Class CStrategyManager
             Dim sMsg As String = String.Empty
             Try
                 Return Name()
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
                 LogError(ex, _
                     Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg)
             End Try

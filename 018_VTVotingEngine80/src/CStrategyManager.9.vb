@@ -42,7 +42,7 @@ Partial Public Class CStrategyManager
 
                 Return VTBase80.enumNotifyPriority.SCRIPT_NotifyBeforeCollections 'before collections are notified, because the ranker updates system probabilities
 
-            Catch Exc As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNATIVEEXCEPTION_INFO)
+            Catch Exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNATIVEEXCEPTION_INFO)
                 modOTError.LogError(Exc, Err.Number, Err.Description, Exc.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNATIVEEXCEPTION_INFO, False)
             Finally
 
@@ -98,7 +98,7 @@ Partial Public Class CStrategyManager
                     oStrategy.SaveSettings(sPath, False)
                 End If
             Next
-        Catch Exc As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNATIVEEXCEPTION_INFO)
+        Catch Exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNATIVEEXCEPTION_INFO)
             modOTError.LogError(Exc, Err.Number, Err.Description, Exc.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNATIVEEXCEPTION_INFO, False)
         Finally
 
@@ -143,7 +143,7 @@ Partial Public Class CStrategyManager
                     oStrategy.SaveSettings(sPath, False)
                 End If
             Next
-        Catch Exc As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNATIVEEXCEPTION_INFO)
+        Catch Exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNATIVEEXCEPTION_INFO)
             modOTError.LogError(Exc, Err.Number, Err.Description, Exc.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNATIVEEXCEPTION_INFO, False)
         Finally
 
@@ -188,7 +188,7 @@ Partial Public Class CStrategyManager
                     oStrategy.SaveSettings(sPath, False)
                 End If
             Next
-        Catch Exc As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNATIVEEXCEPTION_INFO)
+        Catch Exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNATIVEEXCEPTION_INFO)
             modOTError.LogError(Exc, Err.Number, Err.Description, Exc.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNATIVEEXCEPTION_INFO, False)
         Finally
 
@@ -311,7 +311,7 @@ Partial Public Class CStrategyManager
             End If
 
             GetNewPath = True
-        Catch Exc As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNATIVEEXCEPTION_INFO)
+        Catch Exc As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNATIVEEXCEPTION_INFO)
             ' A logged exception leaves the result False, so the caller sees a failed attempt.
             modOTError.LogError(Exc, Err.Number, Err.Description, Exc.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sNATIVEEXCEPTION_INFO, False)
         Finally

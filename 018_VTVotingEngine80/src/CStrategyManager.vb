@@ -61,7 +61,7 @@ Partial Public Class CStrategyManager
                 ' Only the bare name is kept, for example C:\Profiles\Daily.ini gives Daily.
                 msProfileName = System.IO.Path.GetFileNameWithoutExtension(Value)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Set
@@ -84,7 +84,7 @@ Partial Public Class CStrategyManager
             ' The results manager can be Nothing, for example after Reset.
             If Not moResultsMgr Is Nothing Then moResultsMgr.ResetCache()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -124,7 +124,7 @@ Partial Public Class CStrategyManager
             matSymbols = New tSymbol() {}
             mnNumSymbols = 0
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -134,7 +134,7 @@ Partial Public Class CStrategyManager
         Try
             ' This overload passes Nothing for both the DAO database and the OleDb connection.
             AddStrategy = AddStrategy(sPath, Nothing, Nothing)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -162,7 +162,7 @@ Partial Public Class CStrategyManager
             RaiseEvent StrategyAdded(oStrategy.UniqueID)
 
             AddStrategy = oStrategy
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -199,7 +199,7 @@ Partial Public Class CStrategyManager
             ' deleted and the profile entry set to False.
             RaiseEvent StrategyRemoved(sProjectID)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -223,7 +223,7 @@ Partial Public Class CStrategyManager
             ' file exists. Under Option Strict Off the nonzero length converts to True.
             If Len(Dir(sStrategyPath)) Then Kill(sStrategyPath)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -235,7 +235,7 @@ Partial Public Class CStrategyManager
             ' for the other functions here: False, Nothing or an empty string.
             NumStrategies = mcolStrategies.Count
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -247,7 +247,7 @@ Partial Public Class CStrategyManager
             ' NumStrategies - 1 makes GetByIndex throw.
             Strategy = CType(mcolStrategies.GetByIndex(nIndex), CStrategyMain).UniqueID
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -266,7 +266,7 @@ Partial Public Class CStrategyManager
 
             Strategy = CType(mcolStrategies(sStrategyPath), CStrategyMain)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -298,7 +298,7 @@ Partial Public Class CStrategyManager
             ' The result is the bAutoTradeStrategy flag from the second read.
             IsMechanicalStrategy = bAutoTradeStrategy
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -327,7 +327,7 @@ Partial Public Class CStrategyManager
             ' The result is the bNonOptimized flag from the second read.
             IsNonOptimizedStrategy = bNonOptimized
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -339,7 +339,7 @@ Partial Public Class CStrategyManager
             ' A strategy with no entry in the Strategies section counts as disabled.
             IsStrategyEnabled = goProfileIni.LoadData("Strategies", sStrategy, False)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -349,7 +349,7 @@ Partial Public Class CStrategyManager
         Try
             goProfileIni.SaveData("Strategies", sStrategy, True)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -359,7 +359,7 @@ Partial Public Class CStrategyManager
         Try
             goProfileIni.SaveData("Strategies", sStrategy, False)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -375,7 +375,7 @@ Partial Public Class CStrategyManager
                 goProfileIni.SaveData("Strategies", oStrategy.UniqueID, False)
             Next
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -385,7 +385,7 @@ Partial Public Class CStrategyManager
         Try
             goProfileIni.SaveData("Analysis", "Enabled", bEnable)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -397,7 +397,7 @@ Partial Public Class CStrategyManager
             ' the opposite default to strategies.
             IsAnalysisEnabled = goProfileIni.LoadData("Analysis", "Enabled", True)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -411,7 +411,7 @@ Partial Public Class CStrategyManager
             ' differs only in case or form is reported as not loaded.
             StrategyLoaded = mcolStrategies.ContainsKey(modAppUtils.AppPath & "\Strategies\" & sStrategy & ".ots")
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -429,7 +429,7 @@ Partial Public Class CStrategyManager
             oStrategy = CType(mcolStrategies(sPath), CStrategyMain)
             GetStrategy = oStrategy
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -452,7 +452,7 @@ Partial Public Class CStrategyManager
 
             Return Nothing
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -463,7 +463,7 @@ Partial Public Class CStrategyManager
             Dim sNativeStack As String = String.Empty
             Try
                 BoostPriority = mbBoostPriority
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get

@@ -167,7 +167,7 @@ Partial Friend Class ctlBlockSystemTestingProbe
             oBackBrush.Dispose()
             oForeBrush.Dispose()
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sProcName)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
 

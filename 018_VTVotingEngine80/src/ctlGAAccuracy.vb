@@ -319,7 +319,7 @@ Partial Friend Class ctlGAAccuracy
                 RaiseEvent DisplayRuleInfo()
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorDescription)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sErrorDescription)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sErrorDescription, True)
         End Try
     End Sub

@@ -275,7 +275,7 @@ Friend Class frmBlockConsensusProbe
 
         Try
             Me.Close()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sData)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sData)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sData, True)
         End Try
     End Sub
@@ -298,7 +298,7 @@ Friend Class frmBlockConsensusProbe
             Next
 
             moMatrix.DisplaySampleReport(msUniqueID, fInputs, bCondition, moProbe.LongSig)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sData)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sData)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sData, True)
         End Try
     End Sub
@@ -324,7 +324,7 @@ Friend Class frmBlockConsensusProbe
             End If
 
             brush.Dispose()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sData)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sData)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sData, True)
         End Try
     End Sub

@@ -118,7 +118,7 @@ Partial Friend Class frmBlockGA
             DialogResult = System.Windows.Forms.DialogResult.OK
             Close()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
             ' This runs only when FilterNativeException returns True. Any other exception
             ' propagates out of the handler.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
@@ -138,7 +138,7 @@ Partial Friend Class frmBlockGA
                 cmdEditSettings.Visible = False
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
     End Sub
@@ -149,7 +149,7 @@ Partial Friend Class frmBlockGA
         Try
             Me.Close()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
     End Sub
@@ -182,7 +182,7 @@ Partial Friend Class frmBlockGA
             ' undisposed.
             fc.Dispose()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
     End Sub
@@ -226,7 +226,7 @@ Partial Friend Class frmBlockGA
             DisplayRuleInfo()
             DisplayGAInfo()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
     End Sub
@@ -237,7 +237,7 @@ Partial Friend Class frmBlockGA
     Try
       DisplayRuleInfo()
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
     End Try
   End Sub
@@ -264,7 +264,7 @@ Partial Friend Class frmBlockGA
         sKeyPressed = ""
       End If
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
     End Try
   End Sub
@@ -283,7 +283,7 @@ Partial Friend Class frmBlockGA
     Try
       DisplayRuleInfo()
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sProcName)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
     End Try
     End Sub

@@ -248,7 +248,7 @@ Friend Class frmBlockScoringProbe
             ' Only exceptions that the native filter accepts are caught and logged here. The When
             ' clause runs before unwinding, and any exception it rejects propagates.
             Me.Close()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sBuild)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sBuild)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sBuild, True)
         End Try
     End Sub
@@ -278,7 +278,7 @@ Friend Class frmBlockScoringProbe
 
             b.Dispose()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sBuild)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sBuild)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.NewLine & ControlChars.NewLine & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.NewLine & sBuild, True)
         End Try
     End Sub

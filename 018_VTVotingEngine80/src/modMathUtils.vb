@@ -26,7 +26,7 @@ Public Module modMathUtils
         ' which callers read as equal. The same holds for every function here.
         Try
             ComparePrices = CompareSingles(fPrice1, fPrice2, PRICE_EPSILON)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
                         "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -41,7 +41,7 @@ Public Module modMathUtils
 
         Try
             CompareDoubleToSingle = CompareDoubles(dDouble, fSingle, dPrecision)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -53,7 +53,7 @@ Public Module modMathUtils
 
         Try
             CompareSingleToDouble = CompareDoubles(fSingle, dDouble, dPrecision)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -79,7 +79,7 @@ Public Module modMathUtils
             Else
                 CompareSingles = 1
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
             "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -103,7 +103,7 @@ Public Module modMathUtils
             Else
                 CompareDoubles = 1
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -152,7 +152,7 @@ Public Module modMathUtils
                 End Select
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
                                     "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -167,7 +167,7 @@ Public Module modMathUtils
 
         Try
             MakePercent = (fValue - 1!) * 100!
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
                         "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -193,7 +193,7 @@ Public Module modMathUtils
             Else
                 CompareSinglesPct = 1
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
             "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -207,7 +207,7 @@ Public Module modMathUtils
             If val > max Then val = max
             ' The min check runs last, so when min exceeds max the value ends at min.
             If val < min Then val = min
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
             "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -230,7 +230,7 @@ Public Module modMathUtils
                 dRes *= nC
             Next
             Factorial = dRes
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
             "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -244,7 +244,7 @@ Public Module modMathUtils
             ' Only "True" or "False" match, in any letter case. Inputs such as "1", "yes" or a
             ' padded " True" return False.
             IsBool = StrComp(Boolean.FalseString, sData, CompareMethod.Text) = 0 Or StrComp(Boolean.TrueString, sData, CompareMethod.Text) = 0
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
             "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try
@@ -264,7 +264,7 @@ Public Module modMathUtils
                 nRes += 1
             End While
             NumDecimals = nRes
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNatError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + _
             "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNatError, False)
         End Try

@@ -54,7 +54,7 @@ Public Module modSDK
         Try
             msLogFileName = sLogFileName
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
 
@@ -76,7 +76,7 @@ Public Module modSDK
                 CriticalError(("TLI.TLIApplication (tlbinfo32.dll) not found! Reinstall the product, or contact technical support!"))
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -110,7 +110,7 @@ Public Module modSDK
 
             Parameters2String = sParams
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
 
@@ -135,7 +135,7 @@ Public Module modSDK
 
             Parameters2String = sParams
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
 
@@ -255,7 +255,7 @@ Public Module modSDK
             End Try
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -507,7 +507,7 @@ Public Module modSDK
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
 
@@ -612,7 +612,7 @@ Public Module modSDK
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -644,7 +644,7 @@ Public Module modSDK
             End If
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -689,7 +689,7 @@ Public Module modSDK
 
             Loop
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -836,7 +836,7 @@ Public Module modSDK
             If nNumSystem > 0 Then Log(((sPath & ": ").PadRight(55) & "system-plugins: ".PadRight(25) & nNumSystem))
 
             Return nCount
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Function
@@ -914,7 +914,7 @@ Public Module modSDK
             Return sName
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Function
@@ -957,7 +957,7 @@ Public Module modSDK
             Return sProgId
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Function
@@ -983,7 +983,7 @@ Public Module modSDK
             AddVBAScript(enumVBAScriptType.ciVBAMeasurementScript, gcolAllMeasurements, gcolAllMeasurementsPath, Nothing, "VBAMeasurement.")
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -1080,7 +1080,7 @@ Public Module modSDK
             InitializeStrategyBlocksByPath(sAppPath & "\SDK\", "*.nsl*", colPaths)
 
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub
@@ -1178,7 +1178,7 @@ Public Module modSDK
                 oIni.SaveData("Default", "Version", "2005 R1")
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack)
         End Try
     End Sub

@@ -60,7 +60,7 @@ Public Class CBrokerage
 
             System.GC.SuppressFinalize(Me)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             ' sHistory is passed to the exception filter and is then added after the managed stack
             ' trace in the log entry.
@@ -92,7 +92,7 @@ Public Class CBrokerage
             '' Now populate the data set with the schema from the XML file
             CCrystalUtils.SetFromXMLSchema(dsAccountData, ACCOUNT_DATA_SCHEMA)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -122,7 +122,7 @@ Public Class CBrokerage
             '' Now populate the data set with the schema from the XML file
             CCrystalUtils.SetFromXMLSchema(dsPositionData, POSITION_DATA_SCHEMA)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -151,7 +151,7 @@ Public Class CBrokerage
             '' Now populate the data set with the schema from the XML file
             CCrystalUtils.SetFromXMLSchema(dsOrderData, ORDER_DATA_SCHEMA)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -180,7 +180,7 @@ Public Class CBrokerage
             '' Now populate the data set with the schema from the XML file
             CCrystalUtils.SetFromXMLSchema(dsTransactionData, TRANSACTION_DATA_SCHEMA)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -213,7 +213,7 @@ Public Class CBrokerage
             '' Now populate the data set with the schema from the XML file
             CCrystalUtils.SetFromXMLSchema(dsEquityData, STATS_DS_SCHEMA_NAME)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -247,7 +247,7 @@ Public Class CBrokerage
 
             CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageAccounts, ACCOUNT_TITLE, Nothing, bPrint, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -280,7 +280,7 @@ Public Class CBrokerage
 
             CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageOpenPositions, OPEN_POSITION_TITLE, Nothing, bPrint, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -317,7 +317,7 @@ Public Class CBrokerage
 
             CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageClosedPositions, CLOSED_POSITION_TITLE, Nothing, bPrint, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -350,7 +350,7 @@ Public Class CBrokerage
 
             CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageClosedPositions, OPEN_ORDER_TITLE, Nothing, bPrint, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -387,7 +387,7 @@ Public Class CBrokerage
 
             CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageTransactions, TRANSACTION_TITLE, Nothing, bPrint, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -425,7 +425,7 @@ Public Class CBrokerage
 
             CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageScheduleD, SCHEDULE_D_TITLE, Nothing, bPrint, True)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)
@@ -446,7 +446,7 @@ Public Class CBrokerage
 
                 Brokerage = msBrokerage
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHistory)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
                 LogError(ex, Err.Number, Err.Description, _
                          ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHistory, False)

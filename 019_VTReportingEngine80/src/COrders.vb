@@ -68,7 +68,7 @@ Public Class COrders
             maoOrderData = Nothing
 
             GC.SuppressFinalize(Me)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -78,7 +78,7 @@ Public Class COrders
 
         Try
             Return SYMBOLS_FILTER_TABLE
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -103,7 +103,7 @@ Public Class COrders
             Next
 
             Return Math.Abs(fTotalMarginAtFirstEntry)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -118,7 +118,7 @@ Public Class COrders
             mtSettings = tSettings
             InitializeDB(sStrategyName)
             moSymbolMgr.SetSymbolInfo(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -128,7 +128,7 @@ Public Class COrders
         Try
             mtSettings = tSettings
             InitializeDB(sStrategyName)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -165,7 +165,7 @@ Public Class COrders
                 modDBUtils.DAOCreateLinkedTable(goDBResults, SYMBOLS_FILTER_TABLE, "FocusList", goGlobals.gdbProfile.Name)
             End If
             Return True
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -184,7 +184,7 @@ Public Class COrders
             oOrderData = ConvertOrders(oDP, aoOrders, tStats, tSettings)
 
             SaveOrderData(oOrderData)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -279,7 +279,7 @@ Public Class COrders
             End If
 
             Return oOrderData
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -336,7 +336,7 @@ Public Class COrders
             If maoOrderData.Length <> nInd Then ReDim Preserve maoOrderData(nInd - 1)
 
             rsRecSet.Close()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -367,7 +367,7 @@ Public Class COrders
                 maoOrderData(0) = GetOrderData(rsRecSet.Fields("OrderData"))
             End If
             rsRecSet.Close()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -385,7 +385,7 @@ Public Class COrders
             End If
 
             maoOrderData(maoOrderData.Length - 1) = tOrderData
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -403,7 +403,7 @@ Public Class COrders
             oOrders.Initialize(sStrategyName, Nothing)
             oOrders.DeleteAllOrders()
             oOrders.Dispose()
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -419,7 +419,7 @@ Public Class COrders
             ' Drops the whole table of the current strategy. Later loads and saves need the table
             ' again, which InitializeDB or ChangeOrdersTable create.
             If TableExists(goDBResults, msTableName) Then goDBResults.Execute("DROP TABLE [" & msTableName & "]")
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -443,7 +443,7 @@ Public Class COrders
                     sSymbolTable & ".[Country] = '" & modDBUtils.SQLFixup(sCountry) & "' AND       " & sSymbolTable & ".[SymbolType] = " & nSymbolType
 
             goDBResults.Execute(sSQL)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -454,7 +454,7 @@ Public Class COrders
         Try
             If moSymbolMgr Is Nothing Then Exit Sub
             moSymbolMgr.DeleteSymbolsNotInFL(sProfileDBPath)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -465,7 +465,7 @@ Public Class COrders
         Try
             If moSymbolMgr Is Nothing Then Exit Sub
             moSymbolMgr.DeleteSymbolsByFilter(sProfilePath, sOmniDataDBPath, sKeepFilter, bStaticList)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -488,7 +488,7 @@ Public Class COrders
             sSQL = "DELETE [" & modDBUtils.SQLFixup(sTableName) & "].* FROM [" & modDBUtils.SQLFixup(sTableName) & "] LEFT JOIN " & sSymbolTable & " ON [" & sTableName & "].[SymbolIndex]=" & sSymbolTable & ".[SymbolIndex] WHERE " & sSymbolTable & ".[SymbolIndex] IS NULL"
 
             goDBResults.Execute(sSQL)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -537,7 +537,7 @@ Public Class COrders
                     End If
                 Next
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -559,7 +559,7 @@ Public Class COrders
             goDBResults.TableDefs.Refresh()
             'create orders table if not exists
             If Not TableExists(goDBResults, msTableName) Then CreateOrdersTable(msTableName)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -593,7 +593,7 @@ Public Class COrders
                 aoOFiltered = FilterByAdvisor(nAdvisorLevel, aoOFiltered)
             End If
             Return aoOFiltered
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -618,7 +618,7 @@ Public Class COrders
 
             If bAdvisorFilter Then aoOFiltered = FilterByAdvisor(nAdvisorLevel, aoOFiltered)
             Return aoOFiltered
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -644,7 +644,7 @@ Public Class COrders
             aoOFiltered = FilterByOrderType(nOrderType, aoOFiltered)
 
             Return aoOFiltered
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -661,7 +661,7 @@ Public Class COrders
 
             Try
                 BTFilterDisabled = mbBTFilterDisabled
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
             End Try
         End Get
@@ -679,7 +679,7 @@ Public Class COrders
 
             Try
                 OrderData = maoOrderData
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
             End Try
         End Get
@@ -757,7 +757,7 @@ Public Class COrders
 
             ' And add it to the database
             goGlobals.gdbProfile.Execute(sSQL)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -772,7 +772,7 @@ Public Class COrders
                 sFilter = sFilter.ToLower().Replace("{p}", "")
             End If
             Return sFilter
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -842,7 +842,7 @@ Public Class COrders
             If sFilter <> "" Then sFilter = "(" & sFilter & ")"
             'Valid filter except for FocusList
             Return sFilter
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -880,7 +880,7 @@ Public Class COrders
             ' 1.414.
             Dim fTmp As Single = CSng(Math.Sqrt(dSum / (nTotalTrades - 1)))
             Return fTmp
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -921,7 +921,7 @@ Public Class COrders
             ' an exception.
             Dim dTmp As Double = (dSum * nTotalTrades * (nTotalTrades + 1) / (dDividend * (nTotalTrades - 1) * (nTotalTrades - 2) * (nTotalTrades - 3)) - ((3 * ((nTotalTrades - 1) ^ 2)) / ((nTotalTrades - 2) * (nTotalTrades - 3))))
             Return dTmp
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -955,7 +955,7 @@ Public Class COrders
             End If
 
             Return nTotalOrders
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -967,7 +967,7 @@ Public Class COrders
             If goDBResults Is Nothing Then Return Nothing
 
             Return moSymbolMgr.GetOrderSymbols(nPeriodicity, nCompression, msTableName, SYMBOLS_FILTER_TABLE)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -984,7 +984,7 @@ Public Class COrders
             ' entries; the other filters only shrink aoOrders, so an entry whose trades were all
             ' filtered out still counts.
             If Not aoOFiltered Is Nothing Then Return aoOFiltered.Length
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1008,7 +1008,7 @@ Public Class COrders
             ' share the same bars per year.
             aoOFiltered = FilterByOrderType(nOrderType, aoOFiltered)
             If Not aoOFiltered Is Nothing AndAlso aoOFiltered.Length > 0 Then Return aoOFiltered(0).nNumBarsPerYear
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1032,7 +1032,7 @@ Public Class COrders
             End If
 
             Return nTotalTrades
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1056,7 +1056,7 @@ Public Class COrders
             End If
 
             Return nTotalTrades
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1078,7 +1078,7 @@ Public Class COrders
                 Next
             End If
             Return nTotalBars
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1093,7 +1093,7 @@ Public Class COrders
             End If
 
             Return CSng(mtSettings.nLenFT / nNumBarsPerYear)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1126,7 +1126,7 @@ Public Class COrders
             End If
 
             Return nProfitableTrades
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1149,7 +1149,7 @@ Public Class COrders
             If nNumberOfTrades > 0 Then fAverageHitRate = CSng(nProfitableTrades / nNumberOfTrades)
             'convert it to percent
             Return fAverageHitRate * 100
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1181,7 +1181,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1216,7 +1216,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1248,7 +1248,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1280,7 +1280,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1317,7 +1317,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1345,7 +1345,7 @@ Public Class COrders
             fValue = CSng(fGeometryMean ^ (BarsPerYear(nOrderType) / fExposure))
 
             Return modMathUtils.MakePercent(fValue)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1369,7 +1369,7 @@ Public Class COrders
             fValue = CSng(fGeometryMean ^ (BarsPerYear(nOrderType) / fAverageTradeLength))
 
             Return modMathUtils.MakePercent(fValue)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1395,7 +1395,7 @@ Public Class COrders
             fValue = CSng(fGeometryMean ^ (BarsPerYear(nOrderType) / fExposure))
 
             Return modMathUtils.MakePercent(fValue)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1419,7 +1419,7 @@ Public Class COrders
             fValue = CSng(fGeometryMean ^ (BarsPerYear(nOrderType) / fAverageTradeLength))
 
             Return modMathUtils.MakePercent(fValue)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1439,7 +1439,7 @@ Public Class COrders
             GeometryMeanF(sSymbol, bBackTest, nOrderType, fBestAlpha)
 
             Return fBestAlpha
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1455,7 +1455,7 @@ Public Class COrders
             GeometryMeanF(sSymbol, dMinDate, dMaxDate, nOrderType, fBestAlpha)
 
             Return fBestAlpha
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1496,7 +1496,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1524,7 +1524,7 @@ Public Class COrders
             End If
 
             Return nLongestTrade
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1555,7 +1555,7 @@ Public Class COrders
             End If
 
             Return nShortestTrade
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1584,7 +1584,7 @@ Public Class COrders
             End If
 
             Return nTotalLength
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1611,7 +1611,7 @@ Public Class COrders
                 Next
             End If
             Return nTotalLength
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1648,7 +1648,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1680,7 +1680,7 @@ Public Class COrders
             End If
 
             Return fHighestProfit
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1713,7 +1713,7 @@ Public Class COrders
             End If
 
             Return fLowestProfit
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1753,7 +1753,7 @@ Public Class COrders
             End If
 
             Return nMaxConsecutiveWins
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1791,7 +1791,7 @@ Public Class COrders
             End If
 
             Return fAveragePctProfit
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1823,7 +1823,7 @@ Public Class COrders
             End If
 
             Return fHighestLoss
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1854,7 +1854,7 @@ Public Class COrders
                 Next
             End If
             Return fLowestLoss
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1892,7 +1892,7 @@ Public Class COrders
             End If
 
             Return nMaxLosses
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1924,7 +1924,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1952,7 +1952,7 @@ Public Class COrders
             End If
 
             Return fLargestWDD
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -1978,7 +1978,7 @@ Public Class COrders
             If nTotalLength > 0 Then fPercent = CSng(nDaysInvested / nTotalLength * 100)
 
             Return fPercent
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2006,7 +2006,7 @@ Public Class COrders
             End If
 
             Return fLargestUnrealGain
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2038,7 +2038,7 @@ Public Class COrders
             End If
 
             Return fAverage
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2358,7 +2358,7 @@ Public Class COrders
             Next
 
             Return CSng(fProfit)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2400,7 +2400,7 @@ Public Class COrders
             Next
 
             Return fLargestInv
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2448,7 +2448,7 @@ Public Class COrders
                     anQuantity(nStep)(nOrderTradeLeg) += aoOrderTradePlan(nInd).fQuantity
                 End If
             Next
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -2498,7 +2498,7 @@ Public Class COrders
             Next
 
             If Not anQuantity Is Nothing AndAlso anQuantity.Length >= nAtStep + 1 Then afQuantity = anQuantity(nAtStep)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub
@@ -2531,7 +2531,7 @@ Public Class COrders
             Else
                 Return CalculateProfitPercent(oOrder.aoOrderTradePlan, sSymbol, sCountry, sExchange, nSymbolType, dPriceFactor, dMargin, bNet)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2552,7 +2552,7 @@ Public Class COrders
             fProfit = CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, bNet, True)
 
             Return CSng(fProfit / fMargin)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2567,7 +2567,7 @@ Public Class COrders
             Else
                 Return CalculateProfitPercentUnWeighted(oOrder.aoOrderTradePlan, sSymbol, sCountry, sExchange, nSymbolType, dPriceFactor, dMargin, bNet)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2587,7 +2587,7 @@ Public Class COrders
             fProfit = CalculateProfit(aoOrderTradePlan, nSymbolType, dPriceFactor, bNet, False)
 
             Return CSng(fProfit / fMargin)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Function
@@ -2825,7 +2825,7 @@ Public Class COrders
                 fEntryPrice += aoOrderTradePlan(0).fPrice * aoOrderTradePlan(0).fQuantity
                 fExitPrice += aoOrderTradePlan(aoOrderTradePlan.Length - 1).fPrice * aoOrderTradePlan(aoOrderTradePlan.Length - 1).fQuantity
             Next
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), msADOErrDesc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
         End Try
     End Sub

@@ -106,7 +106,7 @@ Public Class CPerformanceSummary
                     Initialize = True
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Function
@@ -137,7 +137,7 @@ Public Class CPerformanceSummary
             Else
                 GenerateSymbolSummary()
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub

@@ -29,7 +29,7 @@ Public Class CReportingEngineLib
         Try
             ' Unlike ReInitialize, this calls goSecurity without checking it for Nothing.
             goSecurity.Initialize()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -45,7 +45,7 @@ Public Class CReportingEngineLib
             If Not (goSecurity Is Nothing) Then
                 goSecurity.Initialize()
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -68,7 +68,7 @@ Public Class CReportingEngineLib
             ' Passes the log location to the shared error module used by LogError throughout
             ' this library.
             VTBase80.modOTError.InitError(sPath, sLogFileName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -90,7 +90,7 @@ Public Class CReportingEngineLib
         Try
             ' If the read throws and is caught, the function returns its default False.
             ErrorOccurred = VTBase80.modOTError.ErrorOccurred
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Function
@@ -111,7 +111,7 @@ Public Class CReportingEngineLib
 
         Try
             VTBase80.modOTError.ResetError()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -134,7 +134,7 @@ Public Class CReportingEngineLib
             ' Raises error number -1 when the flag is True and -2 otherwise, so the error
             ' takes the same filter-and-log path as a real failure in any other method.
             Err.Raise(IIf(bErrorHasBeenSolved, -1, -2), "CReportingEngineLib.TestErrorHandling", "Testing error handling")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -157,7 +157,7 @@ Public Class CReportingEngineLib
             ' COM has no overloading, so COM clients see this method and the one below under
             ' distinct exported names.
             VTBase80.modOTError.AddFilterException(sExceptionTypeName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -179,7 +179,7 @@ Public Class CReportingEngineLib
             ' Same registration as the overload above, with an error number also passed to the
             ' error module.
             VTBase80.modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub
@@ -194,7 +194,7 @@ Public Class CReportingEngineLib
             ' Handlers run synchronously before this returns. An exception thrown inside a
             ' handler reaches the Catch below if the filter accepts it.
             RaiseEvent GenerateVotingLineReportDB(sSymbol, nReportType, nPeriodicity, nCompression)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeStack, False)
         End Try
     End Sub

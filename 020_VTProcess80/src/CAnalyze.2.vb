@@ -27,7 +27,7 @@ Imports VTVotingEngine80
         Try
             'Add this to the list
             Call mcolNotify.Add(oNotify)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -49,7 +49,7 @@ Imports VTVotingEngine80
                     Exit For
                 End If
             Next
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -63,7 +63,7 @@ Imports VTVotingEngine80
             Try
                 'Get the number of references
                 ReferenceCount = mcolNotify.Count
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -77,7 +77,7 @@ Imports VTVotingEngine80
         Dim sNativeStack As String = String.Empty
         Try
             DataObjectExists = Not (moData Is Nothing)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -97,7 +97,7 @@ Imports VTVotingEngine80
                 ReleaseDataObject = True
             End If
             moData = Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -113,7 +113,7 @@ Imports VTVotingEngine80
             Try
                 ' This is the cached value. Only NeedToTest refreshes it.
                 BacktestOutOfDate = mbBacktestOutOfDate
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -166,7 +166,7 @@ Imports VTVotingEngine80
             End If
 
             NeedToTest = bOutOfDate
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -199,7 +199,7 @@ Imports VTVotingEngine80
                 End If
             Next nIndex
             NeedToRunSignals = False
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -274,7 +274,7 @@ Imports VTVotingEngine80
                 'Test to see if we should run the signals, if we do run them and update the screen
                 Call RunSignals(bForceOptimize, nTrainingPass, bCalcGroupStats)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -354,7 +354,7 @@ Imports VTVotingEngine80
             goOTProcessCallback.frmFocusListRefreshRow(msSymbol, msCountry, msExchange, mnSymbolType)
             goProcess.ProcessMajor = ""
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -394,7 +394,7 @@ Imports VTVotingEngine80
                 'Process it
                 Call RunIndicatorColumnsPC(New CPeriod(matPCS(nIndex).nPeriodicity, matPCS(nIndex).nCompression), tSettings)
             Next
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
@@ -482,7 +482,7 @@ Imports VTVotingEngine80
             Next
             goProcess.ProcessMajor = TL("Done")
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 

@@ -436,7 +436,7 @@ Partial Public Class CAnalyze
                 Next lCt
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStr, False)
         End Try
     End Sub
@@ -461,7 +461,7 @@ Partial Public Class CAnalyze
                 oServer.NotifyVote(Me, nPeriodicity, nCompression)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStr, False)
         End Try
     End Sub
@@ -479,7 +479,7 @@ Partial Public Class CAnalyze
                 matPCS(lCt).oSignals = Nothing
             Next lCt
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStr, False)
         End Try
     End Sub
@@ -491,7 +491,7 @@ Partial Public Class CAnalyze
             ' The array keeps one slot, so mnPCCount is what marks the list empty.
             ReDim matPCS(0)
             mnPCCount = 0
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStr, False)
         End Try
     End Sub
@@ -537,7 +537,7 @@ Partial Public Class CAnalyze
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStr)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sStr, False)
         End Try
     End Sub

@@ -312,7 +312,7 @@ Imports System.Collections.Generic
 
             nPCR = PCRecord(nPeriodicity, nCompression, False)
             If nPCR >= 0 Then PreviousSignal = matPCS(nPCR).nPreviousSignal
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -329,7 +329,7 @@ Imports System.Collections.Generic
 
             nPCR = PCRecord(nPeriodicity, nCompression, False)
             If nPCR >= 0 Then CurrentSignal = matPCS(nPCR).nCurrentSignal
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
@@ -416,7 +416,7 @@ Imports System.Collections.Generic
             ' afterwards drops them all.
             mcolNotify = New Collection
             mbInitialized = False
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, _
                      ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try

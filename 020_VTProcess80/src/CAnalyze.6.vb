@@ -17,7 +17,7 @@ Partial Public Class CAnalyze
         Dim sFNCS As String = String.Empty
         Try
             moSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             ' Only exceptions accepted by FilterNativeException reach this handler; any other
             ' exception propagates to the caller. The filter runs before the stack unwinds and
             ' fills sFNCS, which is why it is appended to the logged stack. Logged errors are not
@@ -57,7 +57,7 @@ Partial Public Class CAnalyze
             Next i
             goProcess.ProcessMajor = TL("")
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Sub
@@ -187,7 +187,7 @@ TrapExitResumeRet:
 
             Return New Date
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Function
@@ -209,7 +209,7 @@ TrapExitResumeRet:
 
             Return New Date
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Function
@@ -220,7 +220,7 @@ TrapExitResumeRet:
             Try
                 Return mbShowReinforcedSignals
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
             End Try
 
@@ -247,7 +247,7 @@ TrapExitResumeRet:
 
             Return New Date
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Function
@@ -365,7 +365,7 @@ TrapExitResumeRet:
 
             Next i
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Sub
@@ -395,7 +395,7 @@ TrapExitResumeRet:
 
             SignalsExists = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
 
@@ -429,7 +429,7 @@ TrapExitResumeRet:
                 End If
             Next i
             LoadSignals = True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
 
@@ -585,7 +585,7 @@ TrapExitResumeRet:
                 End If
             Next i
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Sub
@@ -613,7 +613,7 @@ TrapExitResumeRet:
                 End If
             Next i
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Sub
@@ -640,7 +640,7 @@ TrapExitResumeRet:
             nPCIndex = PCRecord(nPeriodicity, nCompression)
             Return (matPCS(nPCIndex).dLastVote < oDP.Date(oDP.NumRec - 1))
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFNCS)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sFNCS, False)
         End Try
     End Function

@@ -23,7 +23,7 @@ Partial Public Class CAnalyze
         Dim nativeExceptionInfo As String = String.Empty
         Try
             DoVote(oVote, oGeometry, nPeriodicity, nCompression, nPatternPower, bRunStrategies, bRunPatterns, bUseOffset, dOffset, False, tSettings, nMinPeriodicity, nMinCompression, sProfileName)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeExceptionInfo, False)
         End Try
     End Sub
@@ -34,7 +34,7 @@ Partial Public Class CAnalyze
             ' tSettings is left at its default here; with bUpdateOnly True, DoVote never passes it
             ' on to the analysis.
             DoVote(oVote, oGeometry, nPeriodicity, nCompression, nPatternPower, bRunStrategies, bRunPatterns, bUseOffset, dOffset, True, tSettings)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeExceptionInfo, False)
         End Try
     End Sub
@@ -647,7 +647,7 @@ DisposeCopy:
                 matPCS(nIndex).lLastRec = 0
             Next
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeExceptionInfo, False)
         End Try
     End Sub
@@ -681,7 +681,7 @@ DisposeCopy:
             If Not (moData Is Nothing) Then goDataServer.FreeReference(moData, Nothing)
             moData = goDataServer.GetReferenceVT(msSymbol, "", msCountry, msExchange, sGroup, mnSymbolType, False, False, Nothing)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), nativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & nativeExceptionInfo, False)
         End Try
     End Sub

@@ -85,7 +85,7 @@ Partial Public Class CAnalyze
 			moSymbol = Nothing
 
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 			' Log the error
 			LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 		End Try
@@ -104,7 +104,7 @@ Partial Public Class CAnalyze
 
 				Return msSymbol
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -124,7 +124,7 @@ Partial Public Class CAnalyze
 
 				Return msCountry
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -144,7 +144,7 @@ Partial Public Class CAnalyze
 
 				Return msExchange
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -164,7 +164,7 @@ Partial Public Class CAnalyze
 
 				Return mnSymbolType
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -186,7 +186,7 @@ Partial Public Class CAnalyze
 
 				Return mbBacktestOutOfDate
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -314,7 +314,7 @@ Partial Public Class CAnalyze
 				nPreviousAdv = tSt.adv
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 			' Log the error
 			LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 		End Try
@@ -383,7 +383,7 @@ Partial Public Class CAnalyze
 
 				Return msSymbol
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -407,7 +407,7 @@ Partial Public Class CAnalyze
 
 				Return msCountry
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -430,7 +430,7 @@ Partial Public Class CAnalyze
 
 				Return msExchange
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -454,7 +454,7 @@ Partial Public Class CAnalyze
 
 				Return mnSymbolType
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -495,7 +495,7 @@ Partial Public Class CAnalyze
 					End If
 				End If
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -527,7 +527,7 @@ Partial Public Class CAnalyze
 					Return oSetupData.Dirty
 				End If
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -582,7 +582,7 @@ Partial Public Class CAnalyze
 					Return oSetupData.Data
 				End If
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -622,7 +622,7 @@ Partial Public Class CAnalyze
 			' succeeded. An unknown periodicity and compression also returns False.
 			Return oSetupData.Dirty
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 			' Log the error
 			LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 		End Try
@@ -641,7 +641,7 @@ Partial Public Class CAnalyze
 
 				Return mnMinPeriodicity
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -661,7 +661,7 @@ Partial Public Class CAnalyze
 
 				Return mnMinCompression
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -681,7 +681,7 @@ Partial Public Class CAnalyze
 
 				Return mdMarketDate
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -713,7 +713,7 @@ Partial Public Class CAnalyze
 				Return New Date(1900, 1, 1)
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 			' Log the error
 			LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 		End Try
@@ -734,7 +734,7 @@ Partial Public Class CAnalyze
 
 				Return mdDateBTEnd
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -763,7 +763,7 @@ Partial Public Class CAnalyze
 
 				Return matPCS(nIdx).dForwardTestStart
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try
@@ -789,7 +789,7 @@ Partial Public Class CAnalyze
 
 				Return matPCS(nIdx).dForwardTestEnd
 
-			Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastFunction)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sLastFunction)
 				' Log the error
 				LogError(ex, Err.Number(), Err.Description(), ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLastFunction, False)
 			End Try

@@ -120,7 +120,7 @@ Partial Public Class CAnalyzeServer
 			
 			mcolAnalysis = Nothing
 			moSymbolObject = Nothing
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			
 		End Try
@@ -211,7 +211,7 @@ Partial Public Class CAnalyzeServer
                 Finally
                     Call moBusyLock.ReleaseReaderLock()
                 End Try
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
             End Try
         End Get
@@ -237,7 +237,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 SymbolObject = moSymbolObject
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -258,7 +258,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 rsFocusList = mrsFocusList
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -276,7 +276,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 NewEnum = mcolAnalysis.GetEnumerator
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -331,7 +331,7 @@ Partial Public Class CAnalyzeServer
             'Sink oNotify with analysis instance
             Call oInstance.AddReference(oNotify)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
         End Try
@@ -359,7 +359,7 @@ Partial Public Class CAnalyzeServer
                 Call oAnalysis.Dispose()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
         End Try
@@ -385,7 +385,7 @@ Partial Public Class CAnalyzeServer
             sHandle = oNotifee.Name & "_" & nSinkCount
             Call mcolNotify.Add(sHandle, oNotifee)
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -401,7 +401,7 @@ Partial Public Class CAnalyzeServer
                 Call mcolNotify.Remove(sHandle)
             End If
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -418,7 +418,7 @@ Partial Public Class CAnalyzeServer
 				Call oInstance.SaveOrders(nPeriodicity, nCompression, tSettings)
 			Next oInstance
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -439,7 +439,7 @@ Partial Public Class CAnalyzeServer
 				Next oInstance
 			End If
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -457,7 +457,7 @@ Partial Public Class CAnalyzeServer
 				Call oInstance.RunAnalysis(, , , True)
 			Next oInstance
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -486,7 +486,7 @@ Partial Public Class CAnalyzeServer
 
             Next oInstance_Renamed
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
         End Try
@@ -504,7 +504,7 @@ Partial Public Class CAnalyzeServer
 				Call oInstance.ResetPatternStats(nPeriodicity, nCompression)
 			Next oInstance
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -521,7 +521,7 @@ Partial Public Class CAnalyzeServer
 				Call oInstance.ClearAllSignals()
 			Next oInstance
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -538,7 +538,7 @@ Partial Public Class CAnalyzeServer
 				Call oInstance.ClearTimeFrameSignals(nPeriodicity, nCompression)
 			Next oInstance
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
 	End Sub
@@ -552,7 +552,7 @@ Partial Public Class CAnalyzeServer
 			Try
 				AnalyzeDailyInterval = mnAnalyzeDailyInterval
 				
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
 		End Get
@@ -569,7 +569,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 Analyze = mbAnalyze
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -587,7 +587,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 AnalyzeDisabled = mbAnalyzeDisabled
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -605,7 +605,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 ForceAnalyzeDaily = mbForceAnalyzeDaily
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -623,7 +623,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 AnalyzeSignals = mbAnalyzeSignals
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -641,7 +641,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 AnalyzePatterns = mbAnalyzePatterns
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -659,7 +659,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 AnalyzeUpdateOrders = mbAnalyzeUpdateOrders
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -677,7 +677,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 TotalTimeSignals = mdTotalTimeSignals
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -695,7 +695,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 TotalTimePatterns = mdTotalTimePatterns
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -713,7 +713,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 NumRunsSignals = mnNumRunsSignals
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -731,7 +731,7 @@ Partial Public Class CAnalyzeServer
 
             Try
                 NumRunsPatterns = mnNumRunsPatterns
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
                 Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
             End Try
@@ -760,7 +760,7 @@ Partial Public Class CAnalyzeServer
             Loop Until (goGlobals.gbExit)
 			
 			Call Log("Analysis thread terminated.")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 
         End Try
@@ -867,7 +867,7 @@ Partial Public Class CAnalyzeServer
                 Finally
                     Call moVoteLock.ReleaseReaderLock()
                 End Try
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 				Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 			End Try
 		End Get
@@ -948,7 +948,7 @@ Partial Public Class CAnalyzeServer
 				Call VoteSynch(sList, sGroup, sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, nPatternPower, bRunStrategies, bRunPatterns, oServerScans, aoGeometry, tSettings, nMinPeriodicity, nMinCompression, sProfileName)
 			End If
 				
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
 			Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
 		End Try
     End Sub
@@ -1075,7 +1075,7 @@ Partial Public Class CAnalyzeServer
                 ThreadPaused = False
             End Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
         End Try
     End Sub

@@ -292,7 +292,7 @@ Public Class CDPMgr
                 End If
 
             Next nSymbolCtr
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
         End Try
 
@@ -320,7 +320,7 @@ EXIT_FUNCTION:
                 ' The value is read from a shared field, so every CDPMgr instance sees the same
                 ' group. The setter stores it without any check.
                 CurrentPlottingGroup = msCurrentPlottingGroup
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get
@@ -337,7 +337,7 @@ EXIT_FUNCTION:
             Dim sMessage As String = String.Empty
             Try
                 CurrentPlottingSymbol = msCurrentplottingSymbol
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMessage)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sMessage)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMessage, False)
             End Try
         End Get

@@ -29,7 +29,7 @@ Imports VTExchangeMgr80
 			' follow the same rule.
 			Try
 				goProfile = VTUtility80.modUtilityMain.goProfile
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -52,7 +52,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goWorld = VTUtility80.modUtilityMain.goWorld
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -73,7 +73,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goTransform = VTProcess80.modMain.goTransform
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -92,7 +92,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goUserInterface = VTProcess80.modMain.goUserInterface
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -111,7 +111,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goProfileIni = VTUtility80.modUtilityMain.goProfileIni
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -130,7 +130,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goVote = VTUtility80.modUtilityMain.goVote
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -149,7 +149,7 @@ Imports VTExchangeMgr80
             Dim sNativeInfo As String = String.Empty
             Try
                 goTradePeriodMgr = VTUtility80.modUtilityMain.goTradePeriodMgr
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
 
@@ -168,7 +168,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goOmniScans = VTProcess80.modMain.goOmniScans
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -187,7 +187,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				OTProcessCallback = VTUtility80.modUtilityMain.goOTProcessCallback
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -206,7 +206,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goDataSymbolObject = VTProcess80.modMain.goDataSymbolObject
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -231,7 +231,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goDataServer = VTProcess80.modMain.goDataServer
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -250,7 +250,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goAnalyzeServer = VTProcess80.modMain.goAnalyzeServer
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -269,7 +269,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goGraphicalObjects = VTProcess80.modMain.goGraphicalObjects
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -288,7 +288,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				goSymbolMgr = VTProcess80.modMain.goSymbolMgr
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 			
@@ -306,7 +306,7 @@ Imports VTExchangeMgr80
 				' A caught exception leaves the Boolean default, so this returns False rather than
 				' failing.
 				TraceData = VTProcess80.modMain.gbTraceData
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -325,7 +325,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				COTData = VTProcess80.modMain.goCOTData
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -341,7 +341,7 @@ Imports VTExchangeMgr80
 			Dim sNativeInfo As String = String.Empty
 			Try
 				Seasonality = VTProcess80.modMain.goSeasonality
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get

@@ -27,7 +27,7 @@ Imports VTBase80
             If System.Threading.Thread.CurrentThread.Name Is Nothing Then
                 System.Threading.Thread.CurrentThread.Name = "Main Thread"
             End If
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 		
@@ -42,7 +42,7 @@ Imports VTBase80
 			If Not (VTProcess80.modMain.goSecurity Is Nothing) Then
                 VTProcess80.modMain.goSecurity.Initialize()
             End If
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 		
@@ -64,7 +64,7 @@ Imports VTBase80
                 VTProcess80.modMain.goSeasonality.Dispose()
                 VTProcess80.modMain.goSeasonality = Nothing
             End If
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -77,7 +77,7 @@ Imports VTBase80
 		Dim sNativeInfo As String = String.Empty
 		Try
 			Call VTBase80.modOTError.InitError(sPath, sLogFileName)
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 		
@@ -89,7 +89,7 @@ Imports VTBase80
 		Try
             ' A caught exception leaves the default, so the result is False.
             ErrorOccurred = VTBase80.modOTError.ErrorOccurred()
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -99,7 +99,7 @@ Imports VTBase80
 		Dim sNativeInfo As String = String.Empty
 		Try
             VTBase80.modOTError.ResetError()
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -112,7 +112,7 @@ Imports VTBase80
 			' CInt. The code is -1 when bErrorHasBeenSolved is True and -2 otherwise. The raised
 			' error passes through the same filter and log path as a real failure.
 			Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), "CProcessLib.TestErrorHandling", "Testing error handling")
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 		

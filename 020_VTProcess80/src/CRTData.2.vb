@@ -106,7 +106,7 @@ Partial Public Class CRTData
 				End If
 			Next i
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -125,7 +125,7 @@ Partial Public Class CRTData
 			' group.
 			mcolRTData = New SortedList(Of String, CRTData)()
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -137,7 +137,7 @@ Partial Public Class CRTData
 		Try
 			AddPCToLoad(oPeriod, False)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -151,7 +151,7 @@ Partial Public Class CRTData
 
 			PCRecord(oPeriod)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -164,7 +164,7 @@ Partial Public Class CRTData
 		Try
 			dDate = IOTRTData_GetRTFieldDate(nFieldID)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -180,7 +180,7 @@ Partial Public Class CRTData
 		Try
 			sValue = IOTRTData_GetRTFieldString(nFieldID)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -195,7 +195,7 @@ Partial Public Class CRTData
 		Try
 			dValue = IOTRTData_GetRTFieldDouble(nFieldID)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -210,7 +210,7 @@ Partial Public Class CRTData
 		Try
 			sValue = IOTRTData_GetRTStatistic(nFieldID)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -241,7 +241,7 @@ Partial Public Class CRTData
 				End If
 			Next i
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -267,7 +267,7 @@ Partial Public Class CRTData
 
 			AddFieldInterest = lHandle
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -287,7 +287,7 @@ Partial Public Class CRTData
 				SetFieldInterest()
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -304,7 +304,7 @@ Partial Public Class CRTData
 				SetFieldInterest()
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -372,7 +372,7 @@ Partial Public Class CRTData
 			If ((lFieldInterest And enuField.NetPct) = 0) Then mfFieldNetPct = 0.0#
 			If ((lFieldInterest And enuField.BidIndicator) = 0) Then msFieldBidIndicator = ""
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -407,7 +407,7 @@ Partial Public Class CRTData
 			End If
 			If (bRequestData) Then RequestMissingData(False)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -428,7 +428,7 @@ Partial Public Class CRTData
 				End If
 			Next i
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try
@@ -470,7 +470,7 @@ Partial Public Class CRTData
 				Log(String.Format("{0}: Downloading RT data took {1}", msSymbol, Now.Subtract(dStart).ToString()))
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack) = True
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack) = True
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 
 		End Try

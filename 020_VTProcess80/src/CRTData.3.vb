@@ -95,7 +95,7 @@ Partial Public Class CRTData
                End If
                maryPCS(nPCIndex).bDataRequested = True
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                    sNativeError, False)
            End Try
@@ -138,7 +138,7 @@ Partial Public Class CRTData
                    Next
                End If
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                    sNativeError, False)
            End Try
@@ -163,7 +163,7 @@ Partial Public Class CRTData
                Next i
                GetPCIndex = -1
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                    sNativeError, False)
            End Try
@@ -177,7 +177,7 @@ Partial Public Class CRTData
                i = GetPCIndex(nPeriodicity, nCompression)
                RequestIntradayDataByIndex(i)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                    sNativeError, False)
            End Try
@@ -330,7 +330,7 @@ Partial Public Class CRTData
 
                Me.IOTRTData_LoadData(sPath, nSourceIndex)
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                    sNativeError, False)
            End Try
@@ -420,7 +420,7 @@ Partial Public Class CRTData
                    oSymbol.EndUpdate()
                End If
 
-           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeError)
+           Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                    sNativeError, False)
            End Try

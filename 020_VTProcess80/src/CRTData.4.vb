@@ -61,7 +61,7 @@ Partial Public Class CRTData
 
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackInfo)
             ' The filter runs before the stack unwinds, so the native exception info is gathered
             ' while still available; exceptions it rejects propagate to the caller, and the ones
             ' it accepts are logged and not rethrown.
@@ -127,7 +127,7 @@ Partial Public Class CRTData
                 Next oNotify
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackInfo, False)
         End Try
 
@@ -168,7 +168,7 @@ Partial Public Class CRTData
                 Next oNotify
             End If
             
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackInfo, False)
         End Try
 
@@ -283,7 +283,7 @@ Partial Public Class CRTData
             Next lIndex
 
            
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackInfo, False)
         End Try
 
@@ -642,7 +642,7 @@ Partial Public Class CRTData
 
             Return bPending
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackInfo, False)
         End Try
 
@@ -657,7 +657,7 @@ Partial Public Class CRTData
         Try
             ' Errors during release are logged and not passed to the caller.
             IOTRTData_Dispose()
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sStackInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStackInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sStackInfo, False)
         End Try
 

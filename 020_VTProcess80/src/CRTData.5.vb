@@ -249,7 +249,7 @@ Partial Public Class CRTData
          For lLoop = 0 To mnPCCount - 1
             ValidateDP(lLoop, 0, DataNow)
          Next lLoop
-      Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
          LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub

@@ -179,7 +179,7 @@ Partial Public Class CRTData
 				MustNotifyFormingBars = (Timer - maryPCS(nIndex).fLastUpdated) >= fSecondsPassed
 				Exit Do
 			Loop
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try
@@ -195,7 +195,7 @@ Partial Public Class CRTData
 			If nIndex < 0 Then nIndex = PCRecord(nPeriodicity, nCompression)
 			maryPCS(nIndex).dLastTickNotified = maryPCS(nIndex).dLastTick
 			maryPCS(nIndex).fLastUpdated = Timer
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try
@@ -232,7 +232,7 @@ Partial Public Class CRTData
 				End If
 				Exit Do
 			Loop
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try
@@ -247,7 +247,7 @@ Partial Public Class CRTData
 			maryPCS(nIndex).dLastTickNotified = maryPCS(nIndex).dLastTick
 			maryPCS(nIndex).fLastUpdated = Timer
 			maryPCS(nIndex).dNextBarNotified = maryPCS(nIndex).dNextBar
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try
@@ -319,7 +319,7 @@ Partial Public Class CRTData
 			Next nTerm
 
 			oDP.UpdateCalculations(0)
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try
@@ -341,7 +341,7 @@ Partial Public Class CRTData
 					.nTicks = 0
 				End With
 			Next
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try
@@ -592,7 +592,7 @@ Partial Public Class CRTData
 			LoadData(msPath, mnSourceIndex)
 
 			If bDownload Then RequestMissingData(True)
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeErrorInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeErrorInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 					"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrorInfo, False)
 		End Try

@@ -169,7 +169,7 @@ Partial Public Class CRTData
 				Next v
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErr)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
 		End Try
 
@@ -193,7 +193,7 @@ Partial Public Class CRTData
 				Next
 			End If
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sErr)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErr, False)
 		End Try
 

@@ -47,7 +47,7 @@ Partial Public Class CRTData
             ' as loaded.
             mbNativeDataSource = StrComp(moLoadSave.VendorName, "Dalriza", CompareMethod.Text) = 0
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             ' Only exceptions the native filter accepts land here; any others propagate to the
             ' caller. A caught exception leaves the result at its default, so Boolean getters
@@ -94,7 +94,7 @@ Partial Public Class CRTData
             ' Same vendor test as in SetDataSourceDirect; keep the two in step.
             mbNativeDataSource = StrComp(moLoadSave.VendorName, "Dalriza", CompareMethod.Text) = 0
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -112,7 +112,7 @@ Partial Public Class CRTData
             Try
                 OldParameters = msOldParameters
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -133,7 +133,7 @@ Partial Public Class CRTData
                 ' The handle is stored and returned unchanged; this class does not interpret it.
                 FLFieldInterestHandle = mlFLFieldInterestHandle
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -157,7 +157,7 @@ Partial Public Class CRTData
                 nNotifyCount = mcolNotify.Count
                 ReferenceCount = nNotifyCount
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -173,7 +173,7 @@ Partial Public Class CRTData
             Try
                 Return mdFieldSharesOutstanding
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -231,7 +231,7 @@ Partial Public Class CRTData
                 bLoadIsPending = bLoadIsPending Or (goGlobals.Mode <> enuMode.ChartAnalysis AndAlso (Me.Handle = 0 And Not goDataServer.EOD))
                 DataLoadDone = Not (bLoadIsPending)
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -251,7 +251,7 @@ Partial Public Class CRTData
                 ' still evaluated, so an unknown period can raise before the result is used.
                 DataLoadDonePC = (Not mbNativeDataSource) Or (Not maryPCS(nPCRecord).DataLoadIsPending)
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -313,7 +313,7 @@ Partial Public Class CRTData
                     InitialDataLoaded = InitialDataLoaded AndAlso maryPCS(ii).InitialDataLoaded
                 Next
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -346,7 +346,7 @@ Partial Public Class CRTData
                 nPCRecord = PCRecord(nPeriodicity, nCompression)
                 InitialDataLoadedPC = maryPCS(nPCRecord).InitialDataLoaded
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -384,7 +384,7 @@ Partial Public Class CRTData
                 ' included.
                 DataOutdated = DataOutdated Or (Me.Handle = 0 And Not goDataServer.EOD)
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -417,7 +417,7 @@ Partial Public Class CRTData
                 DataOutdatedPC = maryPCS(nPCRecord).DataOutdated Or _
                                     (Me.Handle = 0 And Not goDataServer.EOD)
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -474,7 +474,7 @@ Partial Public Class CRTData
             ' Public entry point; the saving itself is done by the interface implementation.
             IOTRTData_SaveData()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -496,7 +496,7 @@ Partial Public Class CRTData
                 mcolNotifyTicks.Add(oNotifyTicks)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -530,7 +530,7 @@ Partial Public Class CRTData
                 Next
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -555,7 +555,7 @@ Partial Public Class CRTData
             Next
             Return False
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -579,7 +579,7 @@ Partial Public Class CRTData
                 End If
             Next
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -598,7 +598,7 @@ Partial Public Class CRTData
 
                 Return mbEnabled
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -631,7 +631,7 @@ Partial Public Class CRTData
             ' added a second time, and BaseSymbol above has already been set on the returned
             ' object.
             mcolRTData.Add(sKey, oRTData)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -653,7 +653,7 @@ Partial Public Class CRTData
             If mcolRTData.ContainsKey(sKey) Then
                 mcolRTData.Remove(sKey)
             End If
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -675,7 +675,7 @@ Partial Public Class CRTData
             mcolRTData.Add(sKey, oRTData)
 
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 
@@ -698,7 +698,7 @@ Partial Public Class CRTData
             oRTData.Weight = fWeight
             mcolRTData.Add(sKey, oRTData)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
 

@@ -43,7 +43,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case Else : Err.Raise(-2147467263) : Return Nothing
             End Select
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             ' Only exceptions the filter accepts are logged and swallowed here, and the member
             ' then returns its default. All other exceptions reach the caller.
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
@@ -65,7 +65,7 @@ Public NotInheritable Class CCalc_DPCOTData
                     Case Else : Err.Raise(-2147467263) : Return Nothing
                 End Select
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -86,7 +86,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case Else : Throw New ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
             End Select
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Function
@@ -104,7 +104,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Else : Err.Raise(-2147467263)
                 End If
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -124,7 +124,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case Else : Err.Raise(-2147467263) : Return Nothing
             End Select
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Function
@@ -258,7 +258,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 ReDim Preserve manWeekDPRecs(mnWeekRecs - 1)
             End If
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub
@@ -271,7 +271,7 @@ Public NotInheritable Class CCalc_DPCOTData
             nNew.Term = mnTerm
             Return nNew
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             Exit Function
         End Try
@@ -283,7 +283,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim strFilterNativeExceptionPointers As String = String.Empty
             Try
                 Err.Raise(-2147467263)
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -304,7 +304,7 @@ Public NotInheritable Class CCalc_DPCOTData
                     Case Else : Err.Raise(-2147467263)
                 End Select
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -324,7 +324,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Return "COT Net Longs"
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -337,7 +337,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Return 6
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -350,7 +350,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Return 0
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -364,7 +364,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Err.Raise(-2147467263)
                 Return vbNullString
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -377,7 +377,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim strFilterNativeExceptionPointers As String = String.Empty
             Try
                 Err.Raise(-2147467263)
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -396,7 +396,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim strFilterNativeExceptionPointers As String = String.Empty
             Try
                 Err.Raise(-2147467263)
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -412,7 +412,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case Else : Err.Raise(-2147467263)
             End Select
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub
@@ -431,7 +431,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 Case Else : Err.Raise(-2147467263)
             End Select
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub
@@ -440,7 +440,7 @@ Public NotInheritable Class CCalc_DPCOTData
         Dim strFilterNativeExceptionPointers As String = String.Empty
         Try
             Err.Raise(-2147467263)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub
@@ -462,7 +462,7 @@ Public NotInheritable Class CCalc_DPCOTData
                     Case Else : Err.Raise(-2147467263)
                 End Select
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -485,7 +485,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Return mnTerm
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -499,7 +499,7 @@ Public NotInheritable Class CCalc_DPCOTData
         Dim strFilterNativeExceptionPointers As String = String.Empty
         Try
             Err.Raise(-2147467263)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Function
@@ -509,7 +509,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim strFilterNativeExceptionPointers As String = String.Empty
             Try
                 Err.Raise(-2147467263)
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -522,7 +522,7 @@ Public NotInheritable Class CCalc_DPCOTData
                 ' UniqueID equals Name, so every instance of this calculation has the same ID.
                 Return Name
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -533,7 +533,7 @@ Public NotInheritable Class CCalc_DPCOTData
         Dim strFilterNativeExceptionPointers As String = String.Empty
         Try
             Err.Raise(-2147467263)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub
@@ -542,7 +542,7 @@ Public NotInheritable Class CCalc_DPCOTData
         Dim strFilterNativeExceptionPointers As String = String.Empty
         Try
             Err.Raise(-2147467263)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Function
@@ -553,7 +553,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Return 1
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -564,7 +564,7 @@ Public NotInheritable Class CCalc_DPCOTData
         Dim strFilterNativeExceptionPointers As String = String.Empty
         Try
             Err.Raise(-2147467263)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub
@@ -574,7 +574,7 @@ Public NotInheritable Class CCalc_DPCOTData
         Try
             Err.Raise(-2147467263) : Return Nothing
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             Exit Function
         End Try
@@ -587,7 +587,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Err.Raise(-2147467263) : Return Nothing
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
                 Exit Property
             End Try
@@ -603,7 +603,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Try
                 Err.Raise(-2147467263)
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -620,7 +620,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim strFilterNativeExceptionPointers As String = String.Empty
             Try
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -635,7 +635,7 @@ Public NotInheritable Class CCalc_DPCOTData
             Dim strFilterNativeExceptionPointers As String = String.Empty
             Try
 
-            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+            Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
                 VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
             End Try
         End Get
@@ -654,7 +654,7 @@ Public NotInheritable Class CCalc_DPCOTData
             mafMin = Nothing
             mafMax = Nothing
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strFilterNativeExceptionPointers)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strFilterNativeExceptionPointers)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strFilterNativeExceptionPointers, False)
         End Try
     End Sub

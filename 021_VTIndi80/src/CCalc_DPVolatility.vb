@@ -31,7 +31,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -52,7 +52,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -70,7 +70,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -95,7 +95,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -120,7 +120,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -144,7 +144,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -178,7 +178,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -198,7 +198,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -221,7 +221,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -244,7 +244,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -267,7 +267,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -291,7 +291,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -314,7 +314,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub
@@ -337,7 +337,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -367,7 +367,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -384,7 +384,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub
@@ -401,7 +401,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -422,7 +422,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -439,7 +439,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub
@@ -456,7 +456,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -486,7 +486,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -530,7 +530,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub
@@ -544,7 +544,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             Exit Sub
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub
@@ -560,7 +560,7 @@ Public NotInheritable Class CCalc_DPVolatility
             Exit Function
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -578,7 +578,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -596,7 +596,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -614,7 +614,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             Exit Sub
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub
@@ -630,7 +630,7 @@ Public NotInheritable Class CCalc_DPVolatility
             Exit Function
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Function
@@ -647,7 +647,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -667,7 +667,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -687,7 +687,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -707,7 +707,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
                 ' - Standard VT-Error handling -
             Catch ex As System.Exception When FilterNativeException(
-                System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+                IntPtr.Zero, sProcName)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
             End Try
         End Get
@@ -730,7 +730,7 @@ Public NotInheritable Class CCalc_DPVolatility
 
             ' - Standard VT-Error handling -
         Catch ex As System.Exception When FilterNativeException(
-            System.Runtime.InteropServices.Marshal.GetExceptionPointers, sProcName)
+            IntPtr.Zero, sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sProcName, False)
         End Try
     End Sub

@@ -36,7 +36,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return "PivotPoints"
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -52,7 +52,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return Me.Name & "(" & mnPeriods & ")"
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -71,7 +71,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return mnTerm
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -90,7 +90,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return 1
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -106,7 +106,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return "Number of periods"
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -123,7 +123,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return mnPeriods
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -153,7 +153,7 @@ Public NotInheritable Class CCalc_DPZigZags
                         Err.Raise(&H80004001)
                 End Select
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -169,7 +169,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return 2
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -193,7 +193,7 @@ Public NotInheritable Class CCalc_DPZigZags
                         Return ""
                 End Select
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -215,7 +215,7 @@ Public NotInheritable Class CCalc_DPZigZags
                     Throw New System.ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
             End Select
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -230,7 +230,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return mnNumRec
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -254,7 +254,7 @@ Public NotInheritable Class CCalc_DPZigZags
                     Return Nothing
             End Select
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -274,7 +274,7 @@ Public NotInheritable Class CCalc_DPZigZags
                     Err.Raise(&H80004001)
             End Select
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -294,7 +294,7 @@ Public NotInheritable Class CCalc_DPZigZags
                         Err.Raise(&H80004001)
                 End Select
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -317,7 +317,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Err.Raise(&H80004001)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -330,7 +330,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Err.Raise(&H80004001)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -344,7 +344,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Err.Raise(&H80004001)
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -358,7 +358,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Err.Raise(&H80004001)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -372,7 +372,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Err.Raise(&H80004001)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -389,7 +389,7 @@ Public NotInheritable Class CCalc_DPZigZags
             Err.Raise(&H80004001)
             Return Nothing
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -402,7 +402,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Err.Raise(&H80004001)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -416,7 +416,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Err.Raise(&H80004001)
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -460,7 +460,7 @@ Public NotInheritable Class CCalc_DPZigZags
                     afHigh, afLow, mnPeriods, _
                     manZZP, manZZV)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -482,7 +482,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Clone = obj
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -502,7 +502,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Return 5
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -529,7 +529,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Err.Raise(&H80004001)
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -546,7 +546,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
             Err.Raise(&H80004001)
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -561,7 +561,7 @@ Public NotInheritable Class CCalc_DPZigZags
             Err.Raise(&H80004001)
             Return Nothing
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)
@@ -581,7 +581,7 @@ Public NotInheritable Class CCalc_DPZigZags
                 Err.Raise(&H80004001)
                 Return ""
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -601,7 +601,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Err.Raise(&H80004001)
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -621,7 +621,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Err.Raise(&H80004001)
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -641,7 +641,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Err.Raise(&H80004001)
 
-            Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+            Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
                 modOTError.LogError(ex, Err.Number, Err.Description, _
                                     ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                     False)
@@ -662,7 +662,7 @@ Public NotInheritable Class CCalc_DPZigZags
             manZZP = Nothing
             manZZV = Nothing
 
-        Catch ex As Exception When (modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sERROR_PATTERN))
+        Catch ex As Exception When (modOTError.FilterNativeException(IntPtr.Zero, sERROR_PATTERN))
             modOTError.LogError(ex, Err.Number, Err.Description, _
                                 ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sERROR_PATTERN, _
                                 False)

@@ -44,7 +44,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Try : Return "EquityCurveData"
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             ' Only exceptions the filter accepts land here, and the filter runs before the stack
             ' unwinds, which is why the native exception pointers can still be read. Any other
             ' exception passes on to the caller. When one is logged, the getter falls through and
@@ -65,7 +65,7 @@ Public NotInheritable Class CCalc_EquityCurve
          ' ID built here.
          Try : Return Name & " (" & mnMethod & ")"
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -79,7 +79,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Try : Return mnTerm
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -97,7 +97,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Try : Return msMethodName
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -116,7 +116,7 @@ Public NotInheritable Class CCalc_EquityCurve
          ' ParameterName and ParameterValue.
          Try : Return 1 ' This one only needs 1
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -137,7 +137,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Throw New ArgumentException("Parameter " & nIndex & " does not exist!")
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -156,7 +156,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Throw New ArgumentException("Parameter " & nIndex & " does not exist!")
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -185,7 +185,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Throw New ArgumentException("Parameter " & nIndex & " does not exist!")
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -200,7 +200,7 @@ Public NotInheritable Class CCalc_EquityCurve
          ' This must match the indices handled by ArrayName and ArrayType, which are 0 through 2.
          Try : Return 3  ' Dates, Equity and PctInv
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -221,7 +221,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Err.Raise(-2147467263)
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -236,7 +236,7 @@ Public NotInheritable Class CCalc_EquityCurve
          ' meant to have the same length.
          Try : Return mnNumRec
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -259,7 +259,7 @@ Public NotInheritable Class CCalc_EquityCurve
             Case Else : Throw New ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
          End Select
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -282,7 +282,7 @@ Public NotInheritable Class CCalc_EquityCurve
             Case Else : Err.Raise(-2147467263)
          End Select
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -312,7 +312,7 @@ Public NotInheritable Class CCalc_EquityCurve
             Case Else : Err.Raise(-2147467263)
          End Select
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Sub
@@ -333,7 +333,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Err.Raise(-2147467263)
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
 
@@ -360,7 +360,7 @@ Public NotInheritable Class CCalc_EquityCurve
          ' This component holds no integer arrays, and every call raises.
          Err.Raise(-2147467263)
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -373,7 +373,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Err.Raise(-2147467263)
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Sub
@@ -387,7 +387,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
             Err.Raise(-2147467263)
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -405,7 +405,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Err.Raise(-2147467263)
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -418,7 +418,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Err.Raise(-2147467263)
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Sub
@@ -432,7 +432,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
             Err.Raise(-2147467263)
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -461,7 +461,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Clone = nclc
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -475,7 +475,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
       Try
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Sub
@@ -489,7 +489,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Err.Raise(-2147467263)
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Sub
@@ -502,7 +502,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Err.Raise(-2147467263)
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -515,7 +515,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
          Try : Return 8
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -536,7 +536,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -567,7 +567,7 @@ Public NotInheritable Class CCalc_EquityCurve
             Case Else : Err.Raise(-2147467263)
          End Select
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
 
@@ -585,7 +585,7 @@ Public NotInheritable Class CCalc_EquityCurve
             Case Else : Err.Raise(-2147467263)
          End Select
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Function
@@ -603,7 +603,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Err.Raise(-2147467263)
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -631,7 +631,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Case Else : Err.Raise(-2147467263)
             End Select
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -655,7 +655,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
             Err.Raise(-2147467263)
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -674,7 +674,7 @@ Public NotInheritable Class CCalc_EquityCurve
 
             Err.Raise(-2147467263)
 
-         Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+         Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
          End Try
       End Get
@@ -695,7 +695,7 @@ Public NotInheritable Class CCalc_EquityCurve
          mafEquity = Nothing
          mafPercentInvested = Nothing
 
-      Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sTraceStack)
+      Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)
       End Try
    End Sub

@@ -36,7 +36,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 '18 characters
                 Name = "Seasonality Module"
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -58,7 +58,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 ' The ID is the display name, so renaming the indicator also changes its ID.
                 UniqueID = Name
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -79,7 +79,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Term = mnTerm
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -104,7 +104,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 NumParameters = 0
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -128,7 +128,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 Call Err.Raise(&H80004001)
                 ParameterName = vbNullString
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -149,7 +149,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -173,7 +173,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -196,7 +196,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 ' ArrayType and ArraySingleData.
                 NumArrays = 2
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -225,7 +225,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                         ArrayName = vbNullString
                 End Select
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -255,7 +255,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                         Call Err.Raise(&H80004001)
                 End Select
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -283,7 +283,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                     Throw New ArgumentOutOfRangeException("nArrayIndex", nArrayIndex, "Invalid argument value to ArrayType()")
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -321,7 +321,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                     ArraySingleData = Nothing
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -347,7 +347,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                     Call Err.Raise(&H80004001)
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -374,7 +374,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                         Call Err.Raise(&H80004001)
                 End Select
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -405,7 +405,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
             Call Err.Raise(&H80004001)
             ArrayIntegerData = Nothing
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -424,7 +424,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Call Err.Raise(&H80004001)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -444,7 +444,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -467,7 +467,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Call Err.Raise(&H80004001)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -486,7 +486,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Call Err.Raise(&H80004001)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -506,7 +506,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -533,7 +533,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Clone = oClone
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -705,7 +705,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 mafSeasonalityYear(c) = 100 * (fVal - 1)
             Next c
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -724,7 +724,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Call Err.Raise(&H80004001)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -743,7 +743,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Call Err.Raise(&H80004001)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -763,7 +763,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 UpdateOrder = 9
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -784,7 +784,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -807,7 +807,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
             Call Err.Raise(&H80004001)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -827,7 +827,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
             Call Err.Raise(&H80004001)
             ArrayDateData = Nothing
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)
@@ -848,7 +848,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
                 Call Err.Raise(&H80004001)
                 StringValue = vbNullString
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -872,7 +872,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -896,7 +896,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -920,7 +920,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
 
                 Call Err.Raise(&H80004001)
 
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
                 Debug.Assert(False)
@@ -951,7 +951,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
             mafSeasonality = Nothing
             mafSeasonalityYear = Nothing
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ERR_STR)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, ERR_STR)
 #If DEBUGON Then
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & ERR_STR)
             Debug.Assert(False)

@@ -31,7 +31,7 @@ Partial Public Class frmDirectX
                 End If
             End If
 			
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             ' The When filter runs before the stack unwinds, which is the only point where
             ' GetExceptionPointers still describes this exception. If FilterNativeException
             ' returns False, the exception is not caught here and keeps propagating.
@@ -55,7 +55,7 @@ Partial Public Class frmDirectX
                 End If
             End If
 			
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 		
@@ -79,7 +79,7 @@ Partial Public Class frmDirectX
                 Me.WindowState = System.Windows.Forms.FormWindowState.Minimized
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
     End Sub
@@ -99,7 +99,7 @@ Partial Public Class frmDirectX
                 End If
             End If
 			
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 		
@@ -117,7 +117,7 @@ Partial Public Class frmDirectX
                 goConverted.PresentDirectX()
             End If
 
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 		
@@ -138,7 +138,7 @@ Partial Public Class frmDirectX
                 End If
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
 	End Sub
@@ -158,7 +158,7 @@ Partial Public Class frmDirectX
                 End If
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
 	End Sub
@@ -189,7 +189,7 @@ Partial Public Class frmDirectX
                     End If
                 End If
             End If
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 		
@@ -224,7 +224,7 @@ Partial Public Class frmDirectX
                     End If
                 End If
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
@@ -254,7 +254,7 @@ Partial Public Class frmDirectX
                     End If
                 End If
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
@@ -284,7 +284,7 @@ Partial Public Class frmDirectX
                     End If
                 End If
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
@@ -312,7 +312,7 @@ Partial Public Class frmDirectX
 					End If
 				End If
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
 			
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
@@ -340,7 +340,7 @@ Partial Public Class frmDirectX
             If KeyAscii = 0 Then
                 eventArgs.Handled = True
             End If
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -367,7 +367,7 @@ Partial Public Class frmDirectX
             mnuPopupPasteSymbolsAutoGroup.Enabled = a_bIsPasteSymbols
 			
 			Exit Sub
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -383,7 +383,7 @@ Partial Public Class frmDirectX
 			goConverted.mnuPopupFLPlotClick()
 			
 			Exit Sub
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -397,7 +397,7 @@ Partial Public Class frmDirectX
 			goConverted.mnuPopupFLPlotFloatingClick()
 			
 			Exit Sub
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -411,7 +411,7 @@ Partial Public Class frmDirectX
 			goConverted.mnuPopupAddSymbolClick()
 			
 			Exit Sub
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -428,7 +428,7 @@ Partial Public Class frmDirectX
             goConverted.mnuPopupFLPasteSymbolsClick(VTBase80.IVTMDIMain.enuPasteSymbolsAction.DefaultPasteAction)
 
             Exit Sub
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try
     End Sub
@@ -445,7 +445,7 @@ Partial Public Class frmDirectX
 			goConverted.mnuPopupFLPasteSymbolsClick(VTBase80.IVTMDIMain.enuPasteSymbolsAction.PasteSymbolsNewGroup)
 			
 			Exit Sub
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -460,7 +460,7 @@ Partial Public Class frmDirectX
 			goConverted.mnuPopupFLPasteSymbolsClick(VTBase80.IVTMDIMain.enuPasteSymbolsAction.PasteSymbolsAutoGroup)
 			
 			Exit Sub
-		Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
 		End Try
 	End Sub
@@ -472,7 +472,7 @@ Partial Public Class frmDirectX
 
         Try
             goConverted.mnuPopupEditTransformMultiplierClick()
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, a_sProc)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, a_sProc)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + a_sProc, True)
         End Try

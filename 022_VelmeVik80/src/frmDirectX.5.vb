@@ -37,7 +37,7 @@ Partial Public Class frmDirectX
             ' The form keeps no state for this command and passes no arguments. What the command
             ' acts on is decided entirely by the controller.
             Call modMain.goConverted.mnuPopupPlaybackBookmarksClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             ' Entering a Visual Basic Catch block loads the Err object from the caught exception,
             ' so Err.Number and Err.Description describe oEx. The managed stack trace is written
             ' first, then a blank line, then the native text under its own header.
@@ -52,7 +52,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPlaybackLabmodeClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -64,7 +64,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPositionsClosePositionClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -76,7 +76,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPositionsPropertiesClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -88,7 +88,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAlertsDeleteClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -105,7 +105,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAlertsDeleteAllClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -121,7 +121,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLoadAllDataClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -133,7 +133,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAlertsDeleteAllWatchlistItemsClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -145,7 +145,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAlertsDeleteAllAcknowledgedClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -157,7 +157,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAlertsDeleteAllUnacknowledgedClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -173,7 +173,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupReloadClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -185,7 +185,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupReloadAllDataClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -201,7 +201,7 @@ Partial Public Class frmDirectX
             ' without the check raise NullReferenceException in that state, and that exception is
             ' logged only if the filter accepts it.
             If modMain.goConverted Is Nothing = False Then modMain.goConverted.mnuPopupLeadingIndicatorNewClockClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -215,7 +215,7 @@ Partial Public Class frmDirectX
             ' This uses the same Nothing check on the controller as the new clock command, with
             ' the same effect. A click before the controller exists is silently ignored.
             If modMain.goConverted Is Nothing = False Then modMain.goConverted.mnuPopupChartBookNewPageClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -227,7 +227,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorPropertiesClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -243,7 +243,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorEnableClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -255,7 +255,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorSilenceClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -267,7 +267,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorEnableAllClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -279,7 +279,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorSilenceAllClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -304,7 +304,7 @@ Partial Public Class frmDirectX
             ' Integer Tag of 7 arrives as "7".
             Dim sKey As String = CStr(oToolStripMenuItem.Tag)
             Call modMain.goConverted.mnuPopupLeadingIndicatorAddClockClick(sKey)
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -316,7 +316,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorRemoveClockClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -332,7 +332,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorEnableGeometryServerClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -344,7 +344,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupLeadingIndicatorDisableGeometryServerClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -356,7 +356,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPlaybackPropertiesClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -372,7 +372,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPlaybackPauseClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -384,7 +384,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPlaybackPlayClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -396,7 +396,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupPlaybackStopClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -408,7 +408,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAddGroupClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -420,7 +420,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupAddToWatchListClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -432,7 +432,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupRenameGroupClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -444,7 +444,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupShowDataSourceClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -456,7 +456,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupViewOptionChainClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try
@@ -472,7 +472,7 @@ Partial Public Class frmDirectX
         Dim sOTError As String = String.Empty
         Try
             Call modMain.goConverted.mnuPopupTradeBasketClick()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sOTError)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sOTError)
             Call LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sOTError, True)
         End Try

@@ -29,7 +29,7 @@ Partial Public Class frmDirectX
             ' only when the item is clicked.
             goConverted.mnuPopupCloseBasketPositionsClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             ' Entering a Catch block sets the VB Err object from ex, so Err.Number and
             ' Err.Description here describe the same exception as ex. The native detail is
             ' appended after the managed stack trace under its own heading, so both show in one
@@ -49,7 +49,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuRemoveGroupOrSymbolClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
 
@@ -65,7 +65,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupChartBookAddClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
 
@@ -82,7 +82,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupChartBookDeleteClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
 
@@ -94,7 +94,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupChartBookCopyLayoutClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -105,7 +105,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupChartBookRenameClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -121,7 +121,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupChartBookPrintClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -137,7 +137,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsRemoveClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -149,7 +149,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsAboveClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -161,7 +161,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsBelowClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -174,7 +174,7 @@ Partial Public Class frmDirectX
             ' the clicked item.
             goConverted.mnuPopupColumnsBodyClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -185,7 +185,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsLastPriceClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -196,7 +196,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsCompClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -213,7 +213,7 @@ Partial Public Class frmDirectX
             ' filter as any other.
             goConverted.mnuPopupColumnsLTime1Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -227,7 +227,7 @@ Partial Public Class frmDirectX
             ' every LTime and STime item, because each forwards its own Text.
             goConverted.mnuPopupColumnsLTime2Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -239,7 +239,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsLTime3Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -250,7 +250,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsLTime4Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -261,7 +261,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsLTime5Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -272,7 +272,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsLTime6Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -283,7 +283,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsLTime7Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -296,7 +296,7 @@ Partial Public Class frmDirectX
             ' caption edits change what mnuPopupColumnsSTime1Click receives.
             goConverted.mnuPopupColumnsSTime1Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -307,7 +307,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSTime2Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -318,7 +318,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSTime3Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -329,7 +329,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSTime4Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -340,7 +340,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSTime5Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -352,7 +352,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSTime6Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -364,7 +364,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSTime7Click(CType(sender, System.Windows.Forms.ToolStripMenuItem).Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -375,7 +375,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsPatternClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -386,7 +386,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsPatternNameClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -397,7 +397,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsRoofClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -412,7 +412,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsSetupClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -423,7 +423,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsStrategyNameClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub
@@ -440,7 +440,7 @@ Partial Public Class frmDirectX
 
             goConverted.mnuPopupColumnsAdvClick()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNativeErrorInfoStack) = True
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, strNativeErrorInfoStack) = True
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeErrorInfoStack, True)
         End Try
     End Sub

@@ -24,7 +24,7 @@ Partial Public Class frmDirectX
             ' is Nothing, the call raises NullReferenceException, which goes through the same
             ' filter below.
             modMain.goConverted.mnuPopupColumnsBarsClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' Inside a Catch block, Err reflects the caught exception, so Err.Number and
             ' Err.Description describe ex. The logged detail is the managed stack trace, a blank
             ' line, a header, then sNativeInfo.
@@ -39,7 +39,7 @@ Partial Public Class frmDirectX
             ' Same call-and-filter pattern as the Bars handler; keep the filter and log arguments
             ' identical when adding a new column item.
             modMain.goConverted.mnuPopupColumnsBTNTClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -49,7 +49,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBTNLClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -59,7 +59,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBTNSClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -69,7 +69,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBTHRClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -79,7 +79,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBTAPRClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -89,7 +89,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBTProfClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -99,7 +99,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsFTNTClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -109,7 +109,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsFTNLClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -119,7 +119,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsFTNSClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -129,7 +129,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsFTHRClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -139,7 +139,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsFTAPRClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -149,7 +149,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsFTProfClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -161,7 +161,7 @@ Partial Public Class frmDirectX
             ' This toggles the Close column through mnuPopupColumnsCloseClick; it does not close
             ' the menu.
             modMain.goConverted.mnuPopupColumnsCloseClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -173,7 +173,7 @@ Partial Public Class frmDirectX
             ' This is the plain High item. HighToolStripMenuItem1 further down goes to a different
             ' call.
             modMain.goConverted.mnuPopupColumnsHighClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -183,7 +183,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsLowClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -193,7 +193,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsOpenClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -203,7 +203,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsVolumeClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -213,7 +213,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsATRClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -223,7 +223,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsExchangeClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -233,7 +233,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsNameClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -243,7 +243,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsAskClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -253,7 +253,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBidClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -263,7 +263,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsNetClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -273,7 +273,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsNetPctClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -286,7 +286,7 @@ Partial Public Class frmDirectX
             ' mnuPopupColumnsHighClick, so swapping the two Handles clauses would change which
             ' column each item toggles.
             modMain.goConverted.mnuPopupColumns52HighClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -298,7 +298,7 @@ Partial Public Class frmDirectX
             ' This second Low item goes to mnuPopupColumns52LowClick, not mnuPopupColumnsLowClick;
             ' keep it paired with its own menu item.
             modMain.goConverted.mnuPopupColumns52LowClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -308,7 +308,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsAskSizeClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -318,7 +318,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsBidSizeClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -328,7 +328,7 @@ Partial Public Class frmDirectX
         Dim sNativeInfo As String = String.Empty
         Try
             modMain.goConverted.mnuPopupColumnsPrevCloseClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -339,7 +339,7 @@ Partial Public Class frmDirectX
         Try
             ' The menu item is named Sig, but the call is mnuPopupColumnsSignalClick.
             modMain.goConverted.mnuPopupColumnsSignalClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -351,7 +351,7 @@ Partial Public Class frmDirectX
             ' Edit width uses the same filter and logging as the toggles, so a failure while
             ' changing width is logged the same way.
             modMain.goConverted.mnuPopupColumnsEditWidthClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -363,7 +363,7 @@ Partial Public Class frmDirectX
             ' The item is mnuPopupColumnSTS, with singular Column, while the call is
             ' mnuPopupColumnsSTSClick; search for both spellings when renaming.
             modMain.goConverted.mnuPopupColumnsSTSClick()
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub

@@ -71,7 +71,7 @@ Partial Public Class mdiMain
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
 
@@ -108,7 +108,7 @@ Partial Public Class mdiMain
             Me.Close()
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
 
@@ -164,7 +164,7 @@ Partial Public Class mdiMain
             End Try
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
         End Try
 
@@ -182,7 +182,7 @@ Partial Public Class mdiMain
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
 
@@ -230,7 +230,7 @@ Partial Public Class mdiMain
 
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
 
@@ -253,7 +253,7 @@ Partial Public Class mdiMain
             dlg = Nothing
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
         End Try
     End Sub
@@ -356,7 +356,7 @@ Partial Public Class mdiMain
             Call goConverted.mnuEditBrokerSettingsClick()
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, True)
         End Try
 

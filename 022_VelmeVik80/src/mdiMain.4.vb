@@ -26,7 +26,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuEditTradePlansClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			' Err.Number and Err.Description are set from ex when the Catch is entered, so they
 			' describe this exception. The native details are appended after the managed stack
 			' trace.
@@ -38,7 +38,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuEditPatternsClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -47,7 +47,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuEditToDoListClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -56,7 +56,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuEditEliteTraderClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -65,7 +65,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuEditVotePCsClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -74,7 +74,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuEditVBAClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -84,7 +84,7 @@ Partial Public Class mdiMain
 		Try
 			If goEasySetupManager.Edit() Then
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -93,7 +93,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuExchangeEditClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -102,7 +102,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuFileImportDataClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -111,7 +111,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuPopupPositionsPropertiesClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -120,7 +120,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuToolsClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -129,7 +129,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuHelpDalrizaClubClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -138,7 +138,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuHolidayEditClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -147,7 +147,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuViewBrokerageClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -156,7 +156,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuViewQuickTradeClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -165,7 +165,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuViewPositionsClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -174,7 +174,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuViewFulcrumManagerClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -183,7 +183,7 @@ Partial Public Class mdiMain
 		Dim nativeInfo As String = String.Empty
 		Try
 			goConverted.mnuViewTradeThrottleClick()
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -198,7 +198,7 @@ Partial Public Class mdiMain
 
 			goGlobals.AllSessions = mnuViewAllSessions.Checked
 			goDataServer.UpdateAllSessions(mnuViewAllSessions.Checked)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -224,7 +224,7 @@ Partial Public Class mdiMain
 
 			FileName = CommonDialog1Open.FileName
 			goConverted.mnuFileDeleteClick(FileName)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -245,7 +245,7 @@ Partial Public Class mdiMain
 			FileName = CommonDialog1Save.FileName
 
 			goConverted.mnuFileNewClick(FileName)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -269,7 +269,7 @@ Partial Public Class mdiMain
 			FileName = CommonDialog1Open.FileName
 
 			goConverted.mnuFileOpenClick(FileName)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -305,7 +305,7 @@ Partial Public Class mdiMain
 					Exit For
 				End If
 			Next position
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -327,7 +327,7 @@ Partial Public Class mdiMain
 			SymbolListName = menuitem.Text
 
 			goConverted.mnuFileImportListClick(SymbolListName)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub
@@ -401,7 +401,7 @@ Partial Public Class mdiMain
 			' The callee is told whether this is a Scans symbol list. For a Scans list FileName is
 			' always empty. It is also empty if the dialog was cancelled.
 			goConverted.mnuFileImportFromOtherProductsClick(SymbolList, FileName)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), nativeInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try
 	End Sub

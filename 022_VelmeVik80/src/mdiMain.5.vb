@@ -95,7 +95,7 @@ Partial Public Class mdiMain
             goConverted.mnuFileImportBrowseClick(sFileName)
 
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
 
             ' Only reached when FilterNativeException returns True. When it returns False, the
             ' exception leaves this handler uncaught. The filter runs before the stack unwinds,
@@ -131,7 +131,7 @@ Partial Public Class mdiMain
             Dim sFileName As String = CommonDialog1Save.FileName
             goConverted.mnuFileSaveAsClick(sFileName)
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
 
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
@@ -148,7 +148,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuEditSymbolListClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -160,7 +160,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuEditTransformClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -172,7 +172,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsOptionsClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -184,7 +184,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsImportPriorSettingsClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -200,7 +200,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsMoneyZoneClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(ex, Err.Number, Err.Description, (ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -216,7 +216,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsInitializeDatafeedClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -231,7 +231,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsDisconnectClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -247,7 +247,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsEnableGeometryServerClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -259,7 +259,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuToolsDisableGeometryServerClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -284,7 +284,7 @@ Partial Public Class mdiMain
             ' The item's Tag is the only thing that tells the manual entries apart. An item
             ' attached without a Tag passes a converted Nothing.
             goConverted.mnuHelpManualClick(CStr(mnuMenuItem.Tag))
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -296,7 +296,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpContentsClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -311,7 +311,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuHelpIndicatorsSystemsClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -326,7 +326,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuWhatsNewClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -338,7 +338,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpTutorialsClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -350,7 +350,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpVelmeVikHomeClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -362,7 +362,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpTechnicalSupportClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -374,7 +374,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpForumClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -386,7 +386,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpRegistrationClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -398,7 +398,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuHelpAboutClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -415,7 +415,7 @@ Partial Public Class mdiMain
 
         Try
             goConverted.mnuTestAllFullRunClick()
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -428,7 +428,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestAllShortRunClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -441,7 +441,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestAlertsClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -454,7 +454,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestChartBookClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -467,7 +467,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestChartingClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -480,7 +480,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestDataFeedsClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -493,7 +493,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestSizingClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -506,7 +506,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestSmokeClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -519,7 +519,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestFullTestClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try
@@ -532,7 +532,7 @@ Partial Public Class mdiMain
         Try
             goConverted.mnuTestTBOsClick()
 
-        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, lsNativeErrorInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, lsNativeErrorInfo)
             LogError(e, Err.Number, Err.Description, (e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & lsNativeErrorInfo), True)
 
         End Try

@@ -36,7 +36,7 @@ Partial Public Class mdiMain
             ' the filter returns False, the exception passes on uncaught.
             goConverted.mnuTestProfilesClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			' Err.Number and Err.Description are filled in when the Catch is entered, so they
 			' describe ex. The logged text is the managed stack trace, a blank line, the header
 			' line, and then whatever sNativeStack holds.
@@ -55,7 +55,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestLocaleSetToInternationalClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -71,7 +71,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestLocaleResetToEnglishClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -83,7 +83,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestEditListClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -102,7 +102,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -118,7 +118,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -130,7 +130,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingExchangeMgrSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -142,7 +142,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingExchangeMgrUnSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -154,7 +154,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingGraphsSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -166,7 +166,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingGraphsUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -178,7 +178,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingIndicatorSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -190,7 +190,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingIndicatorUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -202,7 +202,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingMeasureSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -214,7 +214,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingMeasureUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -226,7 +226,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingLoadSaveSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -238,7 +238,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingLoadSaveUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -250,7 +250,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingControlsSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -262,7 +262,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingControlsUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -274,7 +274,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingReportingEngineSolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -290,7 +290,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestErrorHandlingReportingEngineUnsolvedClick()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 
@@ -304,7 +304,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestExchangeInfoClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -318,7 +318,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestFileMenusClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -332,7 +332,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestGraphicalObjectsClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -346,7 +346,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestIndicatorsClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -360,7 +360,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestLinksClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -374,7 +374,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestTransformsClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -392,7 +392,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestMeasurementsAllShortRunClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -408,7 +408,7 @@ Partial Public Class mdiMain
 
             goConverted.mnuTestMeasurementsAllFullRunClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -432,7 +432,7 @@ Partial Public Class mdiMain
             ' the measure. Renaming a menu caption changes what is requested.
             goConverted.mnuTestMeasurementSpecificClick(oMenuItem.Text)
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -450,7 +450,7 @@ Partial Public Class mdiMain
             ' decides whether it is logged here or escapes the handler.
             goConverted.mnuTestUserInterfaceRandomClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -468,7 +468,7 @@ Partial Public Class mdiMain
             ' differs.
             goConverted.mnuTestUserInterfaceSpecificRandomClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -486,7 +486,7 @@ Partial Public Class mdiMain
             ' position the test reached is left as it is.
             goConverted.mnuTestPageUpDownClick()
 
-		Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
 		End Try
 
@@ -507,7 +507,7 @@ Partial Public Class mdiMain
             ' handler.
             goConverted.tmrEODUpdateTimer()
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStack, True)
         End Try
 

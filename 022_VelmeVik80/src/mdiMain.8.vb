@@ -677,7 +677,7 @@ Partial Public Class mdiMain
                     EnablePopupColumnsTimeframes(nTTLCaptions, 6, False, asCaptions)
             End Select
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sErrorInfo)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorInfo, False)
         End Try
     End Sub

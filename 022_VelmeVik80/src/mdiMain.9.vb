@@ -101,7 +101,7 @@ Partial Public Class mdiMain
 
         Try
             Call goConverted.mnuWindowCloseAllChartsClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             ' The text the filter leaves in strException is appended after the managed stack
             ' trace.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
@@ -113,7 +113,7 @@ Partial Public Class mdiMain
 
         Try
             Call goConverted.mnuWindowHideShowChartsClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -127,7 +127,7 @@ Partial Public Class mdiMain
             mnuWindowTileHorizontal.Checked = True
             mnuWindowTileVerticle.Checked = False
             Call goConverted.mnuWIndowTileHorizontalClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -140,7 +140,7 @@ Partial Public Class mdiMain
             mnuWindowTileVerticle.Checked = True
 
             Call goConverted.mnuWindowTileVerticalClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -151,7 +151,7 @@ Partial Public Class mdiMain
 
         Try
             Call goConverted.mnuPopupLeadingIndicatorEnableAllClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -162,7 +162,7 @@ Partial Public Class mdiMain
 
         Try
             Call goConverted.mnuPopupLeadingIndicatorSilenceAllClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -174,7 +174,7 @@ Partial Public Class mdiMain
 
         Try
             Call goConverted.mnuHelpGXTraderQuickStartClick()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -189,7 +189,7 @@ Partial Public Class mdiMain
             mnuEditSymbolList.Enabled = goWorld IsNot Nothing AndAlso goWorld.IsSymbolsListEditable()
             ' Broker settings are shown only when an API broker or GXTrader is connected.
             mnuEditBrokerSettings.Visible = goBrokerManager.HasAPIBroker() OrElse goBrokerManager.HasGXTrader()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -199,7 +199,7 @@ Partial Public Class mdiMain
 
         Try
             mnuFileMainImport.Enabled = goWorld IsNot Nothing AndAlso goWorld.IsSymbolsListEditable()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -214,7 +214,7 @@ Partial Public Class mdiMain
         Try
             mnuFileMainImport.Enabled = goWorld IsNot Nothing AndAlso goWorld.IsSymbolsListEditable()
             mnuEditSymbolList.Enabled = goWorld IsNot Nothing AndAlso goWorld.IsSymbolsListEditable()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub
@@ -227,7 +227,7 @@ Partial Public Class mdiMain
             ' connected.
             mnuHelpDalrizaOnTheWeb.Visible = Not goBrokerManager.HasGXTrader()
             mnuHelpGXTraderQuickStart.Visible = goBrokerManager.HasGXTrader()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strException)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strException, True)
         End Try
     End Sub

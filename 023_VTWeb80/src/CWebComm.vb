@@ -32,7 +32,7 @@ Imports System.Windows.Forms
                 moOTWebService.Dispose()
             End If
             GC.SuppressFinalize(Me)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
         End Try
     End Sub

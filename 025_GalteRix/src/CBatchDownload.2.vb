@@ -64,7 +64,7 @@ Imports VTUtility80
 
 			DeleteSymbolData = True
 
-		Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSubErrDescription)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sSubErrDescription)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSubErrDescription, False)
 		End Try
 
@@ -116,7 +116,7 @@ Imports VTUtility80
 
 			DeleteSymbolDataByDate = True
 
-		Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSubErrDescription)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sSubErrDescription)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSubErrDescription, False)
 		End Try
 
@@ -165,7 +165,7 @@ Imports VTUtility80
 
 			DeleteSymbolDataByBars = True
 
-		Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSubErrDescription)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sSubErrDescription)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSubErrDescription, False)
 		End Try
 
@@ -563,7 +563,7 @@ Imports VTUtility80
 				Return goDBCD.LastUpdatedDate(sCountry, nSymbolType)
 			End If
 
-		Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSubErrDescription)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sSubErrDescription)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSubErrDescription, False)
 		End Try
 
@@ -585,7 +585,7 @@ Imports VTUtility80
 				Return goDBCD.SubscriptionsLastUpdatedDate(sCountry, nSymbolType, bData)
 			End If
 
-		Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSubErrDescription)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sSubErrDescription)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSubErrDescription, False)
 		End Try
 
@@ -620,7 +620,7 @@ Imports VTUtility80
 
 			Return oSubs
 
-		Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sSubErrDescription)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sSubErrDescription)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSubErrDescription, False)
 		End Try
 

@@ -312,7 +312,7 @@ Partial Public Class CBatchDownload
             oStatus.BytesReceived = e.BytesReceived
             oStatus.TotalBytesToReceive = e.TotalBytesToReceive
             oStatus.ProgressPercentage = e.ProgressPercentage
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeEx)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeEx)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeEx, True)
         End Try
     End Sub
@@ -322,7 +322,7 @@ Partial Public Class CBatchDownload
             Dim oStatus As CDownloadStatus = CType(e.UserState, CDownloadStatus)
             oStatus.Complete = True
             oStatus.Canceled = e.Cancelled
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeEx)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeEx)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeEx, True)
         End Try
     End Sub

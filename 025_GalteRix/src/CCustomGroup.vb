@@ -41,7 +41,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -64,7 +64,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -81,7 +81,7 @@ Public Class CCustomGroup
 
                 Exit Property
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                     "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
             End Try
@@ -99,7 +99,7 @@ Public Class CCustomGroup
 
                 Exit Property
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                     "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
             End Try
@@ -118,7 +118,7 @@ Public Class CCustomGroup
 
                 Exit Property
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                     "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
             End Try
@@ -136,7 +136,7 @@ Public Class CCustomGroup
 
                 Exit Property
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                     "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
             End Try
@@ -158,7 +158,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -215,7 +215,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -246,7 +246,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -264,7 +264,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -285,7 +285,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -304,7 +304,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -322,7 +322,7 @@ Public Class CCustomGroup
 
             Exit Sub
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -339,7 +339,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -364,7 +364,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -380,7 +380,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -407,7 +407,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -448,7 +448,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -482,7 +482,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try
@@ -502,7 +502,7 @@ Public Class CCustomGroup
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCONTEXT)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCONTEXT)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + _
                 "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sCONTEXT, False)
         End Try

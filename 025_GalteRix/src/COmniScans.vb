@@ -111,7 +111,7 @@ Partial Public Class COmniScans
             'Success
             mbInitialized = True
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             ' This is reached only when FilterNativeException accepts the exception. The filter
             ' runs before the stack unwinds, which is why the exception pointers can still be read
             ' there. Exceptions it rejects propagate to the COM caller. After logging, every
@@ -132,7 +132,7 @@ Partial Public Class COmniScans
             If Not mbInitialized Then Exit Sub
             modDataGlobal.TerminateOmniScans()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -195,7 +195,7 @@ Partial Public Class COmniScans
                 mfrmStatus = Nothing
             End Try
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -212,7 +212,7 @@ Partial Public Class COmniScans
             Return Date.Now
 
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -228,7 +228,7 @@ Partial Public Class COmniScans
             Return goFundamentalScans.GetFields(atFields)
 
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -247,7 +247,7 @@ Partial Public Class COmniScans
 
             Return goSymbolListManager.GetScanListsAnalyzedSQL(dbProfile)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -265,7 +265,7 @@ Partial Public Class COmniScans
 
             Return goSymbolListManager.GetStaticListsAnalyzedSQL()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -283,7 +283,7 @@ Partial Public Class COmniScans
 
             Return goSymbolListManager.GetCustomGroupsAnalyzedSQL()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -300,7 +300,7 @@ Partial Public Class COmniScans
 
             Return goSymbolListManager.GetPositionsListsAnalyzedSQL()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -332,7 +332,7 @@ Partial Public Class COmniScans
                 Return goSymbolListManager.Folders
             End If
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -347,7 +347,7 @@ Partial Public Class COmniScans
 
             Return goSymbolListManager.GetLists(bAnalyzeOnly, sBasedOn)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -369,7 +369,7 @@ Partial Public Class COmniScans
 
             Return oFolderCopy
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -391,7 +391,7 @@ Partial Public Class COmniScans
 
             Return oListCopy
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -407,7 +407,7 @@ Partial Public Class COmniScans
             Dim oList As CSymbolList = goSymbolListManager.FindListByName(sListId)
             Return oList
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -426,7 +426,7 @@ Partial Public Class COmniScans
             ' Unlike GetList, this returns the manager's own object.
             Return oList
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -444,7 +444,7 @@ Partial Public Class COmniScans
 
             Return oList.GetSymbols(atSymbols, nNumSymbols)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -462,7 +462,7 @@ Partial Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
             Return goFundamentalScans.GetSubGroups(anSubGroupIDs, anSubGroupNames)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -478,7 +478,7 @@ Partial Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
             Return goFundamentalScans.GetGroups(anGroupIDs, anGroupNames)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -494,7 +494,7 @@ Partial Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
             Return goFundamentalScans.GetSectors(anSectorIDs, anSectorNames)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -510,7 +510,7 @@ Partial Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
             Return goFundamentalScans.GetETFFamilies(anIDs, asNames)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -526,7 +526,7 @@ Partial Public Class COmniScans
             If goFundamentalScans Is Nothing Then Return 0
             Return goFundamentalScans.GetETFCategories(anIDs, asNames)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -544,7 +544,7 @@ Partial Public Class COmniScans
 
             Return oFolder.IsAnalyzed
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -563,7 +563,7 @@ Partial Public Class COmniScans
             ' A list also counts as analyzed when any of its children is.
             Return oList.IsAnalyzed Or oList.IsAnyChildAnalyzed
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -581,7 +581,7 @@ Partial Public Class COmniScans
 
                 Return mbInitialized
 
-            Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
             End Try
 
@@ -598,7 +598,7 @@ Partial Public Class COmniScans
 
                 Return gbOmniScanEntitled
 
-            Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
             End Try
 
@@ -617,7 +617,7 @@ Partial Public Class COmniScans
                 If goDBCD Is Nothing Then Return #1/1/1900#
                 Return goDBCD.LastOmniScanEntitledDate(gsCountry, gnSymbolType)
 
-            Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
             End Try
 
@@ -634,7 +634,7 @@ Partial Public Class COmniScans
             If goDBCD Is Nothing Then Return #1/1/1900#
             Return goDBCD.LastUpdatedDate(sCountry, nSymbolType)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -655,7 +655,7 @@ Partial Public Class COmniScans
                 ' non-null database.
                 Return IsInstalled(oDB)
 
-            Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
             End Try
 
@@ -695,7 +695,7 @@ Partial Public Class COmniScans
                 If modNSDataMain.goSymbolListManager Is Nothing Then Return False
                 Return modNSDataMain.goSymbolListManager.ETFDataReady
 
-            Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
             End Try
 
@@ -720,7 +720,7 @@ Partial Public Class COmniScans
 
             Return modNSDataStorage.enuOmniScanStatus.enuOK
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -759,7 +759,7 @@ Partial Public Class COmniScans
 
                 Return mbIsCorrupted
 
-            Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+            Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
                 LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
             End Try
 
@@ -775,7 +775,7 @@ Partial Public Class COmniScans
 
             Return goDBCD.GetSymbolsDatabaseName(sCountry, nSymbolType)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -853,7 +853,7 @@ Partial Public Class COmniScans
             'Get num symbols
             Return nNumSymbols
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -874,7 +874,7 @@ Partial Public Class COmniScans
             If Not cDB.GetSymbolInfo(sSymbol, tInfo) Then Return ""
             Return GetComponentFilter(tInfo.tSymbol)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -889,7 +889,7 @@ Partial Public Class COmniScans
 
             Return TypeSymbol.SymbolClassEnum(sClass)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -910,7 +910,7 @@ Partial Public Class COmniScans
                 Return (TypeSymbol.SymbolClassEnum(sClass) And enuSymbolClass.knParentGroup) <> 0
             End If
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -941,7 +941,7 @@ Partial Public Class COmniScans
                 Return (nSymbolClass And enuSymbolClass.knParentGroup) <> 0
             End If
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -995,7 +995,7 @@ Partial Public Class COmniScans
             If goOneHistoryFile Is Nothing Then Return #1/1/1900#
             Return goOneHistoryFile.EndDate
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1014,7 +1014,7 @@ Partial Public Class COmniScans
             If goOneHistoryFile Is Nothing Then Exit Sub
             goOneHistoryFile.MaxNumBars = nNumBars
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1033,7 +1033,7 @@ Partial Public Class COmniScans
             ' once.
             modAppUtils.ForceGC()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1071,7 +1071,7 @@ Partial Public Class COmniScans
                 Return oList.SQLTextActive
             End If
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1098,7 +1098,7 @@ Partial Public Class COmniScans
                 frmNew.Dispose()
             End Try
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1120,7 +1120,7 @@ Partial Public Class COmniScans
 
             Return GroupCorrelation(afChildClose, afParentClose)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1140,7 +1140,7 @@ Partial Public Class COmniScans
 
             Return GroupBeta(afChildClose, afParentClose)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1160,7 +1160,7 @@ Partial Public Class COmniScans
 
             Return GroupRelativeStrength(afChildClose, afParentClose)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1180,7 +1180,7 @@ Partial Public Class COmniScans
             oSymbol.FromOTSymbol(tSymbol)
             Return modDataGlobal.goDBCD.GetFieldDouble(oSymbol, sField, dValue)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1327,7 +1327,7 @@ Partial Public Class COmniScans
             If goSymbolListManager Is Nothing Then Return False
             Return goSymbolListManager.AnalyzeList(oSymbolList, bForce, sErrors)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1392,7 +1392,7 @@ Partial Public Class COmniScans
                 eResult = Windows.Forms.DialogResult.OK
             End If
             Return eResult = Windows.Forms.DialogResult.OK
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 
@@ -1413,7 +1413,7 @@ Partial Public Class COmniScans
             mfrmGTSettings.Dispose()
             mfrmGTSettings = Nothing
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAddlInfo)
+        Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAddlInfo, False)
         End Try
 

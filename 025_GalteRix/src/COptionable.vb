@@ -51,7 +51,7 @@ Public Class COptionable
 
 				Return mbSupportOptions
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -68,7 +68,7 @@ Public Class COptionable
 
 				Return mbHasWeeklyOptions
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -99,7 +99,7 @@ Public Class COptionable
 						Return moPutChain.Values
 					End If
 				End SyncLock
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -150,7 +150,7 @@ Public Class COptionable
 				Next
 				Return adReturn
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -188,7 +188,7 @@ Public Class COptionable
 				Next
 				Return adReturn
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -204,7 +204,7 @@ Public Class COptionable
 					End If
 					Return matHistory(0).Date
 				End SyncLock
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -217,7 +217,7 @@ Public Class COptionable
 
 				Return mnSortField
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -254,7 +254,7 @@ Public Class COptionable
 					Return True
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -269,7 +269,7 @@ Public Class COptionable
 					Return GetIndexOfInChain(moPutChain, fStrike, dExpDate, bCall)
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -324,7 +324,7 @@ Public Class COptionable
 				oContract = Nothing
 			End If
 			Return oContract
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -493,7 +493,7 @@ Public Class COptionable
 					Return moSortedPutByDate
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -514,7 +514,7 @@ Public Class COptionable
 					Return GetSortedChainGroupedByDate(moHistSortedPut)
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -536,7 +536,7 @@ Public Class COptionable
 				Return GetHistOptionContract(sOptionContractSymbol)
 			End If
 			Return Nothing
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -561,7 +561,7 @@ Public Class COptionable
 			' historical chain.
 			oCont = BuildHistContractFromOptionSymbol(sOptionContractSymbol)
 			Return oCont
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -619,7 +619,7 @@ Public Class COptionable
 					mbResort = False
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
@@ -673,7 +673,7 @@ Public Class COptionable
 					End If
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
@@ -706,7 +706,7 @@ Public Class COptionable
 				' Averages the call and put IVC values of the last record on or before the date.
 				Return (matHistory(lIndex).tParamsCalls.IVC + matHistory(lIndex).tParamsPuts.IVC) / 2.0!
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -734,7 +734,7 @@ Public Class COptionable
 				End If
 				Return ImpliedVolatility(bCall, fStrikePrice, lDaysToExp, fStockPrice, matHistory(lIndex))
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -774,7 +774,7 @@ Public Class COptionable
 					Return CSng(Math.Round(fPrice, 2))
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -846,7 +846,7 @@ Public Class COptionable
 				Next
 			Next
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -858,7 +858,7 @@ Public Class COptionable
 
 				Return msSymbol
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -871,7 +871,7 @@ Public Class COptionable
 
 				Return msCountry
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -884,7 +884,7 @@ Public Class COptionable
 
 				Return msExchange
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -897,7 +897,7 @@ Public Class COptionable
 
 				Return mdMostRecentQuoteTime
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -913,7 +913,7 @@ Public Class COptionable
 
 				Return mdUpdated
 
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -935,7 +935,7 @@ Public Class COptionable
 				mcolContracts = Nothing
 				mbHasWeeklyOptions = False
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -946,7 +946,7 @@ Public Class COptionable
 			moHistCallChain.Clear()
 			moHistPutChain.Clear()
 			mcolContracts = Nothing
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -967,7 +967,7 @@ Public Class COptionable
 					moPutChain.Add(oContract.Contract.Symbol, oContract)
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1004,7 +1004,7 @@ Public Class COptionable
 						oUpdatedContract.OpenInterest, oUpdatedContract.IV, oUpdatedContract.Delta, oUpdatedContract.Gamma, _
 						oUpdatedContract.Theta, oUpdatedContract.Vega, oUpdatedContract.Date)
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
@@ -1033,7 +1033,7 @@ Public Class COptionable
 			If String.Compare(sUnderlyingSymbol, sUnderlyer, True) <> 0 Then Return False
 			If goSecurity.AuthorizedOptionsModule2 = False AndAlso oOption.IsWeekly = True Then Return False
 			Return True
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -1055,7 +1055,7 @@ Public Class COptionable
 					End If
 				End If
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1069,7 +1069,7 @@ Public Class COptionable
 				End If
 			End SyncLock
 			Return True
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -1082,7 +1082,7 @@ Public Class COptionable
 				' ReDim(100) allocates 101 slots.
 				ReDim matHistory(100)
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1099,7 +1099,7 @@ Public Class COptionable
 				matHistory(mnNumRecords) = tRecord
 				mnNumRecords += 1
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1113,7 +1113,7 @@ Public Class COptionable
 				ReDim Preserve matHistory(mnNumRecords - 1)
 				mbHistoryLoaded = True
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1125,7 +1125,7 @@ Public Class COptionable
 			' and clear out existing chain.
 
 			Call ClearChain()
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1152,7 +1152,7 @@ Public Class COptionable
 					End If
 				Next
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1165,7 +1165,7 @@ Public Class COptionable
 					' True only when both calls and puts are present.
 					Return CBool(If(moPutChain.Count > 0 AndAlso moCallChain.Count > 0, 1, 0))
 				End SyncLock
-			Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+			Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 				LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 			End Try
 		End Get
@@ -1189,7 +1189,7 @@ Public Class COptionable
 				Next
 				oDestination.mdMostRecentQuoteTime = mdMostRecentQuoteTime
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1206,7 +1206,7 @@ Public Class COptionable
 				Next
 				oDestination.EndAddHistory()
 			End SyncLock
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1362,7 +1362,7 @@ Public Class COptionable
 				' Contracts already read stay in the chains.
 				LogError(ex, Err.Number, Err.Description, True)
 			End Try
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -1440,7 +1440,7 @@ Public Class COptionable
 					oXmlTextWriter.Close()
 				End If
 			End Try
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub

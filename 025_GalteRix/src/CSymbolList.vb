@@ -69,7 +69,7 @@ Partial Public Class CSymbolList
             Dim tempGetResult As String = String.Empty
             Try
                 VTGroupName = msVTGroupName
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
             End Try
         End Get
     End Property
@@ -85,7 +85,7 @@ Partial Public Class CSymbolList
                     mcolSubListColl = New CSymbolListCollection
                 End If
                 Lists = mcolSubListColl
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -100,7 +100,7 @@ Partial Public Class CSymbolList
                     moStartLists = New CSymbolListCollection
                 End If
                 StartLists = moStartLists
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -115,7 +115,7 @@ Partial Public Class CSymbolList
                     masStartListIDs = New ArrayList
                 End If
                 StartListIDs = masStartListIDs
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -132,7 +132,7 @@ Partial Public Class CSymbolList
                     mcolCriteriaRules = New CCriteriaRuleCollection
                 End If
                 CriteriaRules = mcolCriteriaRules
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -147,7 +147,7 @@ Partial Public Class CSymbolList
             Dim tempGetResult As String = String.Empty
             Try
                 SortCriteria = moSortCriteria
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -161,7 +161,7 @@ Partial Public Class CSymbolList
             Dim tempGetResult As String = String.Empty
             Try
                 SortOrder = msSortOrder
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -182,7 +182,7 @@ Partial Public Class CSymbolList
                 Else
                     LastCriteriaRule = Nothing
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -197,7 +197,7 @@ Partial Public Class CSymbolList
                     moStaticSymbols = New SortedList
                 End If
                 StaticSymbols = moStaticSymbols
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -212,7 +212,7 @@ Partial Public Class CSymbolList
             Try
 
                 Symbols = moSymbols
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -229,7 +229,7 @@ Partial Public Class CSymbolList
 
             Try
                 ListName = msListName
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -263,7 +263,7 @@ Partial Public Class CSymbolList
                 Else
                     ListShortName = ("LIST_" & msListID)
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, tempGetResult) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & tempGetResult, False)
 
             End Try
         End Get
@@ -274,7 +274,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 ListFileName = ListFileName(msListName)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -284,7 +284,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 ListFileName = CIDE.MakeValidVBAFileName(sListName)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -295,7 +295,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 ListID = msListID
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -325,7 +325,7 @@ Partial Public Class CSymbolList
                 End Select
 
                 DescriptiveID = sPrefix & msListID
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -336,7 +336,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 ParentListID = msParentListID
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -350,7 +350,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 FolderID = msFolderID
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -364,7 +364,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 FolderLookupID = msFolderLookupID
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -378,7 +378,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 Description = msDescription
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -392,7 +392,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 Script = msScript
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -407,7 +407,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 SortCriteriaText = msSortCriteria
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -421,7 +421,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 SQLText = msSQLText
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -435,7 +435,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 UpdatePeriodically = mbUpdatePeriodically
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -450,7 +450,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 UpdateInterval = mnUpdateInterval
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -471,7 +471,7 @@ Partial Public Class CSymbolList
                 Else
                     SQLTextActive = msSQLText
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -482,7 +482,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 IsEditable = mbIsEditable
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -496,7 +496,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 IsViewable = mbIsViewable
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -511,7 +511,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 IsDeletable = mbIsDeletable
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -529,7 +529,7 @@ Partial Public Class CSymbolList
 
                 ' Clonability follows only IsQueryBased.
                 IsClonable = (Not IsQueryBased)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -540,7 +540,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 IsAnalyzed = mbIsAnalyzed
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -568,7 +568,7 @@ Partial Public Class CSymbolList
                     End If
                 Next
                 IsAnyChildAnalyzed = False
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -579,7 +579,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 IsAlwaysAnalyzed = mbIsAlwaysAnalyzed
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -597,7 +597,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 IsQueryBased = mbIsQueryBased
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -611,7 +611,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 BasedOn = mcBasedOn
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -633,7 +633,7 @@ Partial Public Class CSymbolList
                     IsUserList = False
                 End If
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -652,7 +652,7 @@ Partial Public Class CSymbolList
                     IsOmniScan = False
                 End If
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -664,7 +664,7 @@ Partial Public Class CSymbolList
             Try
                 IsStatic = (ListType = enuListType.enuStaticSymbolList)
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -676,7 +676,7 @@ Partial Public Class CSymbolList
             Try
                 IsCustomGroup = (ListType = enuListType.enuCustomGroup)
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -688,7 +688,7 @@ Partial Public Class CSymbolList
             Try
                 IsPairTrader = (ListType = enuListType.enuPairTrader)
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -707,7 +707,7 @@ Partial Public Class CSymbolList
                 End If
                 IsIndustryGroup = (nFolderLookupID > 0)
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -719,7 +719,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 Template = msTemplate
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -734,7 +734,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 ListType = mnListType
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -752,7 +752,7 @@ Partial Public Class CSymbolList
             Try
                 ' Reading Lists creates the empty child collection if needed.
                 HasChildren = Lists.Count > 0
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -764,7 +764,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 Count = mnPassedCount
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -779,7 +779,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 Periodicity = mnPeriodicity
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -794,7 +794,7 @@ Partial Public Class CSymbolList
             Dim sReturn As String = String.Empty
             Try
                 Compression = mnCompression
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -813,7 +813,7 @@ Partial Public Class CSymbolList
             Try
                 ' return the count as a display string with comma separators
                 CountText = String.Format("{0:#,##0}", mnPassedCount)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -836,7 +836,7 @@ Partial Public Class CSymbolList
                 End If
                 LastEdited = mdLastEdited
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -857,7 +857,7 @@ Partial Public Class CSymbolList
                     mdLastCalculated = Now
                 End If
                 LastCalculated = mdLastCalculated
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -883,7 +883,7 @@ Partial Public Class CSymbolList
                     End If
                 Next
                 ContainsTechnicalFormulas = False
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -899,7 +899,7 @@ Partial Public Class CSymbolList
             Else
                 BuildListShortName = "LIST_" & nId.ToString
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -910,7 +910,7 @@ Partial Public Class CSymbolList
             ' Only emptiness is checked; this is the test behind the ListName and VTGroupName
             ' setters.
             IsValidListName = sNewValue.Length > 0
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -921,7 +921,7 @@ Partial Public Class CSymbolList
         Try
             Call Lists.AddList(oSymbolList)
             AddList = oSymbolList
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -933,7 +933,7 @@ Partial Public Class CSymbolList
         Try
             ' IDs are added without a duplicate check.
             StartListIDs.Add(sListID)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
 
@@ -951,7 +951,7 @@ Partial Public Class CSymbolList
             End If
             moStartLists.AddList(oSymbolList)
             AddStartList = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -961,7 +961,7 @@ Partial Public Class CSymbolList
         Dim sReturn As String = String.Empty
         Try
             DeleteStartList = StartLists.Remove(oSymbolList)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -981,7 +981,7 @@ Partial Public Class CSymbolList
             Next
             StaticSymbols.Add(sStaticSymbol, sStaticSymbol)
             AddStaticSymbol = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1000,7 +1000,7 @@ Partial Public Class CSymbolList
                 End If
             Next
             DeleteStaticSymbol = False
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1013,7 +1013,7 @@ Partial Public Class CSymbolList
             ' least one symbol matches.
             Call modDataGlobal.goDBCD.GetNumSymbolSQL(enuSymbolType.enuStock, SQLText, True, nNumSymbols)
             GetNumOfSymbols = (nNumSymbols > 0)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1060,7 +1060,7 @@ Partial Public Class CSymbolList
                 Call modDataGlobal.goDBCD.GetSymbolListSQL("US", enuSymbolType.enuStock, SQLText, True, atSymbols, nNumSymbols)
                 GetSymbols = (nNumSymbols > 0)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1155,7 +1155,7 @@ Partial Public Class CSymbolList
                 Next
                 GetSymbolsUsedInVb60 = (nNumSymbols > 0)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1224,7 +1224,7 @@ Partial Public Class CSymbolList
                 End If
             Next
             GetSymbolsMinMaxGroup = nNumSymbols > 0
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1262,7 +1262,7 @@ Partial Public Class CSymbolList
                 nSortIndex = nSortIndex + 1
             End If
             GetDBFieldsUsed = nSortIndex
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1275,7 +1275,7 @@ Partial Public Class CSymbolList
             ' Passes -1 as the rule index, so errors are reported as sort-rule errors and the
             ' failure flags are discarded.
             Compile = Compile(sErrors, -1, False, False)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1365,7 +1365,7 @@ Partial Public Class CSymbolList
             End If
 
             Compile = (sErrors Is Nothing OrElse sErrors.Length = 0)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1418,7 +1418,7 @@ Partial Public Class CSymbolList
 
             oCustomGroupManager.Save()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Sub
@@ -1541,7 +1541,7 @@ Partial Public Class CSymbolList
                     IsAnalyzable = False
                 End If
                 Exit Property
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
             End Try
         End Get
@@ -1854,7 +1854,7 @@ JustCount:
 
             Call TraceTiming(tStart, String.Format("{0}: ENTIRE EVALUATION took ", msListName))
             Evaluate = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -1900,7 +1900,7 @@ JustCount:
                     Call goSymbolListManager.DAOSystemLists.Execute(sSQL)
                 End If
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Sub
@@ -1916,7 +1916,7 @@ JustCount:
             sSQLExecute = "UPDATE [Lists] SET [TotalCount] =" & NumericToUS(mnPassedCount) & " WHERE [ListID] = " & ListID
             Call goSymbolListManager.DAOSystemLists.Execute(sSQLExecute)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Sub
@@ -1977,7 +1977,7 @@ JustCount:
                 oList.AddList(oSubListCopy)
 SkipSubList:
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Sub
@@ -1997,7 +1997,7 @@ SkipSubList:
                 End If
                 oSubList.GetLists(colLists, bAnalyzedOnly, sBasedOn)
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
         End Try
     End Sub
 
@@ -2022,7 +2022,7 @@ SkipSubList:
                 End If
             Next
             FindListByID = Nothing
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2049,7 +2049,7 @@ SkipSubList:
                 End If
             Next
             FindListByIDForImport = Nothing
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2073,7 +2073,7 @@ SkipSubList:
                 End If
             Next
             FindListByName = Nothing
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2103,7 +2103,7 @@ SkipSubList:
                 Case enuListType.enuCustomGroup
                     SetDefaultGroupListProperties()
             End Select
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Sub
@@ -2125,7 +2125,7 @@ SkipSubList:
                 End If
             Next
             ContainsAnyField = False
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2163,7 +2163,7 @@ SkipSubList:
                 End Select
             Next
             ContainsTimeframe = False
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
 
@@ -2181,7 +2181,7 @@ SkipSubList:
                 End If
             Next
             HasPrePostMarketCriterias = False
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2199,7 +2199,7 @@ SkipSubList:
                 End If
             Next
             HasOnlyPrePostMarketCriterias = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2221,7 +2221,7 @@ SkipSubList:
                 End If
             Next
             GetMinimumTimeframe = oMinTF
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2357,7 +2357,7 @@ SkipSubList:
                 End If
             End If
             Return True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2448,7 +2448,7 @@ SkipSubList:
                 'Not even a proper type
                 Return False
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function
@@ -2483,7 +2483,7 @@ SkipSubList:
                 ' this throw is not reached from there.
                 Throw New ApplicationException("Can't build a technical formula for other criteria than fundamental range.")
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
     End Function

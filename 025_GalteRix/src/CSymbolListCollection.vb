@@ -20,7 +20,7 @@ Inherits CollectionBase
             Else
                Return Nothing
             End If
-         Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             ' Inside a Catch, Err is set from ex. After logging, the getter returns Nothing.
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
@@ -40,7 +40,7 @@ Inherits CollectionBase
          ' through the filter and AddList returns Nothing.
          List.Add(oSymbolList)
          AddList = oSymbolList
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -50,7 +50,7 @@ Inherits CollectionBase
       Try
          ' A logged failure leaves the result at 0, not -1.
          IndexOf = List.IndexOf(oSymbolList)
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -70,7 +70,7 @@ Inherits CollectionBase
 
          ' Reached only when nothing matched, including an empty collection.
          IndexOf = -1
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -80,7 +80,7 @@ Inherits CollectionBase
       Dim sNativeInfo As String = String.Empty
       Try
          List.Insert(index, oSymbolList)
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -102,7 +102,7 @@ Inherits CollectionBase
             ' The string value given did not return a valid index. 
             Remove = False
          End If
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -118,7 +118,7 @@ Inherits CollectionBase
          Else
             Remove = False
          End If
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -129,7 +129,7 @@ Inherits CollectionBase
       Dim sNativeInfo As String = String.Empty
       Try
          Contains = List.Contains(oSymbolList)
-      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -141,7 +141,7 @@ Inherits CollectionBase
          Try
             ' A logged failure returns 0.
             Count = List.Count
-         Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+         Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
          End Try
       End Get

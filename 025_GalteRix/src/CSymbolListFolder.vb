@@ -48,7 +48,7 @@ Public Class CSymbolListFolder
             ' default value. The same holds for every handler in this class.
             Try
                 FolderName = msFolderName
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -65,7 +65,7 @@ Public Class CSymbolListFolder
 
             Try
                 FolderID = msFolderID
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -84,7 +84,7 @@ Public Class CSymbolListFolder
                     moSymbolLists = New CSymbolListCollection
                 End If
                 Lists = moSymbolLists
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -95,7 +95,7 @@ Public Class CSymbolListFolder
 
             Try
                 IsEditable = mbIsEditable
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -109,7 +109,7 @@ Public Class CSymbolListFolder
 
             Try
                 IsDeletable = mbIsDeletable
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -132,7 +132,7 @@ Public Class CSymbolListFolder
                     End If
                 Next
                 IsAnalyzed = False
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -144,7 +144,7 @@ Public Class CSymbolListFolder
 
             Try
                 IsViewable = mbIsViewable
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -161,7 +161,7 @@ Public Class CSymbolListFolder
                 ' The static folder is the one whose ID is exactly "0". A Nothing ID compares
                 ' lower, so it is not static.
                 IsStaticFolder = String.Compare(FolderID, "0") = 0
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -173,7 +173,7 @@ Public Class CSymbolListFolder
 
             Try
                 IsCustomGroupFolder = String.Compare(FolderID, "MYGROUPS") = 0
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -186,7 +186,7 @@ Public Class CSymbolListFolder
                 ' This covers every folder that is not static, custom group or pair-trader, so
                 ' user folders count here too.
                 IsOmniScanFolder = Not (Me.IsStaticFolder OrElse Me.IsCustomGroupFolder OrElse Me.IsPairTraderFolder)
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -199,7 +199,7 @@ Public Class CSymbolListFolder
                 ' Pair-trader folders are recognised by name, not by ID, so renaming a folder
                 ' changes its kind.
                 IsPairTraderFolder = String.Compare(FolderName, "PairTrader") = 0
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -213,7 +213,7 @@ Public Class CSymbolListFolder
                 ' Only IDs that parse as integers below zero count as user folders. For example,
                 ' "-3" is a user folder, while "0" and "5" are not.
                 IsUserFolder = Convert.ToInt32(FolderID) < 0
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -239,7 +239,7 @@ Public Class CSymbolListFolder
                     End If
                 Next
                 IsAlwaysAnalyzed = True
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -259,7 +259,7 @@ Public Class CSymbolListFolder
             ' list.
             oList = Lists.AddList(New CSymbolList(sListName, Me.FolderID))
             AddList = (Not oList Is Nothing)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -271,7 +271,7 @@ Public Class CSymbolListFolder
             Lists.AddList(oSymbolList)
             ' This returns the argument itself, not whatever the collection's AddList gives back.
             AddList = oSymbolList
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -285,7 +285,7 @@ Public Class CSymbolListFolder
             ' This reads the field directly, so the collection must already have been created
             ' through Lists.
             DeleteList = moSymbolLists.Remove(sListID)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -294,7 +294,7 @@ Public Class CSymbolListFolder
 
         Try
             DeleteList = moSymbolLists.Remove(oSymbolList)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -304,7 +304,7 @@ Public Class CSymbolListFolder
 
         Try
             IsValidFolderName = sNewValue.Length > 0
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -345,7 +345,7 @@ Public Class CSymbolListFolder
             Next oList
 
             Exit Sub
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Sub
@@ -370,7 +370,7 @@ Public Class CSymbolListFolder
             Next oList
 
             ContainsTimeframe = False
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -413,7 +413,7 @@ Public Class CSymbolListFolder
             ' oFolder is typed CSymbolListFolder, so this binds to the typed overload below rather
             ' than recursing into this one.
             Return CompareTo(oFolder)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -433,7 +433,7 @@ Public Class CSymbolListFolder
             Else
                 Return -1
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function

@@ -67,7 +67,7 @@ Partial Public Class CSymbolListManager
 
             CopySymbolsToStaticList = True
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -151,7 +151,7 @@ Partial Public Class CSymbolListManager
                 ReDim Preserve atSymbols(nNumSymbols - 1)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Sub
@@ -231,7 +231,7 @@ Partial Public Class CSymbolListManager
         Try
             Return AnalyzeList(oSymbolList, bForce, sErrors, -1, False, False)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
 
@@ -276,7 +276,7 @@ Partial Public Class CSymbolListManager
             ' The result reflects compilation only, not evaluation.
             Return bCompile
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
 
@@ -294,7 +294,7 @@ Partial Public Class CSymbolListManager
             oAllAnalyzedList = FindListByID(Folders, "1")
             oAllAnalyzedList.SQLText = GetScanListsAnalyzedSQL()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Sub
@@ -341,7 +341,7 @@ Partial Public Class CSymbolListManager
                 mrsProfileLists.MoveNext()
             Loop
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Sub
@@ -366,7 +366,7 @@ Partial Public Class CSymbolListManager
             sSQL = String.Format("UPDATE [Lists] SET [LastCalculated]='{0}' WHERE [ListId]={1}", DateFormatToUS(dLastCalculated), oList.ListID)
             DAOSystemLists.Execute(sSQL)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Sub
@@ -383,7 +383,7 @@ Partial Public Class CSymbolListManager
             ' New user folders take their ID from the same sequence as custom lists. They are
             ' editable, deletable and viewable.
             Return AddFolder(colFolders, FindNewFolderName(colFolders, ""), Convert.ToString(GetNewID(False, enuListType.enuCustomList)), True, True, True)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -435,7 +435,7 @@ Partial Public Class CSymbolListManager
                 AddFolderToDB = False
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -479,7 +479,7 @@ Partial Public Class CSymbolListManager
 
             Return oSymbolList
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -525,7 +525,7 @@ Partial Public Class CSymbolListManager
                 Return oList
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -581,7 +581,7 @@ Partial Public Class CSymbolListManager
 
             GetMySymbolsFolder = oFolder
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -612,7 +612,7 @@ Partial Public Class CSymbolListManager
 
             GetMySymbolsProfileFolder = oFolder
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function
@@ -636,7 +636,7 @@ Partial Public Class CSymbolListManager
                 GetMyGroupsFolder = CreateMyCustomGroupsFolder()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNative)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNative, False)
         End Try
     End Function

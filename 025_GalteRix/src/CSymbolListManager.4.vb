@@ -114,7 +114,7 @@ Partial Public Class CSymbolListManager
 			End If
 
 			RenameList = False
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -144,7 +144,7 @@ Partial Public Class CSymbolListManager
 
 			'Store the result in the ExportList return value
 			ExportList = bRetVal
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -186,7 +186,7 @@ Partial Public Class CSymbolListManager
 
 			'Store the result in the ExportAllCustomLists return value
 			ExportAllCustomLists = bRetVal
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -197,7 +197,7 @@ Partial Public Class CSymbolListManager
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
 			ImportList = ImportSymbolList(oFolder)
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -236,7 +236,7 @@ Partial Public Class CSymbolListManager
 			Next
 
 			GetLists = oReturnList
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -259,7 +259,7 @@ Partial Public Class CSymbolListManager
 				AddStartList = False
 				Exit Function
 			End If
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -272,7 +272,7 @@ Partial Public Class CSymbolListManager
 			oSymbolList.AddStartList(oStartList)
 
 			Return UpdateOmniScript(oSymbolList)
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -293,7 +293,7 @@ Partial Public Class CSymbolListManager
 				DeleteStartList = False
 				Exit Function
 			End If
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -308,7 +308,7 @@ Partial Public Class CSymbolListManager
 			Else
 				Return False
 			End If
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -320,7 +320,7 @@ Partial Public Class CSymbolListManager
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
 			Return oSymbolList.CriteriaRules.AddRule_Blank()
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -332,7 +332,7 @@ Partial Public Class CSymbolListManager
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
 			oSymbolList.CriteriaRules.Add(oCriteriaRule)
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -364,7 +364,7 @@ Partial Public Class CSymbolListManager
 				End If
 			End If
 			Return False
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -388,7 +388,7 @@ Partial Public Class CSymbolListManager
 			End If
 
 			Return False
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -410,7 +410,7 @@ Partial Public Class CSymbolListManager
 			End If
 
 			Return False
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -431,7 +431,7 @@ Partial Public Class CSymbolListManager
 			End With
 
 			Return oCriteriaRule
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -446,7 +446,7 @@ Partial Public Class CSymbolListManager
 			End If
 
 			Return Nothing
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -467,7 +467,7 @@ Partial Public Class CSymbolListManager
 			End If
 
 			Return Nothing
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, _
 				Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
@@ -526,7 +526,7 @@ Partial Public Class CSymbolListManager
 			End With
 
 			Return oCriteriaRule
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -551,7 +551,7 @@ Partial Public Class CSymbolListManager
 
 				Return False
 			End If
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function
@@ -573,7 +573,7 @@ Partial Public Class CSymbolListManager
 
 				Return False
 			End If
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExceptionInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
 	End Function

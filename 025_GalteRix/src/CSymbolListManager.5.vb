@@ -51,7 +51,7 @@ Partial Public Class CSymbolListManager
             ' returns Nothing.
             FindFolderByID = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -84,7 +84,7 @@ Partial Public Class CSymbolListManager
 
             FindFolderByName = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -144,7 +144,7 @@ Partial Public Class CSymbolListManager
 
             FindListByID = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -188,7 +188,7 @@ Partial Public Class CSymbolListManager
 
             FindListByIDForImport = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -236,7 +236,7 @@ Partial Public Class CSymbolListManager
 
             FindListByName = Nothing
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -295,7 +295,7 @@ Partial Public Class CSymbolListManager
 
             FindNewListName = sNewListName
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -340,7 +340,7 @@ Public Function ListNameExists(ByVal sListName As String) As Boolean
 
         ListNameExists = False
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
         LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
     End Try
@@ -387,7 +387,7 @@ End Function
 
             FindNewFolderName = sFolderName
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -420,7 +420,7 @@ End Function
 
             FolderNameExists = False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -459,7 +459,7 @@ End Function
 
             GetFieldDataPoints = False
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -513,7 +513,7 @@ End Function
                 GetDataPointValue = Math.Round(adDataPoints(iPoint), 3)
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -541,7 +541,7 @@ End Function
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
 
         End Try
@@ -577,7 +577,7 @@ End Function
 
         Try
             FieldExists = DBSystemLists.FieldExists("Symbols", sField)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
         End Try
     End Function
@@ -620,7 +620,7 @@ End Function
             ' list. It runs through the DAO connection rather than DBSystemLists.
             Dim sSQL As String = "UPDATE [Symbols] SET [" & SQLFixup(oList.ListShortName) & "] = 0"
             DAOSystemLists.Execute(sSQL)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
         End Try
     End Sub
@@ -633,7 +633,7 @@ End Function
             If DBSystemLists.FieldExists("Symbols", SQLFixup(oList.ListShortName)) = True Then
                 ResetListDBField(oList)
             End If
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
         End Try
     End Sub
@@ -684,7 +684,7 @@ End Function
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEH)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sEH)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sEH, False)
         End Try
     End Function

@@ -163,7 +163,7 @@ Partial Public Class CSymbolListManager
 			End If
 			LoadCustomGroups = (oFolder IsNot Nothing)
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Function
@@ -181,7 +181,7 @@ Partial Public Class CSymbolListManager
 
 			oList = Nothing
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
@@ -201,7 +201,7 @@ Partial Public Class CSymbolListManager
 
 			oList = Nothing
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
@@ -397,7 +397,7 @@ Partial Public Class CSymbolListManager
 				Next
 			Next
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -432,7 +432,7 @@ Partial Public Class CSymbolListManager
 				Next
 			Next
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub
@@ -469,7 +469,7 @@ Partial Public Class CSymbolListManager
 				Next
 			Next
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 
@@ -503,7 +503,7 @@ Partial Public Class CSymbolListManager
 				Next
 			Next
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try
 	End Sub

@@ -174,7 +174,7 @@ Partial Public Class CSymbolListManager
 			End If
 
 			Return oCriteriaRule
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurProc)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCurProc)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
 			 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurProc, False)
 		Finally
@@ -267,7 +267,7 @@ Partial Public Class CSymbolListManager
 			xmlOmniScript.Close()
 
 			Return sOmniScript
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurProc)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCurProc)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
 			 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurProc, False)
 		Finally
@@ -377,7 +377,7 @@ Partial Public Class CSymbolListManager
 				End If
 			End If
 
-		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurProc)
+		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCurProc)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
 			 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurProc, False)
 		Finally

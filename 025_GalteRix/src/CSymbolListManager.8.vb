@@ -208,7 +208,7 @@ Partial Public Class CSymbolListManager
             ' If an exception is caught, this returns False.
             Return ExportAllCustomLists(bManual)
         Catch ex As Exception
-            If FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace) Then
+            If FilterNativeException(IntPtr.Zero, sStackTrace) Then
                 LogError(ex, nErrNum:=Err.Number, sErrPrompt:=Err.Description, sNewStack:=ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
             End If
         End Try
@@ -223,7 +223,7 @@ Partial Public Class CSymbolListManager
         Try
             Return File.Exists(GetOmniScanApplicationDataPath() & TIIf(bManual, "OmniScanListBackup_Manual.osb", "OmniScanListBackup_Auto.osb"))
         Catch ex As Exception
-            If FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace) Then
+            If FilterNativeException(IntPtr.Zero, sStackTrace) Then
                 LogError(ex, nErrNum:=Err.Number, sErrPrompt:=Err.Description, sNewStack:=ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
             End If
         End Try
@@ -391,7 +391,7 @@ Partial Public Class CSymbolListManager
             Return True
 
         Catch ex As Exception
-            If FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace) Then
+            If FilterNativeException(IntPtr.Zero, sStackTrace) Then
                 LogError(ex, nErrNum:=Err.Number, sErrPrompt:=Err.Description, sNewStack:=ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
             End If
         End Try
@@ -558,7 +558,7 @@ Partial Public Class CSymbolListManager
             Return False
 
         Catch ex As Exception
-            If FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace) Then
+            If FilterNativeException(IntPtr.Zero, sStackTrace) Then
                 LogError(ex, nErrNum:=Err.Number, sErrPrompt:=Err.Description, sNewStack:=ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
             End If
         End Try
@@ -582,7 +582,7 @@ Partial Public Class CSymbolListManager
             Return False
 
         Catch ex As Exception
-            If FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace) Then
+            If FilterNativeException(IntPtr.Zero, sStackTrace) Then
                 LogError(ex, nErrNum:=Err.Number, sErrPrompt:=Err.Description, sNewStack:=ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
             End If
         End Try
@@ -613,7 +613,7 @@ Partial Public Class CSymbolListManager
             db.Execute(sSQL)
 
         Catch ex As Exception
-            If FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace) Then
+            If FilterNativeException(IntPtr.Zero, sStackTrace) Then
                 LogError(ex, nErrNum:=Err.Number, sErrPrompt:=Err.Description, sNewStack:=ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace)
             End If
         End Try

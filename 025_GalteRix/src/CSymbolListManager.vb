@@ -93,7 +93,7 @@ Partial Public Class CSymbolListManager
                     moSymbolListFolders = New CSymbolListFolderCollection()
                 End If
                 Return moSymbolListFolders
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -107,7 +107,7 @@ Partial Public Class CSymbolListManager
             Dim sNativeStack As String = String.Empty
             Try
                 Return mbIsInitialized
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -118,7 +118,7 @@ Partial Public Class CSymbolListManager
             Dim sNativeStack As String = String.Empty
             Try
                 Return mbETFDataReady
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -143,7 +143,7 @@ Partial Public Class CSymbolListManager
 
                 End If
                 Return (moDBSystemLists)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -165,7 +165,7 @@ Partial Public Class CSymbolListManager
                 End If
 
                 Return (goDBProfileLists)
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -182,7 +182,7 @@ Partial Public Class CSymbolListManager
                     moDAOSystemLists = goDBEngine.OpenDatabase(Me.msSystemDatabase, False)
                 End If
                 Return moDAOSystemLists
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -195,7 +195,7 @@ Partial Public Class CSymbolListManager
                 ' The values come out ordered by the CPeriod key. Before Initialize creates the
                 ' list, this field is Nothing.
                 Return mcolTimeframes.Values
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
             End Try
         End Get
@@ -313,7 +313,7 @@ Partial Public Class CSymbolListManager
 
 
             Initialize = True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             ' This is reached only when the filter accepts the exception. Initialize then returns
             ' False, because its result was never set.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
@@ -331,7 +331,7 @@ Partial Public Class CSymbolListManager
 
         Try
             ReleaseDatabaseObjects()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -369,7 +369,7 @@ Partial Public Class CSymbolListManager
 
             InitializeProfile = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -380,7 +380,7 @@ Partial Public Class CSymbolListManager
 
         Try
             CloseProfileDatabase()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -405,7 +405,7 @@ Partial Public Class CSymbolListManager
 
             CloseProfileDatabase()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -431,7 +431,7 @@ Partial Public Class CSymbolListManager
                 Me.OpenProfileDatabase()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -472,7 +472,7 @@ Partial Public Class CSymbolListManager
             ' statements ran.
             AddProfileListsTable = DAOTableExists(goGlobals.gdbProfile, "Lists")
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
 
@@ -494,7 +494,7 @@ Partial Public Class CSymbolListManager
             End With
 
             Return oFolder
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -567,7 +567,7 @@ Partial Public Class CSymbolListManager
             End With
 
             Return oSymbolList
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function
@@ -584,7 +584,7 @@ Partial Public Class CSymbolListManager
             End With
 
             Return oFolder
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
         End Try
     End Function

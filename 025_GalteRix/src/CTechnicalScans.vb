@@ -44,7 +44,7 @@ Public Class CTechnicalScans
             Dim oDP As IOTDP = goDPMgr.CreateDP("DELL", "US", "NASDAQ", enuSymbolType.gcnType_Stock, New CPeriod(enuPeriodicity.gcnDaily, 1))
             moDP = CType(oDP, COTDPBase)     'Need to get the OTDP version so we can use the add methods
             mbInitialized = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -62,7 +62,7 @@ Public Class CTechnicalScans
                 goOneHistoryFile.Terminate()
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -76,7 +76,7 @@ Public Class CTechnicalScans
             Try
                 IsInitialized = mbInitialized
 
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
             End Try
@@ -152,7 +152,7 @@ Public Class CTechnicalScans
             bReturn = oFormula.Evaluate(moDP, 0, moDP.NumRec - 1, goIndiLib, Nothing)
             Evaluate = bReturn
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -231,7 +231,7 @@ Public Class CTechnicalScans
             Else
                 Return False
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -248,7 +248,7 @@ Public Class CTechnicalScans
 
             goIDE.Compile(enuVBACompileProject.enuVBA_TechScan, sListName, False, False, True, False, gdNULL_DATE, sCompileErrors) 'Filename here is a CVBAFile so it is the FileName without extension
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -293,7 +293,7 @@ Public Class CTechnicalScans
 
             SaveFormulaToVBAPath = True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -320,7 +320,7 @@ Public Class CTechnicalScans
                 File.Delete(oFiles(nIndex).FullName)
             Next nIndex
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try
@@ -353,7 +353,7 @@ Public Class CTechnicalScans
                 End Try
             Next nIndex
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & VB.vbCrLf & sNativeStack, False)
 
         End Try

@@ -79,7 +79,7 @@ Partial Public Class CSymbolListManager
             ' When no list qualifies the result is an empty string. If the catch filter accepts an
             ' exception, it is logged and the function returns Nothing.
             Return sCustomFilter
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -128,7 +128,7 @@ Partial Public Class CSymbolListManager
             End If
 
             Return sCustomFilter
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -157,7 +157,7 @@ Partial Public Class CSymbolListManager
             Next symbolList
 
             Return sCustomFilter
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -178,7 +178,7 @@ Partial Public Class CSymbolListManager
             End If
 
             Return sPositionsLists
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -205,7 +205,7 @@ Partial Public Class CSymbolListManager
             Next symbolList
 
             Return sSymbolLists
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -478,7 +478,7 @@ Partial Public Class CSymbolListManager
                 oSymbolList.ListID)
             UpdateOmniScript = UpdateDBWithListInfo(sSQL, oSymbolList.ListType)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -559,7 +559,7 @@ Partial Public Class CSymbolListManager
                 End If
             End If
             xmlDoc = Nothing
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -584,7 +584,7 @@ Partial Public Class CSymbolListManager
             Next
 
             LoadOmniScriptCriteriaRules = True
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function
@@ -613,7 +613,7 @@ Partial Public Class CSymbolListManager
             Next
 
             LoadOmniScriptSortCriteria = True
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sAPICall)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sAPICall)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sAPICall, False)
         End Try
     End Function

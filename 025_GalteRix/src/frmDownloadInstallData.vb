@@ -54,7 +54,7 @@ Friend Class frmDownloadInstallData
         Try
             Me.UpdateDownloadSize()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                 strNative, True)
@@ -73,7 +73,7 @@ Friend Class frmDownloadInstallData
             Me.optYesFull.Checked = True
             Me.UpdateDownloadSize()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                 strNative, True)
@@ -91,7 +91,7 @@ Friend Class frmDownloadInstallData
             Me.optYes2Years.Checked = True
             Me.UpdateDownloadSize()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, strNative)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, strNative)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
                 strNative, True)

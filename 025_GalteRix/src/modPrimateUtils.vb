@@ -38,7 +38,7 @@ Public Module modPrimateUtils
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorString)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & _
                   vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorString, _
                   False)
@@ -70,7 +70,7 @@ Public Module modPrimateUtils
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorString)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & _
                   vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorString, _
                   False)
@@ -125,7 +125,7 @@ Public Module modPrimateUtils
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorString)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & _
                   vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorString, _
                   False)
@@ -213,7 +213,7 @@ Public Module modPrimateUtils
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorString)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & _
                   vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorString, _
                   False)
@@ -303,7 +303,7 @@ Public Module modPrimateUtils
 
             Exit Function
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrorString)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErrorString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & _
                   vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sErrorString, _
                   False)

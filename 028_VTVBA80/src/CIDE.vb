@@ -163,7 +163,7 @@ Public Class CIDE
             bRetVal = Compile(enuVBACompileProject.enuTemplates, "", False, False, False, False, Nothing, sAssemblyPath)
             Return bRetVal
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -205,7 +205,7 @@ Public Class CIDE
             mfrmIDE.Dispose()
             mfrmIDE = Nothing
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -227,7 +227,7 @@ Public Class CIDE
 
         Try
             Return mcolCompileNotification.Count
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -250,7 +250,7 @@ Public Class CIDE
                 sTrace = sTrace & "--- " & CType(oNotify, CPlottableBase).Name & "; " & oNotify.Key() & " ---------------------------------------" & vbCrLf & oNotify.StackTrace() & vbCrLf & vbCrLf
             Next
             Return sTrace
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -280,7 +280,7 @@ Public Class CIDE
         Try
             ' Errors are shown in the build tab. The returned log is not used.
             Compile(nCompileType, sProject, False, False, False, bForce, Nothing, ErrorLog)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, True)
         End Try
     End Sub
@@ -333,7 +333,7 @@ Public Class CIDE
                     End If
                 Next
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, True)
         End Try
     End Sub
@@ -359,7 +359,7 @@ Public Class CIDE
 
         Try
             mfrmIDE.GetEditor.AddSDKWrapperIntoCollection(sDllPath)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -391,7 +391,7 @@ Public Class CIDE
             mnNotifyUniqueID = mnNotifyUniqueID + 1
             oNotify.VBAScriptNotifyUniqueID = mnNotifyUniqueID
             mcolNotify.Add(oNotify.VBAScriptNotifyUniqueID, oNotify)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -424,7 +424,7 @@ Public Class CIDE
                 ' Resetting the ID to 0 marks the object as unregistered.
                 oNotify.VBAScriptNotifyUniqueID = 0
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -447,7 +447,7 @@ Public Class CIDE
             If mfrmIDE.WindowState = System.Windows.Forms.FormWindowState.Minimized Then mfrmIDE.WindowState = System.Windows.Forms.FormWindowState.Normal
             mfrmIDE.Focus()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -459,7 +459,7 @@ Public Class CIDE
         Try
             mfrmIDE.Hide()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -589,7 +589,7 @@ Public Class CIDE
         Try
             'This is not a SDK function and is called only from the IDE
             bRET = Compile(enuVBACompileProject.enuAllTemplates, "", bDebug, False, False, bForce, Nothing, sNoUse)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -692,7 +692,7 @@ Public Class CIDE
 
             Compile = bRetval
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -733,7 +733,7 @@ Public Class CIDE
             Else
                 Return False
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -755,7 +755,7 @@ Public Class CIDE
             Else
                 Return ""
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -1576,7 +1576,7 @@ Public Class CIDE
             oType = Nothing
             Return Editor.TextEditorControl.IsValidConstant(sToken, oType)   'VT base version
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -1657,7 +1657,7 @@ Public Class CIDE
 
             Return False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -1681,7 +1681,7 @@ Public Class CIDE
 
             Return False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -1784,7 +1784,7 @@ Public Class CIDE
             oReturnType = Nothing
             Return False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -1861,7 +1861,7 @@ Public Class CIDE
                     End If
                 Next
             Next
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2007,7 +2007,7 @@ Public Class CIDE
         Try
             Return CheckReservedFileName(MakeValidUniqueVBAIdentifier(sString))
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2061,7 +2061,7 @@ Public Class CIDE
             Next nPos
             MakeValidUniqueVBAIdentifier = sNew
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2169,7 +2169,7 @@ Public Class CIDE
             ' An input of just "_" decodes to "".
             RestoreFromUniqueVBAIdentifier = sNew
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2208,7 +2208,7 @@ Public Class CIDE
             ' underscores and non-ASCII letters and digits.
             Return oRegExp.IsMatch(sName.Trim)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2249,7 +2249,7 @@ Public Class CIDE
             ' passes and "2Trend" fails. The keyword check above uses the untrimmed name.
             Return oRegExp.IsMatch(sName.Trim)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2284,7 +2284,7 @@ Public Class CIDE
             Return False
 
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -2314,7 +2314,7 @@ Public Class CIDE
         Try
             ScriptNameFix = ScriptNameFix(sString, True)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2343,7 +2343,7 @@ Public Class CIDE
             sString = Regex.Replace(sString, "^([0-9])", "_$&", RegexOptions.IgnoreCase)
             ' A leading digit gets a "_" prefix, so "1x" becomes "_1x".
             Return sString
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2390,7 +2390,7 @@ Public Class CIDE
             Next nIndex
             Return sMessage
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2418,7 +2418,7 @@ Public Class CIDE
         Try
             ' Returns Nothing after Dispose.
             Return goIDE
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2490,7 +2490,7 @@ Public Class CIDE
                     GetScriptDirectory = "\"
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2558,7 +2558,7 @@ Public Class CIDE
                     GetScriptDirective = ""
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2642,7 +2642,7 @@ Public Class CIDE
 
             Return enumVBAScriptType.enuNone
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2718,7 +2718,7 @@ Public Class CIDE
             '******************************************************************************
             DetermineScriptTypeFromFunctionName = enumVBAScriptType.enuNone
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2750,7 +2750,7 @@ Public Class CIDE
         Try
             Return GetVBAProgID(sPath, DetermineScriptType(sPath))
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -2822,7 +2822,7 @@ Public Class CIDE
                     Return ""
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -2917,7 +2917,7 @@ Public Class CIDE
             ' final trim.
             Return sScriptFiles
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3234,7 +3234,7 @@ Public Class CIDE
             End Select
 
             Return sScriptFiles
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3333,7 +3333,7 @@ Public Class CIDE
         Try
             DeleteAllVBAFiles(sPath, sFilter, bDeletteStatsFile, Nothing)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3365,7 +3365,7 @@ Public Class CIDE
             ' protected.
             DeleteAllFilesWithExtension(sPath, sFilter, VBA_EXTENSION, Nothing)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3474,7 +3474,7 @@ Public Class CIDE
 
             VBATempFileName = sPath & sVBAFileName
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -3732,7 +3732,7 @@ Public Class CIDE
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3789,7 +3789,7 @@ Public Class CIDE
             ' Returns the path even when an existing file was left untouched.
             SaveScript = sFullPath
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3856,7 +3856,7 @@ Public Class CIDE
 
             Return False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -3900,7 +3900,7 @@ Public Class CIDE
                 End If
             Next nScript
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -3962,7 +3962,7 @@ Public Class CIDE
 
             Return False
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
 
         Finally
@@ -4024,7 +4024,7 @@ Public Class CIDE
                 DeleteScript(aoErrMsg(nScript).sName, nType, sProject)
             Next nScript
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try
@@ -4133,7 +4133,7 @@ Public Class CIDE
 
             Return True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStackTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStackTrace, False)
         Finally
         End Try

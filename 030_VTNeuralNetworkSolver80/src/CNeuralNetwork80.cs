@@ -78,7 +78,7 @@ namespace VTNeuralNetworkSolver80
 
 				nResult = nEpoch;
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -130,7 +130,7 @@ namespace VTNeuralNetworkSolver80
 				oConnection.Close();
 				oConnection.Dispose();
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -179,7 +179,7 @@ namespace VTNeuralNetworkSolver80
 					mnMaxBins = Math.Max(mnMaxBins, manBins[i]);
 				}
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -214,7 +214,7 @@ namespace VTNeuralNetworkSolver80
 
 				SetAutomaticSettings();
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -245,7 +245,7 @@ namespace VTNeuralNetworkSolver80
 
 				mfOutlierStDev = 5.0f;
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -299,7 +299,7 @@ namespace VTNeuralNetworkSolver80
 						mafWho[j] = Microsoft.VisualBasic.VBMath.Rnd()* 2 - 1;
 				}
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -372,7 +372,7 @@ namespace VTNeuralNetworkSolver80
 				}
 				functionReturnValue = true;
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -438,7 +438,7 @@ namespace VTNeuralNetworkSolver80
 					VTBase80.modMain.goProcess.DoEvents(true);
 				}
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -589,7 +589,7 @@ namespace VTNeuralNetworkSolver80
 					}
 				}
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();
@@ -702,7 +702,7 @@ namespace VTNeuralNetworkSolver80
 					functionReturnValue = true;
 				}
 			}
-			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref nativeStackInfo))
+			catch (Exception exc) when (SetProjectErrorFilter(exc) && modOTError.FilterNativeException(IntPtr.Zero, ref nativeStackInfo))
 			{
 				modOTError.LogError(exc, Information.Err().Number, Information.Err().Description, exc.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + nativeStackInfo, false);
 				ProjectData.ClearProjectError();

@@ -976,7 +976,7 @@ Partial Public Class CMBClient
             End If
 
             Return True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
     End Function
@@ -1137,7 +1137,7 @@ Partial Public Class CMBClient
         Try
             sError = TL("Account deletion is not supported in MB Trading.")
             Return False
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
 
@@ -1150,7 +1150,7 @@ Partial Public Class CMBClient
         Try
             sError = TL("Account deletion is not supported in MB Trading.")
             Return False
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
 
@@ -1532,7 +1532,7 @@ Partial Public Class CMBClient
 
         Try
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1798,7 +1798,7 @@ Partial Public Class CMBClient
         Try
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnHealthUpdate, New Object() {nIndex, nState})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1814,7 +1814,7 @@ Partial Public Class CMBClient
         Try
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnCriticalShutdown)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1836,7 +1836,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnQuoteServerConnect, New Object() {lErrorCode})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1852,7 +1852,7 @@ Partial Public Class CMBClient
         Try
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnQuoteServerClose, New Object() {lErrorCode})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1865,7 +1865,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnQuoteServerLogonSucceed)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1882,7 +1882,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnOrderServerConnect, New Object() {lErrorCode})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1894,7 +1894,7 @@ Partial Public Class CMBClient
         Try
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnOrderServerClose, New Object() {lErrorCode})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1907,7 +1907,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnOrderServerLogonSucceed)
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1920,7 +1920,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnAccountLoaded, New Object() {oMBAccount})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1933,7 +1933,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnBalanceUpdate, New Object() {oMBAccount})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1946,7 +1946,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnDefaultAccountChanged, New Object() {oMBAccount})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1959,7 +1959,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnSubmit, New Object() {oMBOpenOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1972,7 +1972,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnAcknowledge, New Object() {oMBOpenOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1985,7 +1985,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnExecute, New Object() {oMBOpenOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -1998,7 +1998,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnReplacePlaced, New Object() {oMBOpenOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -2011,7 +2011,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnReplaceRejected, New Object() {oMBOpenOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -2024,7 +2024,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnRemove, New Object() {oMBOpenOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -2037,7 +2037,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnHistoryAdded, New Object() {oMBHistOrder})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -2050,7 +2050,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnPositionAdded, New Object() {oMBPosition})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -2063,7 +2063,7 @@ Partial Public Class CMBClient
             If mbDisconnecting Then Return
             If moThreadSynch Is Nothing Then Return
             moThreadSynch.ctlThreadSynchronization.BeginInvoke(mdelOnPositionUpdated, New Object() {oMBPosition})
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -2081,7 +2081,7 @@ Partial Public Class CMBClient
             mcolServerStatus(nIndex) = nState
 
             CLogUtils.LogIt("MB Trading Health Update Event (Server Index: " & nIndex.ToString & ", State: " & nState.ToString & ")")
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
@@ -2098,7 +2098,7 @@ Partial Public Class CMBClient
 
             'Force a disconnect...
             Disconnect()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2112,7 +2112,7 @@ Partial Public Class CMBClient
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2143,7 +2143,7 @@ Partial Public Class CMBClient
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2154,7 +2154,7 @@ Partial Public Class CMBClient
             mbQuotesLoggedIn = True
             moNotifyManager.NotifyBrokerEvent(Broker, Name, CNotificationManager.enuBrokerEvent.QuoteServerLogonSucceed, True)
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2167,7 +2167,7 @@ Partial Public Class CMBClient
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2195,7 +2195,7 @@ Partial Public Class CMBClient
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2222,7 +2222,7 @@ Partial Public Class CMBClient
             LoadRoutes()
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2268,7 +2268,7 @@ Partial Public Class CMBClient
             mbOrdersLoggedIn = bLoggedIn
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2290,7 +2290,7 @@ Partial Public Class CMBClient
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2306,7 +2306,7 @@ Partial Public Class CMBClient
                 moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.AccountDefault, mcolAccounts.Account(oMBAccount.Account))
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2367,7 +2367,7 @@ Partial Public Class CMBClient
                 End If
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2386,7 +2386,7 @@ Partial Public Class CMBClient
                 moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.OrderAcked, oOrder)
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2412,7 +2412,7 @@ Partial Public Class CMBClient
                 oOrder.OrderEvent = IOrder.enuOrderEvent.ExecReceivedPending
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2431,7 +2431,7 @@ Partial Public Class CMBClient
                 moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.OrderReplaced, oOrder)
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2450,7 +2450,7 @@ Partial Public Class CMBClient
                 moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.OrderReplaceRejected, oOrder)
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2476,7 +2476,7 @@ Partial Public Class CMBClient
                 End If
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2581,7 +2581,7 @@ Partial Public Class CMBClient
                 End If
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2643,7 +2643,7 @@ Partial Public Class CMBClient
 
             End If
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2706,7 +2706,7 @@ Partial Public Class CMBClient
             End If
 
             Exit Sub
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError, True)
         End Try
     End Sub
@@ -2721,7 +2721,7 @@ Partial Public Class CMBClient
             Finally
                 goProcess.ProcessMajor = TL("Done.")
             End Try
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try
@@ -3155,7 +3155,7 @@ Partial Public Class CMBClient
             objInst = Registry.CurrentUser.OpenSubKey(sKey, False)
 
             Return objInst IsNot Nothing
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)
         End Try

@@ -52,7 +52,7 @@ Public Class CResultSymbolMgr
         Try
 
             GC.SuppressFinalize(Me)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Sub
@@ -80,7 +80,7 @@ Public Class CResultSymbolMgr
                 'Get the unique Key for the symbol
                 mnSymbolIndex = GetSymbolIndex()
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Sub
@@ -101,7 +101,7 @@ Public Class CResultSymbolMgr
             mnPeriodicity = nPeriodicity
             mnCompression = nCompression
             msKey = msSymbol & ";" & msCountry & ";" & msExchange & ";" & CInt(mnSymbolType).ToString & ";" & CInt(nPeriodicity).ToString & ";" & CInt(nCompression).ToString
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
 
@@ -135,7 +135,7 @@ Public Class CResultSymbolMgr
             m_rs.Close()
 
             Return m_aIndexes
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Function
@@ -170,7 +170,7 @@ Public Class CResultSymbolMgr
             rs.Close()
 
             Return sSymbols
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Function
@@ -209,7 +209,7 @@ Public Class CResultSymbolMgr
             rs.Close()
 
             Return sSymbols
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Function
@@ -240,7 +240,7 @@ Public Class CResultSymbolMgr
             rs.Close()
 
             Return nCount
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Function
@@ -289,7 +289,7 @@ Public Class CResultSymbolMgr
             If bOwnFL Then
                 Call DAODeleteTable(goDBResults, "FocusList")
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Sub
@@ -326,7 +326,7 @@ Public Class CResultSymbolMgr
             If bOwnList Then
                 Call DAODeleteTable(goDBResults, sList)
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Sub
@@ -370,7 +370,7 @@ Public Class CResultSymbolMgr
             Try
 
                 Symbol = msSymbol
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -384,7 +384,7 @@ Public Class CResultSymbolMgr
             Try
 
                 Country = msCountry
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -398,7 +398,7 @@ Public Class CResultSymbolMgr
             Try
 
                 Exchange = msExchange
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -412,7 +412,7 @@ Public Class CResultSymbolMgr
             Try
 
                 SymbolType = mnSymbolType
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -426,7 +426,7 @@ Public Class CResultSymbolMgr
             Try
 
                 Periodicity = mnPeriodicity
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -440,7 +440,7 @@ Public Class CResultSymbolMgr
             Try
 
                 Compression = mnCompression
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -454,7 +454,7 @@ Public Class CResultSymbolMgr
             Try
 
                 MemoryDatabase = mbMemoryDatabase
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -473,7 +473,7 @@ Public Class CResultSymbolMgr
             Try
 
                 SymbolIndex = mnSymbolIndex
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -488,7 +488,7 @@ Public Class CResultSymbolMgr
             Try
 
                 Key = msKey
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -503,7 +503,7 @@ Public Class CResultSymbolMgr
             Try
 
                 TableName = SYMBOL_INFO_TABLE
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
                 LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
             End Try
         End Get
@@ -517,7 +517,7 @@ Public Class CResultSymbolMgr
         Try
 
             MakeKey = sSymbol & ";" & sCountry & ";" & sExchange & ";" & CInt(nSymbolType).ToString & ";" & CInt(nPeriodicity).ToString & ";" & CInt(nCompression).ToString
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sCallStack)
             LogError(ex, Err().Number, Err().Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Function

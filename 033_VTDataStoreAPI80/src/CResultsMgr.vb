@@ -37,7 +37,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -60,7 +60,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -102,7 +102,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -118,7 +118,7 @@ Public Class CResultsMgr
 
                 Exit Property
 
-            Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+            Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
                 LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
             End Try
         End Get
@@ -159,7 +159,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -205,7 +205,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -233,7 +233,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -263,7 +263,7 @@ Public Class CResultsMgr
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -334,7 +334,7 @@ Public Class CResultsMgr
 
             Exit Function
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Function
@@ -488,7 +488,7 @@ ErrHandler:
 
             Exit Sub
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Sub
@@ -509,7 +509,7 @@ ErrHandler:
 
             Exit Function
 
-        Catch oEx As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sAns)
+        Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
         End Try
     End Function

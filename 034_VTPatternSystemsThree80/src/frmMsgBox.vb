@@ -140,7 +140,7 @@ Public Class frmMsgBox
                 LogError(ex, Err.Number, Err.Description, True)
             End Try
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatchValue)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatchValue)
             ' Reached only by an exception escaping the inner handler, and only when
             ' FilterNativeException accepts it.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMatchValue, False)
@@ -169,7 +169,7 @@ Public Class frmMsgBox
                 LogError(ex, Err.Number, Err.Description, True)
             End Try
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatchValue)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatchValue)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMatchValue, True)
         End Try
 
@@ -209,7 +209,7 @@ Public Class frmMsgBox
                 LogError(ex, Err.Number, Err.Description, True)
             End Try
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatchValue)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatchValue)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMatchValue, True)
         End Try
 

@@ -17,7 +17,7 @@ Public MustInherit Class CExceptionBase
          Dim sExceptionInfo As String = String.Empty
          Try
             ErrorCode = mnErrorCode
-         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+         Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
          End Try
       End Get
@@ -35,7 +35,7 @@ Public MustInherit Class CExceptionBase
          End If
          ' Recursion depth equals the length of the inner chain.
          GetInnerException = GetInnerException(e.InnerException)
-      Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Function

@@ -143,7 +143,7 @@ Public Class CInet
          moResetEvent = Nothing
          mcolParamValues = Nothing
          GC.SuppressFinalize(Me)
-      Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Sub
@@ -187,7 +187,7 @@ Public Class CInet
             msResponse = ""
          End If
          ReadURL = msResponse
-      Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Function
@@ -211,7 +211,7 @@ Public Class CInet
          Else
             msResponse = e.Result
          End If
-      Catch x As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch x As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(x, Err.Number, Err.Description, x.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, True)
       End Try
    End Sub
@@ -284,7 +284,7 @@ Public Class CInet
                Throw e
             End If
          End Try
-      Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Function
@@ -451,7 +451,7 @@ Public Class CInet
          ' Replacing the container discards every stored cookie; PostData uses the new, empty
          ' container for the next request.
          moCookies = New CookieContainer()
-      Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Sub
@@ -477,7 +477,7 @@ Public Class CInet
             ' Set by any failed post or download and never cleared by this class; callers reset it
             ' through the setter.
             ConnectionError = mbErrorsOccurred
-         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+         Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
          End Try
       End Get
@@ -492,7 +492,7 @@ Public Class CInet
          Dim sExceptionInfo As String = String.Empty
          Try
             ConnectionTimeout = mnTimeout
-         Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+         Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
             modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
          End Try
       End Get
@@ -527,7 +527,7 @@ Public Class CInet
             ' Runs even when a non-network exception is rethrown.
             oClient.Dispose()
          End Try
-      Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Function
@@ -575,7 +575,7 @@ Public Class CInet
             ' Closing the response frees the connection for reuse.
             objResponse.Close()
          End Try
-      Catch e As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
+      Catch e As Exception When modOTError.FilterNativeException(IntPtr.Zero, sExceptionInfo)
          modOTError.LogError(e, Err.Number, Err.Description, e.StackTrace + vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
       End Try
    End Function

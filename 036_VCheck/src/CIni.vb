@@ -97,7 +97,7 @@ Partial Public Class CIni
             Cleanup()
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -157,7 +157,7 @@ Partial Public Class CIni
             ' spaces.
             Return Trim(CString(sData))
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -178,7 +178,7 @@ Partial Public Class CIni
             ' False.
             Return StrComp(sData, "True", CompareMethod.Text) = 0
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -224,7 +224,7 @@ Partial Public Class CIni
 
             Return oList
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -266,7 +266,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -295,7 +295,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -315,7 +315,7 @@ Partial Public Class CIni
             SaveStringToIni(sPath, sSection, sItem, sValue)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -350,7 +350,7 @@ Partial Public Class CIni
             msTable = ""
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -471,7 +471,7 @@ Partial Public Class CIni
             oTemp = Nothing
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -527,7 +527,7 @@ Partial Public Class CIni
             Initialize(sPath, sTable, vbNullString)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -561,7 +561,7 @@ Partial Public Class CIni
             Init(sPath, sTable, sPassword, Nothing, Nothing)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -578,7 +578,7 @@ Partial Public Class CIni
             Init(sPath, sTable, sPassword, oDB, oDBEngine)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -814,7 +814,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -853,7 +853,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -879,7 +879,7 @@ Partial Public Class CIni
 
             Return bFound
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -894,7 +894,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, bDefault), Boolean)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -935,7 +935,7 @@ Partial Public Class CIni
             Initialize(Me.msDatabasePath, Me.msTable, Nothing, Nothing, goDBEngine)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -950,7 +950,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, dDefault), Date)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -965,7 +965,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, sDefault), String)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -980,7 +980,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, nDefault), Byte)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -995,7 +995,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, nDefault), Short)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1009,7 +1009,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, nDefault), Int32)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1023,7 +1023,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, lDefault), Int64)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1038,7 +1038,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, fDefault), Single)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1053,7 +1053,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, dDefault), Double)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1068,7 +1068,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, fDefault), Decimal)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1083,7 +1083,7 @@ Partial Public Class CIni
         Try
             Return CType(LoadTypedData(sSection, sItem, abDefault), Byte())
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1110,7 +1110,7 @@ Partial Public Class CIni
             oFont.Italic = LoadData(sSection, sItem & "_FontItalic", oDefaultFont.Italic)
 
             Return oFont
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1126,7 +1126,7 @@ Partial Public Class CIni
             ' -1.
             Return Drawing.Color.FromArgb(LoadData(sSection, sItem, oColor.ToArgb))
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1152,7 +1152,7 @@ Partial Public Class CIni
 
             Return aoColor
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1172,7 +1172,7 @@ Partial Public Class CIni
             Next nIt
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1187,7 +1187,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniBoolean, bData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1203,7 +1203,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniDate, dData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1222,7 +1222,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniString, sData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1237,7 +1237,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniLong, nData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1252,7 +1252,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniLong, nData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1267,7 +1267,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniLong, lData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1282,7 +1282,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniSingle, fData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1297,7 +1297,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniDouble, dData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1313,7 +1313,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniCurrency, fData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1328,7 +1328,7 @@ Partial Public Class CIni
             SaveTypedData(sSection, sItem, enuIniType.enuIniBlob, abData)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1349,7 +1349,7 @@ Partial Public Class CIni
             SaveData(sSection, sItem + "_FontItalic", oFont.Italic)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1365,7 +1365,7 @@ Partial Public Class CIni
             SaveData(sSection, sItem, oColor.ToArgb)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1381,7 +1381,7 @@ Partial Public Class CIni
             SaveFormPosition(oFrm, oFrm.Name)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1415,7 +1415,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1430,7 +1430,7 @@ Partial Public Class CIni
             RestoreFormPosition(oFrm, oFrm.Name, oLocationDefault, oSizeDefault)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1480,7 +1480,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1518,7 +1518,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1570,7 +1570,7 @@ Partial Public Class CIni
             oDialog.CustomColors = anColor
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1592,7 +1592,7 @@ Partial Public Class CIni
             Next nIt
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1609,7 +1609,7 @@ Partial Public Class CIni
             SaveData(oControl.Name, "Height", oControl.Height)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1625,7 +1625,7 @@ Partial Public Class CIni
             oControl.Height = LoadData(oControl.Name, "Height", oSizeDefault.Height)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1663,7 +1663,7 @@ Partial Public Class CIni
 
             Return vData
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1689,7 +1689,7 @@ Partial Public Class CIni
             End If
             Return bResult
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1749,7 +1749,7 @@ Partial Public Class CIni
 
             Return bMatch
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1779,7 +1779,7 @@ Partial Public Class CIni
             End If
             Return bResult
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1800,7 +1800,7 @@ Partial Public Class CIni
 
             Return bResult
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -1903,7 +1903,7 @@ Partial Public Class CIni
 
                 Return msDatabasePath
 
-            Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+            Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             Finally
 
@@ -1921,7 +1921,7 @@ Partial Public Class CIni
 
                 Return msTable
 
-            Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+            Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             Finally
 
@@ -1939,7 +1939,7 @@ Partial Public Class CIni
 
                 Return moDBEngine
 
-            Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+            Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
                 modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             Finally
 
@@ -1970,7 +1970,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2018,7 +2018,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2052,7 +2052,7 @@ Partial Public Class CIni
 
             Return nRes
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2081,7 +2081,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2138,7 +2138,7 @@ Partial Public Class CIni
             End If
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2175,7 +2175,7 @@ Partial Public Class CIni
             Initialize(Me.msDatabasePath, Me.msTable, Nothing, Nothing, goDBEngine)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2207,7 +2207,7 @@ Partial Public Class CIni
             moDB.Execute(sSQL)
 
             Exit Sub
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2241,7 +2241,7 @@ Partial Public Class CIni
 
             Return oCopy
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2268,7 +2268,7 @@ Partial Public Class CIni
             End If
             Return CompareSections(oSection1, oSection2)
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2437,7 +2437,7 @@ Partial Public Class CIni
                     Return CompareData(mcolData, oIni.mcolData)
                 End If
             End If
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 
@@ -2577,7 +2577,7 @@ Partial Public Class CIni
 
             Return bSuccess
 
-        Catch oExcept As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeInfo)
+        Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         Finally
 

@@ -58,7 +58,7 @@ Public Function TL(ByVal sFormat As String, ByVal ParamArray asArguments() As Ob
 
         Exit Function
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHdr)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHdr)
         ' //it IS a native exception - see catch for FilterNativeException
         LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHdr, False)
 
@@ -78,7 +78,7 @@ Public Sub InitializeLocalization(ByVal sPath As String, ByVal sADOCNS As String
 
     Try
 
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sHdr)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHdr)
         ' //it IS a native exception - see catch for FilterNativeException
         LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sHdr, False)
 

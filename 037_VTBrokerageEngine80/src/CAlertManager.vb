@@ -486,7 +486,7 @@ Public Class CAlertManager
 
         Try
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
 
@@ -497,7 +497,7 @@ Public Class CAlertManager
 
         Try
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, False)
         End Try
 
@@ -681,7 +681,7 @@ Public Class CAlertManager
                 moOTUtility.GetCurrentPC(nPeriodicity, nCompression)
             End If
             moOTUtility.ReplaceChart(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
 
@@ -694,7 +694,7 @@ Public Class CAlertManager
             Dim nID As Integer
             ' Passing Nothing and 0 opens the add dialog with no symbol and no price filled in.
             AddRegularAlert(Nothing, 0, nID)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
 
@@ -714,7 +714,7 @@ Public Class CAlertManager
                 Me.EditAlert(nAlertID, enumAlertType, oINSSymbol)
 
             End If
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
 
@@ -725,7 +725,7 @@ Public Class CAlertManager
 
         Try
             Me.RemoveAlert(nAlertID, True)
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sCallStack)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCallStack, True)
         End Try
     End Sub

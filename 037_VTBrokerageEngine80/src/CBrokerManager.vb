@@ -1802,7 +1802,7 @@ Public Class CBrokerManager
 
                 Return mnVBAScriptUniqueID
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeException)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
 
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeException, False)
 
@@ -1842,7 +1842,7 @@ Public Class CBrokerManager
                 moDefaultClient.TradePlanManager.UpdateSDKCollections()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeException)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeException)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeException, False)
 

@@ -26,7 +26,7 @@ Public Class CBrokerSettings
 
             System.GC.SuppressFinalize(Me)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             Call LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & _
                           vbCrLf & sNativeStack, False)
@@ -198,7 +198,7 @@ Public Class CBrokerSettings
             ' 0, even if the array was partly filled.
             nCount = nSize
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)
             Call LogError(ex, Err.Number, Err.Description, _
                           ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & _
                           vbCrLf & sNativeStack, False)

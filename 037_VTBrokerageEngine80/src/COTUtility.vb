@@ -523,7 +523,7 @@ Public Class COTUtility
         Try
             Return moSignalWatch.SelectGraph(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oGraph)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
             ' Log it
             LogError(ex, Err.Number, Err.Description, _
                 ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, _
@@ -796,7 +796,7 @@ Public Class COTUtility
                 lResult = goSecurity.AuthorizedPRO()
                 Return lResult
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 ' Log it
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, _
@@ -818,7 +818,7 @@ Public Class COTUtility
                 lResult = mnCustNum
                 Return lResult
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 ' Log it
                 LogError(ex, Err.Number, Err.Description, _
                     ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, _

@@ -235,7 +235,7 @@ Imports VTBase80.IAlertManager
 
             RaiseEvent AlertsChanged(mcolAlerts)
             RaiseEvent WatchListChanged(mcolWatchList)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -262,7 +262,7 @@ Imports VTBase80.IAlertManager
             mnAlertID = 0
             RaiseEvent AlertsChanged(mcolAlerts)
             RaiseEvent WatchListChanged(mcolWatchList)
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -272,7 +272,7 @@ Imports VTBase80.IAlertManager
         Dim sHandler As String = String.Empty
         Try
             RaiseEvent AlertsChanged(mcolAlerts)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -398,7 +398,7 @@ Imports VTBase80.IAlertManager
                 End If
                 CUtility.PlaySound(sWav)
             End If
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -417,7 +417,7 @@ Imports VTBase80.IAlertManager
                 SaveAlert(oAlert)
                 RaiseEvent AlertsChanged(mcolAlerts)
             End If
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -453,7 +453,7 @@ Imports VTBase80.IAlertManager
                 End If
                 RaiseEvent WatchListChanged(mcolWatchList)
             End If
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -475,7 +475,7 @@ Imports VTBase80.IAlertManager
                 goGlobals.gdbProfile.Execute(sSQL)
                 RaiseEvent WatchListChanged(mcolWatchList)
             End If
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -485,7 +485,7 @@ Imports VTBase80.IAlertManager
         Dim sHandler As String = String.Empty
         Try
             GetAlert = mcolAlerts.Item(nAlertID)
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -541,7 +541,7 @@ Imports VTBase80.IAlertManager
 
             RaiseEvent AlertsChanged(mcolAlerts)
             Return oAlert.AlertID
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -580,7 +580,7 @@ Imports VTBase80.IAlertManager
             End If
 
             RaiseEvent AlertsChanged(mcolAlerts)
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -600,7 +600,7 @@ Imports VTBase80.IAlertManager
                                    oAlert.Exchange, oAlert.SymbolType, _
                                    oAlert)
             RaiseEvent AlertsChanged(mcolAlerts)
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -611,7 +611,7 @@ Imports VTBase80.IAlertManager
             Dim sHandler As String = String.Empty
             Try
                 Alerts = mcolAlerts
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
             End Try
@@ -623,7 +623,7 @@ Imports VTBase80.IAlertManager
             Dim sHandler As String = String.Empty
             Try
                 WatchList = mcolWatchList
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
             End Try
@@ -635,7 +635,7 @@ Imports VTBase80.IAlertManager
             Dim sHandler As String = String.Empty
             Try
                 moUserInterface = Value
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
             End Try
@@ -785,7 +785,7 @@ Imports VTBase80.IAlertManager
                                                       sExchange, nSymbolType)
             End If
             GetRTData = oRTData
-        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try
@@ -796,7 +796,7 @@ Imports VTBase80.IAlertManager
             Dim sHandler As String = String.Empty
             Try
                 Return "AlertManager"
-            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+            Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                               "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
             End Try
@@ -832,7 +832,7 @@ Imports VTBase80.IAlertManager
                 'This is for the alerts on all PCs.
                 If nPeriodicity >= 2 Then ProcessAlerts(oData, False, 0, 0, 0, oSymbolInfo)
             End If
-       Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sHandler)
+       Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
         End Try

@@ -18,7 +18,7 @@ Partial Public Class COrder
         Dim sDetails As String = String.Empty
         Try
             Return Nothing
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetails)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sDetails)
             ' The filter runs before the stack unwinds, which lets it read the native exception
             ' pointers while they are still valid. Whatever it placed in sDetails is appended to
             ' the logged stack trace.
@@ -321,7 +321,7 @@ Partial Public Class COrder
             ' nResult is 0 here unless the option comparison returned a difference, so fully
             ' matching orders return 0.
             CompareTo = nResult
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetails)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sDetails)
             ' The result is assigned only just before each Exit Function, so an exception caught
             ' here leaves CompareTo at its default of 0, the same value as a match.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sDetails, False)

@@ -24,7 +24,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_MARKET Or nOrderType = IOrder.enuOrderType.ORDTYP_MARKETONCLOSE Or nOrderType = IOrder.enuOrderType.ORDTYP_MARKETONOPEN Or nOrderType = IOrder.enuOrderType.ORDTYP_MARKETTRAIL Or nOrderType = IOrder.enuOrderType.ORDTYP_MARKETTTO Or nOrderType = IOrder.enuOrderType.ORDTYP_BOO)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -38,7 +38,7 @@ Public Class COrderUtils
 
 		Try
 			Return ((nOrderType = IOrder.enuOrderType.ORDTYP_LIMIT Or nOrderType = IOrder.enuOrderType.ORDTYP_LIMITONCLOSE Or nOrderType = IOrder.enuOrderType.ORDTYP_LIMITONOPEN Or nOrderType = IOrder.enuOrderType.ORDTYP_LIMITTRAIL Or nOrderType = IOrder.enuOrderType.ORDTYP_LIMITTTO Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPLIMIT) OrElse IsDiscretionaryOrder(nOrderType) OrElse IsReserveOrder(nOrderType))
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -48,7 +48,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_LIMITTTO Or nOrderType = IOrder.enuOrderType.ORDTYP_MARKETTTO Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPTTO Or nOrderType = IOrder.enuOrderType.ORDTYP_TIMETOORDER Or nOrderType = IOrder.enuOrderType.ORDTYP_RESERVETTO)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -58,7 +58,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_STOPLIMIT Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPMARKET Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPTTO)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -68,7 +68,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_DS Or nOrderType = IOrder.enuOrderType.ORDTYP_RD)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -78,7 +78,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_RESERVE Or nOrderType = IOrder.enuOrderType.ORDTYP_RD Or nOrderType = IOrder.enuOrderType.ORDTYP_RESERVETTO)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -88,7 +88,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_TRAILINGSTOP)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -98,7 +98,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_LIMIT Or nOrderType = IOrder.enuOrderType.ORDTYP_MARKET)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -111,7 +111,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_LIMIT Or nOrderType = IOrder.enuOrderType.ORDTYP_LIMITONOPEN Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPMARKET Or nOrderType = IOrder.enuOrderType.ORDTYP_TRAILINGSTOP Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPLIMIT)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -121,7 +121,7 @@ Public Class COrderUtils
 
 		Try
 			Return (nOrderType = IOrder.enuOrderType.ORDTYP_LIMIT Or nOrderType = IOrder.enuOrderType.ORDTYP_STOPMARKET)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -153,7 +153,7 @@ Public Class COrderUtils
 					End If
 				Next
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -193,7 +193,7 @@ Public Class COrderUtils
 			End If
 
 			HasVirtualDependent = False
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -215,7 +215,7 @@ Public Class COrderUtils
 				IsVirtualDependent = (oTPOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.Level)
 				Exit Function
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -237,7 +237,7 @@ Public Class COrderUtils
 				Case IOrder.enuOrderClass.SpreadB : Return "SPREAD B"
 				Case Else : Return "UNK"
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -254,7 +254,7 @@ Public Class COrderUtils
 				Case IOrder.enuOrderAction.None : Return TL("-")
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -298,7 +298,7 @@ Public Class COrderUtils
 				Case IOrder.enuOrderType.ORDTYP_TIMETOORDER : Return TL("TTO")
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -317,7 +317,7 @@ Public Class COrderUtils
 				Case IOrder.enuTimeInForce.None : Return TL("None")
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -361,7 +361,7 @@ Public Class COrderUtils
 				Case IOrder.enuOrderType.ORDTYP_NOORDER : Return TL("")
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -389,7 +389,7 @@ Public Class COrderUtils
 				Case IOrder.enuOrderEvent.OENTEVT_PENDCANCEL : Return "Pending Cancel"
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -414,7 +414,7 @@ Public Class COrderUtils
 				Case IOrder.enuOffsetDirection.AO : Return TL("Above Open")
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -431,7 +431,7 @@ Public Class COrderUtils
 				Case IOrder.enuOffsetUnit.Level : Return TL("Virtual Level")
 				Case Else : Return ""
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -442,7 +442,7 @@ Public Class COrderUtils
 
 			Try
 				Return 100
-			Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+			Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 				modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 			End Try
 		End Get
@@ -457,7 +457,7 @@ Public Class COrderUtils
 
 			Try
 				Return 14
-			Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+			Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 				modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 			End Try
 		End Get
@@ -469,7 +469,7 @@ Public Class COrderUtils
 
 			Try
 				Return 100
-			Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+			Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 				modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 			End Try
 		End Get
@@ -481,7 +481,7 @@ Public Class COrderUtils
 
 			Try
 				Return "Default"
-			Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+			Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 				modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 			End Try
 		End Get
@@ -557,7 +557,7 @@ Public Class COrderUtils
 			' price of 10.04 gives 0.04, which rounds to 0.05 and triggers a replace. A new
 			' price of 10.02 rounds to 0 and the order is kept.
 			ReplaceOrder = (CompareDoubles(dPriceDiff, dTickSize, 0.00001) >= 0)
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -610,7 +610,7 @@ Public Class COrderUtils
 						.StopOffset = COrderUtils.CalculateOffset(oDP, nRec, .StopOffsetDirection, .StopOffsetUnit, .ATRPeriods, dRecentOrderLevel, dLevel, oDP.TickSize, bRoundToTick)
 				End Select
 			End With
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Sub
@@ -667,7 +667,7 @@ Public Class COrderUtils
 			If bRoundToTick Then dOffset = RoundPrice(dOffset, dTickSize)
 
 			CalculateOffset = dOffset
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -694,7 +694,7 @@ Public Class COrderUtils
 				Case IOrder.enuOffsetDirection.BO : CalculateATROffset = (dBasis - dLevel) / dATR
 				Case IOrder.enuOffsetDirection.AO : CalculateATROffset = (dLevel - dBasis) / dATR
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -720,7 +720,7 @@ Public Class COrderUtils
 				Case IOrder.enuOffsetDirection.BO : CalculatePercentOffset = ((dBasis - dLevel) / dBasis) * 100
 				Case IOrder.enuOffsetDirection.AO : CalculatePercentOffset = ((dLevel - dBasis) / dBasis) * 100
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -743,7 +743,7 @@ Public Class COrderUtils
 				Case IOrder.enuOffsetDirection.BO : CalculatePointsOffset = (dBasis - dLevel)
 				Case IOrder.enuOffsetDirection.AO : CalculatePointsOffset = (dLevel - dBasis)
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -792,7 +792,7 @@ Public Class COrderUtils
 			End With
 
 			tOrderDetails.dLastPrice = dCurrentClose
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Sub
@@ -841,7 +841,7 @@ Public Class COrderUtils
 			Else
 				GetPriceFromOffset = dBasis
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -942,7 +942,7 @@ ContinueAfterOCLookup:
 			Else
 				GetPriceFromOffset = dBasis
 			End If
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -983,7 +983,7 @@ ContinueAfterOCLookup:
 			Catch exOverflow As OverflowException
 				RoundPrice = dLevel
 			End Try
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1009,7 +1009,7 @@ ContinueAfterOCLookup:
 			End If
 
 			FindRecordByDate = nRec
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1073,7 +1073,7 @@ ContinueAfterOCLookup:
 			Next
 
 			GetBaseOrderSupport = oOrderSupport
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1089,7 +1089,7 @@ ContinueAfterOCLookup:
 			dFillPrice = GetFillPrice(nOrderType, nOrderAction, bProfitStop, dStopPrice, dLimitPrice, fCloseableQuantity, oDP.Open(nRec), oDP.High(nRec), oDP.Low(nRec), oDP.Close(nRec), bStrategy)
 
 			GetFillPrice = dFillPrice
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1119,7 +1119,7 @@ ContinueAfterOCLookup:
 			dFillPrice = GetFillPrice(nOrderType, nOrderAction, bProfitStop, dStopPrice, dLimitPrice, fCloseableQuantity, dOpen, dHigh, dLow, dClose, bStrategy)
 
 			GetFillPrice = dFillPrice
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1259,7 +1259,7 @@ ContinueAfterOCLookup:
 			End Select
 
 			GetFillPrice = dFillPrice
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1425,7 +1425,7 @@ ContinueAfterOCLookup:
 			End Select
 
 			GetFillPrice = dFillPrice
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1445,7 +1445,7 @@ ContinueAfterOCLookup:
 				Case Else
 					IsOrderLive = True
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1465,7 +1465,7 @@ ContinueAfterOCLookup:
 				Case Else
 					IsOrderReplaceable = True
 			End Select
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function
@@ -1517,7 +1517,7 @@ ContinueAfterOCLookup:
 			fFulcrumLevel = fPeriodSlope * (lCalcDate - lDate1) + fPrice1
 
 			CalculateFulcrumLevel = True
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeErrInfo)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErrInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeErrInfo, False)
 		End Try
 	End Function

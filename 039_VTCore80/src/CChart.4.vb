@@ -67,7 +67,7 @@ Partial Public Class CChart
 				ProcessAddPlotWhenGraphExists = False
 			End If
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 
@@ -111,7 +111,7 @@ Partial Public Class CChart
 			mbWasDeleteGraph = False
 			mbWasRightClicked = False
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 
@@ -208,7 +208,7 @@ Partial Public Class CChart
 			moTemplate.RemovePlot(oPlot, bTemp)
 			RemoveTemplatePlot = bTemp
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 
@@ -239,7 +239,7 @@ Partial Public Class CChart
 				End If
 			End With
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 	End Function
@@ -330,7 +330,7 @@ Partial Public Class CChart
 			fXPixel = ((fX2 - fX1) / 1000)
 			fYPixel = (Math.Abs(fY2 - fY1) / 1000)
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 	End Sub
@@ -565,7 +565,7 @@ Partial Public Class CChart
 			End If
 			oSymbolProcess.Dispose()
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 	End Sub
@@ -577,7 +577,7 @@ Partial Public Class CChart
 		sText = String.Empty
 		Try
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 	End Sub
@@ -588,7 +588,7 @@ Partial Public Class CChart
 		sText = String.Empty
 		Try
 
-		Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sText)
+		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sText)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sText, False)
 		End Try
 	End Sub

@@ -707,7 +707,7 @@ Partial Public Class CChart
 
             moPicture.BufferDrawing = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeCallStack)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeCallStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeCallStack, False)
         End Try
     End Sub

@@ -68,7 +68,7 @@ Public Class CSeasonalityModule
 
             If bLoadSettings Then LoadSettings()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -133,7 +133,7 @@ Public Class CSeasonalityModule
 
             goMouse.Done()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -200,7 +200,7 @@ Public Class CSeasonalityModule
 
             indMonthlySeasonality = True
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -230,7 +230,7 @@ Public Class CSeasonalityModule
             ' The first show reuses already loaded data instead of reloading it.
             Analyze(sSymbol, sCountry, sExchange, nSymbolType, False)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -251,7 +251,7 @@ Public Class CSeasonalityModule
             ' Closing raises FormClosed, which saves the settings and drops the form.
             If Not moFrm Is Nothing Then moFrm.Close()
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -278,7 +278,7 @@ Public Class CSeasonalityModule
                 SaveSettings()
             End If
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, True)
 
@@ -309,7 +309,7 @@ Public Class CSeasonalityModule
             mnYearEnd = goGlobals.goIni.LoadData("SeasonalityModule", "YearEnd", mnYearEnd)
             mbShowStats = goGlobals.goIni.LoadData("SeasonalityModule", "ShowStats", mbShowStats)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -341,7 +341,7 @@ Public Class CSeasonalityModule
             goGlobals.goIni.SaveData("SeasonalityModule", "YearEnd", mnYearEnd)
             goGlobals.goIni.SaveData("SeasonalityModule", "ShowStats", mbShowStats)
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -358,7 +358,7 @@ Public Class CSeasonalityModule
 
                 MarketRelative = mbMarketRelative
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -377,7 +377,7 @@ Public Class CSeasonalityModule
 
                 ReferenceSymbol = msRefSymbol
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -396,7 +396,7 @@ Public Class CSeasonalityModule
 
                 ThresholdAvg = mfThresholdAvg
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -415,7 +415,7 @@ Public Class CSeasonalityModule
 
                 ThresholdDirectional = mfThresholdDirectional
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -434,7 +434,7 @@ Public Class CSeasonalityModule
 
                 ShowStats = mbShowStats
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -453,7 +453,7 @@ Public Class CSeasonalityModule
 
                 ColorUpAbove = moColorUpAbove
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -472,7 +472,7 @@ Public Class CSeasonalityModule
 
                 ColorUp = moColorUp
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -491,7 +491,7 @@ Public Class CSeasonalityModule
 
                 ColorDown = moColorDown
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -510,7 +510,7 @@ Public Class CSeasonalityModule
 
                 ColorDownBelow = moColorDownBelow
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -549,7 +549,7 @@ Public Class CSeasonalityModule
             ' Or, not OrElse, so the data check and its prompt run even when a reload is already
             ' needed.
             SetYearRange = bNeedUpdate Or CheckDataRequirements()
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -570,7 +570,7 @@ Public Class CSeasonalityModule
 
                 YearStart = mnYearStart
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -598,7 +598,7 @@ Public Class CSeasonalityModule
 
                 YearEnd = mnYearEnd
 
-            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                 "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -978,7 +978,7 @@ Public Class CSeasonalityModule
 
             goProcess.ProcessMajor = ""
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 
@@ -1064,7 +1064,7 @@ Public Class CSeasonalityModule
 
             End Select
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sTag)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sTag)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
             "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sTag, False)
 

@@ -45,7 +45,7 @@ Imports VTEditor80
 			mfOrigRadius = fRadius
 			mfOrigBodyColor = fBodyColor
 			mfOrigRoofColor = fRoofColor
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Sub
@@ -57,7 +57,7 @@ Imports VTEditor80
 				' Uses an exact Single comparison. Setting a value back to its original clears
 				' Dirty again. A NaN baseline always reads as changed, because NaN <> NaN is True.
 				Dirty = (mfHeight <> mfOrigHeight) Or (mfRadius <> mfOrigRadius) Or (mfBodyColor <> mfOrigBodyColor) Or (mfRoofColor <> mfOrigRoofColor)
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -71,7 +71,7 @@ Imports VTEditor80
 			Dim sNativeStack As String = String.Empty
 			Try
 				Transform = msTransform
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -82,7 +82,7 @@ Imports VTEditor80
 			Dim sNativeStack As String = String.Empty
 			Try
 				Height = mfHeight
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -97,7 +97,7 @@ Imports VTEditor80
 			Dim sNativeStack As String = String.Empty
 			Try
 				Radius = mfRadius
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -111,7 +111,7 @@ Imports VTEditor80
 			Dim sNativeStack As String = String.Empty
 			Try
 				BodyColor = mfBodyColor
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -125,7 +125,7 @@ Imports VTEditor80
 			Dim sNativeStack As String = String.Empty
 			Try
 				RoofColor = mfRoofColor
-			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+			Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 				VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 			End Try
 		End Get
@@ -140,7 +140,7 @@ Imports VTEditor80
 			' Returns the transform name, so the object shows by that name wherever ToString is
 			' used.
 			ToString = msTransform
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Function

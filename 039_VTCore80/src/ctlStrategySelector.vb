@@ -87,7 +87,7 @@ Friend Class ctlStrategySelector
             ' still available to FilterNativeException; exceptions it rejects are not caught here.
             Try
                 EditStrategy("")
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -134,7 +134,7 @@ Friend Class ctlStrategySelector
 
                 LoadStrategies(msProfilePath)
                 SelectStrategy(sNewName)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -145,7 +145,7 @@ Friend Class ctlStrategySelector
 
             Try
                 EditSelectedStrategy()
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -156,7 +156,7 @@ Friend Class ctlStrategySelector
 
             Try
                 EditSelectedStrategy()
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -189,7 +189,7 @@ Friend Class ctlStrategySelector
                         LoadStrategies(msProfilePath)
                     End If
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -200,7 +200,7 @@ Friend Class ctlStrategySelector
 
             Try
                 SelectRow(0)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -215,7 +215,7 @@ Friend Class ctlStrategySelector
                 If tdbStrategies.RowContaining(e.Y) > -1 Then
                     SelectRow((tdbStrategies.RowContaining(e.Y)))
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub
@@ -230,7 +230,7 @@ Friend Class ctlStrategySelector
                     ' Only the release raises the event, so one click notifies listeners once.
                     RaiseEvent SelectedStrategyChanged()
                 End If
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMatch)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMatch)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMatch, True)
             End Try
     End Sub

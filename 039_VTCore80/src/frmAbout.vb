@@ -50,7 +50,7 @@ Imports VTVotingEngine80
 			' A modal form is not disposed on close, so it is released here. The instance cannot
 			' be shown again after this.
 			Me.Dispose()
-		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
+		Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeStack)
 			VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
 		End Try
 	End Sub

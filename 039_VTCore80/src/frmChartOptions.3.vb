@@ -77,7 +77,7 @@ Partial Friend Class frmChartOptions
                 End If
             Next dtRow
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -125,7 +125,7 @@ Partial Friend Class frmChartOptions
                 i = i + 1
             Loop
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -157,7 +157,7 @@ Partial Friend Class frmChartOptions
             'the template will raise an event and our handler will delete the current row from grid.
 
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -303,7 +303,7 @@ Partial Friend Class frmChartOptions
             ' it.
             e.Handled = True
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -342,7 +342,7 @@ Partial Friend Class frmChartOptions
             'remove the event handlers
             RemoveHandler frmLibrary.InsertButtonClick, AddressOf InsertLibraryRuleClick
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -405,7 +405,7 @@ Partial Friend Class frmChartOptions
             'clear the menu
             mnuLibrary.MenuItems.Clear()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -427,7 +427,7 @@ Partial Friend Class frmChartOptions
             oItem = CType(sender, MenuItem)
             InsertLibraryRule(oItem.Text)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -448,7 +448,7 @@ Partial Friend Class frmChartOptions
             'add/edit rule with selected rule from library
             InsertLibraryRule(e.NamedFormula.FormulaName)
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _
@@ -670,7 +670,7 @@ Partial Friend Class frmChartOptions
 
             UpdateTradesTab()
 
-        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sLastError)
+        Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sLastError)
 
             'Unhandled error - trap it but let the user know there was a problem
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, _

@@ -15,7 +15,7 @@ Public Class frmLabModeBegin
 
         Try
             Me.ShowDialog()
-        Catch eX As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sTrace)
+        Catch eX As Exception When FilterNativeException(IntPtr.Zero, sTrace)
             LogError(eX, Err.Number, Err.Description, eX.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
         End Try
     End Sub
@@ -34,7 +34,7 @@ Public Class frmLabModeBegin
             Else
                 optNew.Checked = True
             End If
-        Catch eX As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sTrace)
+        Catch eX As Exception When FilterNativeException(IntPtr.Zero, sTrace)
             LogError(eX, Err.Number, Err.Description, eX.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
         End Try
     End Sub
@@ -48,7 +48,7 @@ Public Class frmLabModeBegin
             ' this only after ShowVB6 returns.
             bCancel = Me.DialogResult = Windows.Forms.DialogResult.Cancel
             bContinue = optContinue.Checked
-        Catch eX As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sTrace)
+        Catch eX As Exception When FilterNativeException(IntPtr.Zero, sTrace)
             LogError(eX, Err.Number, Err.Description, eX.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sTrace, False)
         End Try
     End Sub

@@ -109,7 +109,7 @@ Partial Public Class frmOptions
             ' of the removals above touch that page.
             Me.Height = Me.TabControlMain.TabPages("tabGroupSignal").Bottom + cmdOK.Height + VTUtility80.modAppUtils.GetCaptionHeight(System.Windows.Forms.FormBorderStyle.FixedDialog) + 25
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
 	End Sub
@@ -121,7 +121,7 @@ Partial Public Class frmOptions
             ' not a tab name.
             goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "LastTabDisplayed", TabControlMain.SelectedIndex)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
 	End Sub
@@ -131,7 +131,7 @@ Partial Public Class frmOptions
         Try
             EnableSingalConsensusControls(optConsensus.Checked)
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
 	End Sub
@@ -157,7 +157,7 @@ Partial Public Class frmOptions
             'Default
             mnVotingMethod = enuGroupVotingMethod.GROUP_VOTE_MAJORITY
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
 	End Sub
@@ -172,7 +172,7 @@ Partial Public Class frmOptions
             ' Setting DialogResult closes the modal dialog only after the options are saved.
             Me.DialogResult = DialogResult.OK
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
 	End Sub
@@ -186,7 +186,7 @@ Partial Public Class frmOptions
                 e.Handled = True
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
     End Sub
@@ -198,7 +198,7 @@ Partial Public Class frmOptions
                 e.Handled = True
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
     End Sub
@@ -210,7 +210,7 @@ Partial Public Class frmOptions
                 e.Handled = True
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
     End Sub
@@ -224,7 +224,7 @@ Partial Public Class frmOptions
         Try
             pnlMTCZoom.Enabled = optMultiTimeframeZoom.Checked
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
     End Sub
@@ -234,7 +234,7 @@ Partial Public Class frmOptions
         Try
             pnlMTCZoom.Enabled = optMultiTimeframeZoom.Checked
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
     End Sub
@@ -246,7 +246,7 @@ Partial Public Class frmOptions
             ' ticked.
             txtMinMTCPixelsPerBar.Enabled = chkMTCEnabled.Checked
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, True)
         End Try
     End Sub
@@ -257,7 +257,7 @@ Partial Public Class frmOptions
         Try
             ShowDialog()
 
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, lsExceptionString)
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, lsExceptionString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & lsExceptionString, False)
         End Try
     End Sub

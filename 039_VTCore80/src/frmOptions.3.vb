@@ -24,7 +24,7 @@ Partial Public Class frmOptions
                 'Use local variables created for that purpose
                 mbStartWithPlayback = Value
 
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sError)
                 ' The When filter runs before the stack unwinds, so native exception details are
                 ' gathered at the throw point; the Catch runs only if FilterNativeException
                 ' returns True, otherwise the exception propagates.

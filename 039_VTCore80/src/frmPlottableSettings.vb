@@ -58,7 +58,7 @@ Partial Public Class frmPlottableSettings
 
         Try
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer)
         End Try
 
@@ -100,7 +100,7 @@ Partial Public Class frmPlottableSettings
                 cmdDefaultValues.Visible = False
             End If
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer)
         End Try
 
@@ -120,7 +120,7 @@ Partial Public Class frmPlottableSettings
 
             ShowSettingsForm = (eDR = Windows.Forms.DialogResult.OK)
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer)
         End Try
 
@@ -167,7 +167,7 @@ Partial Public Class frmPlottableSettings
             moCopy.Dispose()
             ShowForm = (eDR = Windows.Forms.DialogResult.OK)
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer)
         End Try
 
@@ -243,7 +243,7 @@ Partial Public Class frmPlottableSettings
 
 
             GetIndicatorInfo = False 'not valid upon cancel, or we calc values here and return True
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer)
         End Try
 
@@ -265,7 +265,7 @@ Partial Public Class frmPlottableSettings
 
             Me.Close()
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, True)
         End Try
 
@@ -284,7 +284,7 @@ Partial Public Class frmPlottableSettings
             ' Uses the current recalc flag. mbChanges is not set here.
             RecalcPlot(mbRecalcAll)
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, True)
         End Try
 
@@ -332,7 +332,7 @@ Partial Public Class frmPlottableSettings
                 ReverseChanges()
             End If
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, True)
         End Try
 
@@ -356,7 +356,7 @@ Partial Public Class frmPlottableSettings
 
             mbChanges = True
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, True)
         End Try
 
@@ -374,7 +374,7 @@ Partial Public Class frmPlottableSettings
             mbChanges = True
 
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, True)
         End Try
 
@@ -392,7 +392,7 @@ Partial Public Class frmPlottableSettings
             mbChanges = True
 
 
-        Catch excep As System.Exception When FilterNativeException(Marshal.GetExceptionPointers, sPointer)
+        Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
             LogError(excep, Err.Number, Err.Description, excep.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, True)
         End Try
 

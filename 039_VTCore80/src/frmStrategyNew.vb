@@ -56,7 +56,7 @@ Public Class frmStrategyNew
             ' window returns False.
             GetNewStrategy = (Len(sStrategyName) > 0)
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEN)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sEN)
 
             Call LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sEN, False)
 
@@ -120,7 +120,7 @@ Public Class frmStrategyNew
         Dim sEN As String = ""
         Try
             Me.Close()
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEN)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sEN)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sEN, True)
         End Try
     End Sub
@@ -129,7 +129,7 @@ Public Class frmStrategyNew
         Dim sEN As String = ""
         Try
             Call CreateStrategy()
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEN)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sEN)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sEN, True)
         End Try
     End Sub
@@ -144,7 +144,7 @@ Public Class frmStrategyNew
                 eventArgs.Handled = True
             End If
 
-        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sEN)
+        Catch ex As System.Exception When FilterNativeException(IntPtr.Zero, sEN)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sEN, True)
         End Try
     End Sub

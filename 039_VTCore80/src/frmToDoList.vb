@@ -73,7 +73,7 @@ Imports VTVotingEngine80
             bDisplayToDoListWhenDone = mbDisplayToDoListWhenDone
             bDirtySettings = mbDirtySettings
             Exit Sub
-        Catch Exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch Exception As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, False)
         End Try
     End Sub
@@ -97,7 +97,7 @@ Imports VTVotingEngine80
             bRunSignals = mbRunSignals
             bDirtySettings = mbDirtySettings
             Exit Sub
-        Catch Exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch Exception As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, False)
         End Try
     End Sub
@@ -176,7 +176,7 @@ Imports VTVotingEngine80
             ' The form closes only when every dirty control saved successfully.
             If SaveSettings() Then Me.Close()
 
-        Catch Exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch Exception As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, True)
         End Try
     End Sub
@@ -193,7 +193,7 @@ Imports VTVotingEngine80
             SaveSettings()
             AddHandler tabMain.SelectedIndexChanged, AddressOf tabMain_SelectedIndexChanged
 
-        Catch Exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch Exception As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, True)
         End Try
     End Sub
@@ -205,7 +205,7 @@ Imports VTVotingEngine80
             ' Voting changes request a signal run even when neither control reported Dirty.
             mbRunSignals = mbRunSignals Or ctlStrategySelector.StrategyVotingDirty
 
-        Catch Exception As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sMsg)
+        Catch Exception As System.Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, True)
         End Try
     End Sub

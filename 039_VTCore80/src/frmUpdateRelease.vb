@@ -45,7 +45,7 @@ Public Class frmUpdateRelease
                     nNumDays = 30
             End Select
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
 
             ' The filter runs before unwinding, while Marshal.GetExceptionPointers still describes
             ' the fault; a caught error makes the function return False.
@@ -63,7 +63,7 @@ Public Class frmUpdateRelease
         Try
 
             mbUpdateNow = True
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try
@@ -79,7 +79,7 @@ Public Class frmUpdateRelease
             ' Only this click records the choice, so after Update Now the earlier index is used.
             mnListIndex = cmbRemindMeLater.SelectedIndex
 
-        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sMsg)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                      "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sMsg, True)
         End Try

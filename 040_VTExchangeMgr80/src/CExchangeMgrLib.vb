@@ -50,7 +50,7 @@ Public Class CExchangeMgrLib
       gsSettingsFile = sSettingsFile
 
       VTBase80.modOTError.InitError(sAppPath, sLogFileName)
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExcInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExcInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExcInfo, False)
     End Try
   End Sub
@@ -61,7 +61,7 @@ Public Class CExchangeMgrLib
       ' If an exception is caught and logged here, the function returns False, the Boolean
       ' default.
       ErrorOccurred = VTBase80.modOTError.ErrorOccurred()
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExcInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExcInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExcInfo, False)
     End Try
   End Function
@@ -70,7 +70,7 @@ Public Class CExchangeMgrLib
     Dim sNativeExcInfo As String = String.Empty
     Try
       VTBase80.modOTError.ResetError()
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExcInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExcInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExcInfo, False)
     End Try
   End Sub
@@ -85,7 +85,7 @@ Public Class CExchangeMgrLib
       Catch ex As Exception
         LogError(ex, Err.Number, Err.Description, True)
       End Try
-    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeExcInfo)
+    Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExcInfo)
       LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExcInfo, False)
     End Try
 

@@ -24,7 +24,7 @@ namespace VTPatterns80
             {
                 modOTError.InitError(sPath, sLogFileName);
             }
-            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref stackTrace))
+            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(IntPtr.Zero, ref stackTrace))
             {
                 // Err.Number and Description are read here because SetProjectError in the filter
                 // already filled them from ex.
@@ -43,7 +43,7 @@ namespace VTPatterns80
             {
                 rValue = modOTError.ErrorOccurred();
             }
-            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref stackTrace))
+            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(IntPtr.Zero, ref stackTrace))
             {
                 modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + stackTrace, false);
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
@@ -58,7 +58,7 @@ namespace VTPatterns80
             {
                 modOTError.ResetError();
             }
-            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref stackTrace))
+            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(IntPtr.Zero, ref stackTrace))
             {
                 modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + stackTrace, false);
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
@@ -73,7 +73,7 @@ namespace VTPatterns80
                 // the handler below.
                 Information.Err().Raise(System.Convert.ToInt32(Interaction.IIf(bErrorHasBeenSolved, -1, -2)), "CPatternsLib.TestErrorHandling", "Testing error handling", null, null);
             }
-            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref stackTrace))
+            catch (Exception ex) when (SetProjectError(ex) && modOTError.FilterNativeException(IntPtr.Zero, ref stackTrace))
             {
                 modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + stackTrace, false);
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
