@@ -1,0 +1,2 @@
+Public Class CEquityOrder
+End Class

@@ -1,0 +1,2 @@
+Public MustInherit Class CGraphBase
+End Class

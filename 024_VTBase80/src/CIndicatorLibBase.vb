@@ -1,0 +1,3 @@
+Public MustInherit Class CIndicatorLibBase
+    Implements INSIndicatorLib
+End Class

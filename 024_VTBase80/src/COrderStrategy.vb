@@ -1,0 +1,2 @@
+Public Class COrderStrategy
+End Class

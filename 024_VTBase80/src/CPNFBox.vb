@@ -1,0 +1,2 @@
+Public Class CPNFBox
+End Class

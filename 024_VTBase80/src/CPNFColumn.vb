@@ -1,0 +1,2 @@
+Public Class CPNFColumn
+End Class

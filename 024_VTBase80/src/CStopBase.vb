@@ -1,0 +1,3 @@
+Public MustInherit Class CStopBase
+    Implements INSPlottable
+End Class

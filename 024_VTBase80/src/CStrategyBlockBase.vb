@@ -1,0 +1,4 @@
+Public MustInherit Class CStrategyBlockBase
+    Public Delegate Sub DelegateAddStrategyFinderParameter()
+    Public Delegate Sub DelegateAddStrategyMakerBlock()
+End Class

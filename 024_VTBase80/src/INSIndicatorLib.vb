@@ -1,0 +1,2 @@
+Public Interface INSIndicatorLib
+End Interface

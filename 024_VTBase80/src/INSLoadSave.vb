@@ -1,0 +1,2 @@
+Public Interface INSLoadSave
+End Interface

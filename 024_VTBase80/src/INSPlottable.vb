@@ -1,0 +1,2 @@
+Public Interface INSPlottable
+End Interface

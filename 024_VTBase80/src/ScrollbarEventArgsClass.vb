@@ -1,0 +1,3 @@
+Public Class ScrollbarEventArgs
+    Inherits EventArgs
+End Class

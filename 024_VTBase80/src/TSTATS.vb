@@ -1,0 +1,3 @@
+Public Structure TSTATS
+    Dim nTrades As Integer
+End Structure

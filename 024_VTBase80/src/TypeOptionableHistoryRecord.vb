@@ -1,0 +1,3 @@
+Public Structure TypeOptionableHistoryRecord
+    Dim dDate As Date
+End Structure
