@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports VTBase80
 Imports VTBase80.modOTError
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTUtility80
 
 Partial Public Class CGeneticAlgorithm

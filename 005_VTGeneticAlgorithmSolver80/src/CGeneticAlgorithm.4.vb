@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modOTError
 
 Imports VTUtility80

@@ -3,7 +3,7 @@ Imports System.Math
 Imports System.Windows.Forms
 Imports System.IO
 Imports VTBase80.modOTError
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTUtility80.modDBUtils
 
 Partial Public Class CGeneticAlgorithm

@@ -3,7 +3,7 @@ Option Strict Off
 
 Imports VTBase80.modMain
 Imports VTBase80.modApplication
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modIni
 Imports VTBase80.modOTDatabase
 Imports VTBase80.modOTError
@@ -470,7 +470,7 @@ Partial Friend Class frmPatternsCPRM3
     Dim sHoldSTACK As String = String.Empty
 
     Try
-      Dim oIni As VTUtility80.CIni
+      Dim oIni As VCheck.CIni
 
       ' The close is cancelled and the form stays open until the right-edge tolerance is a whole
       ' number of at least 1. Grid layouts and the window position are saved only once this
@@ -488,7 +488,7 @@ Partial Friend Class frmPatternsCPRM3
       End If
 
       'Need to save grid settings
-      oIni = New VTUtility80.CIni(msSettingsPath, "Ini")
+      oIni = New VCheck.CIni(msSettingsPath, "Ini")
 
       ' Both grids' layouts go into the same settings file that the window position is then
       ' written to.

@@ -181,7 +181,7 @@ Partial Friend Class frmPatternsCPRM3
     'Purpose:    Initialize GridColoring and the column widths based on settings
     '            from the user's ini file.
     '[MD-00875] - Error: Failed to load tab structure from the license.
-    Private Sub InitPatternsGrid(ByVal oIni As VTUtility80.CIni)
+    Private Sub InitPatternsGrid(ByVal oIni As VCheck.CIni)
         ' The column names used below must match the names given to the DataTable columns in the
         ' Display...DataInGrid methods. Renaming a column there breaks these lookups.
         CGrid.InitGrid(tdbPatterns)

@@ -229,8 +229,8 @@ Public Class CTranscendClient
             Else                                                    ' Use host and port defined in web.ini file
                 ' The default server from web.ini. It is used as is when no gateway answers, and
                 ' MessageLogon overwrites it when one does.
-                msGatewayResponse_IPAddress = VTUtility80.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "ServerAddress", "")
-                mnGatewayResponse_Port = CInt(VTUtility80.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "Port", "0"))
+                msGatewayResponse_IPAddress = VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "ServerAddress", "")
+                mnGatewayResponse_Port = CInt(VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "Port", "0"))
 
                 Dim sGateway As String
                 ' Tries GatewayAddress_0, GatewayAddress_1 and so on until one replies. The first
@@ -240,8 +240,8 @@ Public Class CTranscendClient
                     ' Reset before each attempt. The wait below ends on any gateway reply that
                     ' arrives after this point.
                     mbGatewayResponse_Received = False
-                    sGateway = VTUtility80.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "GatewayAddress_" & nGateway, "").Trim
-                    nCurrentGatewayPort = CInt(VTUtility80.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "GatewayPort_" & nGateway, "0"))
+                    sGateway = VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "GatewayAddress_" & nGateway, "").Trim
+                    nCurrentGatewayPort = CInt(VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & VTBrokerageUtility80.CDBUtils.WebINIPath, "FIXServer", "GatewayPort_" & nGateway, "0"))
 
                     If sGateway.Length > 0 AndAlso nCurrentGatewayPort <> 0 Then
                         'Ask the gateway for a server
@@ -297,9 +297,9 @@ Public Class CTranscendClient
                 Return True
             Else
                 If Not mbLoggedIn Then
-                    sError = VTBase80.modLocalize.TL("We could not login to the server.")
+                    sError = VCheck.modLocalize.TL("We could not login to the server.")
                 Else
-                    sError = VTBase80.modLocalize.TL("There are no enabled accounts for the given login.")
+                    sError = VCheck.modLocalize.TL("There are no enabled accounts for the given login.")
                 End If
 
                 ' Clearing the credentials makes the next MonitorConnection tick stop the timer
@@ -506,18 +506,18 @@ Public Class CTranscendClient
         Dim oOrderCancelMessage As CMessageF_OrderCancel
         Dim sNewOrderNumber As String
         If mbLoggedIn = False Then
-            sError = VTBase80.modLocalize.TL("Broker '%1' is not connected.", Broker)
+            sError = VCheck.modLocalize.TL("Broker '%1' is not connected.", Broker)
             Return False
         End If
 
         If mcolOpenOrders.ContainsOrder(sOrderNumber) Then
             oOriginalOrder = mcolOpenOrders.Order(sOrderNumber).Clone()
         Else
-            sError = VTBase80.modLocalize.TL("The given order number does not exist to cancel: '%1'", sOrderNumber)
+            sError = VCheck.modLocalize.TL("The given order number does not exist to cancel: '%1'", sOrderNumber)
             Return False
         End If
 
-        VTBase80.modMain.goProcess.ProcessMajor = VTBase80.modLocalize.TL("Cancelling order: '%1'.", sOrderNumber)
+        VTBase80.modMain.goProcess.ProcessMajor = VCheck.modLocalize.TL("Cancelling order: '%1'.", sOrderNumber)
         CLogUtils.LogIt(String.Format("{0}, {1}: {2} cancelling order (Order Number: {3}).", oOriginalOrder.Symbol, oOriginalOrder.Exchange, Broker, sOrderNumber), CLogUtils.enuLogFrequency.enuMedium)
 
         'Create new order for cancellation
@@ -543,7 +543,7 @@ Public Class CTranscendClient
         If bReturn Then
             CLogUtils.LogIt(String.Format("{0}, {1}: {2} order cancelled (Order Number: {3}).", oOriginalOrder.Symbol, oOriginalOrder.Exchange, Broker, sOrderNumber), CLogUtils.enuLogFrequency.enuMedium)
         Else
-            sError = VTBase80.modLocalize.TL("Attempting to cancel order#: '%1' has timed out.  Please try again later.", sOrderNumber)
+            sError = VCheck.modLocalize.TL("Attempting to cancel order#: '%1' has timed out.  Please try again later.", sOrderNumber)
             CLogUtils.LogIt(String.Format("{0}, {1}: {2} order cancellation failed (Order Number: {3}, Reason: {4})!", oOriginalOrder.Symbol, oOriginalOrder.Exchange, Broker, sOrderNumber, sError), CLogUtils.enuLogFrequency.enuMedium)
         End If
 
@@ -560,7 +560,7 @@ Public Class CTranscendClient
         Dim oOrder As VTBase80.IOrder
 
         If mbLoggedIn = False Then
-            sError = VTBase80.modLocalize.TL("Broker '%1' is not connected.", Broker)
+            sError = VCheck.modLocalize.TL("Broker '%1' is not connected.", Broker)
             Return False
         End If
 
@@ -586,7 +586,7 @@ Public Class CTranscendClient
         Dim oOrder As VTBase80.IOrder
 
         If mbLoggedIn = False Then
-            sError = VTBase80.modLocalize.TL("Broker '%1' is not connected.", Broker)
+            sError = VCheck.modLocalize.TL("Broker '%1' is not connected.", Broker)
             Return False
         End If
 
@@ -637,7 +637,7 @@ Public Class CTranscendClient
         Dim oOrder As VTBase80.IOrder
 
         If mbLoggedIn = False Then
-            sError = VTBase80.modLocalize.TL("Broker '%1' is not connected.", Broker)
+            sError = VCheck.modLocalize.TL("Broker '%1' is not connected.", Broker)
             Return False
         End If
 
@@ -647,9 +647,9 @@ Public Class CTranscendClient
                     bReturn = CancelOrder(oOrder.OrderNumber, sError)
                     If Not bReturn Then Return False
                 Next oOrder
-            Else : sError = VTBase80.modLocalize.TL("The given account does not contain any open orders: '%1'.", sAccountName) : Return False
+            Else : sError = VCheck.modLocalize.TL("The given account does not contain any open orders: '%1'.", sAccountName) : Return False
             End If
-        Else : sError = VTBase80.modLocalize.TL("The given account to cancel orders under does not exist: '%1'.", sAccountName) : Return False
+        Else : sError = VCheck.modLocalize.TL("The given account to cancel orders under does not exist: '%1'.", sAccountName) : Return False
         End If
         Return bReturn
     End Function
@@ -667,7 +667,7 @@ Public Class CTranscendClient
         Dim sLocalError As String
 
         If mbLoggedIn = False Then
-            sError = VTBase80.modLocalize.TL("Broker '%1' is not connected.", Broker)
+            sError = VCheck.modLocalize.TL("Broker '%1' is not connected.", Broker)
             Return False
         End If
 
@@ -782,7 +782,7 @@ Public Class CTranscendClient
                     End With
                 Next oSubPosition
             Next oPosition
-        Else : sError = VTBase80.modLocalize.TL("The account does not exist: '%1'", sAccountName)
+        Else : sError = VCheck.modLocalize.TL("The account does not exist: '%1'", sAccountName)
         End If
         Return bReturn
     End Function
@@ -850,21 +850,21 @@ Public Class CTranscendClient
 
 
     Private Function AddAccount(ByVal sAccountName As String, ByVal sAccountNumber As String, ByVal dCash As Double, ByRef oCommissions As VTBase80.ICommissions, ByVal dMargin As Double, ByVal bDefaultAccount As Boolean, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.AddAccount
-        sError = VTBase80.modLocalize.TL("Account creation is not supported in Transcend.") : Return False
+        sError = VCheck.modLocalize.TL("Account creation is not supported in Transcend.") : Return False
     End Function
 
     Private Function ResetAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.ResetAccount
-        sError = VTBase80.modLocalize.TL("Account reset is not supported in Transcend.") : Return False
+        sError = VCheck.modLocalize.TL("Account reset is not supported in Transcend.") : Return False
     End Function
 
     Private Function DeleteAccount(ByVal sAccountName As String, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.DeleteAccount
-        sError = VTBase80.modLocalize.TL("Account deletion is not supported in Transcend.") : Return False
+        sError = VCheck.modLocalize.TL("Account deletion is not supported in Transcend.") : Return False
     End Function
 
     Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
         Dim sNatvError As String = String.Empty
         Try
-            sError = VTBase80.modLocalize.TL("Account deletion is not supported in Transcend.")
+            sError = VCheck.modLocalize.TL("Account deletion is not supported in Transcend.")
             Return False
 
         Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNatvError)
@@ -907,18 +907,18 @@ Public Class CTranscendClient
         Dim oNSSymbol As VTBase80.INSSymbol
 
         If mbLoggedIn = False Then
-            sOrderToken = VTBase80.modLocalize.TL("Broker '%1' is not connected.", Broker)
+            sOrderToken = VCheck.modLocalize.TL("Broker '%1' is not connected.", Broker)
             Return False
         Else
             If mcolAccounts.ContainsAccount(tOrderDetails.sAccountName) = False Then
-                sOrderToken = VTBase80.modLocalize.TL("The given account to place the order under does not exist: '%1'.", tOrderDetails.sAccountName)
+                sOrderToken = VCheck.modLocalize.TL("The given account to place the order under does not exist: '%1'.", tOrderDetails.sAccountName)
                 Return False
             End If
         End If
 
         If moOTUtility.GetSymbolInfo(tOrderDetails.sSymbol, Country, oNSSymbol) Then
             If oNSSymbol.SymbolType <> VTBase80.enuSymbolType.enuStock AndAlso oNSSymbol.SymbolType <> VTBase80.enuSymbolType.enuOption Then
-                sOrderToken = VTBase80.modLocalize.TL("Symbol type is not supported with Transcend Broker!")
+                sOrderToken = VCheck.modLocalize.TL("Symbol type is not supported with Transcend Broker!")
                 Return False
             End If
 
@@ -943,7 +943,7 @@ Public Class CTranscendClient
             End If
 
             If oRoute Is Nothing Then
-                sOrderToken = VTBase80.modLocalize.TL("The order route could not be found or is not supported!")
+                sOrderToken = VCheck.modLocalize.TL("The order route could not be found or is not supported!")
                 Return False
             End If
 
@@ -1029,7 +1029,7 @@ Public Class CTranscendClient
             moFixServer.Connection.AddMsgToSend(oOrderSingleMessage)
             Return True
         Else
-            sOrderToken = VTBase80.modLocalize.TL("The given symbol does not exist: '%1'.", tOrderDetails.sSymbol)
+            sOrderToken = VCheck.modLocalize.TL("The given symbol does not exist: '%1'.", tOrderDetails.sSymbol)
             Return False
         End If
     End Function
@@ -1087,7 +1087,7 @@ Public Class CTranscendClient
         End If
 
         If oRoute Is Nothing Then
-            sError = VTBase80.modLocalize.TL("The order route could not be found or is not supported!")
+            sError = VCheck.modLocalize.TL("The order route could not be found or is not supported!")
             Return False
         End If
 
@@ -1212,7 +1212,7 @@ Public Class CTranscendClient
     ''' </summary>
     Private Function ValidateTradePlan(ByVal oTradePlan As VTBase80.ITradePlan, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.ValidateTradePlan
         If oTradePlan.SymbolType = enuSymbolType.enuFXSpot OrElse oTradePlan.SymbolType = enuSymbolType.enuFuture Then
-            sError = VTBase80.modLocalize.TL("Futures are not supported with '%1'.", Broker)
+            sError = VCheck.modLocalize.TL("Futures are not supported with '%1'.", Broker)
             Return False
         End If
         Return True
@@ -1467,9 +1467,9 @@ Public Class CTranscendClient
                 oPosition = oPositionManager.Position(sSymbol, nSymbolType)
                 If Not oPosition Is Nothing Then
                     bReturn = CloseSubPosition(oPosition, sError)
-                Else : sError = VTBase80.modLocalize.TL("The position for symbol '%1' under account '%2' could not be found.", sSymbol, sAccountName)
+                Else : sError = VCheck.modLocalize.TL("The position for symbol '%1' under account '%2' could not be found.", sSymbol, sAccountName)
                 End If
-            Else : sError = VTBase80.modLocalize.TL("The position manager for symbol '%1' under account '%2' could not be found.", sSymbol, sAccountName)
+            Else : sError = VCheck.modLocalize.TL("The position manager for symbol '%1' under account '%2' could not be found.", sSymbol, sAccountName)
             End If
 
             If Not bReturn Then
@@ -1583,14 +1583,14 @@ Public Class CTranscendClient
                             End If
                         End If
                         If tOrderDetails.OptionContract Is Nothing Then
-                            If Not moNSManager Is Nothing Then moNSManager.ShowError(VTBase80.modLocalize.TL("Information for option symbol '%1' could not be found, ensure option is in chain.", oOrder.Symbol))
+                            If Not moNSManager Is Nothing Then moNSManager.ShowError(VCheck.modLocalize.TL("Information for option symbol '%1' could not be found, ensure option is in chain.", oOrder.Symbol))
                             Exit Sub
                         End If
                         ' Option quantities from the dialog are in underlying units and must be
                         ' whole lots; they are sent as contracts. Example: 300 with a unit of 100
                         ' is 3 contracts, and 250 is refused.
                         If oOrder.Quantity Mod tOrderDetails.OptionContract.Unit <> 0 Then
-                            If Not moNSManager Is Nothing Then moNSManager.ShowError(VTBase80.modLocalize.TL("You must trade in lot sizes of (%1) to trade options.", tOrderDetails.OptionContract.Unit))
+                            If Not moNSManager Is Nothing Then moNSManager.ShowError(VCheck.modLocalize.TL("You must trade in lot sizes of (%1) to trade options.", tOrderDetails.OptionContract.Unit))
                             Exit Sub
                         End If
 
@@ -1613,10 +1613,10 @@ Public Class CTranscendClient
                     tOrderDetails.dLimitPrice = oOrder.LimitPrice
 
                     If Not PlaceOrder(tOrderDetails, sOrderToken) Then
-                        If Not moNSManager Is Nothing Then moNSManager.ShowError(VTBase80.modLocalize.TL("Order could not be place for the following reason: '%1'", sOrderToken))
+                        If Not moNSManager Is Nothing Then moNSManager.ShowError(VCheck.modLocalize.TL("Order could not be place for the following reason: '%1'", sOrderToken))
                     End If
                 Else
-                    If Not moNSManager Is Nothing Then moNSManager.ShowError(VTBase80.modLocalize.TL("The entered symbol '%1' could not be found.", oOrder.Symbol))
+                    If Not moNSManager Is Nothing Then moNSManager.ShowError(VCheck.modLocalize.TL("The entered symbol '%1' could not be found.", oOrder.Symbol))
                 End If
             End If
 
@@ -2269,7 +2269,7 @@ Public Class CTranscendClient
         If sMessage Is Nothing OrElse sMessage.Length <= 0 Then Exit Sub
         Dim oFrmAlert As New frmAlert
 
-        oFrmAlert.ShowMessage(VTBase80.modLocalize.TL("GXTrader Welcome Message"), sMessage)
+        oFrmAlert.ShowMessage(VCheck.modLocalize.TL("GXTrader Welcome Message"), sMessage)
     End Sub
 #End Region
 

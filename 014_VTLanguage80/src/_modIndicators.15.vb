@@ -3,7 +3,7 @@ Imports VTIndicators80
 Imports VTIndicators80.Indicators
 Imports VTBase80
 Imports Editor
-Imports VTBase80.modConstants
+Imports VCheck.modConstants
 Imports VTBase80.modOTError
 
 Partial Public Module _modIndicators

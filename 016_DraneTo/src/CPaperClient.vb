@@ -201,7 +201,7 @@ Partial Public Class CPaperClient
                         ' Lets check the symbol
                         If uPlaceOrder.OptionContract Is Nothing Then
                             If Not moNSManager Is Nothing Then
-                                moNSManager.ShowError(VTBase80.modLocalize.TL("Information for option symbol '%1' could not be found, ensure option is in chain.", oOrder.Symbol))
+                                moNSManager.ShowError(VCheck.modLocalize.TL("Information for option symbol '%1' could not be found, ensure option is in chain.", oOrder.Symbol))
                             End If
                             Exit Sub
                         Else
@@ -210,7 +210,7 @@ Partial Public Class CPaperClient
                             ' 50) and 300 is accepted.
                             If oOrder.Quantity Mod uPlaceOrder.OptionContract.Unit <> 0 Then
                                 If Not moNSManager Is Nothing Then
-                                    moNSManager.ShowError(VTBase80.modLocalize.TL("You must trade in lot sizes of (%1) to trade options.", uPlaceOrder.OptionContract.Unit))
+                                    moNSManager.ShowError(VCheck.modLocalize.TL("You must trade in lot sizes of (%1) to trade options.", uPlaceOrder.OptionContract.Unit))
                                 End If
                                 Exit Sub
                             End If
@@ -239,12 +239,12 @@ Partial Public Class CPaperClient
 
                     If Not Me.PlaceOrder(uPlaceOrder, sMessage) Then
                         If Not moNSManager Is Nothing Then
-                            moNSManager.ShowError(VTBase80.modLocalize.TL("Order could not be place for the following reason: '%1'", sMessage))
+                            moNSManager.ShowError(VCheck.modLocalize.TL("Order could not be place for the following reason: '%1'", sMessage))
                         End If
                     End If
                 Else
                     If Not moNSManager Is Nothing Then
-                        moNSManager.ShowError(VTBase80.modLocalize.TL("The entered symbol '%1' could not be found.", oOrder.Symbol))
+                        moNSManager.ShowError(VCheck.modLocalize.TL("The entered symbol '%1' could not be found.", oOrder.Symbol))
                     End If
                 End If
             End If
@@ -381,7 +381,7 @@ Partial Public Class CPaperClient
                             oNewPosition.ExitDate = dNow
                             ' The entry date cannot be later than the last loaded bar.
                             If oNewPosition.EntryDate > dNow Then
-                                Call MsgBox(VTBase80.modLocalize.TL("The entry date you entered is past the end of the loaded data!"), vbOKOnly, VTBase80.modLocalize.TL("Open Position Failure"))
+                                Call MsgBox(VCheck.modLocalize.TL("The entry date you entered is past the end of the loaded data!"), vbOKOnly, VCheck.modLocalize.TL("Open Position Failure"))
                                 oDlgNewPosition = Nothing
                                 Exit Sub
                             End If
@@ -395,7 +395,7 @@ Partial Public Class CPaperClient
                     If Not mcolOpenPositions.ContainsPosition(.AccountName, .Symbol, .Country, .Exchange, .SymbolType) Then
                         Call AddPosition(oNewPosition, True, bHistorical)
                     Else
-                        Call MsgBox(VTBase80.modLocalize.TL("An open position for '%1' already exists, please close existing open position first.", .Symbol), vbOKOnly, VTBase80.modLocalize.TL("Open Position Failure"))
+                        Call MsgBox(VCheck.modLocalize.TL("An open position for '%1' already exists, please close existing open position first.", .Symbol), vbOKOnly, VCheck.modLocalize.TL("Open Position Failure"))
                     End If
                 End With
             End If
@@ -588,7 +588,7 @@ Partial Public Class CPaperClient
                         ' already been unapplied and the orders cancelled, and neither step is
                         ' undone.
                         If oDP Is Nothing OrElse oDP.NumRec <= 0 Then
-                            sMessage = VTBase80.modLocalize.TL("No data could be loaded for symbol '%1'.", oNewPosition.Symbol)
+                            sMessage = VCheck.modLocalize.TL("No data could be loaded for symbol '%1'.", oNewPosition.Symbol)
                             moNSManager.ShowError(sMessage)
                             Exit Sub
                         End If
@@ -681,7 +681,7 @@ Partial Public Class CPaperClient
             If bConfirm Then
                 ' The prompt is shown only when bConfirm is True. Any answer except Yes cancels
                 ' the removal.
-                If MsgBox(VTBase80.modLocalize.TL("Are you sure you want to remove the selected position?"), MsgBoxStyle.YesNo, VTBase80.modLocalize.TL("Confirm Position Removal")) <> MsgBoxResult.Yes Then
+                If MsgBox(VCheck.modLocalize.TL("Are you sure you want to remove the selected position?"), MsgBoxStyle.YesNo, VCheck.modLocalize.TL("Confirm Position Removal")) <> MsgBoxResult.Yes Then
                     Exit Sub
                 End If
             End If

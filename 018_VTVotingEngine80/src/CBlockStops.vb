@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Data.OleDb
 Imports System.Math
 Imports VTBase80
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTEditor80
 Imports VTNeuralNetworkSolver80
 Imports VTReportingEngine80

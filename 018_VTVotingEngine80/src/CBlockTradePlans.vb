@@ -289,7 +289,7 @@ Partial Public Class CBlockTradePlans
         End Try
     End Sub
 
-    Private Sub ApplySettings(ByVal oIni As VTUtility80.CIni)
+    Private Sub ApplySettings(ByVal oIni As VCheck.CIni)
 
         ' If EnterTrades is missing, this falls back to OnStandingQueue. If SettingsDate is
         ' missing, it falls back to 1/1/1970, which LoadSettings treats as unset.

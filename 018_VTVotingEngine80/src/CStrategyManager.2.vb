@@ -40,7 +40,7 @@ Partial Public Class CStrategyManager
         End Get
         Set(ByVal dSettingsDate As Date)
             ' The setter has no handler of its own, so an ini failure reaches the caller.
-            Dim oIni As New VTUtility80.CIni(msProfilePath, msUniqueID)
+            Dim oIni As New VCheck.CIni(msProfilePath, msUniqueID)
 
             'save date variable
             mdSettingsDate = dSettingsDate
@@ -127,7 +127,7 @@ Partial Public Class CStrategyManager
         Dim oDB As Database
         Dim oADOConn As OleDbConnection
         Dim oOldStrategy As CStrategyBlockBase
-        Dim oStrategyIni As VTUtility80.CIni
+        Dim oStrategyIni As VCheck.CIni
         Dim sCatchDetails As String = String.Empty
 
         Try
@@ -154,7 +154,7 @@ Partial Public Class CStrategyManager
                         If goDBEngine Is Nothing Then Exit For
                         ' Only strategies whose ini lacks strategy info are upgraded. The others
                         ' go straight to GetStrategyInfo with this ini.
-                        oStrategyIni = New VTUtility80.CIni(sStrategy, "Ini")
+                        oStrategyIni = New VCheck.CIni(sStrategy, "Ini")
                         'test whether strategy needs to be upgraded
                         If Not CStrategyMain.HasStrategyInfo(oStrategyIni) Then
                             'show upgrade progress
@@ -190,7 +190,7 @@ Partial Public Class CStrategyManager
                             oStrategyIni.Dispose()
                             ' Reopened after the save so GetStrategyInfo below reads the upgraded
                             ' settings, not the state from before the upgrade.
-                            oStrategyIni = New VTUtility80.CIni(sStrategy, "Ini")
+                            oStrategyIni = New VCheck.CIni(sStrategy, "Ini")
                         End If
                         'load info from strategy
                         CStrategyMain.GetStrategyInfo(oStrategyIni, atStrategyInfo(i).bMechanicalExits, atStrategyInfo(i).bNonOptimized, atStrategyInfo(i).bDynOptimized, atStrategyInfo(i).bUsesOptions)

@@ -7,7 +7,7 @@ Imports VTVotingEngine80.modVoteEngine
 Imports VTDataStoreAPI80.CResultsMgr
 Imports VTReportingEngine80
 Imports VTUtility80.modUtilityMain
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTUtility80.modProperties
 Imports VTBase80.modMain
 Imports VTUtility80.modUtility

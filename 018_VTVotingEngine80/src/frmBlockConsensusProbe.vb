@@ -48,24 +48,24 @@ Friend Class frmBlockConsensusProbe
                 oImage = oRes.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource80.X.ico")
         End Select
 
-        lblCutOff.Text = VTBase80.modLocalize.TL("Score: " & nScore)
+        lblCutOff.Text = VCheck.modLocalize.TL("Score: " & nScore)
 
         ' Target Measurement
 
-        lblPrediction.Text = VTBase80.modLocalize.TL("Predicted Value: " & Math.Round(fPrediction, 5))
+        lblPrediction.Text = VCheck.modLocalize.TL("Predicted Value: " & Math.Round(fPrediction, 5))
         ' A NaN actual value means the outcome is not known yet, so all three actual-side labels
         ' say Not Available.
         If Single.IsNaN(fActualValue) = True Then
-            lblActual.Text = VTBase80.modLocalize.TL("Actual Value: Not Available")
-            lblError.Text = VTBase80.modLocalize.TL("Score Error: Not Available")
-            lblActualScore.Text = VTBase80.modLocalize.TL("Actual Score: Not Available")
+            lblActual.Text = VCheck.modLocalize.TL("Actual Value: Not Available")
+            lblError.Text = VCheck.modLocalize.TL("Score Error: Not Available")
+            lblActualScore.Text = VCheck.modLocalize.TL("Actual Score: Not Available")
         Else
-            lblActual.Text = VTBase80.modLocalize.TL("Actual Value: " & Math.Round(fActualValue, 5))
+            lblActual.Text = VCheck.modLocalize.TL("Actual Value: " & Math.Round(fActualValue, 5))
             ' The error is relative to the predicted score. For a score of 50 and an actual score
             ' of 40, |(40 - 50) / 50 * 100| = 20 %. Because / is floating-point division, a score
             ' of 0 gives Infinity or NaN text instead of an exception.
-            lblError.Text = VTBase80.modLocalize.TL("Score Error: " & Math.Round(Math.Abs((nActualScore - nScore) / nScore * 100), 2) & " %")
-            lblActualScore.Text = VTBase80.modLocalize.TL("Actual Score: " & nActualScore)
+            lblError.Text = VCheck.modLocalize.TL("Score Error: " & Math.Round(Math.Abs((nActualScore - nScore) / nScore * 100), 2) & " %")
+            lblActualScore.Text = VCheck.modLocalize.TL("Actual Score: " & nActualScore)
         End If
 
         picFilterSignal.Image = Drawing.Image.FromStream(oImage)
@@ -224,28 +224,28 @@ Friend Class frmBlockConsensusProbe
                             ByVal oStopNPP As VTBase80.CStopBase)
         Select Case nTargetType
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.ProfitPerTrade
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Profit per Trade")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Profit per Trade")
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.APR
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: APR")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: APR")
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.Direction
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Direction")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Direction")
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.SNR
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Signal To Noise Ratio")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Signal To Noise Ratio")
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.Excursion
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Excursion")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Excursion")
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.Wilders
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Wilders Risk")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Wilders Risk")
             Case VTConsensusMatrixSolver80.CMatrix.enuTargetType.OmniLanguageFormula
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: OmniLanguage Formula")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: OmniLanguage Formula")
             Case Else
         End Select
 
         ' The N-bars target wins when both stops are enabled.
         If oStopNBar.Enabled = True Then
-            lblTarget.Text = VTBase80.modLocalize.TL("Target: N-bars")
-            lblTargetInfo.Text = VTBase80.modLocalize.TL("Number of bars: " & oStopNBar.ParameterValue(0).ToString)
+            lblTarget.Text = VCheck.modLocalize.TL("Target: N-bars")
+            lblTargetInfo.Text = VCheck.modLocalize.TL("Number of bars: " & oStopNBar.ParameterValue(0).ToString)
         ElseIf oStopNPP.Enabled = True Then
-            lblTarget.Text = VTBase80.modLocalize.TL("Target: Next Pivot Point")
+            lblTarget.Text = VCheck.modLocalize.TL("Target: Next Pivot Point")
 
             Select Case oStopNPP.Term
                 Case VTBase80.enuTerm.Short
@@ -256,7 +256,7 @@ Friend Class frmBlockConsensusProbe
                     lblTargetInfo.Text = "Term: Long"
             End Select
         Else 'OmniStop (which is a strategy exit)
-            lblTarget.Text = VTBase80.modLocalize.TL("Target: Srategy's Exits")
+            lblTarget.Text = VCheck.modLocalize.TL("Target: Srategy's Exits")
             lblTargetInfo.Text = ""
         End If
     End Sub
@@ -266,9 +266,9 @@ Friend Class frmBlockConsensusProbe
     ''' Consensus Matrix Information rather than Neural Network Information.
     ''' </summary>
     Protected Overrides Sub TranslateForm()
-        fraNNScore.Text = VTBase80.modLocalize.TL("Consensus Score")
-        fraInformation.Text = VTBase80.modLocalize.TL("Consensus Matrix Information")
-        cmdOK.Text = VTBase80.modLocalize.TL("&OK")
+        fraNNScore.Text = VCheck.modLocalize.TL("Consensus Score")
+        fraInformation.Text = VCheck.modLocalize.TL("Consensus Matrix Information")
+        cmdOK.Text = VCheck.modLocalize.TL("&OK")
     End Sub
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Dim sData As String = String.Empty

@@ -2,7 +2,7 @@ Imports VB = Microsoft.VisualBasic
 Imports System.Diagnostics
 Imports System.Math
 Imports System.Runtime.InteropServices
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modOTError
 Imports VTBase80.modPrivateProfileString
 Imports VTBase80.modTextFileRoutines

@@ -60,20 +60,20 @@ Friend Class frmBlockScoringProbe
                 oStream = oResources.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource80.X.ico")
         End Select
 
-        lblCutOff.Text = VTBase80.modLocalize.TL("Score: " & CStr(nScore))
+        lblCutOff.Text = VCheck.modLocalize.TL("Score: " & CStr(nScore))
 
-        lblPrediction.Text = VTBase80.modLocalize.TL("Predicted Value: " & CStr(System.Math.Round(fPrediction, 5)))
+        lblPrediction.Text = VCheck.modLocalize.TL("Predicted Value: " & CStr(System.Math.Round(fPrediction, 5)))
 
         ' Only NaN switches all three labels to "Not Available"; any other value is shown.
         If Single.IsNaN(fActualValue) = True Then
-            lblActual.Text = VTBase80.modLocalize.TL("Actual Value: Not Available")
-            lblError.Text = VTBase80.modLocalize.TL("Score Error: Not Available")
-            lblActualScore.Text = VTBase80.modLocalize.TL("Actual Score: Not Available")
+            lblActual.Text = VCheck.modLocalize.TL("Actual Value: Not Available")
+            lblError.Text = VCheck.modLocalize.TL("Score Error: Not Available")
+            lblActualScore.Text = VCheck.modLocalize.TL("Actual Score: Not Available")
         Else
-            lblActual.Text = VTBase80.modLocalize.TL("Actual Value: " & CStr(System.Math.Round(fActualValue, 5)))
+            lblActual.Text = VCheck.modLocalize.TL("Actual Value: " & CStr(System.Math.Round(fActualValue, 5)))
             ' Example: score 80, actual score 60 gives |(60 - 80) / 80 * 100| = 25 %.
-            lblError.Text = VTBase80.modLocalize.TL("Score Error: " & CStr(System.Math.Round(Math.Abs((nActualScore - nScore) / nScore * 100), 2)) & " %")
-            lblActualScore.Text = VTBase80.modLocalize.TL("Actual Score: " & nActualScore)
+            lblError.Text = VCheck.modLocalize.TL("Score Error: " & CStr(System.Math.Round(Math.Abs((nActualScore - nScore) / nScore * 100), 2)) & " %")
+            lblActualScore.Text = VCheck.modLocalize.TL("Actual Score: " & nActualScore)
         End If
 
         ' Anything other than Long or Short shows the X icon.
@@ -185,41 +185,41 @@ Friend Class frmBlockScoringProbe
         ' An unlisted target type leaves the label as "Calculation:".
         Select Case nTargetType
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.ProfitPerTrade
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Profit per Trade")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Profit per Trade")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.APR
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: APR")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: APR")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.Direction
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Direction")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Direction")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.SignalToNoiseRatio
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Signal To Noise Ratio")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Signal To Noise Ratio")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.Excursion
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Excursion")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Excursion")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.WildersRisk
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Wilders Risk")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Wilders Risk")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.Range
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Range")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Range")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.NetRange
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Net Range")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Net Range")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.RangeSignChanges
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Range Sign Changes")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Range Sign Changes")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.DirectionChanges
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Direction Changes")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Direction Changes")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.HurstExponent
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: Hurst Exponent")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: Hurst Exponent")
             Case VTNeuralNetworkSolver80.CNeuralNetwork.enuTargetType.CustomFormula
-                lblCalculation.Text = VTBase80.modLocalize.TL("Calculation: OmniLanguage Formula")
+                lblCalculation.Text = VCheck.modLocalize.TL("Calculation: OmniLanguage Formula")
         End Select
 
         ' The N-bars stop wins over the next pivot point stop. When neither is enabled, the
         ' strategy's exits are the target.
         If oStopNBar.Enabled = True Then
 
-            lblTarget.Text = VTBase80.modLocalize.TL("Target: N-bars")
-            lblTargetInfo.Text = VTBase80.modLocalize.TL("Number of bars: " & oStopNBar.ParameterValue(0).ToString)
+            lblTarget.Text = VCheck.modLocalize.TL("Target: N-bars")
+            lblTargetInfo.Text = VCheck.modLocalize.TL("Number of bars: " & oStopNBar.ParameterValue(0).ToString)
 
         ElseIf oStopNPP.Enabled = True Then
 
-            lblTarget.Text = VTBase80.modLocalize.TL("Target: Next Pivot Point")
+            lblTarget.Text = VCheck.modLocalize.TL("Target: Next Pivot Point")
             ' Any other term leaves lblTargetInfo with its designer text.
             Select Case oStopNPP.Term
                 Case VTBase80.enuTerm.ShortTerm
@@ -230,16 +230,16 @@ Friend Class frmBlockScoringProbe
                     lblTargetInfo.Text = "Term: Long"
             End Select
         Else
-            lblTarget.Text = VTBase80.modLocalize.TL("Target: Srategy's Exits")
+            lblTarget.Text = VCheck.modLocalize.TL("Target: Srategy's Exits")
             lblTargetInfo.Text = ""
         End If
     End Sub
 
     Protected Overrides Sub TranslateForm()
-        fraNNScore.Text = VTBase80.modLocalize.TL("Neural Network Score")
-        fraInformation.Text = VTBase80.modLocalize.TL("Neural Network Information")
+        fraNNScore.Text = VCheck.modLocalize.TL("Neural Network Score")
+        fraInformation.Text = VCheck.modLocalize.TL("Neural Network Information")
 
-        cmdOK.Text = VTBase80.modLocalize.TL("&OK")
+        cmdOK.Text = VCheck.modLocalize.TL("&OK")
     End Sub
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
         Dim sBuild As String = String.Empty

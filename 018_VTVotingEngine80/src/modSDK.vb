@@ -1157,7 +1157,7 @@ Public Module modSDK
     ''' Makes sure the settings carry the fixed Default/Version value, keeping the earlier value
     ''' under General/StrategyVersion.
     ''' </summary>
-    Public Sub UpdateVersion(ByRef oIni As VTUtility80.CIni)
+    Public Sub UpdateVersion(ByRef oIni As VCheck.CIni)
         Dim sStack As String = String.Empty
 
         Try

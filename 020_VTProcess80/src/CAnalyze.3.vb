@@ -9,7 +9,7 @@ Imports VTUtility80.modDBUtils
 Imports VTUtility80.modGlobals
 Imports VTBase80.modTraderTypes
 Imports VTBase80.modMain
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports GalteRix.modNSDataMain
 Imports VTVotingEngine80
 Imports VTPatternEngine80

@@ -3,7 +3,7 @@ Option Explicit On
 Imports VTUtility80.modUtilityMain
 Imports VTUtility80.CProgressStatus
 Imports VTBase80.modEventLog
-Imports VTBase80.modGlobals
+Imports VCheck.modGlobals
 Imports VTBase80.modLookup
 Imports VTBase80.modPeriodicity
 Imports VTBase80.modFunctionNameArrays

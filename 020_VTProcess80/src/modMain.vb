@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Imports VTBase80.modGlobals
+Imports VCheck.modGlobals
 
 Public Module modMain
 

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On 
 Imports VTUtility80.modOptionsUtils
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTUtility80
 Imports VTBase80
 

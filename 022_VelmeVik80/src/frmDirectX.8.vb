@@ -330,7 +330,7 @@ Partial Public Class frmDirectX
     ''' Only the option chain caption is localized here.
     ''' </summary>
     Protected Overrides Sub TranslateForm()
-        Me.mnuPopupViewOptionChain.Text = VTBase80.modLocalize.TL("View Option Chain")
+        Me.mnuPopupViewOptionChain.Text = VCheck.modLocalize.TL("View Option Chain")
 
     End Sub
 

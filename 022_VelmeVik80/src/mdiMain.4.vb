@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 Imports VTBase80
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTCore80
 Imports VTUtility80.modUtilityMain
 Imports VTUtility80.modAppUtils

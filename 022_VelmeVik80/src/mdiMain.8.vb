@@ -6,8 +6,8 @@ Imports VTCore80.modVTApp
 Imports VTUtility80.modAppUtils
 Imports VTUtility80.modUtilityMain
 Imports VTUtility80.modUtility
-Imports VTBase80.modGlobals
-Imports VTBase80.modLocalize
+Imports VCheck.modGlobals
+Imports VCheck.modLocalize
 Imports VTBase80.modOTError
 
 

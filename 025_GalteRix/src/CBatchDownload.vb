@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports VTUtility80.FileDatabase
 Imports GalteRix.modNSDataStorage
-Imports VTBase80.modGlobals
+Imports VCheck.modGlobals
 Imports VTUtility80.modUtilityMain
 Imports VTUtility80.modFile
 Imports VTUtility80.XML
@@ -167,9 +167,9 @@ ehExit:
 		End If
 
 		' The check is skipped only when all three DontAsk flags are True.
-		If VTUtility80.CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstall", False) Then
-			If VTUtility80.CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False) Then
-				If VTUtility80.CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False) Then
+		If VCheck.CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstall", False) Then
+			If VCheck.CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallOptionsV2", False) Then
+				If VCheck.CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", "DontAskToInstallFutures", False) Then
 					GoTo ExitProc
 				End If
 			End If
@@ -285,10 +285,10 @@ ehExit:
 		On Error GoTo ehExit
 
 		Dim oProxySettings As CProxySettings
-		Dim oIni As VTUtility80.CIni
+		Dim oIni As VCheck.CIni
 
 		oProxySettings = New CProxySettings
-		oIni = New VTUtility80.CIni(sIniPath, "Ini")
+		oIni = New VCheck.CIni(sIniPath, "Ini")
 
 		oProxySettings.Load(oIni, INISECTIONPROXY)
 		oProxySettings.EditSettings(oIni, INISECTIONPROXY)
@@ -440,7 +440,7 @@ ehExit:
 									bBATCH, bSilent, bData)
 
 			If Not bData Then
-				VTUtility80.CIni.SaveStringToIni(gsDalrizaINI, "Subscriptions", "Entitled", "True")
+				VCheck.CIni.SaveStringToIni(gsDalrizaINI, "Subscriptions", "Entitled", "True")
 			End If
 
 			DownloadBatch = bUpdated
@@ -468,7 +468,7 @@ ehExit:
 				CheckException(oEx, bSuccess, False, "OmniData Error")
 			Else
 				Log("Updating subscriptions: Not entiled for OmniScan or any other subscription")
-				VTUtility80.CIni.SaveStringToIni(gsDalrizaINI, "Subscriptions", "Entitled", "False")
+				VCheck.CIni.SaveStringToIni(gsDalrizaINI, "Subscriptions", "Entitled", "False")
 				If moFrm IsNot Nothing Then
 					moFrm.Terminate()
 					moFrm = Nothing

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.IO
 Imports VTBase80
 Imports VTBase80.modMain
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTUtility80.modUtilityMain
 Imports VTUtility80.modOptionsUtils
 Imports VTUtility80.modDBUtils

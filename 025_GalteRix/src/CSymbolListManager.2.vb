@@ -11,7 +11,7 @@ Imports VTUtility80.modFileAccess
 Imports VTUtility80.modDBUtils
 Imports VTBase80.modOTFunctions
 
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 
 
 Partial Public Class CSymbolListManager

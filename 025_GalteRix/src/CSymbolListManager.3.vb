@@ -450,7 +450,7 @@ Partial Public Class CSymbolListManager
             If Not bNameSame AndAlso FolderNameExists(Folders, sNewName) Then
 
                 'Name Used - Notify
-                modGeneral.NSMsgBox(VTBase80.modLocalize.TL(String.Format("The folder name '{0}' has already been used.{1}{1}Please select a unique name.", sNewName, vbNewLine)), MsgBoxStyle.Exclamation, "OmniScan")
+                modGeneral.NSMsgBox(VCheck.modLocalize.TL(String.Format("The folder name '{0}' has already been used.{1}{1}Please select a unique name.", sNewName, vbNewLine)), MsgBoxStyle.Exclamation, "OmniScan")
 
             Else
                 ' The stored name is sNewName as given, untrimmed.

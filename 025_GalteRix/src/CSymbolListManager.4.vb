@@ -7,7 +7,7 @@ Imports VTUtility80.modStringsEx
 Imports VTUtility80.modAppUtils
 Imports VTUtility80.modDBUtils
 Imports ADODB
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports GalteRix.modMSAccessDB
 Imports GalteRix.modNSDataMain
 Imports System.Data.SqlClient

@@ -12,10 +12,10 @@ Imports System.Xml
 
 Imports VTBase80
 Imports VTBase80.modAppErrors
-Imports VTBase80.modConstants
+Imports VCheck.modConstants
 Imports VTBase80.modErrorCodes
 Imports VTBase80.modOTError
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modSettings
 Imports VTBase80.modTypes
 

@@ -4,7 +4,7 @@ Imports VTUtility80.modDateTime
 Imports VTUtility80.modUtility
 Imports VTUtility80.modRegistry
 Imports VTUtility80.modStringsL
-Imports VTUtility80.CIni
+Imports VCheck.CIni
 Imports Microsoft.VisualBasic.FileIO
 Imports System.Text
 Imports System.IO

@@ -1103,7 +1103,7 @@ Public Class CAlertManager
         End If
 
         ' The title is passed through TL for localization.
-        sTitle = VTBase80.modLocalize.TL(oAlert.Symbol & "-" & CStr(IIf(bNewSignal, "New Signal ", "")) & CStr(IIf(bNewPattern, "New Pattern ", "")) & "Alert Triggered")
+        sTitle = VCheck.modLocalize.TL(oAlert.Symbol & "-" & CStr(IIf(bNewSignal, "New Signal ", "")) & CStr(IIf(bNewPattern, "New Pattern ", "")) & "Alert Triggered")
         oAlertForm.ShowAlert(sTitle, sMessage, 0)
     End Sub
 

@@ -10,7 +10,7 @@ Imports System.Windows.Forms
 Imports System.Runtime.InteropServices  ' For Marshal.GetExceptionPointers
 Imports VTBase80
 Imports VTBase80.modMain
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modOTError
 Imports VTUtility80
 Imports VTUtility80.modAppUtils

@@ -11,7 +11,7 @@ Friend Class CEliteAccountManager
 #Region "Properties and Methods"
     Friend Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As Boolean
         Get
-            Dim oIni As VTUtility80.CIni
+            Dim oIni As VCheck.CIni
 
             ' The prefix is added before the cache lookup, so cache keys match the INI section
             ' suffix. Broker and account keys compare case-insensitively under the current
@@ -23,7 +23,7 @@ Friend Class CEliteAccountManager
 
             With mcolSend(sBroker)
                 If Not .ContainsKey(sAccountName) Then
-                    oIni = New VTUtility80.CIni(VTBrokerageUtility80.CDBUtils.BrokerageDBPath, VTBrokerageUtility80.CDBUtils.INITableName)
+                    oIni = New VCheck.CIni(VTBrokerageUtility80.CDBUtils.BrokerageDBPath, VTBrokerageUtility80.CDBUtils.INITableName)
                     ' An account with no stored value reads as False and is cached that way.
                     .Add(sAccountName, oIni.LoadData("TradeProcessor_" & sBroker, sAccountName, False))
                     oIni.Dispose()
@@ -33,14 +33,14 @@ Friend Class CEliteAccountManager
             End With
         End Get
         Set(ByVal value As Boolean)
-            Dim oIni As VTUtility80.CIni
+            Dim oIni As VCheck.CIni
 
             ' This runs before the prefix is added below, because the getter adds its own prefix;
             ' swapping these lines would prefix it twice. An unchanged value skips the INI write.
             If value = SendTrades(sBroker, sAccountName) Then Exit Property
             sBroker = "EliteTrader_" & sBroker
 
-            oIni = New VTUtility80.CIni(VTBrokerageUtility80.CDBUtils.BrokerageDBPath, VTBrokerageUtility80.CDBUtils.INITableName)
+            oIni = New VCheck.CIni(VTBrokerageUtility80.CDBUtils.BrokerageDBPath, VTBrokerageUtility80.CDBUtils.INITableName)
             oIni.SaveData("TradeProcessor_" & sBroker, sAccountName, value)
             oIni.Dispose()
 

@@ -536,7 +536,7 @@ Public Class CSecurity
     Friend ReadOnly Property CustomerNumber() As Integer
         Get
             ' Read from the file at msPath on every access, with nothing cached.
-            Dim sValue As String = VTUtility80.CIni.LoadStringFromIni(msPath, "KEYS_LNG", "1", "0")
+            Dim sValue As String = VCheck.CIni.LoadStringFromIni(msPath, "KEYS_LNG", "1", "0")
             ' A non-numeric value gives 0. A decimal such as "12.5" passes IsNumeric and CInt
             ' rounds it half to even, giving 12. A value beyond the Integer range passes IsNumeric
             ' but CInt throws OverflowException.
@@ -551,7 +551,7 @@ Public Class CSecurity
     ''' </summary>
     Friend ReadOnly Property UserName() As String
         Get
-            Return VTUtility80.CIni.LoadStringFromIni(msPath, "KEYS_STR", "2", "")
+            Return VCheck.CIni.LoadStringFromIni(msPath, "KEYS_STR", "2", "")
         End Get
     End Property
 
@@ -561,7 +561,7 @@ Public Class CSecurity
     ''' </summary>
     Friend ReadOnly Property Company() As String
         Get
-            Return VTUtility80.CIni.LoadStringFromIni(msPath, "KEYS_STR", "1", "")
+            Return VCheck.CIni.LoadStringFromIni(msPath, "KEYS_STR", "1", "")
         End Get
     End Property
 

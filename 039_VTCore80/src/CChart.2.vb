@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports VTBase80
 Imports VTBase80.modEnumerations
-Imports VTBase80.modConstants
+Imports VCheck.modConstants
 Imports VTProcess80
 Imports VTUtility80.modUtility
 Imports VTUtility80.modUtilityMain
@@ -228,7 +228,7 @@ Partial Public Class CChart
         ' leaves fXCB unchanged.
         SetChartScale(CChart.enuChartArea.enuChartAreaLockAutoScale, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(fButtonLength), -nPixelHeightTitleDateArea)
 
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VTBase80.modLocalize.TL("G", New System.Object() {}), VTBase80.modLocalize.TL("Group", New System.Object() {}))) + 15 * mfOnePixelSizeX
+        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL("G", New System.Object() {}), VCheck.modLocalize.TL("Group", New System.Object() {}))) + 15 * mfOnePixelSizeX
         If mbLockGroupVisible Then
             fXCB = fXCB - fButtonLength - 5
         Else
@@ -308,7 +308,7 @@ Partial Public Class CChart
         Else
             sTemplate = moTemplate.Name
         End If
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VTBase80.modLocalize.TL(" T: ", New System.Object() {}), VTBase80.modLocalize.TL("  Template: ", New System.Object() {})) & sTemplate)
+        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL(" T: ", New System.Object() {}), VCheck.modLocalize.TL("  Template: ", New System.Object() {})) & sTemplate)
         ' The template label starts at the left edge and is 20 wider than its text. The bid/ask
         ' area begins right after it.
         SetChartScale(CChart.enuChartArea.enuChartAreaTemplate, False, False, fX, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(fButtonLength + 24 - 4), -nPixelHeightTitleDateArea)

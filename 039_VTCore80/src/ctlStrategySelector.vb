@@ -2,7 +2,7 @@ Imports ADODB
 
 Imports VTBase80
 Imports VTVotingEngine80
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modOTError
 Imports VTVotingEngine80.CStrategyManager
 Imports VTUtility80.modAppUtils

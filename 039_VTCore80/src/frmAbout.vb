@@ -42,7 +42,7 @@ Imports VTVotingEngine80
 			
 			lblLicensedTo.Text = "This product is licensed to:" & vbNewLine & Trim(goSecurity.UserName) & vbNewLine & Trim(goSecurity.Company)
 			
-			lblCustNum.Text = VTBase80.modLocalize.TL("Customer Number:") & vbNewLine & goSecurity.CustomerNumber
+			lblCustNum.Text = VCheck.modLocalize.TL("Customer Number:") & vbNewLine & goSecurity.CustomerNumber
 			
 			' Blocks until the user closes the dialog.
 			Me.ShowDialog()
@@ -56,7 +56,7 @@ Imports VTVotingEngine80
 	End Sub
 	
 	Protected Overrides Sub TranslateForm()
-        Me.Text = VTBase80.modLocalize.TL("About VelmeVik")
-        cmdOK.Text = VTBase80.modLocalize.TL("&OK")
+        Me.Text = VCheck.modLocalize.TL("About VelmeVik")
+        cmdOK.Text = VCheck.modLocalize.TL("&OK")
 	End Sub
 End Class

@@ -482,7 +482,7 @@ Partial Friend Class frmChartOptions
 #End Region
 
 #Region "Methods"
-    Private Sub InitTradesTab(ByVal oIni As VTUtility80.CIni)
+    Private Sub InitTradesTab(ByVal oIni As VCheck.CIni)
         'get current template iterators and put them in Checkboxes
         chkPlotVotedSignals.Checked = moTemplate.PlotVotedSignals
         chkShowAllReinforcedSignals.Checked = moTemplate.ShowReinforcedSignals
@@ -596,7 +596,7 @@ Partial Friend Class frmChartOptions
 
         'If Plottable doesn't include lines, exit - nothing to format
         If oStop.NumLines = 0 Then
-            MsgBox(VTBase80.modLocalize.TL("%1 stop doesn't plot, so no line's styles can be edited.", oStop.Name), Microsoft.VisualBasic.MsgBoxStyle.Information, VTBase80.modLocalize.TL("Edit Stop"))
+            MsgBox(VCheck.modLocalize.TL("%1 stop doesn't plot, so no line's styles can be edited.", oStop.Name), Microsoft.VisualBasic.MsgBoxStyle.Information, VCheck.modLocalize.TL("Edit Stop"))
             Exit Sub
         End If
 
@@ -686,23 +686,23 @@ Partial Friend Class frmChartOptions
         'translate the trades tab
 
         'trades tab
-        tabTrades.Text = VTBase80.modLocalize.TL("Trades")
-        chkPlotVotedSignals.Text = VTBase80.modLocalize.TL("Plot Voted Signals in Chart")
-        chkShowAllReinforcedSignals.Text = VTBase80.modLocalize.TL("Show All Reinforced Signals")
-        chkShowEntryDelays.Text = VTBase80.modLocalize.TL("Show Entry Delays")
-        chkShowExitDelays.Text = VTBase80.modLocalize.TL("Show Exit Delays")
-        chkShowExitCodes.Text = VTBase80.modLocalize.TL("Show Exit Codes")
-        chkShowStops.Text = VTBase80.modLocalize.TL("Plot Stops on Chart")
-        cmdEditStop.Text = VTBase80.modLocalize.TL("&Edit")
+        tabTrades.Text = VCheck.modLocalize.TL("Trades")
+        chkPlotVotedSignals.Text = VCheck.modLocalize.TL("Plot Voted Signals in Chart")
+        chkShowAllReinforcedSignals.Text = VCheck.modLocalize.TL("Show All Reinforced Signals")
+        chkShowEntryDelays.Text = VCheck.modLocalize.TL("Show Entry Delays")
+        chkShowExitDelays.Text = VCheck.modLocalize.TL("Show Exit Delays")
+        chkShowExitCodes.Text = VCheck.modLocalize.TL("Show Exit Codes")
+        chkShowStops.Text = VCheck.modLocalize.TL("Plot Stops on Chart")
+        cmdEditStop.Text = VCheck.modLocalize.TL("&Edit")
 
         'tool tips
-        ToolTip1.SetToolTip(tabTrades, VTBase80.modLocalize.TL("Trade information displayed in the chart."))
-        ToolTip1.SetToolTip(chkPlotVotedSignals, VTBase80.modLocalize.TL("Plot the signals from the voteline in the chart."))
-        ToolTip1.SetToolTip(chkShowAllReinforcedSignals, VTBase80.modLocalize.TL("Display all reinforced signals."))
-        ToolTip1.SetToolTip(chkShowEntryDelays, VTBase80.modLocalize.TL("Show entry delays in the voteline."))
-        ToolTip1.SetToolTip(chkShowExitDelays, VTBase80.modLocalize.TL("Show exit delays in the voteline."))
-        ToolTip1.SetToolTip(chkShowExitCodes, VTBase80.modLocalize.TL("Show exit codes in the voteline."))
-        ToolTip1.SetToolTip(chkShowStops, VTBase80.modLocalize.TL("Plot stops on the chart. "))
+        ToolTip1.SetToolTip(tabTrades, VCheck.modLocalize.TL("Trade information displayed in the chart."))
+        ToolTip1.SetToolTip(chkPlotVotedSignals, VCheck.modLocalize.TL("Plot the signals from the voteline in the chart."))
+        ToolTip1.SetToolTip(chkShowAllReinforcedSignals, VCheck.modLocalize.TL("Display all reinforced signals."))
+        ToolTip1.SetToolTip(chkShowEntryDelays, VCheck.modLocalize.TL("Show entry delays in the voteline."))
+        ToolTip1.SetToolTip(chkShowExitDelays, VCheck.modLocalize.TL("Show exit delays in the voteline."))
+        ToolTip1.SetToolTip(chkShowExitCodes, VCheck.modLocalize.TL("Show exit codes in the voteline."))
+        ToolTip1.SetToolTip(chkShowStops, VCheck.modLocalize.TL("Plot stops on the chart. "))
     End Sub
 
 #End Region

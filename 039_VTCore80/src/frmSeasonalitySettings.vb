@@ -1,4 +1,4 @@
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTUtility80
 
 Friend Class frmSeasonalitySettings

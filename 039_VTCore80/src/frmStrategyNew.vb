@@ -14,15 +14,15 @@ Public Class frmStrategyNew
 
 	Protected Overrides Sub TranslateForm()
         ' Translate - Form caption
-        Me.Text = VTBase80.modLocalize.TL("New Strategy")
+        Me.Text = VCheck.modLocalize.TL("New Strategy")
 
         ' Translate - Buttons
-        Me.cmdOK.Text = VTBase80.modLocalize.TL("&OK")
-        Me.cmdCancel.Text = VTBase80.modLocalize.TL("&Cancel")
+        Me.cmdOK.Text = VCheck.modLocalize.TL("&OK")
+        Me.cmdCancel.Text = VCheck.modLocalize.TL("&Cancel")
 
         ' Translate - Labels
-        Me.lblBaseStrategy.Text = VTBase80.modLocalize.TL("Base the strategy on:")
-        Me.lblStrategyName.Text = VTBase80.modLocalize.TL("Strategy Name:")
+        Me.lblBaseStrategy.Text = VCheck.modLocalize.TL("Base the strategy on:")
+        Me.lblStrategyName.Text = VCheck.modLocalize.TL("Strategy Name:")
     End Sub
 
 

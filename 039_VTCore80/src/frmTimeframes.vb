@@ -28,10 +28,10 @@ Public Class frmTimeframes
     Public Sub ShowMe(ByVal sIniPath As String, ByRef bDirty As Boolean)
 
         Dim sNativeInfo As String = String.Empty
-        Dim oIni As VTUtility80.CIni
+        Dim oIni As VCheck.CIni
 
         Try
-            oIni = New VTUtility80.CIni(sIniPath, "Ini")
+            oIni = New VCheck.CIni(sIniPath, "Ini")
             bDirty = False
 
             Call InitTimeframes(oIni)
@@ -54,7 +54,7 @@ Public Class frmTimeframes
     ''' Builds the table behind the grid from the Timeframes section. Periodicity and Compression
     ''' identify a row and are hidden, and Timeframe is read-only.
     ''' </summary>
-    Private Sub InitTimeframes(ByVal oIni As VTUtility80.CIni)
+    Private Sub InitTimeframes(ByVal oIni As VCheck.CIni)
 
         Dim bPatterns As Boolean, bStrategies As Boolean, enuPeriodicity As VTBase80.enuPeriodicity
         Dim i As Integer, nBarsLoaded As Integer, nNumTimeframes As Integer
@@ -121,7 +121,7 @@ Public Class frmTimeframes
     ''' <summary>
     ''' Returns True only when it wrote the section.
     ''' </summary>
-    Private Function SaveChanges(ByVal oIni As VTUtility80.CIni) As Boolean
+    Private Function SaveChanges(ByVal oIni As VCheck.CIni) As Boolean
 
         Dim i As Integer
 
@@ -150,19 +150,19 @@ Public Class frmTimeframes
     End Function
 
     Protected Overrides Sub TranslateForm()
-        Me.Text = VTBase80.modLocalize.TL("Timeframes")
+        Me.Text = VCheck.modLocalize.TL("Timeframes")
 
         'Command buttons
-        cmdCancel.Text = VTBase80.modLocalize.TL("&Cancel")
-        cmdOK.Text = VTBase80.modLocalize.TL("&OK")
-        cmdAdd.Text = VTBase80.modLocalize.TL("&Add")
-        cmdDelete.Text = VTBase80.modLocalize.TL("&Delete")
+        cmdCancel.Text = VCheck.modLocalize.TL("&Cancel")
+        cmdOK.Text = VCheck.modLocalize.TL("&OK")
+        cmdAdd.Text = VCheck.modLocalize.TL("&Add")
+        cmdDelete.Text = VCheck.modLocalize.TL("&Delete")
 
         'ToolTips
-        ToolTip1.SetToolTip(cmdCancel, VTBase80.modLocalize.TL("Cancel any changes made."))
-        ToolTip1.SetToolTip(cmdOK, VTBase80.modLocalize.TL("Accept the changes made"))
-        ToolTip1.SetToolTip(cmdAdd, VTBase80.modLocalize.TL("Add a timeframe."))
-        ToolTip1.SetToolTip(cmdDelete, VTBase80.modLocalize.TL("Remove a timeframe."))
+        ToolTip1.SetToolTip(cmdCancel, VCheck.modLocalize.TL("Cancel any changes made."))
+        ToolTip1.SetToolTip(cmdOK, VCheck.modLocalize.TL("Accept the changes made"))
+        ToolTip1.SetToolTip(cmdAdd, VCheck.modLocalize.TL("Add a timeframe."))
+        ToolTip1.SetToolTip(cmdDelete, VCheck.modLocalize.TL("Remove a timeframe."))
 
     End Sub
 
@@ -230,7 +230,7 @@ Public Class frmTimeframes
                     ' save both depend on that pair being unique.
                     If CInt(mdtData.Rows(i).Item("Periodicity")) = oNewTP.Periodicity AndAlso CInt(mdtData.Rows(i).Item("Compression")) = oNewTP.Compression Then
                         'We already have this value.
-                        MsgBox(VTBase80.modLocalize.TL("The timeframe '%1' is already enabled.", sDesc), MsgBoxStyle.Exclamation, _
+                        MsgBox(VCheck.modLocalize.TL("The timeframe '%1' is already enabled.", sDesc), MsgBoxStyle.Exclamation, _
                                "Timeframe already exists!")
                         oForm.Dispose()
                         Exit Sub
@@ -349,8 +349,8 @@ Public Class frmTimeframes
                 If nBarsRequired = 0 Then
                     mbValidated = True
                 ElseIf nBarsLoaded < nBarsRequired Then
-                    sMsg = VTBase80.modLocalize.TL("Number of bars loaded is less than the number of bars defined in back test( %1 ), and you might get incorrect votes, do you want to proceed?", nBarsRequired)
-                    eResult = MsgBox(sMsg, MsgBoxStyle.YesNo, VTBase80.modLocalize.TL("Not Enough Bars Loaded"))
+                    sMsg = VCheck.modLocalize.TL("Number of bars loaded is less than the number of bars defined in back test( %1 ), and you might get incorrect votes, do you want to proceed?", nBarsRequired)
+                    eResult = MsgBox(sMsg, MsgBoxStyle.YesNo, VCheck.modLocalize.TL("Not Enough Bars Loaded"))
                     ' Answering No rejects the edit. Answering Yes keeps it even though fewer bars
                     ' are loaded than required.
                     If eResult = MsgBoxResult.No Then
@@ -366,14 +366,14 @@ Public Class frmTimeframes
                 ' raise both messages.
                 If enuPeriodicity = VTBase80.enuPeriodicity.EOD_1 Then
                     If nBarsLoaded > 250 Then
-                        eResult = MsgBox(VTBase80.modLocalize.TL("The max number of bars allowed for this timeframe is ") & 250, MsgBoxStyle.Information, VTBase80.modLocalize.TL("Too Many Bars Loaded"))
+                        eResult = MsgBox(VCheck.modLocalize.TL("The max number of bars allowed for this timeframe is ") & 250, MsgBoxStyle.Information, VCheck.modLocalize.TL("Too Many Bars Loaded"))
                         mbValidated = False
                     End If
                 End If
                 ' With no analysis ticked, nFlatPatternBTBars keeps its starting value of 2000.
                 ' Otherwise the limit is goPatternMgr.MaxBarsToRun.
                 If nBarsLoaded > nFlatPatternBTBars Then
-                    eResult = MsgBox(VTBase80.modLocalize.TL("The max number of bars allowed for this timeframe is ") & nFlatPatternBTBars, MsgBoxStyle.Information, VTBase80.modLocalize.TL("Too Many Bars Loaded"))
+                    eResult = MsgBox(VCheck.modLocalize.TL("The max number of bars allowed for this timeframe is ") & nFlatPatternBTBars, MsgBoxStyle.Information, VCheck.modLocalize.TL("Too Many Bars Loaded"))
                     mbValidated = False
                 End If
             End If

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports VTUtility80.CUtility
-Imports VTBase80.modLocalize
+Imports VCheck.modLocalize
 Imports VTBase80.modOTError
 Imports System.Runtime.InteropServices
 
