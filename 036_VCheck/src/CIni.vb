@@ -48,12 +48,7 @@ Partial Public Class CIni
     Private Const DEFAULT_ITEM_VERSION As String = "Version"
 
 
-    ''' <summary>
-    ''' The "A" entry points take ANSI strings, so text outside the system code page does not
-    ''' round-trip through INI files.
-    ''' </summary>
-    Private Declare Function GPPS Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String, ByVal lpReturnedString As String, ByVal nSize As Int32, ByVal lpFileName As String) As Int32
-    Private Declare Function WPPS Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal sSection As String, ByVal sItem As String, ByVal sNewValue As String, ByVal lpFileName As String) As Int32
+    ' GPPS, WPPS and WritePrivateProfileSection (kernel32's profile calls) are in CIni.Profile.vb.
 
     ''' <summary>
     ''' The numeric values of this enum are stored in the Type column of every table, so members
@@ -80,6 +75,26 @@ Partial Public Class CIni
     Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
         mcolData = CType(oData.GetValue("mcolData", GetType(SortedList)), SortedList)
     End Sub 'New
+
+    ''' <summary>
+    ''' An empty store in memory only.
+    ''' </summary>
+    Public Sub New()
+        mcolData = New SortedList(CType(New CaseInsensitiveComparer, IComparer))
+    End Sub
+
+    ''' <summary>
+    ''' A store on table sTable of the database sPath (created when missing), or on the caller's
+    ''' open database oDB.
+    ''' </summary>
+    Public Sub New(ByVal sPath As String, ByVal sTable As String, Optional ByVal sPassword As String = "", Optional ByVal oDB As dao.Database = Nothing)
+        Me.New()
+        If oDB Is Nothing Then
+            Initialize(sPath, sTable, sPassword)
+        Else
+            Initialize(sPath, sTable, sPassword, oDB, goDBEngine)
+        End If
+    End Sub
 
     <SecurityPermission(SecurityAction.Demand, SerializationFormatter:=True)> _
     Protected Sub GetObjectData(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext) Implements ISerializable.GetObjectData
@@ -273,7 +288,6 @@ Partial Public Class CIni
         End Try
     End Sub
 
-    Private Declare Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
     Public Shared Sub SaveSectionToIni(ByVal sSection As String, ByVal sData As String, ByVal sPath As String)
         Const sPROC_NAME As String = "CIni.SaveSectionToIni"
 
@@ -2448,7 +2462,7 @@ Partial Public Class CIni
         Return LoadData(sSection, sItem, lDefaultColor)
     End Function
 
-    Private Function INSDisplaySettings_LineStyle(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineStyle As modConstants.enuLineStyle) As modConstants.enuLineStyle Implements INSDisplaySettings.LineStyle
+    Private Function INSDisplaySettings_LineStyle(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineStyle As VTBase80.enuLineStyle) As VTBase80.enuLineStyle Implements INSDisplaySettings.LineStyle
         ' The line style is stored as its Int32 value.
         Return CType(LoadData(sSection, sItem, CInt(nDefaultLineStyle)), enuLineStyle)
     End Function

@@ -20,6 +20,13 @@ Public Module modConstants
     ''' The trailing backslash lets an executable's file name be appended directly to form its
     ''' subkey path.
     ''' </summary>
+    ''' <summary>
+    ''' The error number that CIni raises for a failed ini write.
+    ''' </summary>
+    Public Enum olErrorConstants
+        olError = CExceptionBase.ERROR_CODE_BASE
+    End Enum
+
     Public Const REG_APP_PATH As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\"
 
     Public Const INI_SECT_PROD As String = "VTDIR"
@@ -35,17 +42,5 @@ Public Module modConstants
     Public Const INI_SECT_REG As String = "REG"
     Public Const INI_SECT_REGVER As String = "REGVER"
 
-    ''' <summary>
-    ''' The GUID fixes this enum's identity for COM. Changing it breaks anything already bound
-    ''' to it.
-    ''' </summary>
-    <Guid("32F68F0C-1362-4F6E-8988-FBA758FF112F")>
-    Public Enum enuLineStyle As Integer
-        enuLineStyleSolid = 0
-        enuLineStyleDash = 1
-        enuLineStyleDot = 2
-        enuLineStyleDashDot = 3
-        enuLineStyleDashDotDot = 4
-    End Enum
 
 End Module

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 
 Imports dao
-Module modGlobals
+Public Module modGlobals
 
 
     'global file system vars

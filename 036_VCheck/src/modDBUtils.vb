@@ -1,0 +1,36 @@
+Namespace Global.VTUtility80
+
+    ''' <summary>
+    ''' Database helpers that the whole program calls as VTUtility80.modDBUtils. They stand here,
+    ''' beside CIni, because CIni needs them and VTUtility80 builds on this library.
+    ''' </summary>
+    Public Module modDBUtils
+
+        ''' <summary>
+        ''' Makes text safe inside a single-quoted SQL literal by doubling its quotes: O'Neil gives
+        ''' O''Neil.
+        ''' </summary>
+        Public Function SQLFixup(ByVal sText As String) As String
+            If sText Is Nothing Then
+                Return ""
+            End If
+            Return sText.Replace("'", "''")
+        End Function
+
+        ''' <summary>
+        ''' True when the database has a table (or linked table) of that name, in any letter case.
+        ''' </summary>
+        Public Function DAOTableExists(ByVal oDB As dao.Database, ByVal sTableName As String) As Boolean
+            Dim nIt As Integer
+            oDB.TableDefs.Refresh()
+            For nIt = 0 To oDB.TableDefs.Count - 1
+                If String.Compare(oDB.TableDefs(nIt).Name, sTableName, StringComparison.OrdinalIgnoreCase) = 0 Then
+                    Return True
+                End If
+            Next nIt
+            Return False
+        End Function
+
+    End Module
+
+End Namespace
