@@ -134,6 +134,16 @@ Public Class CInet
    End Class
 
    '***********************************************************
+   Public Sub New(nTimeout As Integer, bEncoding As Boolean)
+      ' nTimeout is the ConnectionTimeout in seconds; bEncoding picks how PostData builds the body.
+      mnTimeout = nTimeout
+      mbEncoding = bEncoding
+      moCookies = New CookieContainer()
+      moResetEvent = New ManualResetEvent(False)
+   End Sub
+
+
+   '***********************************************************
    Public Sub Dispose() Implements System.IDisposable.Dispose
       ' The callbacks test moResetEvent for Nothing before signalling, so a callback arriving
       ' after Dispose does not fail on it.
