@@ -17,7 +17,7 @@ Imports VTBase80.VTIndicator
 Imports VTBase80.VTMainForm
 
 Partial Public Class mdiMain
-	Inherits VTBase80.frmDirectX
+	Inherits frmDirectX
 
     ' Shared UserInterface Attributes
 

@@ -1,12 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-Imports VTBase80.INSMouseForm
-Imports VTBase80.IVTMDIMainUI
-Imports VTBase80.IVTEXE
 Imports VTBase80.IVTDACEnumUtilities
 Imports VTBase80.modExports
-Imports VTBase80.IVTMDIMain
 Imports VTBase80.DASMgr
 Imports VTBase80.API_BROKERCONNECTIVITY
 Imports VTBase80.API_BROKERCONNECTIVITY.APIErrors

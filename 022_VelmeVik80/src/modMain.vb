@@ -1,6 +1,5 @@
 Imports System.Runtime.Remoting.Channels.Http
 Imports VTBase80.API_BROKERCONNECTIVITY.APIErrors
-Imports VTBase80.IVTMDIMain
 Imports VTBase80.modRemote
 Imports VTBase80.DASMgr.MAP_ID
 
@@ -13,6 +12,12 @@ Module modMain
     Public goConverted As VTBase80.IVTMDIMain
 
     Public goRemoteChannel As HttpServerChannel
+
+    ''' <summary>
+    ''' The VB6 scale modes that IVTMDIMainUI.ScaleX and ScaleY convert between.
+    ''' </summary>
+    Public Const vbTwips As Short = 1
+    Public Const vbPixels As Short = 3
 
 
 End Module

@@ -12,9 +12,9 @@ Public Interface IVTMDIMain
     ''' </summary>
     <Guid("EB2F2E97-887C-451c-A225-F8D9F3E94235")> _
     Enum enuPasteSymbolsAction
-        enuCurrentGroup
-        enuNewGroup
-        enuAutoGroup
+        DefaultPasteAction
+        PasteSymbolsNewGroup
+        PasteSymbolsAutoGroup
     End Enum
 
     ''' <summary>
