@@ -418,74 +418,74 @@ Partial Public Class mdiMain
             ' reads as vbCustom.
             Select Case Cursor
                 Case Cursors.Arrow
-                    Return enuMousePointers.vbArrow
+                    Return enuMousePointers.enuArrow
                 Case Cursors.WaitCursor
-                    Return enuMousePointers.vbArrowHourglass
+                    Return enuMousePointers.enuArrowHourGlass
                 Case Cursors.Cross
-                    Return enuMousePointers.vbCrosshair
+                    Return enuMousePointers.enuCrossHair
                 Case Cursors.Default
-                    Return enuMousePointers.vbDefault
+                    Return enuMousePointers.enuDefault
                 Case Cursors.WaitCursor
-                    Return enuMousePointers.vbHourglass
+                    Return enuMousePointers.enuHourGlass
                 Case Cursors.IBeam
-                    Return enuMousePointers.vbIbeam
+                    Return enuMousePointers.enuIBeam
                 Case Cursors.No
-                    Return enuMousePointers.vbNoDrop
+                    Return enuMousePointers.enuNoDrop
                 Case Cursors.SizeAll
-                    Return enuMousePointers.vbSizeAll
+                    Return enuMousePointers.enuSizeAll
                 Case Cursors.SizeNESW
-                    Return enuMousePointers.vbSizeNESW
+                    Return enuMousePointers.enuSizeNESW
                 Case Cursors.SizeNS
-                    Return enuMousePointers.vbSizeNS
+                    Return enuMousePointers.enuSizeNS
                 Case Cursors.SizeNWSE
-                    Return enuMousePointers.vbSizeNWSE
+                    Return enuMousePointers.enuSizeNWSE
                 Case Cursors.SizeAll
-                    Return enuMousePointers.vbSizePointer
+                    Return enuMousePointers.enuSizePointer
                 Case Cursors.SizeWE
-                    Return enuMousePointers.vbSizeWE
+                    Return enuMousePointers.enuSizeWE
                 Case Cursors.UpArrow
-                    Return enuMousePointers.vbUpArrow
+                    Return enuMousePointers.enuUpArrow
                 Case Else
-                    Return enuMousePointers.vbCustom
+                    Return enuMousePointers.enuCustom
             End Select
         End Get
         Set(ByVal Value As enuMousePointers)
             Select Case Value
                 ' vbCustom and vbIconPointer leave the current cursor unchanged; a custom image is
                 ' set through MouseIcon instead. Any code not listed also leaves it unchanged.
-                Case enuMousePointers.vbCustom
-                Case enuMousePointers.vbIconPointer
-                Case enuMousePointers.vbArrow
+                Case enuMousePointers.enuCustom
+                Case enuMousePointers.enuIconPointer
+                Case enuMousePointers.enuArrow
                     Me.Cursor = Cursors.Arrow
-                Case enuMousePointers.vbArrowHourglass
+                Case enuMousePointers.enuArrowHourGlass
                     Me.Cursor = Cursors.WaitCursor
                 ' There is no question-mark cursor here, so vbArrowQuestion shows the plain arrow
                 ' and reads back as vbArrow.
-                Case enuMousePointers.vbArrowQuestion
+                Case enuMousePointers.enuArrowQuestion
                     Me.Cursor = Cursors.Arrow
-                Case enuMousePointers.vbCrosshair
+                Case enuMousePointers.enuCrossHair
                     Me.Cursor = Cursors.Cross
-                Case enuMousePointers.vbDefault
+                Case enuMousePointers.enuDefault
                     Me.Cursor = Cursors.Default
-                Case enuMousePointers.vbHourglass
+                Case enuMousePointers.enuHourGlass
                     Me.Cursor = Cursors.WaitCursor
-                Case enuMousePointers.vbIbeam
+                Case enuMousePointers.enuIBeam
                     Me.Cursor = Cursors.IBeam
-                Case enuMousePointers.vbNoDrop
+                Case enuMousePointers.enuNoDrop
                     Me.Cursor = Cursors.No
-                Case enuMousePointers.vbSizeAll
+                Case enuMousePointers.enuSizeAll
                     Me.Cursor = Cursors.SizeAll
-                Case enuMousePointers.vbSizeNESW
+                Case enuMousePointers.enuSizeNESW
                     Me.Cursor = Cursors.SizeNESW
-                Case enuMousePointers.vbSizeNS
+                Case enuMousePointers.enuSizeNS
                     Me.Cursor = Cursors.SizeNS
-                Case enuMousePointers.vbSizeNWSE
+                Case enuMousePointers.enuSizeNWSE
                     Me.Cursor = Cursors.SizeNWSE
-                Case enuMousePointers.vbSizePointer
+                Case enuMousePointers.enuSizePointer
                     Me.Cursor = Cursors.SizeAll
-                Case enuMousePointers.vbSizeWE
+                Case enuMousePointers.enuSizeWE
                     Me.Cursor = Cursors.SizeWE
-                Case enuMousePointers.vbUpArrow
+                Case enuMousePointers.enuUpArrow
                     Me.Cursor = Cursors.UpArrow
 
             End Select

@@ -574,28 +574,28 @@ Public Enum enuMouseButtons
 End Enum
 
 ''' <summary>
-''' Members are listed by name, not by value. Values run 0 to 15 plus 99 for vbCustom, so check for
+''' Members are listed by name, not by value. Values run 0 to 15 plus 99 for enuCustom, so check for
 ''' a free number before adding one.
 ''' </summary>
 <Guid("545C27A9-CD1E-4F0A-AAB1-0609ABA46AF8")> _
 Public Enum enuMousePointers
-    vbArrow = 1
-    vbArrowHourglass = 13
-    vbArrowQuestion = 14
-    vbCrosshair = 2
-    vbCustom = 99
-    vbDefault = 0
-    vbHourglass = 11
-    vbIbeam = 3
-    vbIconPointer = 4
-    vbNoDrop = 12
-    vbSizeAll = 15
-    vbSizeNESW = 6
-    vbSizeNS = 7
-    vbSizeNWSE = 8
-    vbSizePointer = 5
-    vbSizeWE = 9
-    vbUpArrow = 10
+    enuArrow = 1
+    enuArrowHourGlass = 13
+    enuArrowQuestion = 14
+    enuCrossHair = 2
+    enuCustom = 99
+    enuDefault = 0
+    enuHourGlass = 11
+    enuIBeam = 3
+    enuIconPointer = 4
+    enuNoDrop = 12
+    enuSizeAll = 15
+    enuSizeNESW = 6
+    enuSizeNS = 7
+    enuSizeNWSE = 8
+    enuSizePointer = 5
+    enuSizeWE = 9
+    enuUpArrow = 10
 End Enum
 
 ''' <summary>

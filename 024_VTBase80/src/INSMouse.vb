@@ -1,8 +1,9 @@
+Imports System.Runtime.InteropServices
+
 ''' <summary>
-''' The program's busy pointer (goMouse): Busy shows the hourglass while a long job runs, Done puts
-''' the pointer back, and Pointer sets a given pointer.
+''' The program's busy cursor: Busy and Done pair up (they may nest), Pointer sets a cursor shape.
 ''' </summary>
-<System.Runtime.InteropServices.Guid(INSMouseGUID)> _
+<Guid(INSMouseGUID)> _
 Public Interface INSMouse
     Sub Busy()
     Sub Done()
