@@ -1,9 +1,12 @@
 Imports System.Runtime.InteropServices
 
 ''' <summary>
-''' The mouse pointer service that the plug-in libraries hold in their goMouse field (Nothing until
-''' the host hands one over). No plug-in calls a member of it yet.
+''' The program's busy pointer (goMouse): Busy shows the hourglass while a long job runs, Done puts
+''' the pointer back, and Pointer sets a given pointer.
 ''' </summary>
-<Guid("D10182F3-F7DD-4F65-AE85-02D65922F928")> _
+<Guid(INSMouseGUID)> _
 Public Interface INSMouse
+    Sub Busy()
+    Sub Done()
+    Property Pointer() As enuMousePointers
 End Interface
