@@ -29,6 +29,13 @@ namespace TordeRex
         bool IsPermedForSymbol([In, MarshalAs(UnmanagedType.BStr)] string bstrSymbol);
         [DispId(0x26)]
         bool IsDemoAccount();
+
+        // Properties callers read; the declarations above list methods only.
+        string Account { get; }
+        enumAcctState State { get; }
+        bool PermedForEquities { get; }
+        bool PermedForFutures { get; }
+        bool PermedForForex { get; }
     }
 
     [ComImport, Guid("09E78339-1410-4CBA-BEE2-345A4927534B"), TypeLibType((short) 0x1040)]
@@ -61,6 +68,9 @@ namespace TordeRex
         void LoadAll();
         [DispId(8)]
         void ClearCache();
+
+        // Properties callers read; the declarations above list methods only.
+        MiroliaAccount DefaultAccount { get; set; }
     }
 
     [ComImport, Guid("B0A7492B-98C1-4A1C-BC62-F611EAFF97C6"), TypeLibType((short) 0x1040)]
@@ -68,6 +78,11 @@ namespace TordeRex
     {
         [DispId(1)]
         void ShowChangeOrderDlg();
+
+        // Properties callers read; the declarations above list methods only.
+        string OrderNumber { get; }
+        string Symbol { get; }
+        MiroliaAccount Account { get; }
     }
 
     [ComImport, Guid("2397E987-F7AC-4EF1-8959-93299079FEE9"), TypeLibType((short) 0x1040)]
@@ -131,6 +146,12 @@ namespace TordeRex
         /// </summary>
         [DispId(0x15)]
         bool SubmitStrategy([In] int lOpenClose, int lVolume, [MarshalAs(UnmanagedType.BStr)] string bstrUnderlier, double dPrice, int lTif, int lCapacity, int lOrdType, int lVolType, [MarshalAs(UnmanagedType.Interface)] MiroliaAccount pAcct, [MarshalAs(UnmanagedType.BStr)] string bstrMarket, [MarshalAs(UnmanagedType.BStr)] string bstrCondSymbol, int lCondType, double dCondPrice, DateTime timeActivate, [MarshalAs(UnmanagedType.Interface)] MiroliaSubmitStrategyLegs pLegs, [MarshalAs(UnmanagedType.BStr), In, Out] ref string pbstrRetMsg);
+
+        // Properties callers read; the declarations above list methods only.
+        MiroliaAccounts Accounts { get; }
+        MiroliaOpenOrders OpenOrders { get; }
+        MiroliaPositions Positions { get; }
+        MiroliaRoutes Routes { get; }
     }
 
     [ComImport, Guid("3AB83090-6DFF-44D8-B85F-F1634E6AAAFB"), TypeLibType((short) 0x1040)]
@@ -162,6 +183,15 @@ namespace TordeRex
         void ShowClosePartDlg();
         [DispId(20)]
         bool CancelAndClose();
+
+        // Properties callers read; the declarations above list methods only.
+        MiroliaAccount Account { get; }
+        string Symbol { get; }
+        int AggregatePosition { get; }
+        int CloseableShares { get; }
+        int PendingBuyShares { get; }
+        int PendingSellShares { get; }
+        double AveragePrice2 { get; }
     }
 
     [ComImport, Guid("F0C57064-A8D5-4B46-BA18-D010E582A767"), TypeLibType((short) 0x1040)]

@@ -28,5 +28,10 @@ namespace TordeRex {
 		public virtual extern bool IsPermedForSymbol([System.Runtime.InteropServices.In, System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] string bstrSymbol);
 		[System.Runtime.InteropServices.DispId(38), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
 		public virtual extern bool IsDemoAccount();
+		public virtual extern string Account { get; }
+		public virtual extern enumAcctState State { get; }
+		public virtual extern bool PermedForEquities { get; }
+		public virtual extern bool PermedForFutures { get; }
+		public virtual extern bool PermedForForex { get; }
 	}
 }

@@ -38,5 +38,6 @@ namespace TordeRex {
 		public virtual extern void LoadAll();
 		[System.Runtime.InteropServices.DispId(8), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
 		public virtual extern void ClearCache();
+		public virtual extern MiroliaAccount DefaultAccount { get; set; }
 	}
 }

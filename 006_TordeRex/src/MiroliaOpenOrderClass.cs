@@ -6,5 +6,8 @@ namespace TordeRex {
 	public class MiroliaOpenOrderClass : IMiroliaOpenOrder, MiroliaOpenOrder {
 		[System.Runtime.InteropServices.DispId(1), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
 		public virtual extern void ShowChangeOrderDlg();
+		public virtual extern string OrderNumber { get; }
+		public virtual extern string Symbol { get; }
+		public virtual extern MiroliaAccount Account { get; }
 	}
 }

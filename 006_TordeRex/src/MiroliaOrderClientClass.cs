@@ -45,5 +45,36 @@ namespace TordeRex {
 		/// </summary>
 		[System.Runtime.InteropServices.DispId(21), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
 		public virtual extern bool SubmitStrategy([System.Runtime.InteropServices.In] int lOpenClose, int lVolume, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] string bstrUnderlier, double dPrice, int lTif, int lCapacity, int lOrdType, int lVolType, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Interface)] MiroliaAccount pAcct, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] string bstrMarket, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] string bstrCondSymbol, int lCondType, double dCondPrice, System.DateTime timeActivate, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.Interface)] MiroliaSubmitStrategyLegs pLegs, [System.Runtime.InteropServices.In, System.Runtime.InteropServices.Out, System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.BStr)] ref string pbstrRetMsg);
+		/// <summary>
+		/// The events of _IMiroliaOrderClientEvents_Event, raised by the component.
+		/// </summary>
+		public virtual extern event _IMiroliaOrderClientEvents_OnConnectEventHandler OnConnect;
+		public virtual extern event _IMiroliaOrderClientEvents_OnCloseEventHandler OnClose;
+		public virtual extern event _IMiroliaOrderClientEvents_OnLogonSucceedEventHandler OnLogonSucceed;
+		public virtual extern event _IMiroliaOrderClientEvents_OnSubmitEventHandler OnSubmit;
+		public virtual extern event _IMiroliaOrderClientEvents_OnAcknowledgeEventHandler OnAcknowledge;
+		public virtual extern event _IMiroliaOrderClientEvents_OnExecuteEventHandler OnExecute;
+		public virtual extern event _IMiroliaOrderClientEvents_OnRemoveEventHandler OnRemove;
+		public virtual extern event _IMiroliaOrderClientEvents_OnHistoryAddedEventHandler OnHistoryAdded;
+		public virtual extern event _IMiroliaOrderClientEvents_OnPositionAddedEventHandler OnPositionAdded;
+		public virtual extern event _IMiroliaOrderClientEvents_OnPositionUpdatedEventHandler OnPositionUpdated;
+		public virtual extern event _IMiroliaOrderClientEvents_OnBalanceUpdateEventHandler OnBalanceUpdate;
+		public virtual extern event _IMiroliaOrderClientEvents_OnDefaultAccountChangedEventHandler OnDefaultAccountChanged;
+		public virtual extern event _IMiroliaOrderClientEvents_OnAccountLoadingEventHandler OnAccountLoading;
+		public virtual extern event _IMiroliaOrderClientEvents_OnAccountLoadedEventHandler OnAccountLoaded;
+		public virtual extern event _IMiroliaOrderClientEvents_OnCancelPlacedEventHandler OnCancelPlaced;
+		public virtual extern event _IMiroliaOrderClientEvents_OnReplacePlacedEventHandler OnReplacePlaced;
+		public virtual extern event _IMiroliaOrderClientEvents_OnReplaceRejectedEventHandler OnReplaceRejected;
+		public virtual extern event _IMiroliaOrderClientEvents_OnCancelRejectedEventHandler OnCancelRejected;
+		public virtual extern event _IMiroliaOrderClientEvents_OnAccountUnavailableEventHandler OnAccountUnavailable;
+		public virtual extern event _IMiroliaOrderClientEvents_OnPositionStrategyGroupAddedEventHandler OnPositionStrategyGroupAdded;
+		public virtual extern event _IMiroliaOrderClientEvents_OnPositionStrategyGroupUpdatedEventHandler OnPositionStrategyGroupUpdated;
+		public virtual extern event _IMiroliaOrderClientEvents_OnPositionStrategyGroupRemovedEventHandler OnPositionStrategyGroupRemoved;
+		public virtual extern event _IMiroliaOrderClientEvents_OnJournalSubmitEventHandler OnJournalSubmit;
+		public virtual extern event _IMiroliaOrderClientEvents_OnBeforeAccountsReloadEventHandler OnBeforeAccountsReload;
+		public virtual extern MiroliaAccounts Accounts { get; }
+		public virtual extern MiroliaOpenOrders OpenOrders { get; }
+		public virtual extern MiroliaPositions Positions { get; }
+		public virtual extern MiroliaRoutes Routes { get; }
 	}
 }

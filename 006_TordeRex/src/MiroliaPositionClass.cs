@@ -24,5 +24,12 @@ namespace TordeRex {
 		/// </summary>
 		[System.Runtime.InteropServices.DispId(20), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
 		public virtual extern bool CancelAndClose();
+		public virtual extern MiroliaAccount Account { get; }
+		public virtual extern string Symbol { get; }
+		public virtual extern int AggregatePosition { get; }
+		public virtual extern int CloseableShares { get; }
+		public virtual extern int PendingBuyShares { get; }
+		public virtual extern int PendingSellShares { get; }
+		public virtual extern double AveragePrice2 { get; }
 	}
 }

@@ -415,6 +415,10 @@ namespace TordeRex {
         /// </summary>
         asReloading = 2,
         asLoaded = 3,
+        /// <summary>
+        /// The name callers test an account's State against once it is loaded and open for trading.
+        /// </summary>
+        MIROLIA_ACCT_ENABLED = asLoaded,
         asUnavailable = 4,
     }
     

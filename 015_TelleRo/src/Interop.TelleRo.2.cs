@@ -234,6 +234,21 @@ namespace TelleRo
         [MethodImpl(MethodImplOptions.InternalCall), SpecialName]
         [DispId(0x8f)]
         public virtual extern enumStopLimitUnit get_StopLimitUnit([In] enumSecurityType type);
+
+        // Events of IMiroliaPrefsEvents_Event, raised by the component.
+        public virtual extern event IMiroliaPrefsEvents_OnPrefsChangedEventHandler OnPrefsChanged;
+        public virtual extern event IMiroliaPrefsEvents_OnWatchlistRemovedEventHandler OnWatchlistRemoved;
+        public virtual extern event IMiroliaPrefsEvents_OnWatchlistAddedEventHandler OnWatchlistAdded;
+        public virtual extern event IMiroliaPrefsEvents_OnWatchlistRenamedEventHandler OnWatchlistRenamed;
+        public virtual extern event IMiroliaPrefsEvents_OnBasketRemovedEventHandler OnBasketRemoved;
+        public virtual extern event IMiroliaPrefsEvents_OnBasketAddedEventHandler OnBasketAdded;
+        public virtual extern event IMiroliaPrefsEvents_OnBasketRenamedEventHandler OnBasketRenamed;
+        public virtual extern event IMiroliaPrefsEvents_OnFXBoardRemovedEventHandler OnFXBoardRemoved;
+        public virtual extern event IMiroliaPrefsEvents_OnFXBoardAddedEventHandler OnFXBoardAdded;
+        public virtual extern event IMiroliaPrefsEvents_OnFXBoardRenamedEventHandler OnFXBoardRenamed;
+        public virtual extern event IMiroliaPrefsEvents_OnChartRemovedEventHandler OnChartRemoved;
+        public virtual extern event IMiroliaPrefsEvents_OnChartAddedEventHandler OnChartAdded;
+        public virtual extern event IMiroliaPrefsEvents_OnChartRenamedEventHandler OnChartRenamed;
     }
 
     /// <summary>

@@ -445,6 +445,12 @@ namespace TelleRo {
         /// One past the last server, so siMAX equals the server count (3).
         /// </summary>
         siMAX = 3,
+
+        /// <summary>
+        /// The names callers use for the quote and the order server.
+        /// </summary>
+        MIROLIA_QUOTE_SERVER = siQuotes,
+        MIROLIA_ORD_SERVER = siOrders,
     }
 
     /// <summary>

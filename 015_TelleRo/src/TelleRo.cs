@@ -1128,7 +1128,7 @@ namespace TelleRo
     {
       // SuppressFinalize comes after this call, so the GC does not run finalization again for an
       // instance already cleaned up here.
-      Finalize();
+      ReleaseEventSinks();
       System.GC.SuppressFinalize(this);
     }
   }
