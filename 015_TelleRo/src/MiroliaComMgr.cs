@@ -15,7 +15,8 @@ namespace TelleRo
         bool IsPreviousInstanceDetected(string bstrUserID);
         /// <summary>
         /// Logs the user on to the quote and order servers for the calling application (lAppID).
-        /// False when the logon is refused; the servers then report through the events.
+        /// False when the logon is refused (OnLogonDeny tells why); after True the quotes and
+        /// order clients report their logon through their events.
         /// </summary>
         bool DoLogin(int lAppID, string bstrUserID, string bstrPassword, string bstrOptions);
         MiroliaPrefs Prefs { get; }

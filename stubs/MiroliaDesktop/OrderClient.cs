@@ -2,8 +2,6 @@
 // accounts, open orders, positions and routes it hands out, and the order life cycle (submit,
 // acknowledge, fill against the given prices, reject, cancel, replace) told through its events.
 using System;
-using System.Collections;
-using System.Collections.Generic;
 using System.Linq;
 using TordeRex;
 

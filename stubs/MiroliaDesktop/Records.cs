@@ -68,7 +68,10 @@ namespace MiroliaDesktop
 
         List<DesktopAccount> Items()
         {
-            return Desktop.Accounts.Values.Where(a => a.moClient == moClient).ToList();
+            lock (Desktop.Lock)
+            {
+                return Desktop.Accounts.Values.Where(a => a.moClient == moClient).ToList();
+            }
         }
 
         public MiroliaAccount DefaultAccount
