@@ -30,14 +30,31 @@ Public Class CPatternGap3
     Private Const COMMON As String = "Common Gap"
 #End Region
 
+#Region "Construction"
+    ''' <summary>
+    ''' Names the finder and sets its nine parameters to the values the parameter notes in
+    ''' FindPatterns give; all of them can be edited.
+    ''' </summary>
+    Public Sub New()
+        msName = "Gaps 3"
+        msShortName = "Gap3"
+        msUniqueID = "Gap3"
+        mbCPRM3 = True
+        mnNumMeasurements = 3
+        masParamName = New String() {"Gap Type", "Min Bars Breakaway", "Min Bars Measured", "Max Bars Measured", "Bars Back", _
+                                     "Large Gap Factor", "Average Gap Bars", "Large Gap Threshold", "Large Gap Ceiling"}
+        mafParamValue = New Single() {0.0F, 5.0F, 3.0F, 10.0F, 1.0F, 2.0F, 10.0F, 1.5F, 3.0F}
+        mabParmIsEditable = New Boolean() {True, True, True, True, True, True, True, True, True}
+    End Sub
+#End Region
+
 #Region "CPatternBase Overrides"
     Public Overrides Function ValidParameters(ByRef sErrorDescription As String) As Boolean
         Dim sNativeErrorInfo As String = String.Empty
 
         Try
-            ' All nine parameters must be strictly positive. Zero or negative in any of them
-            ' fails.
-            If Me.mafParamValue(0) > 0.0F And Me.mafParamValue(1) > 0.0F And Me.mafParamValue(2) > 0.0F And _
+            ' Parameter 0 may be 0 (all gap types); the other eight must be strictly positive.
+            If Me.mafParamValue(0) >= 0.0F And Me.mafParamValue(1) > 0.0F And Me.mafParamValue(2) > 0.0F And _
                Me.mafParamValue(3) > 0.0F And Me.mafParamValue(4) > 0.0F And Me.mafParamValue(5) > 0.0F And _
                Me.mafParamValue(6) > 0.0F And Me.mafParamValue(7) > 0.0F And Me.mafParamValue(8) > 0.0F Then
                 ValidParameters = True
@@ -399,7 +416,7 @@ Public Class CPatternGap3
             .dStartDate = oDP.Date(.nStartRec)
             .nEndRec = nBrokeRec
             .dEndDate = oDP.Date(nBrokeRec)
-            .nTerm = enuTerm.Short
+            .nTerm = enuTerm.enuTermShort
 
             If nDirection = CPatternBase.enuSignalSign.Bullish Then
 
@@ -487,7 +504,7 @@ Public Class CPatternGap3
             'MACD histogram at the start of the pattern
             .sTimeCode = CInt(Math.Min(Math.Max(afMACDHist(.nStartRec) * 10.0F, -9.0F), 9.0F))
             atResults(nNumPatterns).afMeasurements(2) = afMACDHist(.nStartRec)
-            .nType = CPatternBase.enuPatternType.Gap
+            .nType = CPatternBase.enuPatternType.COMPLETE
 
             If bPattern = True Then
                 sKey = AddResult(atPatternData, nNumPatterns, atResults, True)
@@ -529,7 +546,7 @@ Public Class CPatternGap3
             .dStartDate = oDP.Date(.nStartRec)
             .nEndRec = nBrokeRec
             .dEndDate = oDP.Date(nBrokeRec)
-            .nTerm = enuTerm.Short
+            .nTerm = enuTerm.enuTermShort
 
             Select Case nDirection
                 Case CPatternBase.enuSignalSign.Bullish
@@ -576,7 +593,7 @@ Public Class CPatternGap3
             'MACD histogram at the start of the pattern
             .sTimeCode = CInt(Math.Min(Math.Max(afMACDHist(.nStartRec) * 10.0F, -9.0F), 9.0F))
             atResults(nNumPatterns).afMeasurements(2) = afMACDHist(.nStartRec)
-            .nType = CPatternBase.enuPatternType.Gap
+            .nType = CPatternBase.enuPatternType.COMPLETE
 
             If bPattern = True Then
                 sKey = AddResult(atPatternData, nNumPatterns, atResults, True)
