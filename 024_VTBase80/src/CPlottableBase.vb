@@ -20,6 +20,8 @@ Public MustInherit Class CPlottableBase
     End Structure
 
     Protected msName As String = ""
+    Protected msShortName As String = ""
+    Protected mnLibraryID As Integer
 
     Protected masParamName() As String = {}
     Protected manParamType() As enuParamType = {}
@@ -48,6 +50,7 @@ Public MustInherit Class CPlottableBase
     ' The name a trade plan step shows; the full name unless the plug-in has a shorter one.
     Public Overridable ReadOnly Property ShortName() As String
         Get
+            If msShortName.Length > 0 Then Return msShortName
             Return Name
         End Get
     End Property
@@ -220,7 +223,7 @@ Public MustInherit Class CPlottableBase
     ''' </summary>
     Public Overridable ReadOnly Property LibraryID() As Integer
         Get
-            Return 0
+            Return mnLibraryID
         End Get
     End Property
 
@@ -253,6 +256,19 @@ Public MustInherit Class CPlottableBase
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' False with a message in sErrorDescription when a parameter value can't be used.
+    ''' </summary>
+    Public Overridable Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Return True
+    End Function
+
+    Public Overridable ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
+        Get
+            Return nIndex >= 0 And nIndex < mafParamValue.Length
+        End Get
+    End Property
 
     ' Releases what the plug-in holds; the base holds nothing to release.
     Public Overridable Sub Dispose()
