@@ -10,30 +10,16 @@ Partial Public Class CGeneticAlgorithm
     '-----------------------------------------------------------------------------
     'Genetic Algorithm - specific member variables, accessors and subs etc.
     '-----------------------------------------------------------------------------
-    Private mnNumGenes As Short,
-            mnNoOfRules As Short,
-            mnDiscretization As Short,
-            mnPopulationSize As Short,
-            mfConstraintMinProfit As Single,
-            mfConstraintMinAPR As Single,
-            mnConstraintMinHits As Integer,
-            mfConstraintMinHitRate As Single,
-            mfConstraintMaxExcursion As Single,
-            mnConstraintMinNumActiveGenes As Integer,
-            mfConstraintMinHRProfit As Single
+    ' The other settings and constraints are declared with the filters in CGeneticAlgorithm.vb.
+    Private mnNumGenes As Short
 
-    Private mbConstraintMinProfitEnabled As Boolean,
-            mbConstraintMinAPREnabled As Boolean,
-            mbConstraintMinHitsEnabled As Boolean,
-            mbConstraintMinHitRateEnabled As Boolean,
-            mbConstraintMaxExcursionEnabled As Boolean
+    Private mbConstraintMinProfitEnabled As Boolean
 
     '----------------------------------------------------------------------------------------
     'mafGridLong() and mafGridShort() hold the discretization intervals generated for
     'each gene.  A default grid is calculated uniformly.
     '-----------------------------------------------------------------------------------------
-    Private mafGridLong(,) As Single,
-            mafGridShort(,) As Single
+    Private mafGridLong(,) As Single
 
 
     '-----------------------------------------------------------------------------------------
@@ -44,8 +30,7 @@ Partial Public Class CGeneticAlgorithm
     '-----------------------------------------------------------------------------------------
     'manTypeLong() and manTypeShort() hold the type (e.g. discrete or continuous) of each gene
     '-----------------------------------------------------------------------------------------
-    Private manTypeLong() As enuGeneType,
-            manTypeShort() As enuGeneType
+    Private manTypeLong() As enuGeneType
 
     '-----------------------------------------------------------------------------------------
     'msName is the file name for the KB
@@ -62,9 +47,7 @@ Partial Public Class CGeneticAlgorithm
     'Note that matGoodRules() holds mnNumRules OUT of a total of mnPopulationSize chromosomes.
     'mnRulesFound is the number of rules actually found (<= mnPopulationSize)
     '-----------------------------------------------------------------------------------------
-    Private matPopulation() As CChromosome,
-            matGoodRules() As CChromosome,
-            mnRulesFound As Integer
+    Private matPopulation() As CChromosome
 
     '-----------------------------------------------------------------------------------------
     'mnFitnessType holds the criterion used to calculate fitness for each chromosome
@@ -306,31 +289,31 @@ Partial Public Class CGeneticAlgorithm
                         ' Profit fitness and penalties 0.4, 0, 0 the factor is 1 - 1.5 * 0.4 / 3 =
                         ' 0.8. Once the mean penalty exceeds 2/3 the factor turns negative.
                         Select Case mnFitnessType
-                            Case enuFitnessType.Profit
+                            Case enuFitnessType.enuPPTFit
                                 .Fitness = .Profit * (1 - 1.5 * (fMinAPRConstraint + fMinNumHitsConstraint + fMinHREffect) / 3)
                                 fSum = CSng(.Profit)
                                 vCurrentFitnessValue = vProfit
-                            Case enuFitnessType.APR
+                            Case enuFitnessType.enuAPRFit
                                 .Fitness = .APR * (1 - 1.5 * (fMinHREffect + fMinNumHitsConstraint + fMinProfitConstraint) / 3)
                                 fSum = CSng(.APR)
                                 vCurrentFitnessValue = vAPR
-                            Case enuFitnessType.HitRate
+                            Case enuFitnessType.enuHitRateFit
                                 .Fitness = .HitRate * (1 - 1.5 * (fMinAPRConstraint + fMinNumHitsConstraint + fMinProfitConstraint) / 3)
                                 fSum = CSng(.HitRate)
                                 vCurrentFitnessValue = vHitRate
-                            Case enuFitnessType.SignalToNoiseRatio
+                            Case enuFitnessType.enuSNRFit
                                 .Fitness = .SignalToNoiseRatio * (1 - (1.5 * (fMinHREffect + fMinAPRConstraint + fMinNumHitsConstraint + fMinProfitConstraint)) / 4)
                                 fSum = .SignalToNoiseRatio
                                 vCurrentFitnessValue = vSNR
-                            Case enuFitnessType.Excursion
+                            Case enuFitnessType.enuExcursionFit
                                 .Fitness = .Excursion * (1 - (1.5 * (fMinHREffect + fMinAPRConstraint + fMinNumHitsConstraint + fMinProfitConstraint)) / 4)
                                 fSum = .Excursion
                                 vCurrentFitnessValue = vExcursion
-                            Case enuFitnessType.WildersRisk
+                            Case enuFitnessType.enuWildersRiskFit
                                 .Fitness = .WildersRisk * (1 - (1.5 * (fMinHREffect + fMinAPRConstraint + fMinNumHitsConstraint + fMinProfitConstraint)) / 4)
                                 fSum = .WildersRisk
                                 vCurrentFitnessValue = vWildersRisk
-                            Case enuFitnessType.VBA_TARGET
+                            Case enuFitnessType.nnVBATarget
                                 .Fitness = fAverageTargetValue * (1 - (1.5 * (fMinHREffect + fMinAPRConstraint + fMinNumHitsConstraint + fMinProfitConstraint)) / 4)
                                 fSum = fAverageTargetValue
                                 vCurrentFitnessValue = vCurrentTargetValue

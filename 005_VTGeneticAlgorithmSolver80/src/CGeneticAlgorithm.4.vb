@@ -135,7 +135,7 @@ Partial Public Class CGeneticAlgorithm
 
                 ' Only threshold genes read Bound columns; other genes keep the zeros left by
                 ' ReDim.
-                If (nGeneType = enuGeneType.THRESHOLD) Then
+                If (nGeneType = enuGeneType.enuContinuous) Then
                     For dx = 0 To mnDiscretization - 2
                         dRet = CSng(oDataTable.Rows(i).Item("Bound" & dx))
                         If bLong Then

@@ -667,11 +667,10 @@ Partial Public Class CGeneticAlgorithm
 
         Try
 
-            Dim CmdDataCount As System.Data.OleDb.OleDbCommand
             Dim bKBExists As Boolean
             Dim bLongKBExists As Boolean
             Dim bShortKBExists As Boolean
-            Dim dbDataCount As System.Data.OleDb.OleDbConnection
+            Dim dbDataCount As VTUtility80.CADOConnection
             Dim nRecordCount As Integer
             Dim sDataTable As String
             Dim sSQL As String
@@ -690,19 +689,19 @@ Partial Public Class CGeneticAlgorithm
                 ' and Short.
                 Select Case nRunFor
 
-                    Case enuRunFor.Both
+                    Case enuRunFor.rfBoth
 
-                    Case enuRunFor.Long
+                    Case enuRunFor.rfLong
                         sSQL_Data &= " WHERE [SignalType] = 0 OR " & _
                          "[SignalType] = 1"
 
-                    Case enuRunFor.Short
+                    Case enuRunFor.rfShort
                         sSQL_Data &= " WHERE [SignalType] = 0 OR [SignalType]" &
                          " = 2"
 
                 End Select
 
-                dbDataCount = New System.Data.OleDb.OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
+                dbDataCount = New VTUtility80.CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";" & _
                     "Jet OLEDB:Engine Type=5;" & _
                     "Jet OLEDB:Compact Without Replica Repair=False;" & _
                     "Jet OLEDB:Create System Database=False;" & _
@@ -720,14 +719,10 @@ Partial Public Class CGeneticAlgorithm
                     "Data Source=" & msPath)
                 dbDataCount.Open()
 
-                CmdDataCount = New System.Data.OleDb.OleDbCommand(sSQL_Data, dbDataCount)
 
-                ' COUNT(*) always returns exactly one row, so ExecuteScalar yields a number even
+                ' COUNT(*) always returns exactly one row, so the first cell holds a number even
                 ' for an empty table.
-                nRecordCount = CInt(CmdDataCount.ExecuteScalar)
-
-                CmdDataCount.Dispose()
-                CmdDataCount = Nothing
+                nRecordCount = CInt(dbDataCount.GetDataTable(sSQL_Data, sDataTable).Rows(0)(0))
 
                 dbDataCount.Close()
                 dbDataCount.Dispose()

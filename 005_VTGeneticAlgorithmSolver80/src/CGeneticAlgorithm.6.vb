@@ -21,7 +21,7 @@ Partial Public Class CGeneticAlgorithm
             Dim db As CADOConnection
             Dim sTable As String
 
-            nOffset = GetDataSetSize(CGeneticAlgorithm.enuRunFor.enuBoth)
+            nOffset = GetDataSetSize(CGeneticAlgorithm.enuRunFor.rfBoth)
             sTable = msName & DATA_TABLE
 
             'set up the SQL statemet to accept the data

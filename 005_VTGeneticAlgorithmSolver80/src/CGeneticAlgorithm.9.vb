@@ -10,13 +10,13 @@ Partial Public Class CGeneticAlgorithm
     ''' the numeric value of every member after it.
     ''' </summary>
     Public Enum enuFitnessType
-        enuProfit
-        enuAPR
-        enuHitRate
-        enuSignalToNoise
-        enuExcursion
-        enuWildersRisk
-        enuOmniLanguageFormula
+        enuPPTFit
+        enuAPRFit
+        enuHitRateFit
+        enuSNRFit
+        enuExcursionFit
+        enuWildersRiskFit
+        nnVBATarget
     End Enum
 
     ''' <summary>
@@ -30,13 +30,13 @@ Partial Public Class CGeneticAlgorithm
     End Enum
 
     ''' <summary>
-    ''' enuBoth is 0, so a field of this type that is never assigned means both longs and
+    ''' rfBoth is 0, so a field of this type that is never assigned means both longs and
     ''' shorts.
     ''' </summary>
     Public Enum enuRunFor
-        enuBoth
-        enuLongs
-        enuShorts
+        rfBoth
+        rfLong
+        rfShort
     End Enum
 
 #Region "TypeGALookup (Type)"

@@ -12,46 +12,6 @@ Partial Public Class CGeneticAlgorithm
 	' Purpose: A simple GA that mimics the classic Genetic Algorithm program.													'
 	'*****************************************************************************************************************'
 
-	Public Enum enuGeneType
-
-		''' <summary>
-		''' These values are saved as numbers inside manTypeLong and manTypeShort, so existing
-		''' members must keep their numbers. 0 is not a member.
-		''' </summary>
-		IS_BINARY = 1
-		IS_TRINARY = 2
-		IS_FOUR_BIT = 3
-
-	End Enum
-
-	''' <summary>
-	''' Saved by number as mnRunFor, so existing members must keep their numbers.
-	''' </summary>
-	Public Enum enuRunFor
-
-		enuDay = 1
-		enuWeek = 2
-		enuBoth = 3
-		enuIntraday = 4
-
-	End Enum
-
-	''' <summary>
-	''' Saved by number as mnFitnessType, so existing members must keep their numbers.
-	''' </summary>
-	Public Enum enuFitnessType
-
-		PROFIT = 1
-		HIT_RATE = 2
-		HIT_RATE_PROFIT = 3
-		APR = 4
-		SNR = 5 'Being phased out - kept here just in case. '
-		HIT_RATE_AND_APR = 7
-		WILDERS = 8
-		MIN_AVERAGE_EXCURSION = 9
-
-	End Enum
-
 	'********************************************************************************************************************
 	' Filter and Constraint Member Variables: I decided (after the fact) that it was best to put all filter and constraint
 	'																		member variables together.
@@ -137,6 +97,23 @@ Partial Public Class CGeneticAlgorithm
 	Public Const SHORT_GRID_TABLE As String = "_Grid-S"
 	Public Const LONG_INFO_TABLE As String = "_Info-L"
 	Public Const SHORT_INFO_TABLE As String = "_Info-S"
+
+	Public Sub New()
+
+	End Sub
+
+	''' <summary>
+	''' A GA for the block sUniqueID: its tables are named after it in the strategy database at
+	''' sPath, and it starts from the default settings and constraints for nGenes genes.
+	''' </summary>
+	Public Sub New(ByVal sUniqueID As String, ByVal nGenes As Short, ByVal sPath As String)
+
+		msName = sUniqueID
+		mnNumGenes = nGenes
+		msPath = sPath
+		InitializeSettings(True)
+
+	End Sub
 
 	''' <summary>
 	''' Reads back exactly the keys written by GetObjectData. A missing key makes GetValue throw, so
@@ -305,7 +282,7 @@ Partial Public Class CGeneticAlgorithm
 				mbDataPeriod = False
 				mdLastDate = Today
 				mnBarsPriorTo = 1000
-				mnRunFor = enuRunFor.enuBoth
+				mnRunFor = enuRunFor.rfBoth
 				mbConstraintMinHitRateEnabled = True
 				mfConstraintMinHitRate = 50
 				mfConstraintMinHRProfit = 0
@@ -431,7 +408,7 @@ Partial Public Class CGeneticAlgorithm
 		'*********************************************'
 
 		Select Case (CType(anType(nGene), enuGeneType))
-			Case enuGeneType.IS_BINARY
+			Case enuGeneType.enuBinary
 
 				If mbDontCare = True Then
 					' Rnd() is in [0, 1), so Rnd() * 3 - 0.5 lies in [-0.5, 2.5) and rounds to 0,
@@ -442,7 +419,7 @@ Partial Public Class CGeneticAlgorithm
 					matPopulation(nChromosome).Genes(nGene) = CType((Rnd() * 2) - 0.5, Short)
 				End If
 
-			Case enuGeneType.IS_TRINARY
+			Case enuGeneType.enuTrinary
 
 				If mbDontCare = True Then
 					' Same scheme with one more level: -1 to 2 here, and 0 to 2 without don't
@@ -452,7 +429,7 @@ Partial Public Class CGeneticAlgorithm
 					matPopulation(nChromosome).Genes(nGene) = CType((Rnd() * 3) - 0.5, Short)
 				End If
 
-			Case enuGeneType.IS_FOUR_BIT
+			Case enuGeneType.enuContinuous
 
 				If mbDontCare = True Then
 					' Levels run from -1 to mnDiscretization - 1 here, and from 0 to
