@@ -97,6 +97,31 @@ namespace VTNeuralNetworkSolver80.Tests
 		}
 
 		[Fact]
+		public void StoredHistoryIsReadForTheSymbolUpToTheDate()
+		{
+			string sDir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+			Directory.CreateDirectory(sDir);
+			string sPath = Path.Combine(sDir, "Strategy.vts");
+			VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close();
+			var oConn = new VTUtility80.CADOConnection("Provider=\"Microsoft.Jet.OLEDB.4.0\";Data Source=" + sPath);
+			oConn.Open();
+			oConn.ExecuteNonQuery("CREATE TABLE [NN1_Info-L] ([Symbol] TEXT(20), [Date] DATE, [Individual] INT, [Epoch] INT, [Certainty] FLOAT, [ValidationCertainty] FLOAT)");
+			oConn.ExecuteNonQuery("INSERT INTO [NN1_Info-L] VALUES ('SYM', #01/10/2024#, 0, 1, 51, 50)");
+			oConn.ExecuteNonQuery("INSERT INTO [NN1_Info-L] VALUES ('SYM', #01/11/2024#, 0, 2, 62, 55)");
+			oConn.ExecuteNonQuery("INSERT INTO [NN1_Info-L] VALUES ('SYM', #07/01/2024#, 0, 3, 70, 60)");
+			oConn.ExecuteNonQuery("INSERT INTO [NN1_Info-L] VALUES ('OTHER', #01/10/2024#, 0, 9, 99, 99)");
+			oConn.Close();
+
+			var oNetwork = new CNeuralNetwork();
+			// Epochs stored for SYM up to the end of June: the July row and the other symbol are left out.
+			Assert.Equal(2, oNetwork.GetNoOfIterations(sPath, "NN1", true, "SYM", new DateTime(2024, 6, 30), 0));
+			Assert.Equal(0, oNetwork.GetNoOfIterations(sPath, "NN1", false, "SYM", new DateTime(2024, 6, 30), 0));
+			float[] afCertainty = new float[3], afValidation = new float[3];
+			oNetwork.GetInfo(sPath, "NN1", true, "SYM", new DateTime(2024, 6, 30), 0, ref afCertainty, ref afValidation);
+			Assert.Equal(new float[] { 0, 51, 62 }, afCertainty);
+		}
+
+		[Fact]
 		public void LibraryErrorHandlingLogsAndResets()
 		{
 			string sDir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
