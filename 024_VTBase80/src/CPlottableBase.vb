@@ -20,6 +20,8 @@ Public MustInherit Class CPlottableBase
     End Structure
 
     Protected msName As String = ""
+    Protected msShortName As String = ""
+    Protected mnLibraryID As Integer
 
     Protected masParamName() As String = {}
     Protected manParamType() As enuParamType = {}
@@ -48,6 +50,7 @@ Public MustInherit Class CPlottableBase
     ' The name a trade plan step shows; the full name unless the plug-in has a shorter one.
     Public Overridable ReadOnly Property ShortName() As String
         Get
+            If msShortName.Length > 0 Then Return msShortName
             Return Name
         End Get
     End Property
@@ -197,8 +200,79 @@ Public MustInherit Class CPlottableBase
 
 #End Region
 
+#Region "Plug-in library"
+
+    Private moLibrary As CLibraryBase
+    Protected masParamEnumNames()() As String = {}
+
+    ''' <summary>
+    ''' The library object of the file the loader found this plottable in (Nothing if the file
+    ''' holds none).
+    ''' </summary>
+    Public Property Library() As CLibraryBase
+        Get
+            Return moLibrary
+        End Get
+        Set(ByVal Value As CLibraryBase)
+            moLibrary = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' The licence library this plottable belongs to; 0 for one that belongs to none.
+    ''' </summary>
+    Public Overridable ReadOnly Property LibraryID() As Integer
+        Get
+            Return mnLibraryID
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' An enumerated parameter read and set by its member's name (case ignored); a name that is
+    ''' not a member leaves the value as it is.
+    ''' </summary>
+    Public Overridable Property ParameterValueEnum(ByVal nIndex As Integer) As String
+        Get
+            Return masParamEnumNames(nIndex)(CInt(mafParamValue(nIndex)))
+        End Get
+        Set(ByVal Value As String)
+            Dim nMember As Integer = Array.FindIndex(masParamEnumNames(nIndex), Function(s) String.Equals(s, Value, StringComparison.OrdinalIgnoreCase))
+            If nMember >= 0 Then mafParamValue(nIndex) = nMember
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Declares the next parameter with its default value. An enumerated parameter takes the names
+    ''' of its members, in the order of their values.
+    ''' </summary>
+    Protected Sub AddParameter(ByVal sName As String, ByVal nType As enuParamType, ByVal fDefault As Single, Optional ByVal asEnumNames() As String = Nothing)
+        Dim n As Integer = masParamName.Length
+        ReDim Preserve masParamName(n), manParamType(n), mafParamValue(n), masParamValueString(n), mafParamMinValue(n), mafParamMaxValue(n), mafParamIncrementValue(n), mafParamFixedValue(n), mabParamOptimized(n), masParamEnumNames(n)
+        masParamName(n) = sName
+        manParamType(n) = nType
+        mafParamValue(n) = fDefault
+        mafParamFixedValue(n) = fDefault
+        masParamEnumNames(n) = asEnumNames
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' False with a message in sErrorDescription when a parameter value can't be used.
+    ''' </summary>
+    Public Overridable Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Return True
+    End Function
+
+    Public Overridable ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
+        Get
+            Return nIndex >= 0 And nIndex < mafParamValue.Length
+        End Get
+    End Property
+
     ' Releases what the plug-in holds; the base holds nothing to release.
     Public Overridable Sub Dispose()
+        moLibrary = Nothing
     End Sub
 
 End Class
