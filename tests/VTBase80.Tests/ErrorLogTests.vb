@@ -1,5 +1,6 @@
 Imports VTBase80
 
+<Collection("Error log")>
 Public Class ErrorLogTests
     ''' A handler of the program's own shape catches under Mono and writes to the log file that InitError named.
     <Fact>
