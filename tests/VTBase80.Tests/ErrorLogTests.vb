@@ -19,4 +19,24 @@ Public Class ErrorLogTests
         Assert.Contains("boom", sLog)
         Assert.Contains("InvalidOperationException", sLog)
     End Sub
+
+    Private Class FilteredException
+        Inherits Exception
+    End Class
+
+    ''' An exception type registered with AddFilterException is neither logged nor flagged; ResetError clears the flag.
+    <Fact>
+    Public Sub FilteredExceptionIsNotLoggedAndResetErrorClears()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        modOTError.InitError(sDir, "Filter.Log")
+        modOTError.AddFilterException(GetType(FilteredException).FullName)
+        modOTError.LogError(New FilteredException, 5, "filtered", "", False)
+        Assert.False(modOTError.ErrorOccurred())
+        Assert.False(IO.File.Exists(IO.Path.Combine(sDir, "Filter.Log")))
+        modOTError.LogError(New InvalidOperationException, 5, "kept", "", False)
+        Assert.True(modOTError.ErrorOccurred())
+        modOTError.ResetError()
+        Assert.False(modOTError.ErrorOccurred())
+    End Sub
 End Class
