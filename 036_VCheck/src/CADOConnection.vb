@@ -91,6 +91,103 @@ Namespace Global.VTUtility80
             Return oTable
         End Function
 
+        ''' <summary>The rows of a query in a data set of their own, as a table named sTableName.</summary>
+        Public Function GetDataSet(ByVal sSQL As String, ByVal sTableName As String) As DataSet
+            Dim oDataSet As New DataSet
+            oDataSet.Tables.Add(GetDataTable(sSQL, sTableName))
+            Return oDataSet
+        End Function
+
+        ''' <summary>
+        ''' Writes the added rows of oTable into the table that sSQL reads (the rows made by
+        ''' CopyAdd); the columns are matched by name.
+        ''' </summary>
+        Public Sub Update(ByVal oTable As DataTable, ByVal sSQL As String)
+            Dim oRecordset As dao.Recordset = moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
+            Try
+                For Each oRow As DataRow In oTable.Rows
+                    If oRow.RowState = DataRowState.Added Then
+                        oRecordset.AddNew()
+                        For Each oColumn As DataColumn In oTable.Columns
+                            oRecordset.Fields(oColumn.ColumnName).Value = oRow(oColumn)
+                        Next
+                        oRecordset.Update()
+                    End If
+                Next
+            Finally
+                oRecordset.Close()
+            End Try
+        End Sub
+
+        ''' <summary>A copy of oTable whose rows are all new, for Update to insert into another table.</summary>
+        Public Shared Function CopyAdd(ByVal oTable As DataTable) As DataTable
+            Dim oCopy As DataTable = oTable.Clone()
+            For Each oRow As DataRow In oTable.Rows
+                oCopy.LoadDataRow(oRow.ItemArray, False)
+            Next
+            Return oCopy
+        End Function
+
+        ''' <summary>The columns of a table as the engine declares them: name, type and pk.</summary>
+        Private Function TableColumns(ByVal sTableName As String) As DataTable
+            Return GetDataTable("SELECT name, type, pk FROM pragma_table_info('" & modDBUtils.SQLFixup(sTableName) & "')", sTableName)
+        End Function
+
+        Private Function FindColumn(ByVal oColumns As DataTable, ByVal sFieldName As String) As DataRow
+            For Each oRow As DataRow In oColumns.Rows
+                If String.Compare(CStr(oRow("name")), sFieldName, StringComparison.OrdinalIgnoreCase) = 0 Then Return oRow
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>
+        ''' True when the table has the field with a type that holds nType (and, for text with
+        ''' nSize above 0, that length). The last three arguments are not checked.
+        ''' </summary>
+        Public Function FieldTypeCheck(ByVal sTableName As String, ByVal sFieldName As String, ByVal nType As System.Data.OleDb.OleDbType, ByVal nSize As Integer, ByVal bRequired As Boolean, ByVal bAutoIncrement As Boolean, ByVal oDefault As Object) As Boolean
+            Dim oColumn As DataRow = FindColumn(TableColumns(sTableName), sFieldName)
+            If oColumn Is Nothing Then Return False
+
+            Dim sDeclared As String = CStr(oColumn("type")).ToUpperInvariant()
+            Dim sBase As String = System.Text.RegularExpressions.Regex.Replace(sDeclared, "\(.*$", "").Trim()
+            Dim asTypes() As String
+            Select Case nType
+                Case System.Data.OleDb.OleDbType.Integer
+                    asTypes = {"INT", "INTEGER", "LONG", "COUNTER"}
+                Case System.Data.OleDb.OleDbType.SmallInt
+                    asTypes = {"SHORT", "SMALLINT"}
+                Case System.Data.OleDb.OleDbType.Double
+                    asTypes = {"FLOAT", "DOUBLE"}
+                Case System.Data.OleDb.OleDbType.Single
+                    asTypes = {"REAL", "SINGLE"}
+                Case System.Data.OleDb.OleDbType.WChar, System.Data.OleDb.OleDbType.VarWChar, System.Data.OleDb.OleDbType.LongVarWChar
+                    asTypes = {"TEXT", "CHAR", "VARCHAR", "LONGTEXT", "MEMO"}
+                Case System.Data.OleDb.OleDbType.Date
+                    asTypes = {"DATE", "DATETIME"}
+                Case System.Data.OleDb.OleDbType.Boolean
+                    asTypes = {"BIT", "YESNO", "BOOLEAN"}
+                Case Else
+                    Return False
+            End Select
+            If Array.IndexOf(asTypes, sBase) < 0 Then Return False
+
+            If nSize > 0 And sDeclared.Contains("(") Then
+                Return sDeclared.Contains("(" & nSize & ")")
+            End If
+            Return True
+        End Function
+
+        ''' <summary>True when sFieldName is (part of) the table's primary key.</summary>
+        Public Function PrimaryKeyCheck(ByVal sTableName As String, ByVal sFieldName As String) As Boolean
+            Dim oColumn As DataRow = FindColumn(TableColumns(sTableName), sFieldName)
+            Return oColumn IsNot Nothing AndAlso CInt(oColumn("pk")) > 0
+        End Function
+
+        ''' <summary>True when the table has exactly nFields fields.</summary>
+        Public Function NumFieldCheck(ByVal sTableName As String, ByVal nFields As Integer) As Boolean
+            Return TableColumns(sTableName).Rows.Count = nFields
+        End Function
+
     End Class
 
 End Namespace

@@ -237,6 +237,8 @@ namespace DAO
         public string Name { get; set; }
         public string Connect { get; set; } = "";
         public string SourceTableName { get; set; } = "";
+        /// <summary>When the table was last changed. SQLite keeps no time per table, so this is when the database file was last written.</summary>
+        public DateTime LastUpdated => File.GetLastWriteTime(moDB.Name);
     }
 
     public class TableDefs : IEnumerable

@@ -1,7 +1,7 @@
 // Stand-in for Microsoft DAO (Jet), which can't be had here: turns the Jet SQL that the callers send
 // into SQLite SQL. Only the forms the callers use: DELETE *, LIKE with * and ? wildcards, #date#
 // literals, double-quoted strings, & concatenation, Jet column types in CREATE TABLE (text compares
-// without case, as Jet does), SELECT TOP n, and INSERT INTO ... IN 'file'.
+// without case, as Jet does), SELECT TOP n, INSERT INTO ... IN 'file', and index names per table.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -138,6 +138,12 @@ namespace DAO
             Match m = Regex.Match(sSQL, @"^(\s*SELECT\s+(?:DISTINCT\s+)?)TOP\s+(\d+)\s+", RegexOptions.IgnoreCase);
             if (m.Success)
                 sSQL = m.Groups[1].Value + sSQL.Substring(m.Length).TrimEnd().TrimEnd(';') + " LIMIT " + m.Groups[2].Value;
+
+            // CREATE [UNIQUE] INDEX name ON t: a Jet index name belongs to its table, an SQLite one to
+            // the whole file, so the index is named after its table too.
+            m = Regex.Match(sSQL, @"^(\s*CREATE\s+(?:UNIQUE\s+)?INDEX\s+)(\[[^\]]+\]|\w+)(\s+ON\s+)(\[[^\]]+\]|\w+)", RegexOptions.IgnoreCase);
+            if (m.Success)
+                sSQL = m.Groups[1].Value + "[" + m.Groups[4].Value.Trim('[', ']') + "." + m.Groups[2].Value.Trim('[', ']') + "]" + m.Groups[3].Value + m.Groups[4].Value + sSQL.Substring(m.Length);
 
             // INSERT INTO t (cols) IN 'file' SELECT ... -> the file is attached for this statement.
             m = Regex.Match(sSQL, @"^\s*INSERT\s+INTO\s+(\[[^\]]+\]|\w+)\s*(\([^)]*\))?\s*IN\s+'((?:[^']|'')*)'", RegexOptions.IgnoreCase);

@@ -81,13 +81,15 @@ Public Class GeneticAlgorithmTests
         ' The default constraints apply: profit of at least 2, 10 hits and a 50 % hit rate.
         Dim oGA As CGeneticAlgorithm = NewGA(sPath)
         oGA.CreateInfoTable(True)
+        ' The short side's rules table exists too: each side keeps its own unique index.
+        oGA.CreateRulesTable(False, GENES)
         Dim nRules As Integer = Train(oGA, True, 1, oGA.Iterations)
         oGA.SaveGrid(GENES, True)
 
         Dim bLong, bShort, bSamples As Boolean
         oGA.CheckKBs(bLong, bShort, bSamples)
         Assert.True(bLong)
-        Assert.False(bShort)
+        Assert.True(bShort)
         Dim nIterations As Integer
         oGA.GetNoOfIterations(True, nIterations)
         Assert.Equal(5, nIterations)
@@ -119,7 +121,7 @@ Public Class GeneticAlgorithmTests
         Assert.Equal(nRules, dtRulesL.Rows.Count)
         Assert.Equal(5, dtInfoL.Rows.Count)
         Assert.Equal({1, 2, 3}, dtGridL.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Type"))).ToArray())
-        Assert.Null(dtRulesS)
+        Assert.Equal(0, dtRulesS.Rows.Count)
         oConn = Connect(sPath)
         Assert.Equal(5, CInt(oConn.GetDataTable("SELECT * FROM [GA1_GAGenes] WHERE [Number] = 1", "GA1_GAGenes").Rows(0)("IterationsLong")))
         oConn.Close()
