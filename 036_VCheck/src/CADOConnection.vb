@@ -49,12 +49,16 @@ Namespace Global.VTUtility80
         ''' values (Object when the query returns no rows).
         ''' </summary>
         Public Function GetDataTable(ByVal sSQL As String, ByVal sTableName As String) As DataTable
-            Dim oRecordset As dao.Recordset = moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenSnapshot)
+            ' Like a data adapter, it opens a closed connection for the query and closes it again.
+            Dim bOpened As Boolean = (moDB Is Nothing)
+            If bOpened Then Open()
+            Dim oRecordset As dao.Recordset
             Dim oTable As New DataTable(sTableName)
             Dim nField As Integer
             Dim aoValues() As Object
 
             Try
+                oRecordset = moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenSnapshot)
                 For nField = 0 To oRecordset.Fields.Count - 1
                     oTable.Columns.Add(oRecordset.Fields(nField).Name, GetType(Object))
                 Next nField
@@ -67,8 +71,9 @@ Namespace Global.VTUtility80
                     oTable.Rows.Add(aoValues)
                     oRecordset.MoveNext()
                 Loop
-            Finally
                 oRecordset.Close()
+            Finally
+                If bOpened Then Close()
             End Try
 
             ' Columns become typed after their first value, as the provider would give them.
@@ -103,8 +108,12 @@ Namespace Global.VTUtility80
         ''' CopyAdd); the columns are matched by name.
         ''' </summary>
         Public Sub Update(ByVal oTable As DataTable, ByVal sSQL As String)
-            Dim oRecordset As dao.Recordset = moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
+            ' Like a data adapter, it opens a closed connection for the update and closes it again.
+            Dim bOpened As Boolean = (moDB Is Nothing)
+            If bOpened Then Open()
+            Dim oRecordset As dao.Recordset
             Try
+                oRecordset = moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
                 For Each oRow As DataRow In oTable.Rows
                     If oRow.RowState = DataRowState.Added Then
                         oRecordset.AddNew()
@@ -114,8 +123,9 @@ Namespace Global.VTUtility80
                         oRecordset.Update()
                     End If
                 Next
-            Finally
                 oRecordset.Close()
+            Finally
+                If bOpened Then Close()
             End Try
         End Sub
 
