@@ -5,14 +5,11 @@ Imports Microsoft.VisualBasic.Compatibility
 
 ''' <summary>
 ''' Calculation with six output arrays: indexes 0 to 4 are per-bar Single series, and index 5 lists
-''' bar indexes that fall on report dates. ComClass takes the class ID and then the interface ID,
-''' and the Guid attribute repeats the class ID. COM clients bind to these values, so they must not
-''' change.
+''' bar indexes that fall on report dates. ComClass takes the class ID and then the interface ID.
+''' COM clients bind to these values, so they must not change.
 ''' </summary>
 <Microsoft.VisualBasic.ComClass("C1B8F85C-693E-4A72-B227-849179C864C8", _
-       "C8F0D895-3194-42CD-85DC-0CB6584FE310"), _
-        System.Runtime.InteropServices.Guid("C1B8F85C-693E-4A72-B227-849179C864C8"), _
-        System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+       "C8F0D895-3194-42CD-85DC-0CB6584FE310")> _
 Public NotInheritable Class CCalc_DPCOTData
     Inherits VTBase80.CCalculationsBase : Implements IDisposable
 

@@ -311,14 +311,14 @@ Public NotInheritable Class CCalc_DPMedian
         Try
             Select Case nArrayIndex
             Case 0
-                If mafMedian Is Nothing Then
+                If mafMAMedian Is Nothing Then
                     ArraySingleData = Nothing
                 Else
                     ' A copy is returned, so the host can change what it receives without touching
-                    ' mafMedian. Because the elements are Single, the shallow Clone is a full
+                    ' mafMAMedian. Because the elements are Single, the shallow Clone is a full
                     ' copy. Before the first Calculate, or after Dispose, the array is Nothing and
                     ' Nothing is returned.
-                    ArraySingleData = mafMedian.Clone
+                    ArraySingleData = mafMAMedian.Clone
                 End If
             Case Else
                 Err.Raise(&H80004001)
@@ -345,7 +345,7 @@ Public NotInheritable Class CCalc_DPMedian
                 ' Replaces the index-0 array with the result of CopyArray. Later SingleData reads
                 ' and ArraySingleData calls return these values until Calculate or Dispose changes
                 ' the array.
-                mafMedian = CopyArray(afData)
+                mafMAMedian = CopyArray(afData)
             Case Else
                 Err.Raise(&H80004001)
             End Select
@@ -370,7 +370,7 @@ Public NotInheritable Class CCalc_DPMedian
                     ' lRec indexes the array directly. Before the first Calculate the array is
                     ' Nothing and the read throws. An lRec outside 0 to the last element also
                     ' throws. Either exception goes through the filter below.
-                    SingleData = mafMedian(lRec)
+                    SingleData = mafMAMedian(lRec)
                 Case Else
                     Err.Raise(&H80004001)
                 End Select
@@ -391,7 +391,7 @@ Public NotInheritable Class CCalc_DPMedian
             Case 0
                 ' This setter has no Try, so writing to a missing array or an out-of-range bar
                 ' throws straight to the caller.
-                mafMedian(lRec) = Value
+                mafMAMedian(lRec) = Value
             Case Else
                 Err.Raise(&H80004001)
             End Select

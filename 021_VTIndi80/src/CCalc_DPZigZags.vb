@@ -147,7 +147,7 @@ Public NotInheritable Class CCalc_DPZigZags
 
                 Select Case nIndex
                     Case 0      'number of periods
-                        Return GetTermDefaultPeriods(VTBase80.enuTerm.TERM_INTERMEDIATE)
+                        Return GetTermDefaultPeriods(VTBase80.enuTerm.enuTermMedium)
 
                     Case Else
                         Err.Raise(&H80004001)
@@ -511,9 +511,9 @@ Public NotInheritable Class CCalc_DPZigZags
     End Property
     Private Shared Function GetTermDefaultPeriods(ByVal nTerm As VTBase80.enuTerm) As Integer
         Select Case nTerm
-            Case VTBase80.enuTerm.TERM_SHORT : Return 3
-            Case VTBase80.enuTerm.TERM_INTERMEDIATE : Return 7
-            Case VTBase80.enuTerm.TERM_LONG : Return 16
+            Case VTBase80.enuTerm.enuTermShort : Return 3
+            Case VTBase80.enuTerm.enuTermMedium : Return 7
+            Case VTBase80.enuTerm.enuTermLong : Return 16
 
             Case Else : Err.Raise(&H80004001, "CCalc_DPZigZags.GetTermDefaultPeriods", "Invalid Term: " & CInt(nTerm))
         End Select

@@ -467,13 +467,35 @@ Public NotInheritable Class CCalc_EquityCurve
    End Function
 
    ''' <summary>
-   ''' Nothing is computed here. The arrays hold only what callers supply through the Set members.
+   ''' Takes the curve from the equity data pack it is attached to: for each bar its date, its close
+   ''' (the equity) and its volume (the percent invested), from nStartRec on, or from bar 0 while no
+   ''' curve is held yet. With no bars, the arrays keep what they hold.
    ''' </summary>
    Public Overrides Sub Calculate(ByVal oDP As VTBase80.COTDPBase, ByVal nStartRec As Integer)
       Const sPROC As String = "Calculate"
       Dim sTraceStack As String = String.Empty
 
       Try
+         Dim adDate() As Date
+         Dim afClose() As Single
+         Dim afVolume() As Single
+         Dim nRec As Integer
+
+         If oDP.NumRec <= 0 Then Exit Sub
+         If nStartRec < 0 OrElse mafEquity Is Nothing OrElse mafEquity.Length = 0 Then nStartRec = 0
+
+         mnNumRec = oDP.NumRec
+         adDate = oDP.ArrDate()
+         afClose = oDP.ArrClose()
+         afVolume = oDP.ArrVolume()
+         ReDim Preserve madDateRange(mnNumRec - 1)
+         ReDim Preserve mafEquity(mnNumRec - 1)
+         ReDim Preserve mafPercentInvested(mnNumRec - 1)
+         For nRec = nStartRec To mnNumRec - 1
+            madDateRange(nRec) = adDate(nRec)
+            mafEquity(nRec) = afClose(nRec)
+            mafPercentInvested(nRec) = afVolume(nRec)
+         Next nRec
 
       Catch ex As System.Exception When modOTError.FilterNativeException(IntPtr.Zero, sTraceStack)
          modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sTraceStack, False)

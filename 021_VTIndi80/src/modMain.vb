@@ -8,7 +8,7 @@ Module modMain
 	''' Module fields are shared, so this is one instance for the whole application. It stays
 	''' Nothing until some code assigns it.
 	''' </summary>
-	Public goSecurity As CSecurity
+	Public goSecurity As Object 'CSecurity stands in VTBrokerageEngine80, which builds on this part
 	
 	''' <summary>
 	''' Each ByRef Single parameter is meant to receive the first element of an array, such as
