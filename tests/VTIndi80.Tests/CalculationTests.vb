@@ -87,4 +87,22 @@ Public Class CalculationTests
         AssertSeries({-0.5013, 4.3551}, oCalc.ArraySingleData(1))
     End Sub
 
+    <Fact>
+    Public Sub SwingLevelsFlagBarsThatReachTheLatestSwingHighOrLow()
+        ' With 2 bars each side: swing high 5 (bar 2) known from bar 4, swing low 0.5 (bar 4) from bar 6.
+        Dim afHigh() As Single = {1, 2, 5, 2, 1, 2, 3, 6}
+        Dim afLow() As Single = {0, 1, 4, 1, 0.5, 1, 2, -1}
+        Dim adDate(7) As Date
+        For i As Integer = 0 To 7
+            adDate(i) = #1/1/2024#.AddDays(i)
+        Next
+        Dim oCalc As New CCalc_DPSWLevels
+        oCalc.ParameterValue(0) = 2
+        oCalc.Calculate(MakeDP(adDate, afLow, afHigh, afLow, afLow), 0)
+        Assert.Equal({0, 0, 0, 0, 0, 0, 0, 1}, oCalc.ArrayIntegerData(0))
+        AssertSeries({0, 0, 0, 0, 5, 5, 5, 5}, oCalc.ArraySingleData(1))
+        Assert.Equal({0, 0, 0, 0, 0, 0, 0, 1}, oCalc.ArrayIntegerData(2))
+        AssertSeries({0, 0, 0, 0, 0, 0, 0.5, 0.5}, oCalc.ArraySingleData(3))
+    End Sub
+
 End Class
