@@ -74,7 +74,7 @@ Public Module modMoneyZone
             Dim nZoneHigh As Integer
             Dim nLevel As Integer
 
-            For i = Math.Max(nStartRec, 0) To nNumRec - 1
+            For i = nStartRec To nNumRec - 1
                 If bDeveloping Then
                     If anPeriod(i) - nLookback + 1 < 0 Then Continue For
                     nFrom = anFirstRec(anPeriod(i) - nLookback + 1)
@@ -166,7 +166,7 @@ Public Module modMoneyZone
             Case Else
                 dIncrement = dTickSize
         End Select
-        If Not (dIncrement > 0) OrElse Double.IsInfinity(dIncrement) Then Return False
+        If Not (dIncrement > 0) Then Return False
 
         ReDim adVolume(CInt(Math.Floor((dHigh - dLow) / dIncrement + EPSILON)))
         For nRec = nFrom To nTo
