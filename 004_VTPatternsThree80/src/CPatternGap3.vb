@@ -7,6 +7,7 @@ Imports VTPatternsThree80.modPatternUtils
 ''' Gap pattern finder: classifies large price gaps against MACD-histogram trend state and records
 ''' them with codes and measurements.
 ''' </summary>
+<Runtime.InteropServices.ProgId("VTPatternsThree80.CPatternGap3")> _
 Public Class CPatternGap3
     Inherits CPatternBase
 #Region "Variable Declarations"

@@ -279,6 +279,25 @@ Public MustInherit Class CPatternBase
         atResults(nIndex) = atOne(0)
     End Sub
 
+    ''' <summary>A pattern's records, code, direction and classification codes, for AppendPattern.</summary>
+    Protected Shared Function PatternData(ByVal nStartRec As Integer, ByVal nEndRec As Integer, ByVal sCode As String, ByVal nDirection As enuSignalSign, _
+                                          Optional ByVal sSlopeCode As String = "0", Optional ByVal sTimeCode As String = "0") As TypePatternData
+        Dim tData As TypePatternData
+
+        tData.nStartRec = nStartRec
+        tData.nEndRec = nEndRec
+        tData.sPatternCode = sCode
+        tData.nDirection = nDirection
+        tData.sSlopeCode = sSlopeCode
+        tData.sTimeCode = sTimeCode
+        Return tData
+    End Function
+
+    ''' <summary>A classification digit: the value rounded and held to 0 to 9.</summary>
+    Protected Shared Function CodeDigit(ByVal fValue As Single) As String
+        Return CStr(Math.Min(Math.Max(CInt(Math.Round(fValue)), 0), 9))
+    End Function
+
     ''' <summary>Short up to 16 bars, medium up to 32, long beyond (the bands the manager filters by).</summary>
     Protected Shared Function TermFromLength(ByVal nBars As Integer) As enuTerm
         If nBars <= 16 Then Return enuTerm.enuTermShort

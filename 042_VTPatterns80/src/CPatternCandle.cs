@@ -125,7 +125,7 @@ namespace VTPatterns80
 
                     if (nCode >= 0)
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nRec - nBars + 1, nRec, masCodes[nCode], nCode % 2 == 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
+                        AppendPattern(ref atResults, oDP, PatternData(nRec - nBars + 1, nRec, masCodes[nCode], nCode % 2 == 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
                     }
                 }
             }

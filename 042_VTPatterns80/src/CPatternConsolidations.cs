@@ -86,11 +86,11 @@ namespace VTPatterns80
                     }
                     if (afClose[nRec] > fTop)
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nRec - nBars, nRec, "U", enuSignalSign.Bullish), new float[0], true);
+                        AppendPattern(ref atResults, oDP, PatternData(nRec - nBars, nRec, "U", enuSignalSign.Bullish), new float[0], true);
                     }
                     else if (afClose[nRec] < fBottom)
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nRec - nBars, nRec, "D", enuSignalSign.Bearish), new float[0], true);
+                        AppendPattern(ref atResults, oDP, PatternData(nRec - nBars, nRec, "D", enuSignalSign.Bearish), new float[0], true);
                     }
                 }
             }

@@ -119,7 +119,7 @@ namespace VTPatterns80
                         }
                         if (bFirstTouch)
                         {
-                            AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nFirst, nRec, masCodes[nLevel], bLastPeak ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
+                            AppendPattern(ref atResults, oDP, PatternData(nFirst, nRec, masCodes[nLevel], bLastPeak ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
                         }
                         break;
                     }

@@ -95,11 +95,11 @@ namespace VTPatterns80
                                                   : fInsideHigh < Math.Min(afLow[nIsland - 1], afLow[nRec]);
                         if (bIsolated)
                         {
-                            AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nIsland - 1, nRec, "I", nGap > 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
+                            AppendPattern(ref atResults, oDP, PatternData(nIsland - 1, nRec, "I", nGap > 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
                             continue;
                         }
                     }
-                    AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nRec - 1, nRec, nGap > 0 ? "U" : "D", nGap > 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
+                    AppendPattern(ref atResults, oDP, PatternData(nRec - 1, nRec, nGap > 0 ? "U" : "D", nGap > 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
                 }
             }
             catch (Exception ex) when (modOTError.FilterNativeException(IntPtr.Zero, ref sNativeErrorInfo))

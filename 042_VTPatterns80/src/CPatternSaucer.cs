@@ -72,7 +72,7 @@ namespace VTPatterns80
                     int nShape = Shape(afClose, nRec);
                     if (nShape != 0 && nShape != nPrevShape)
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nRec - nBars + 1, nRec, nShape > 0 ? "B" : "T", nShape > 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
+                        AppendPattern(ref atResults, oDP, PatternData(nRec - nBars + 1, nRec, nShape > 0 ? "B" : "T", nShape > 0 ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
                     }
                     nPrevShape = nShape;
                 }

@@ -71,11 +71,11 @@ namespace VTPatterns80
                     int nFirstTouch = 0;
                     if (CrossesLevel(afHigh, afClose, nRec, true, ref nFirstTouch))
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nFirstTouch, nRec, "R", enuSignalSign.Bullish), new float[0], true);
+                        AppendPattern(ref atResults, oDP, PatternData(nFirstTouch, nRec, "R", enuSignalSign.Bullish), new float[0], true);
                     }
                     else if (CrossesLevel(afLow, afClose, nRec, false, ref nFirstTouch))
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nFirstTouch, nRec, "S", enuSignalSign.Bearish), new float[0], true);
+                        AppendPattern(ref atResults, oDP, PatternData(nFirstTouch, nRec, "S", enuSignalSign.Bearish), new float[0], true);
                     }
                 }
             }

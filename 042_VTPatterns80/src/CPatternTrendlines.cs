@@ -72,11 +72,11 @@ namespace VTPatterns80
                     int nFirst;
                     if ((afLine = BrokenLine(afHigh, afClose, nRec, true, out nFirst)) != null)
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nFirst, nRec, "U", enuSignalSign.Bullish), afLine, true);
+                        AppendPattern(ref atResults, oDP, PatternData(nFirst, nRec, "U", enuSignalSign.Bullish), afLine, true);
                     }
                     else if ((afLine = BrokenLine(afLow, afClose, nRec, false, out nFirst)) != null)
                     {
-                        AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nFirst, nRec, "D", enuSignalSign.Bearish), afLine, true);
+                        AppendPattern(ref atResults, oDP, PatternData(nFirst, nRec, "D", enuSignalSign.Bearish), afLine, true);
                     }
                 }
             }

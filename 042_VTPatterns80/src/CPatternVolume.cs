@@ -75,7 +75,7 @@ namespace VTPatterns80
                         continue;
                     }
                     bool bUp = afClose[nRec] > afClose[nRec - 1];
-                    AppendPattern(ref atResults, oDP, PatternGlobals.PatternData(nRec, nRec, bUp ? "A" : "D", bUp ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
+                    AppendPattern(ref atResults, oDP, PatternData(nRec, nRec, bUp ? "A" : "D", bUp ? enuSignalSign.Bullish : enuSignalSign.Bearish), new float[0], true);
                 }
             }
             catch (Exception ex) when (modOTError.FilterNativeException(IntPtr.Zero, ref sNativeErrorInfo))

@@ -29,19 +29,6 @@ namespace VTPatterns80
             return fFrom > 0f ? (fTo - fFrom) / fFrom * 100f : 0f;
         }
 
-        /// <summary>A pattern's record, codes and direction, ready for CPatternBase.AppendPattern.</summary>
-        public static CPatternBase.TypePatternData PatternData(int nStartRec, int nEndRec, string sCode, CPatternBase.enuSignalSign nDirection)
-        {
-            CPatternBase.TypePatternData tData = new CPatternBase.TypePatternData();
-            tData.nStartRec = nStartRec;
-            tData.nEndRec = nEndRec;
-            tData.sPatternCode = sCode;
-            tData.sSlopeCode = "0";
-            tData.sTimeCode = "0";
-            tData.nDirection = nDirection;
-            return tData;
-        }
-
         /// <summary>Logs an exception a finder caught, in the program's log.</summary>
         public static void LogFinderError(Exception ex, string sNativeErrorInfo)
         {
