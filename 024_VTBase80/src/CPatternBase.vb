@@ -328,7 +328,7 @@ Public MustInherit Class CPatternBase
     ''' True when afValue(nRec) is above (bPeak) or below every value nStrength bars to its left and
     ''' not exceeded by any nStrength bars to its right. The caller keeps those bars in the array.
     ''' </summary>
-    Protected Shared Function IsPivot(ByVal afValue() As Single, ByVal nRec As Integer, ByVal nStrength As Integer, ByVal bPeak As Boolean) As Boolean
+    Public Shared Function IsPivot(ByVal afValue() As Single, ByVal nRec As Integer, ByVal nStrength As Integer, ByVal bPeak As Boolean) As Boolean
         Dim nOther As Integer, fDiff As Single
 
         If nRec - nStrength < 0 OrElse nRec + nStrength > afValue.Length - 1 Then Return False
