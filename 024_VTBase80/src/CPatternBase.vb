@@ -80,6 +80,13 @@ Public MustInherit Class CPatternBase
     Protected mnNumMeasurements As Integer
     Protected manMinHitsDefault() As Integer = New Integer() {5, 5, 5, 5, 5}
     Protected mafMinProfitDefault() As Single = New Single() {0.0F, 2.0F, 4.0F, 6.0F, 8.0F}
+
+    ''' <summary>Line 0 draws bearish patterns, line 1 bullish ones.</summary>
+    Protected Sub New()
+        manLineColor = New Integer() {Drawing.ColorTranslator.ToWin32(Drawing.Color.Red), Drawing.ColorTranslator.ToWin32(Drawing.Color.Green)}
+        manLineStyle = New enuLineStyle() {enuLineStyle.enuLineStyleSolid, enuLineStyle.enuLineStyleSolid}
+        manLineWidth = New Short() {1, 1}
+    End Sub
 #End Region
 
 #Region "Properties"

@@ -11,4 +11,7 @@ Public Class CPlotRecorder
     Public Overrides Sub PlotPriceEngulfRect(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal fHighValue As Single, ByVal fLowValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short)
         Calls.Add(String.Format("Rect {0} {1} {2} {3} {4}", lStartRec, lEndRec, fHighValue, fLowValue, lLineColor))
     End Sub
+    Public Overrides Sub PlotPriceVerticalMarker(ByVal lRecords As Integer, ByVal fHigh As Single, ByVal fLow As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal lLineWidth As Short)
+        Throw New NotSupportedException()
+    End Sub
 End Class
