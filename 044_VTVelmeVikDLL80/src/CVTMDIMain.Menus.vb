@@ -1,0 +1,860 @@
+''' <summary>
+''' The menus that the menus issue joins, area by area: each member names the part that holds its
+''' job and goes there once that part is in the program; until then it says so (NotJoined).
+''' </summary>
+Partial Public Class CVTMDIMain
+
+    ''' <summary>
+    ''' Tells the user (and the log) that the menu's part is not in the program yet.
+    ''' </summary>
+    Private Sub NotJoined(ByVal sMember As String, ByVal sPart As String)
+        Log("[Info] {0}: {1} is not joined yet", sMember, sPart)
+        MsgBox(TL("This command needs %1, which is not installed yet.", sPart), MsgBoxStyle.Information)
+    End Sub
+
+#Region "Edit menu"
+
+    Public Sub mnuEditBrokerSettingsClick() Implements IVTMDIMain.mnuEditBrokerSettingsClick
+        NotJoined("mnuEditBrokerSettingsClick", "037 VTBrokerageEngine80 (goBrokerManager.EditSettings)")
+    End Sub
+
+    Public Sub mnuEditTradePlansClick() Implements IVTMDIMain.mnuEditTradePlansClick
+        NotJoined("mnuEditTradePlansClick", "038 VTBrokerageUtility80 / 037 trade plans")
+    End Sub
+
+    Public Sub mnuEditPatternsClick() Implements IVTMDIMain.mnuEditPatternsClick
+        NotJoined("mnuEditPatternsClick", "009 VTPatternEngine80 frmPatternsCPRM3")
+    End Sub
+
+    Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
+        NotJoined("mnuEditToDoListClick", "039 VTCore80 frmToDoList")
+    End Sub
+
+    Public Sub mnuEditEliteTraderClick() Implements IVTMDIMain.mnuEditEliteTraderClick
+        NotJoined("mnuEditEliteTraderClick", "037 VTBrokerageEngine80 (EditEliteTraderSettings)")
+    End Sub
+
+    Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
+        NotJoined("mnuEditVotePCsClick", "018 VTVotingEngine80")
+    End Sub
+
+    Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
+        NotJoined("mnuEditVBAClick", "028 VTVBA80 CIDE")
+    End Sub
+
+    Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
+        NotJoined("mnuExchangeEditClick", "040 VTExchangeMgr80")
+    End Sub
+
+    Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
+        NotJoined("mnuHolidayEditClick", "040 VTExchangeMgr80")
+    End Sub
+
+    Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
+        NotJoined("mnuEditSymbolListClick", "025 GalteRix CSymbolListManager")
+    End Sub
+
+    Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
+        NotJoined("mnuEditTransformClick", "039 VTCore80 CTransformMultiplier")
+    End Sub
+
+    Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
+        NotJoined("mnuEditDataSettingsClick", "026 NSDataSettings")
+    End Sub
+
+    Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
+        NotJoined("mnuEditBackupGroupsLocationClick", "025 GalteRix (group locations)")
+    End Sub
+
+    Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
+        NotJoined("mnuEditRestoreGroupsLocationClick", "025 GalteRix (group locations)")
+    End Sub
+
+    Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
+        NotJoined("mnuEditResetGroupsLocationClick", "025 GalteRix (group locations)")
+    End Sub
+
+    Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
+        NotJoined("mnuEditServerSettingsClick", "025 GalteRix (data servers)")
+    End Sub
+
+    Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
+        NotJoined("mnuEditMapOptionsClick", "039 VTCore80")
+    End Sub
+
+    Public Sub mnuEditChartOptionsClick() Implements IVTMDIMain.mnuEditChartOptionsClick
+        NotJoined("mnuEditChartOptionsClick", "039 VTCore80 frmChartOptions")
+    End Sub
+
+    Public Sub mnuEditNewLeadingIndicatorClick() Implements IVTMDIMain.mnuEditNewLeadingIndicatorClick
+        NotJoined("mnuEditNewLeadingIndicatorClick", "039 VTCore80 (leading indicator)")
+    End Sub
+
+    Public Sub mnuEditLeadingIndicatorClick() Implements IVTMDIMain.mnuEditLeadingIndicatorClick
+        NotJoined("mnuEditLeadingIndicatorClick", "039 VTCore80 (leading indicator)")
+    End Sub
+
+#End Region
+
+#Region "View menu"
+
+    Public Sub mnuViewBrokerageClick() Implements IVTMDIMain.mnuViewBrokerageClick
+        NotJoined("mnuViewBrokerageClick", "037 VTBrokerageEngine80")
+    End Sub
+
+    Public Sub mnuViewQuickTradeClick() Implements IVTMDIMain.mnuViewQuickTradeClick
+        NotJoined("mnuViewQuickTradeClick", "037 VTBrokerageEngine80")
+    End Sub
+
+    Public Sub mnuViewPositionsClick() Implements IVTMDIMain.mnuViewPositionsClick
+        NotJoined("mnuViewPositionsClick", "037 VTBrokerageEngine80 (ShowPositionInfo)")
+    End Sub
+
+    Public Sub mnuViewFulcrumManagerClick() Implements IVTMDIMain.mnuViewFulcrumManagerClick
+        NotJoined("mnuViewFulcrumManagerClick", "037 VTBrokerageEngine80 (GlobalFulcrumManager)")
+    End Sub
+
+    Public Sub mnuViewTradeThrottleClick() Implements IVTMDIMain.mnuViewTradeThrottleClick
+        NotJoined("mnuViewTradeThrottleClick", "037 VTBrokerageEngine80")
+    End Sub
+
+    Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick
+        NotJoined("mnuViewCheckSpeedClick", "010 CGDIPlus")
+    End Sub
+
+    Public Sub mnuViewListClick() Implements IVTMDIMain.mnuViewListClick
+        NotJoined("mnuViewListClick", "039 VTCore80 (list window)")
+    End Sub
+
+    Public Sub mnuViewList2Click() Implements IVTMDIMain.mnuViewList2Click
+        NotJoined("mnuViewList2Click", "039 VTCore80 (list window)")
+    End Sub
+
+    Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
+        NotJoined("mnuViewPlaybackFeatureClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
+        NotJoined("mnuViewPatternsFeatureClick", "009 VTPatternEngine80")
+    End Sub
+
+    Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick
+        NotJoined("mnuViewResetClick", "039 VTCore80 CChart")
+    End Sub
+
+#End Region
+
+#Region "Tools menu"
+
+    ''' <summary>
+    ''' The Tools menu opens: its items follow the data feed's state (043 VTRTManager80) once that
+    ''' part is joined.
+    ''' </summary>
+    Public Sub mnuToolsClick() Implements IVTMDIMain.mnuToolsClick
+    End Sub
+
+    Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick
+        NotJoined("mnuToolsOptionsClick", "039 VTCore80 frmOptions")
+    End Sub
+
+    Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
+        NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80")
+    End Sub
+
+    Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
+        NotJoined("mnuToolsMoneyZoneClick", "035/029 MoneyZone")
+    End Sub
+
+    Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
+        NotJoined("mnuToolsInitializeDatafeedClick", "043 VTRTManager80")
+    End Sub
+
+    Public Sub mnuToolsDisconnectClick() Implements IVTMDIMain.mnuToolsDisconnectClick
+        NotJoined("mnuToolsDisconnectClick", "043 VTRTManager80")
+    End Sub
+
+    Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
+        NotJoined("mnuToolsEnableGeometryServerClick", "039 VTCore80 (geometry server)")
+    End Sub
+
+    Public Sub mnuToolsDisableGeometryServerClick() Implements IVTMDIMain.mnuToolsDisableGeometryServerClick
+        NotJoined("mnuToolsDisableGeometryServerClick", "039 VTCore80 (geometry server)")
+    End Sub
+
+#End Region
+
+#Region "Help menu"
+
+    Public Sub mnuHelpDalrizaClubClick() Implements IVTMDIMain.mnuHelpDalrizaClubClick
+        NotJoined("mnuHelpDalrizaClubClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpManualClick(ByVal sPath As String) Implements IVTMDIMain.mnuHelpManualClick
+        NotJoined("mnuHelpManualClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpContentsClick() Implements IVTMDIMain.mnuHelpContentsClick
+        NotJoined("mnuHelpContentsClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpIndicatorsSystemsClick() Implements IVTMDIMain.mnuHelpIndicatorsSystemsClick
+        NotJoined("mnuHelpIndicatorsSystemsClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuWhatsNewClick() Implements IVTMDIMain.mnuWhatsNewClick
+        NotJoined("mnuWhatsNewClick", "help files")
+    End Sub
+
+    Public Sub mnuHelpTutorialsClick() Implements IVTMDIMain.mnuHelpTutorialsClick
+        NotJoined("mnuHelpTutorialsClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpVelmeVikHomeClick() Implements IVTMDIMain.mnuHelpVelmeVikHomeClick
+        NotJoined("mnuHelpVelmeVikHomeClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpTechnicalSupportClick() Implements IVTMDIMain.mnuHelpTechnicalSupportClick
+        NotJoined("mnuHelpTechnicalSupportClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpForumClick() Implements IVTMDIMain.mnuHelpForumClick
+        NotJoined("mnuHelpForumClick", "help files and web pages")
+    End Sub
+
+    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
+        NotJoined("mnuHelpRegistrationClick", "037 CSecurity (licence check)")
+    End Sub
+
+    Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
+        NotJoined("mnuHelpAboutClick", "039 VTCore80 frmAbout")
+    End Sub
+
+    Public Sub mnuHelpGXTraderQuickStartClick() Implements IVTMDIMain.mnuHelpGXTraderQuickStartClick
+        NotJoined("mnuHelpGXTraderQuickStartClick", "037 VTBrokerageEngine80")
+    End Sub
+
+#End Region
+
+#Region "Test menu"
+
+    Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean Implements IVTMDIMain.RunSmokeTest
+        NotJoined("RunSmokeTest", "Test menu: smoke test")
+        Return False
+    End Function
+
+    Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean Implements IVTMDIMain.RunFullTest
+        NotJoined("RunFullTest", "Test menu: full test")
+        Return False
+    End Function
+
+    Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
+        NotJoined("mnuTestAllFullRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestAllShortRunClick() Implements IVTMDIMain.mnuTestAllShortRunClick
+        NotJoined("mnuTestAllShortRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
+        NotJoined("mnuTestAlertsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
+        NotJoined("mnuTestChartBookClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
+        NotJoined("mnuTestChartingClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestDataFeedsClick() Implements IVTMDIMain.mnuTestDataFeedsClick
+        NotJoined("mnuTestDataFeedsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
+        NotJoined("mnuTestSizingClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
+        NotJoined("mnuTestSmokeClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestFullTestClick() Implements IVTMDIMain.mnuTestFullTestClick
+        NotJoined("mnuTestFullTestClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
+        NotJoined("mnuTestTBOsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestProfilesClick() Implements IVTMDIMain.mnuTestProfilesClick
+        NotJoined("mnuTestProfilesClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestLocaleSetToInternationalClick() Implements IVTMDIMain.mnuTestLocaleSetToInternationalClick
+        NotJoined("mnuTestLocaleSetToInternationalClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestLocaleResetToEnglishClick() Implements IVTMDIMain.mnuTestLocaleResetToEnglishClick
+        NotJoined("mnuTestLocaleResetToEnglishClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
+        NotJoined("mnuTestEditListClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
+        NotJoined("mnuTestErrorHandlingSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingUnsolvedClick
+        NotJoined("mnuTestErrorHandlingUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
+        NotJoined("mnuTestErrorHandlingExchangeMgrSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingExchangeMgrUnSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrUnSolvedClick
+        NotJoined("mnuTestErrorHandlingExchangeMgrUnSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingGraphsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsSolvedClick
+        NotJoined("mnuTestErrorHandlingGraphsSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingGraphsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsUnsolvedClick
+        NotJoined("mnuTestErrorHandlingGraphsUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
+        NotJoined("mnuTestErrorHandlingIndicatorSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingIndicatorUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorUnsolvedClick
+        NotJoined("mnuTestErrorHandlingIndicatorUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingMeasureSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureSolvedClick
+        NotJoined("mnuTestErrorHandlingMeasureSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingMeasureUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureUnsolvedClick
+        NotJoined("mnuTestErrorHandlingMeasureUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingLoadSaveSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveSolvedClick
+        NotJoined("mnuTestErrorHandlingLoadSaveSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingLoadSaveUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveUnsolvedClick
+        NotJoined("mnuTestErrorHandlingLoadSaveUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
+        NotJoined("mnuTestErrorHandlingControlsSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingControlsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsUnsolvedClick
+        NotJoined("mnuTestErrorHandlingControlsUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
+        NotJoined("mnuTestErrorHandlingReportingEngineSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
+        NotJoined("mnuTestErrorHandlingReportingEngineUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
+        NotJoined("mnuTestExchangeInfoClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
+        NotJoined("mnuTestFileMenusClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestGraphicalObjectsClick() Implements IVTMDIMain.mnuTestGraphicalObjectsClick
+        NotJoined("mnuTestGraphicalObjectsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
+        NotJoined("mnuTestIndicatorsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
+        NotJoined("mnuTestLinksClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
+        NotJoined("mnuTestTransformsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestMeasurementsAllShortRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllShortRunClick
+        NotJoined("mnuTestMeasurementsAllShortRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestMeasurementsAllFullRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllFullRunClick
+        NotJoined("mnuTestMeasurementsAllFullRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestMeasurementSpecificClick(ByVal sMeasurement As String) Implements IVTMDIMain.mnuTestMeasurementSpecificClick
+        NotJoined("mnuTestMeasurementSpecificClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
+        NotJoined("mnuTestUserInterfaceRandomClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
+        NotJoined("mnuTestUserInterfaceSpecificRandomClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+    Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
+        NotJoined("mnuTestPageUpDownClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+    End Sub
+
+#End Region
+
+#Region "File menu: data import and reports"
+
+    Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
+        NotJoined("mnuFileImportDataClick", "025 GalteRix / 033 VTDataStoreAPI80 (data import)")
+    End Sub
+
+    Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
+        NotJoined("mnuPrintReportsClick", "019 VTReportingEngine80 / 037 (goBrokerManager.GenerateReport)")
+    End Sub
+
+#End Region
+
+#Region "Chart window: symbol box and context menus"
+
+    Public Sub mnuPopupAddSymbolClick() Implements IVTMDIMain.mnuPopupAddSymbolClick
+        NotJoined("mnuPopupAddSymbolClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupFLPasteSymbolsClick(ByVal pasteAction As IVTMDIMain.enuPasteSymbolsAction) Implements IVTMDIMain.mnuPopupFLPasteSymbolsClick
+        NotJoined("mnuPopupFLPasteSymbolsClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupEditTransformMultiplierClick() Implements IVTMDIMain.mnuPopupEditTransformMultiplierClick
+        NotJoined("mnuPopupEditTransformMultiplierClick", "039 VTCore80 CTransformMultiplier")
+    End Sub
+
+    Public Sub mnuPopupPlaybackBookmarksClick() Implements IVTMDIMain.mnuPopupPlaybackBookmarksClick
+        NotJoined("mnuPopupPlaybackBookmarksClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuPopupPlaybackLabmodeClick() Implements IVTMDIMain.mnuPopupPlaybackLabmodeClick
+        NotJoined("mnuPopupPlaybackLabmodeClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
+        NotJoined("mnuPopupPositionsClosePositionClick", "037 VTBrokerageEngine80 (positions)")
+    End Sub
+
+    Public Sub mnuPopupPositionsPropertiesClick() Implements IVTMDIMain.mnuPopupPositionsPropertiesClick
+        NotJoined("mnuPopupPositionsPropertiesClick", "037 VTBrokerageEngine80 (positions)")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteClick() Implements IVTMDIMain.mnuPopupAlertsDeleteClick
+        NotJoined("mnuPopupAlertsDeleteClick", "037 VTBrokerageEngine80 (alerts)")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllClick
+        NotJoined("mnuPopupAlertsDeleteAllClick", "037 VTBrokerageEngine80 (alerts)")
+    End Sub
+
+    Public Sub mnuPopupLoadAllDataClick() Implements IVTMDIMain.mnuPopupLoadAllDataClick
+        NotJoined("mnuPopupLoadAllDataClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllWatchlistItemsClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllWatchlistItemsClick
+        NotJoined("mnuPopupAlertsDeleteAllWatchlistItemsClick", "037 VTBrokerageEngine80 (alerts)")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllAcknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllAcknowledgedClick
+        NotJoined("mnuPopupAlertsDeleteAllAcknowledgedClick", "037 VTBrokerageEngine80 (alerts)")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllUnacknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllUnacknowledgedClick
+        NotJoined("mnuPopupAlertsDeleteAllUnacknowledgedClick", "037 VTBrokerageEngine80 (alerts)")
+    End Sub
+
+    Public Sub mnuPopupFLPlotClick() Implements IVTMDIMain.mnuPopupFLPlotClick
+        NotJoined("mnuPopupFLPlotClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupFLPlotFloatingClick() Implements IVTMDIMain.mnuPopupFLPlotFloatingClick
+        NotJoined("mnuPopupFLPlotFloatingClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupReloadClick() Implements IVTMDIMain.mnuPopupReloadClick
+        NotJoined("mnuPopupReloadClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupReloadAllDataClick() Implements IVTMDIMain.mnuPopupReloadAllDataClick
+        NotJoined("mnuPopupReloadAllDataClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorPropertiesClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorPropertiesClick
+        NotJoined("mnuPopupLeadingIndicatorPropertiesClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorEnableClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableClick
+        NotJoined("mnuPopupLeadingIndicatorEnableClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorSilenceClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorSilenceClick
+        NotJoined("mnuPopupLeadingIndicatorSilenceClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorEnableAllClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableAllClick
+        NotJoined("mnuPopupLeadingIndicatorEnableAllClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorSilenceAllClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorSilenceAllClick
+        NotJoined("mnuPopupLeadingIndicatorSilenceAllClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorAddClockClick(ByVal sMap As String) Implements IVTMDIMain.mnuPopupLeadingIndicatorAddClockClick
+        NotJoined("mnuPopupLeadingIndicatorAddClockClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorNewClockClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorNewClockClick
+        NotJoined("mnuPopupLeadingIndicatorNewClockClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorRemoveClockClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorRemoveClockClick
+        NotJoined("mnuPopupLeadingIndicatorRemoveClockClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorEnableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableGeometryServerClick
+        NotJoined("mnuPopupLeadingIndicatorEnableGeometryServerClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorDisableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorDisableGeometryServerClick
+        NotJoined("mnuPopupLeadingIndicatorDisableGeometryServerClick", "039 VTCore80 (leading indicator clocks)")
+    End Sub
+
+    Public Sub mnuPopupPlaybackPropertiesClick() Implements IVTMDIMain.mnuPopupPlaybackPropertiesClick
+        NotJoined("mnuPopupPlaybackPropertiesClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuPopupPlaybackPauseClick() Implements IVTMDIMain.mnuPopupPlaybackPauseClick
+        NotJoined("mnuPopupPlaybackPauseClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuPopupPlaybackPlayClick() Implements IVTMDIMain.mnuPopupPlaybackPlayClick
+        NotJoined("mnuPopupPlaybackPlayClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuPopupPlaybackStopClick() Implements IVTMDIMain.mnuPopupPlaybackStopClick
+        NotJoined("mnuPopupPlaybackStopClick", "039 VTCore80 (playback)")
+    End Sub
+
+    Public Sub mnuPopupAddGroupClick() Implements IVTMDIMain.mnuPopupAddGroupClick
+        NotJoined("mnuPopupAddGroupClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupAddToWatchListClick() Implements IVTMDIMain.mnuPopupAddToWatchListClick
+        NotJoined("mnuPopupAddToWatchListClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupRenameGroupClick() Implements IVTMDIMain.mnuPopupRenameGroupClick
+        NotJoined("mnuPopupRenameGroupClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupShowDataSourceClick() Implements IVTMDIMain.mnuPopupShowDataSourceClick
+        NotJoined("mnuPopupShowDataSourceClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupViewOptionChainClick() Implements IVTMDIMain.mnuPopupViewOptionChainClick
+        NotJoined("mnuPopupViewOptionChainClick", "025 GalteRix (option chain)")
+    End Sub
+
+    Public Sub mnuPopupTradeBasketClick() Implements IVTMDIMain.mnuPopupTradeBasketClick
+        NotJoined("mnuPopupTradeBasketClick", "037 VTBrokerageEngine80 (trade basket)")
+    End Sub
+
+    Public Sub mnuPopupCloseBasketPositionsClick() Implements IVTMDIMain.mnuPopupCloseBasketPositionsClick
+        NotJoined("mnuPopupCloseBasketPositionsClick", "037 VTBrokerageEngine80 (trade basket)")
+    End Sub
+
+    Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick
+        NotJoined("mnuRemoveGroupOrSymbolClick", "039 VTCore80 CChart (focus list)")
+    End Sub
+
+    Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
+        NotJoined("mnuPopupChartBookAddClick", "039 VTCore80 (chart book)")
+    End Sub
+
+    Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
+        NotJoined("mnuPopupChartBookDeleteClick", "039 VTCore80 (chart book)")
+    End Sub
+
+    Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
+        NotJoined("mnuPopupChartBookNewPageClick", "039 VTCore80 (chart book)")
+    End Sub
+
+    Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
+        NotJoined("mnuPopupChartBookCopyLayoutClick", "039 VTCore80 (chart book)")
+    End Sub
+
+    Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
+        NotJoined("mnuPopupChartBookRenameClick", "039 VTCore80 (chart book)")
+    End Sub
+
+    Public Sub mnuPopupChartBookPrintClick() Implements IVTMDIMain.mnuPopupChartBookPrintClick
+        NotJoined("mnuPopupChartBookPrintClick", "039 VTCore80 (chart book)")
+    End Sub
+
+    Public Sub txtSymbolKeyPress(ByVal sSymbol As String) Implements IVTMDIMain.txtSymbolKeyPress
+        NotJoined("txtSymbolKeyPress", "039 VTCore80 CChart")
+    End Sub
+
+    Public Sub ReplaceChart(ByVal sSymbol As String, ByVal bRequireInProfile As Boolean, ByVal bAddIfNotInProfile As Boolean) Implements IVTMDIMain.ReplaceChart
+        NotJoined("ReplaceChart", "039 VTCore80 CChart")
+    End Sub
+
+    Public Sub mnuPopupColumnsAboveClick() Implements IVTMDIMain.mnuPopupColumnsAboveClick
+        NotJoined("mnuPopupColumnsAboveClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBelowClick() Implements IVTMDIMain.mnuPopupColumnsBelowClick
+        NotJoined("mnuPopupColumnsBelowClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBodyClick() Implements IVTMDIMain.mnuPopupColumnsBodyClick
+        NotJoined("mnuPopupColumnsBodyClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsRoofClick() Implements IVTMDIMain.mnuPopupColumnsRoofClick
+        NotJoined("mnuPopupColumnsRoofClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSignalClick() Implements IVTMDIMain.mnuPopupColumnsSignalClick
+        NotJoined("mnuPopupColumnsSignalClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsPatternClick() Implements IVTMDIMain.mnuPopupColumnsPatternClick
+        NotJoined("mnuPopupColumnsPatternClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsPatternNameClick() Implements IVTMDIMain.mnuPopupColumnsPatternNameClick
+        NotJoined("mnuPopupColumnsPatternNameClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsCompClick() Implements IVTMDIMain.mnuPopupColumnsCompClick
+        NotJoined("mnuPopupColumnsCompClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSetupClick() Implements IVTMDIMain.mnuPopupColumnsSetupClick
+        NotJoined("mnuPopupColumnsSetupClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsStrategyNameClick() Implements IVTMDIMain.mnuPopupColumnsStrategyNameClick
+        NotJoined("mnuPopupColumnsStrategyNameClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsAdvClick() Implements IVTMDIMain.mnuPopupColumnsAdvClick
+        NotJoined("mnuPopupColumnsAdvClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBarsClick() Implements IVTMDIMain.mnuPopupColumnsBarsClick
+        NotJoined("mnuPopupColumnsBarsClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBTNTClick() Implements IVTMDIMain.mnuPopupColumnsBTNTClick
+        NotJoined("mnuPopupColumnsBTNTClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBTNLClick() Implements IVTMDIMain.mnuPopupColumnsBTNLClick
+        NotJoined("mnuPopupColumnsBTNLClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBTNSClick() Implements IVTMDIMain.mnuPopupColumnsBTNSClick
+        NotJoined("mnuPopupColumnsBTNSClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBTHRClick() Implements IVTMDIMain.mnuPopupColumnsBTHRClick
+        NotJoined("mnuPopupColumnsBTHRClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBTAPRClick() Implements IVTMDIMain.mnuPopupColumnsBTAPRClick
+        NotJoined("mnuPopupColumnsBTAPRClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBTProfClick() Implements IVTMDIMain.mnuPopupColumnsBTProfClick
+        NotJoined("mnuPopupColumnsBTProfClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsFTNTClick() Implements IVTMDIMain.mnuPopupColumnsFTNTClick
+        NotJoined("mnuPopupColumnsFTNTClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsFTNLClick() Implements IVTMDIMain.mnuPopupColumnsFTNLClick
+        NotJoined("mnuPopupColumnsFTNLClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsFTNSClick() Implements IVTMDIMain.mnuPopupColumnsFTNSClick
+        NotJoined("mnuPopupColumnsFTNSClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsFTHRClick() Implements IVTMDIMain.mnuPopupColumnsFTHRClick
+        NotJoined("mnuPopupColumnsFTHRClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsFTAPRClick() Implements IVTMDIMain.mnuPopupColumnsFTAPRClick
+        NotJoined("mnuPopupColumnsFTAPRClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsFTProfClick() Implements IVTMDIMain.mnuPopupColumnsFTProfClick
+        NotJoined("mnuPopupColumnsFTProfClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsCloseClick() Implements IVTMDIMain.mnuPopupColumnsCloseClick
+        NotJoined("mnuPopupColumnsCloseClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsHighClick() Implements IVTMDIMain.mnuPopupColumnsHighClick
+        NotJoined("mnuPopupColumnsHighClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLowClick() Implements IVTMDIMain.mnuPopupColumnsLowClick
+        NotJoined("mnuPopupColumnsLowClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsOpenClick() Implements IVTMDIMain.mnuPopupColumnsOpenClick
+        NotJoined("mnuPopupColumnsOpenClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsVolumeClick() Implements IVTMDIMain.mnuPopupColumnsVolumeClick
+        NotJoined("mnuPopupColumnsVolumeClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsATRClick() Implements IVTMDIMain.mnuPopupColumnsATRClick
+        NotJoined("mnuPopupColumnsATRClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsExchangeClick() Implements IVTMDIMain.mnuPopupColumnsExchangeClick
+        NotJoined("mnuPopupColumnsExchangeClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsNameClick() Implements IVTMDIMain.mnuPopupColumnsNameClick
+        NotJoined("mnuPopupColumnsNameClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsAskClick() Implements IVTMDIMain.mnuPopupColumnsAskClick
+        NotJoined("mnuPopupColumnsAskClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBidClick() Implements IVTMDIMain.mnuPopupColumnsBidClick
+        NotJoined("mnuPopupColumnsBidClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLastPriceClick() Implements IVTMDIMain.mnuPopupColumnsLastPriceClick
+        NotJoined("mnuPopupColumnsLastPriceClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsNetClick() Implements IVTMDIMain.mnuPopupColumnsNetClick
+        NotJoined("mnuPopupColumnsNetClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsNetPctClick() Implements IVTMDIMain.mnuPopupColumnsNetPctClick
+        NotJoined("mnuPopupColumnsNetPctClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumns52HighClick() Implements IVTMDIMain.mnuPopupColumns52HighClick
+        NotJoined("mnuPopupColumns52HighClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumns52LowClick() Implements IVTMDIMain.mnuPopupColumns52LowClick
+        NotJoined("mnuPopupColumns52LowClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsAskSizeClick() Implements IVTMDIMain.mnuPopupColumnsAskSizeClick
+        NotJoined("mnuPopupColumnsAskSizeClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsBidSizeClick() Implements IVTMDIMain.mnuPopupColumnsBidSizeClick
+        NotJoined("mnuPopupColumnsBidSizeClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsPrevCloseClick() Implements IVTMDIMain.mnuPopupColumnsPrevCloseClick
+        NotJoined("mnuPopupColumnsPrevCloseClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTSClick() Implements IVTMDIMain.mnuPopupColumnsSTSClick
+        NotJoined("mnuPopupColumnsSTSClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsRemoveClick() Implements IVTMDIMain.mnuPopupColumnsRemoveClick
+        NotJoined("mnuPopupColumnsRemoveClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime1Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime1Click
+        NotJoined("mnuPopupColumnsLTime1Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime2Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime2Click
+        NotJoined("mnuPopupColumnsLTime2Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime3Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime3Click
+        NotJoined("mnuPopupColumnsLTime3Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime4Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime4Click
+        NotJoined("mnuPopupColumnsLTime4Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime5Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime5Click
+        NotJoined("mnuPopupColumnsLTime5Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime6Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime6Click
+        NotJoined("mnuPopupColumnsLTime6Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsLTime7Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime7Click
+        NotJoined("mnuPopupColumnsLTime7Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime1Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime1Click
+        NotJoined("mnuPopupColumnsSTime1Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime2Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime2Click
+        NotJoined("mnuPopupColumnsSTime2Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime3Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime3Click
+        NotJoined("mnuPopupColumnsSTime3Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime4Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime4Click
+        NotJoined("mnuPopupColumnsSTime4Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime5Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime5Click
+        NotJoined("mnuPopupColumnsSTime5Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime6Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime6Click
+        NotJoined("mnuPopupColumnsSTime6Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsSTime7Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime7Click
+        NotJoined("mnuPopupColumnsSTime7Click", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+    Public Sub mnuPopupColumnsEditWidthClick() Implements IVTMDIMain.mnuPopupColumnsEditWidthClick
+        NotJoined("mnuPopupColumnsEditWidthClick", "039 VTCore80 CChart (list columns)")
+    End Sub
+
+#End Region
+
+End Class

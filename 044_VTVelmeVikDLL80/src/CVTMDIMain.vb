@@ -1,0 +1,117 @@
+''' <summary>
+''' The program's core (goConverted in mdiMain): every menu, timer and window event of the main
+''' window and its chart windows comes here and is carried out here or by the part that holds the
+''' job. Start joins the core to the main window (IVTMDIMainUI), loads the program's settings
+''' (goGlobals.goIni, table INI of VelmeVik.otd in the program's folder) and shows the window.
+''' The members are split by menu: CVTMDIMain.File.vb, .Window.vb and .Menus.vb.
+''' </summary>
+Partial Public Class CVTMDIMain
+    Implements IVTMDIMain
+
+    Private Const PROGRAM_DB As String = "VelmeVik.otd"
+    Private Const INI_TABLE As String = "INI"
+    Private Const INI_SECT_OPTIONS As String = "Options"
+
+    Private ReadOnly msAppPath As String
+    Private ReadOnly msCommandArgs As String
+    Private moUI As IVTMDIMainUI
+    Private mbInitialized As Boolean
+    Private mbExiting As Boolean
+
+    Friend Sub New(ByVal sAppPath As String, ByVal sCommandArgs As String)
+        msAppPath = sAppPath
+        msCommandArgs = sCommandArgs
+    End Sub
+
+    ''' <summary>
+    ''' The program's folder, as the launcher was given it.
+    ''' </summary>
+    Friend ReadOnly Property AppFolder() As String
+        Get
+            Return msAppPath
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Starts the core on the main window: settings, globals, brokerage, menus, then shows the
+    ''' window. False when the program cannot run.
+    ''' </summary>
+    Friend Function Start(ByVal oUI As IVTMDIMainUI) As Boolean
+        moUI = oUI
+        If moUI Is Nothing Then Return False
+
+        goGlobals = New CGlobals
+        goGlobals.ConfigDatabasePath = IO.Path.Combine(msAppPath, PROGRAM_DB)
+        goGlobals.goIni = New CIni(goGlobals.ConfigDatabasePath, INI_TABLE)
+        goMainWindow = moUI.GetIWindowInfo()
+        goBrokerManager = CreateBrokerManager()
+
+        ' Profiles live in the PROFILES folder of the program's folder.
+        IO.Directory.CreateDirectory(ProfilesFolder)
+
+        ' No profile is open yet: only the File menu works until one is.
+        moUI.SetProfileCaption("", "", False)
+        moUI.UpdateRecentFileList("")
+        moUI.EnableMenus(False, False, False)
+        moUI.UpdateMenuStatus(False, False, False, False, False)
+        moUI.InitializeProfileList()
+
+        moUI.Show()
+        mbInitialized = True
+        Log("VelmeVik started in {0}", msAppPath)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The brokerage engine (037 VTBrokerageEngine80.CBrokerManager) when it is in the program's
+    ''' folder; otherwise CNoBrokerage, which has no broker set up.
+    ''' </summary>
+    Private Function CreateBrokerManager() As IBrokerManager
+        If FindProgIdType("VTBrokerageEngine80.CBrokerManager") IsNot Nothing Then
+            Return CType(CreateObject("VTBrokerageEngine80.CBrokerManager"), IBrokerManager)
+        End If
+        Log("[Info] The brokerage engine (VTBrokerageEngine80) is not installed; no broker is available.")
+        Return New CNoBrokerage
+    End Function
+
+#Region "State"
+
+    Public ReadOnly Property GetgoGlobals() As Object Implements IVTMDIMain.GetgoGlobals
+        Get
+            Return goGlobals
+        End Get
+    End Property
+
+    Public Sub VTStatus(ByRef bInitialized As Boolean, ByRef bExiting As Boolean) Implements IVTMDIMain.VTStatus
+        bInitialized = mbInitialized
+        bExiting = mbExiting
+    End Sub
+
+    ''' <summary>
+    ''' Closes the program as File > Exit does, whatever the method asked.
+    ''' </summary>
+    Public Sub CloseVT(ByVal nMethod As enumShutdownMethod) Implements IVTMDIMain.CloseVT
+        Log("--- CloseVT ({0}) ---", nMethod)
+        mnuFileExitClick()
+    End Sub
+
+    Public Sub FormLoad() Implements IVTMDIMain.FormLoad
+    End Sub
+
+    ''' <summary>
+    ''' Writes the end of the session into the log (the program is being ended from outside).
+    ''' </summary>
+    Public Sub SubmitLogs() Implements IVTMDIMain.SubmitLogs
+        Log("Session ended; log {0}", LogFile)
+    End Sub
+
+    ''' <summary>
+    ''' The subscriptions shown in the caption: none without a licence server.
+    ''' </summary>
+    Public Function FormatSubscriptionsInfo() As String Implements IVTMDIMain.FormatSubscriptionsInfo
+        Return String.Empty
+    End Function
+
+#End Region
+
+End Class
