@@ -109,7 +109,9 @@ Partial Public Class CVTMDIMain
 
         ' The caption names the profile; the recent profile list gets it on top.
         moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)
-        moUI.EnableMenus(True, goSecurity.AuthorizedPRO, goSecurity.AuthorizedEliteTrader)
+        ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity AuthorizedPRO,
+        ' AuthorizedEliteTrader); until that part is joined neither is granted.
+        moUI.EnableMenus(True, False, False)
         Log("Profile opened: {0}", sProfile)
     End Sub
 
