@@ -110,7 +110,7 @@ Partial Public Class mdiMain
 	Sub mnuPrintReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPrintReports.Click
 		Dim nativeInfo As String = String.Empty
 		Try
-			goConverted.mnuPopupPositionsPropertiesClick()
+			goConverted.mnuPrintReportsClick()
 		Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, nativeInfo)
 			modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & nativeInfo, True)
 		End Try

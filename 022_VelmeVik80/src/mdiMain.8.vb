@@ -492,7 +492,7 @@ Partial Public Class mdiMain
                     sRecentFiles(nCurrentMRUFiles) = sFile
                 End If
             End If
-            sFile = goGlobals.goIni.LoadData(INI_SECT_RECENTFILES, iMRUFile, "")
+            sFile = goGlobals.goIni.LoadData(INI_SECT_RECENTFILES, CStr(iMRUFile), "")
         Next iMRUFile
         mnuFileOpenSeparatorPre.Visible = nCurrentMRUFiles >= 1
 
@@ -501,7 +501,7 @@ Partial Public Class mdiMain
         ' NumFileList is written first and bounds every later read, so stored entries past the new
         ' count are ignored even though they are not erased.
         For iMRUFile = 1 To nCurrentMRUFiles
-            goGlobals.goIni.SaveData(INI_SECT_RECENTFILES, iMRUFile, sRecentFiles(iMRUFile))
+            goGlobals.goIni.SaveData(INI_SECT_RECENTFILES, CStr(iMRUFile), sRecentFiles(iMRUFile))
         Next iMRUFile
     End Sub
 

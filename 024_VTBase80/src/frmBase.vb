@@ -13,6 +13,7 @@ Public Class frmBase
     ''' </summary>
     Protected mnWindowID As Short
     Private mbFormClosed As Boolean
+    Private mbLoadRaised As Boolean
 
     Protected Overridable Sub InitializeNSComponents()
     End Sub
@@ -20,7 +21,13 @@ Public Class frmBase
     Protected Overridable Sub TranslateForm()
     End Sub
 
+    ''' <summary>
+    ''' Load comes once, as in .NET: Mono raises it again when a Load handler hides and shows the
+    ''' form (mdiMain does).
+    ''' </summary>
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
+        If mbLoadRaised Then Exit Sub
+        mbLoadRaised = True
         InitializeNSComponents()
         TranslateForm()
         MyBase.OnLoad(e)

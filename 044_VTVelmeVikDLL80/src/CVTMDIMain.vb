@@ -88,11 +88,12 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' Closes the program as File > Exit does, whatever the method asked.
+    ''' Closes the program as File > Exit does, whatever the method asked. A remote caller
+    ''' (CCtrlWalkForward) comes on a Remoting thread, so the main window's thread does it.
     ''' </summary>
     Public Sub CloseVT(ByVal nMethod As enumShutdownMethod) Implements IVTMDIMain.CloseVT
         Log("--- CloseVT ({0}) ---", nMethod)
-        mnuFileExitClick()
+        CType(moUI, Control).BeginInvoke(New MethodInvoker(AddressOf mnuFileExitClick))
     End Sub
 
     Public Sub FormLoad() Implements IVTMDIMain.FormLoad

@@ -3,7 +3,7 @@
 ' compiles; then it moves there (and leaves this file).
 Namespace Global.VTProcess80
 
-    Public Module modDataServer
+    Public Module modMain
         Public goDataServer As New CDataServer
     End Module
 

@@ -1,0 +1,109 @@
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+Imports VTBase80
+
+''' <summary>
+''' Starts the program once for all tests, as its start command does (Application.Run of mdiMain on
+''' its own thread), from a copy of VelmeVik80.exe in a temp folder: the program's folder, where
+''' its log, settings (VelmeVik.otd) and PROFILES go, is that temp folder.
+''' </summary>
+Public Class ProgramFixture
+    Implements IDisposable
+
+    Public ReadOnly AppDir As String
+    Public ReadOnly Program As Assembly
+    Public Main As Form
+    Private ReadOnly moThread As Thread
+
+    Public Sub New()
+        AppDir = IO.Path.Combine(IO.Path.GetTempPath(), "VelmeVik80.Tests." & Guid.NewGuid.ToString("N"))
+        IO.Directory.CreateDirectory(AppDir)
+        ' The launcher's part is loaded first, so that CreateObject finds CVTLaunch among the loaded parts.
+        Dim tLauncher As Type = GetType(VTVelmeVikDLL80.CVTLaunch)
+        IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VelmeVik80.exe"), IO.Path.Combine(AppDir, "VelmeVik80.exe"))
+        Program = Assembly.LoadFrom(IO.Path.Combine(AppDir, "VelmeVik80.exe"))
+
+        Dim oCreated As New ManualResetEvent(False)
+        moThread = New Thread(Sub()
+                                  Main = CType(Activator.CreateInstance(Program.GetType("VelmeVik80.mdiMain")), Form)
+                                  oCreated.Set()
+                                  Application.Run(Main)
+                              End Sub)
+        moThread.SetApartmentState(ApartmentState.STA)
+        moThread.IsBackground = True
+        moThread.Start()
+        oCreated.WaitOne()
+
+        Dim dEnd As Date = Now.AddSeconds(60)
+        Do
+            Dim bInitialized, bExiting As Boolean
+            If Core IsNot Nothing Then Core.VTStatus(bInitialized, bExiting)
+            If bInitialized Then Exit Do
+            If Now > dEnd Then Throw New TimeoutException("The program did not start.")
+            Thread.Sleep(100)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' The core the launcher joined to the main window (mdiMain's goConverted).
+    ''' </summary>
+    Public ReadOnly Property Core() As IVTMDIMain
+        Get
+            Return CType(Program.GetType("VelmeVik80.modMain").GetField("goConverted").GetValue(Nothing), IVTMDIMain)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Runs on the program's window thread; a message box there would hang it, so it fails after 30 s.
+    ''' </summary>
+    Public Function UI(Of T)(ByVal fnWork As Func(Of T)) As T
+        Dim oResult As IAsyncResult = Main.BeginInvoke(fnWork)
+        If Not oResult.AsyncWaitHandle.WaitOne(30000) Then Throw New TimeoutException("The program's window thread is blocked.")
+        Return CType(Main.EndInvoke(oResult), T)
+    End Function
+
+    Public Sub UI(ByVal oWork As Action)
+        UI(Function()
+               oWork()
+               Return True
+           End Function)
+    End Sub
+
+    ''' <summary>
+    ''' A field of the main window (menu items are Friend or Public fields of mdiMain).
+    ''' </summary>
+    Public Function Field(Of T)(ByVal sName As String) As T
+        Dim oField As FieldInfo = Main.GetType().GetField(sName, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.FlattenHierarchy)
+        If oField Is Nothing Then oField = Main.GetType().BaseType.GetField(sName, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+        Return CType(oField.GetValue(Main), T)
+    End Function
+
+    Public Function ProfilePath(ByVal sName As String) As String
+        Return IO.Path.Combine(IO.Path.Combine(AppDir, "PROFILES"), sName & ".vtp")
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            IO.Directory.Delete(AppDir, True)
+        Catch ex As IO.IOException
+        End Try
+    End Sub
+End Class
+
+<CollectionDefinition("Program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of ProgramFixture)
+End Class
+
+''' <summary>
+''' The program is started once; the tests run in name order, and the Exit test, which ends the
+''' program, last.
+''' </summary>
+Public Class ExitLastOrderer
+    Implements Xunit.Sdk.ITestCaseOrderer
+
+    Public Function OrderTestCases(Of TTestCase As Xunit.Abstractions.ITestCase)(ByVal testCases As IEnumerable(Of TTestCase)) As IEnumerable(Of TTestCase) Implements Xunit.Sdk.ITestCaseOrderer.OrderTestCases
+        Return testCases.OrderBy(Function(t) If(t.TestMethod.Method.Name.StartsWith("Exit"), 1, 0)).ThenBy(Function(t) t.TestMethod.Method.Name)
+    End Function
+End Class
