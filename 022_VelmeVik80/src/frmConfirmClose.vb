@@ -17,6 +17,10 @@ Public Class frmConfirmClose
         cmdYes = New System.Windows.Forms.Button
         cmdNo = New System.Windows.Forms.Button
         SuspendLayout()
+        lblMessage.Name = "lblMessage"
+        chkDoNotAskAgain.Name = "chkDoNotAskAgain"
+        cmdYes.Name = "cmdYes"
+        cmdNo.Name = "cmdNo"
         lblMessage.SetBounds(12, 12, 300, 36)
         chkDoNotAskAgain.SetBounds(12, 52, 300, 20)
         cmdYes.SetBounds(156, 80, 75, 24)

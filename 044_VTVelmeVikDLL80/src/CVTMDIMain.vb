@@ -40,6 +40,8 @@ Partial Public Class CVTMDIMain
         moUI = oUI
         If moUI Is Nothing Then Return False
 
+        ' The program's folder (AppPath) is the one the launcher was given.
+        gsAppPath = msAppPath
         goGlobals = New CGlobals
         goGlobals.ConfigDatabasePath = IO.Path.Combine(msAppPath, PROGRAM_DB)
         goGlobals.goIni = New CIni(goGlobals.ConfigDatabasePath, INI_TABLE)

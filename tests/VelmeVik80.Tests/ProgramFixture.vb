@@ -74,9 +74,17 @@ Public Class ProgramFixture
     ''' A field of the main window (menu items are Friend or Public fields of mdiMain).
     ''' </summary>
     Public Function Field(Of T)(ByVal sName As String) As T
-        Dim oField As FieldInfo = Main.GetType().GetField(sName, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.FlattenHierarchy)
-        If oField Is Nothing Then oField = Main.GetType().BaseType.GetField(sName, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
-        Return CType(oField.GetValue(Main), T)
+        Const FLAGS As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+        Dim tType As Type = Main.GetType()
+        Do While tType IsNot Nothing
+            ' A WithEvents field is a property over a hidden field.
+            Dim oProperty As PropertyInfo = tType.GetProperty(sName, FLAGS Or BindingFlags.DeclaredOnly)
+            If oProperty IsNot Nothing Then Return CType(oProperty.GetValue(Main), T)
+            Dim oField As FieldInfo = tType.GetField(sName, FLAGS Or BindingFlags.DeclaredOnly)
+            If oField IsNot Nothing Then Return CType(oField.GetValue(Main), T)
+            tType = tType.BaseType
+        Loop
+        Throw New MissingMemberException(sName)
     End Function
 
     Public Function ProfilePath(ByVal sName As String) As String
