@@ -18,8 +18,9 @@ Public Class WoodiesCCITests
         Return New CTestDP(adDate, afClose, afHigh, afLow, afClose, afVolume, enuPeriodicity.enuPeriodDaily, 0.01)
     End Function
 
+    ' As the script function WoodiesCCI does: the class by its ProgID, its four parameters, then
+    ' computed with the indicator library. Nothing when it can't be computed.
     Private Shared Function Compute(ByVal afParams() As Single, ByRef afShort() As Single) As Single()
-        ' As the script function WoodiesCCI does: the class by its ProgID, then its four parameters.
         Dim oIndicator As CIndicatorBase = CType(CreateObject("VTWoodiesCCI80.CWoodiesCCI"), CIndicatorBase)
         Assert.Equal("Woodies CCI", oIndicator.Name)
         Assert.Equal(4, oIndicator.NumParameters)
@@ -28,7 +29,7 @@ Public Class WoodiesCCITests
         Next
         Dim afLong() As Single = Nothing
         Dim bSeperate As Boolean
-        Assert.True(oIndicator.GetEntryFilterData(MakeDP(), Nothing, afLong, afShort, bSeperate))
+        If Not oIndicator.GetEntryFilterData(MakeDP(), New VTIndi80.CIndicatorLib(), afLong, afShort, bSeperate) Then Return Nothing
         Assert.True(bSeperate)
         Return afLong
     End Function
@@ -50,6 +51,9 @@ Public Class WoodiesCCITests
         ' An LSMA of two closes ends on the close itself, so no close is beyond it.
         afLong = Compute(New Single() {3, 1, 2, 2}, afShort)
         Assert.True(afLong.Concat(afShort).All(Function(f) f = 0))
+
+        ' A CCI longer than the data: nothing to give.
+        Assert.Null(Compute(New Single() {20, 2, 3, 2}, afShort))
     End Sub
 
     Private Shared Function Rounded(ByVal af() As Single) As Single()
