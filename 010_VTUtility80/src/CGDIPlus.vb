@@ -134,7 +134,7 @@ Partial Public Class CGDIPlus
 		End Try
 	End Sub
 
-	Public Sub Terminate() Implements IOTPicture.Terminate, IOTGraphManager.Terminate
+	Public Sub Terminate()
 		Dim sStack As String = String.Empty
 
 		Try
@@ -202,7 +202,7 @@ Partial Public Class CGDIPlus
 		End Try
 	End Sub
 
-	Public Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTPicture.KeyDown
+	Public Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraphManager.KeyDown
 		Dim sStack As String = String.Empty
 		Dim bHandled As Boolean
 
@@ -236,7 +236,7 @@ Partial Public Class CGDIPlus
 		Return bHandled
 	End Function
 
-	Public Function DoubleClick(ByVal fX As Single, ByVal fY As Single) As Boolean
+	Public Function DoubleClick(ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.DoubleClick
 		Dim sStack As String = String.Empty
 
 		Try
@@ -255,7 +255,7 @@ Partial Public Class CGDIPlus
 		End Try
 	End Function
 
-	Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean
+	Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseDown
 		Dim sStack As String = String.Empty
 
 		Try
@@ -284,7 +284,7 @@ Partial Public Class CGDIPlus
 		End Try
 	End Function
 
-	Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTPicture.MouseMove
+	Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseMove
 		Dim sStack As String = String.Empty
 
 		Try
@@ -313,7 +313,7 @@ Partial Public Class CGDIPlus
 		End Try
 	End Function
 
-	Public Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTPicture.MouseUp
+	Public Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseUp
 		Dim sStack As String = String.Empty
 
 		Try
@@ -1319,7 +1319,7 @@ Partial Public Class CGDIPlus
 		RaiseEvent DrawCrosshairs(mbCrosshairsVisible, mnCrosshairsX, bLegendOnly)
 	End Sub
 
-	Private Sub Line(ByVal nFlags As Short, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal nColor As Integer)
+	Private Sub Line(ByVal nFlags As Short, ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, ByVal nColor As Integer) Implements IOTPicture.Line
 		Dim nBuffer As Integer
 		Dim nLine As Integer
 
@@ -1417,7 +1417,7 @@ Partial Public Class CGDIPlus
 		End With
 	End Sub
 
-	Private Sub PolyLine(ByRef afCoorX() As Single, ByRef afCoorY() As Single, ByVal nNumPoints As Integer, ByVal nColor As Integer)
+	Private Sub PolyLine(ByRef afCoorX() As Single, ByRef afCoorY() As Single, ByVal nNumPoints As Integer, ByVal nColor As Integer) Implements IOTPicture.PolyLine
 		Dim nPoint As Integer
 		Dim nPolyLine As Integer
 
@@ -1695,7 +1695,7 @@ Partial Public Class CGDIPlus
 		Set(ByVal nNewLineStyle As enuLineStyle)
 			' Only styles from PS_SOLID through PS_DASHDOTDOT are accepted, because the stored
 			' style is assigned straight to Pen.DashStyle.
-			If nNewLineStyle < enuLineStyle.PS_SOLID OrElse nNewLineStyle > enuLineStyle.PS_DASHDOTDOT Then
+			If nNewLineStyle < enuLineStyle.enuLineStyleSolid OrElse nNewLineStyle > enuLineStyle.enuLineStyleDashDotDot Then
 				Throw (New ApplicationException("Invalid line style: " & nNewLineStyle.ToString))
 			End If
 
@@ -1906,7 +1906,7 @@ Partial Public Class CGDIPlus
 		Throw (New NotImplementedException("CGDIPlus does not support IOTPicture.Create3DIdentityScale"))
 	End Function
 
-	Public Function SetChartAreaUserScaleFrom(ByVal nGraphZone As enuPCDChartZone, ByVal nFromScale As Integer) As Boolean
+	Public Function SetChartAreaUserScaleFrom(ByVal nGraphZone As enuPCDChartZone, ByVal nFromScale As Integer) As Boolean Implements IOTPicture.SetChartAreaUserScaleFrom
 		Dim sStack As String = String.Empty
 		Try
 			Throw (New NotImplementedException("CGDIPlus does not support IOTPicture.SetChartAreaUserScaleFrom"))
@@ -2139,7 +2139,7 @@ Partial Public Class CGDIPlus
 		Throw (New NotImplementedException("CGDIPlus does not support IOTPicture.YUserToDev"))
 	End Function
 
-	Public Function Clip(ByVal nChartZone As enuPCDChartZone, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fDevWidth As Single, ByVal fDevHeight As Single, ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean
+	Public Function Clip(ByVal nChartZone As enuPCDChartZone, ByVal fUserX As Single, ByVal fUserY As Single, ByVal fDevWidth As Single, ByVal fDevHeight As Single, ByVal fHPixelOffset As Single, ByVal fVPixelOffset As Single) As Boolean Implements IOTPicture.Clip
 		Dim sStack As String = String.Empty
 		Try
 			Throw (New NotImplementedException("CGDIPlus does not support IOTPicture.Clip"))

@@ -7,13 +7,10 @@ Imports VTD80 = VTBase80.modMain
 Imports System.Windows.Forms
 
 ''' <summary>
-''' The class GUID appears twice, here and as the first argument of ComClass, and the two must stay
-''' identical. COM clients find the class by this value, so changing it breaks existing
-''' registrations.
+''' COM clients find the class by this GUID, so changing it breaks existing registrations.
 ''' </summary>
 <System.Runtime.InteropServices.Guid("316A9533-0AE4-4535-8E22-E94E09402D35")> _
 <System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
-<Microsoft.VisualBasic.ComClass("316A9533-0AE4-4535-8E22-E94E09402D35", "494AFC01-1A28-4DD0-8439-EC942F5E6960")> _
 Public Class CGlobals
 
     ''' <summary>

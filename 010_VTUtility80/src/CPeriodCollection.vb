@@ -6,7 +6,6 @@ Imports VTBase80
 ''' </summary>
 <Guid("4E4B2ADA-AA33-4E54-923C-63180FBA5AFF")> _
 <ClassInterface(ClassInterfaceType.None)> _
-<ComClass("4E4B2ADA-AA33-4E54-923C-63180FBA5AFF", "7C51EF20-0318-429D-9905-72975179EDC3")> _
 Partial Public Class CPeriod
     Implements IPeriod
     Implements IComparer

@@ -302,6 +302,12 @@ Public Class CAIResult
     Private mnBin As Integer
     Private mbBoolOperator As Boolean
 
+    Public Sub New(ByVal bSystem As Boolean, ByVal fValue As Single, Optional ByVal bCondition As Boolean = False)
+        mbSystem = bSystem
+        mfValue = fValue
+        mbCondition = bCondition
+    End Sub
+
     Public Property SystemBased() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty

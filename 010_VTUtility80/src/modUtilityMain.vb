@@ -26,6 +26,8 @@ Public Module modUtilityMain
     'NOTE: tp manager
     Public goProfileIni As CIni
     'NOTE: profile based preferences (stored in registry)
+    Public goProfile As CProfile
+    'NOTE: the open profile
 #End Region
 
 #Region "TIER 2 Globals"

@@ -91,6 +91,8 @@ Public Enum enuDPConfirmation
     enuDPConfirmationSector = 2
     enuDPConfirmationGroup = 3
     enuDPConfirmationSubGroup = 4
+    ' The names the other parts use for these values:
+    Current = enuDPConfirmationTimeFrame
 End Enum
 
 <Guid("33A73A0A-3B78-41F8-9523-2EE2FBEE3552")> _
@@ -364,6 +366,10 @@ Public Enum enuGlobalCurrencyIndicator
     enuGlobalCurrencyBase
     enuGlobalCurrencyCounter
     enuGlobalCurrencyNotPresent
+    ' The names the other parts use for these values:
+    GLOBAL_CURRENCY_INDICATOR_USD = enuGlobalCurrencyBase
+    GLOBAL_CURRENCY_INDICATOR_NOT_USD = enuGlobalCurrencyCounter
+    GLOBAL_CURRENCY_INDICATOR_OTHER = enuGlobalCurrencyNotPresent
 End Enum
 
 ''' <summary>
@@ -426,6 +432,8 @@ Public Enum enuGraphType
     enuGraphTypeTarget
     enuGraphTypeInsideRange
     enuGraphTypeOutsideRange
+    ' The names the other parts use for these values:
+    IGraphEx = enuGraphTypeChart
 End Enum
 
 <Guid("D87FBFDA-D6F9-4716-AC44-7520CF1AB987")> _
@@ -483,6 +491,9 @@ End Enum
 Public Enum enuLineFlags As Short
     B = 22
     BF = 38
+    ' The names the other parts use for these values:
+    RectFrame = B
+    FillRect = BF
 End Enum
 
 ''' <summary>
@@ -531,6 +542,10 @@ Public Enum enuMode
     REMOTE_MODE = 9
     SIMULATION_MODE = 10
     HOT_STRATEGY_FINDER_MODE = 11
+    ' The names the other parts use for these values:
+    ModeAnalysis = REAL_MODE
+    ModeBacktest = LAB_MODE
+    ModeGame = GAME_MODE
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -709,6 +724,11 @@ Public Enum enuOptionType
     enuWeekly
     enuRegular
     enuQuarterly
+    ' The names the other parts use for these values:
+    NONE = enuUnknown
+    Weekly = enuWeekly
+    Monthly = enuRegular
+    Quarterly = enuQuarterly
 End Enum
 
 ''' <summary>
@@ -845,6 +865,8 @@ Public Enum enuPCDDrawMode
     enuDrawMergePenNot
     enuDrawMergePen
     enuDrawWhite
+    ' The names the other parts use for these values:
+    XorPen = enuDrawXorPen
 End Enum
 
 ''' <summary>
@@ -885,4 +907,6 @@ Public Enum enuPCDGraphMode
     enuGraphModeTarget
     enuGraphModeInRange
     enuGraphModeOutRange
+    ' The names the other parts use for these values:
+    Preview = enuGraphModeNone
 End Enum

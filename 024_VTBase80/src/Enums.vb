@@ -163,6 +163,9 @@ Public Enum enuCalculationMethod
 	''' </summary>
 	enuCalculationMethodNet
 	enuCalculationMethodPercent
+    ' The names the other parts use for these values:
+    enuFixedAmount = enuCalculationMethodNet
+    enuPercentOfPrice = enuCalculationMethodPercent
 End Enum
 <System.Runtime.InteropServices.Guid("9F94837A-DBC5-4EDF-8DAE-7B68BD3CB50D")> _
 Public Enum enuBrokerHistory

@@ -17,6 +17,12 @@
     enuSymbolTypeForexBase
     enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionableEquityV2
+    ' The names the other parts use for these values:
+    SYMBOLTYPE_STOCKS = enuSymbolTypeStock
+    SYMBOLTYPE_INDEXES = enuSymbolTypeIndex
+    [Option] = enuSymbolTypeOption
+    Forex = enuSymbolTypeForex
+    Currency = enuSymbolTypeForex
 End Enum
 
 

@@ -21,6 +21,8 @@ End Enum
     AUTOBUILD ' for small autobuild fixing problems
     PRERELEASE
     OFFICIALRELEASE
+    ' The names the other parts use for these values:
+    RELEASE_PRODUCTION = OFFICIALRELEASE
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("60D9D8E9-C607-4878-9408-7061295B6D17")> Public Enum enuSignalAlertDirections

@@ -43,4 +43,14 @@ End Enum
     enuTextFormatPathEllipsis = 16384
     enuTextFormatEndEllipsis = 32768
     enuTextFormatWordEllipsis = 262144
+    ' The names the other parts use for these values:
+    ALIGN_CENTER = enuTextFormatHCenter
+    ALIGN_RIGHT = enuTextFormatRight
+    ALIGN_VCENTER = enuTextFormatVCenter
+    ALIGN_BOTTOM = enuTextFormatBottom
+    DT_SINGLELINE = enuTextFormatSingleLine
+    DT_NOPREFIX = enuTextFormatNoPrefix
+    TRIM_PATH = enuTextFormatPathEllipsis
+    TRIM_CHARACTER = enuTextFormatEndEllipsis
+    TRIM_WORD = enuTextFormatWordEllipsis
 End Enum

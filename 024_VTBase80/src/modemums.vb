@@ -33,6 +33,22 @@ End Enum
     enuPeriodQuarterly = 5
     enuPeriodYearly = 6
     enuPeriodAll = 255
+    ' The names the other parts use for these values:
+    Undefined = enuPeriodInvalid
+    Tick = enuPeriodTicks
+    Minute = enuPeriodMinutes
+    Daily = enuPeriodDaily
+    Weekly = enuPeriodWeekly
+    Monthly = enuPeriodMonthly
+    Quarterly = enuPeriodQuarterly
+    Yearly = enuPeriodYearly
+    AllData = enuPeriodAll
+    Range = enuPeriodRange
+    Renko = enuPeriodRenko
+    Point = enuPeriodPointAndFigure
+    Shares = enuPeriodVolume
+    Candle = -7
+    MonthlyDW = -8
 End Enum
 
 ''' <summary>
@@ -120,6 +136,10 @@ End Enum
     enuPriceUnitATR
     enuPriceUnitPercent
     enuPriceUnitPoints
+    ' The names the other parts use for these values:
+    ATR = enuPriceUnitATR
+    Percent = enuPriceUnitPercent
+    Shares = enuPriceUnitPoints
 End Enum
 
 ''' <summary>
@@ -164,6 +184,8 @@ End Enum
     enuEOD
     enuRT
     enuTest
+    ' The names the other parts use for these values:
+    ProfileModeTest = enuTest
 End Enum
 
 ''' <summary>
@@ -270,6 +292,14 @@ End Enum
     enuSignalsPendingLong = 4096
     enuSignalsPendingShort = 8192
     enuSignalsPendingExit = 2048
+    ' The names the other parts use for these values:
+    BuySignal = enuSignalsLong
+    SellSignal = enuSignalsShort
+    HollowSignal = 65536
+    IndicatorBuySignal = 131072
+    IndicatorSellSignal = 262144
+    PauseUpSignal = 524288
+    PauseDownSignal = 1048576
 End Enum
 
 
@@ -387,4 +417,7 @@ End Enum
     enuZOrderMiddle
     enuZOrderFront
     enuZOrderFrontFront
+    ' The names the other parts use for these values:
+    Charts = enuZOrderMiddle
+    Texts = enuZOrderFrontFront
 End Enum

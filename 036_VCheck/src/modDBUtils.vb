@@ -31,6 +31,27 @@ Namespace Global.VTUtility80
             Return False
         End Function
 
+        ''' <summary>
+        ''' A number as SQL and stored strings need it: invariant culture, so 1234.5 never becomes
+        ''' 1234,5.
+        ''' </summary>
+        Public Function NumericToUS(ByVal vNumber As Object) As String
+            Return Convert.ToString(vNumber, Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>
+        ''' Reads a number written by NumericToUS; an empty or non-numeric text gives 0.
+        ''' </summary>
+        Public Function StringToDecimalUS(ByVal sText As String) As Decimal
+            Dim dValue As Decimal
+            Decimal.TryParse(sText, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, dValue)
+            Return dValue
+        End Function
+
+        Public Function StringToIntegerUS(ByVal sText As String) As Integer
+            Return CInt(Math.Round(StringToDecimalUS(sText)))
+        End Function
+
     End Module
 
 End Namespace

@@ -1,0 +1,5 @@
+''' <summary>
+''' Formatting and program helpers that the parts call as VTUtility80.CUtility.
+''' </summary>
+Public Class CUtility
+End Class

@@ -1,0 +1,2 @@
+Public MustInherit Class CVotingResultBase
+End Class

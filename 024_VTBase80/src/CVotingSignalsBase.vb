@@ -1,0 +1,2 @@
+Public MustInherit Class CVotingSignalsBase
+End Class

@@ -1,0 +1,372 @@
+// Stand-in for ComponentOne's C1TrueDBGrid (a commercial WinForms grid), which can't be had here.
+// A Windows Forms DataGridView inside a control shows and edits the data; the C1 members that the
+// callers use (one split, display columns with widths, the selected-rows list, first/visible rows,
+// hit tests) are mapped onto it.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.ComponentModel;
+using System.Drawing;
+using System.Linq;
+using System.Windows.Forms;
+
+namespace C1.Win.C1TrueDBGrid
+{
+    public enum MarqueeEnum { DottedCellBorder = 0, SolidCellBorder = 1, HighlightCell = 2, HighlightRow = 3, HighlightRowRaiseCell = 4, NoMarquee = 5, FloatingEditor = 6, DottedRowBorder = 7 }
+    public enum RowSizingEnum { None = 0, AllRows = 1, IndividualRows = 2 }
+    public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3 }
+    public enum SortDirEnum { None = 0, Ascending = 1, Descending = 2 }
+    public enum RowTypeEnum { DataRow = 0, CollapsedGroupRow = 1, ExpandedGroupRow = 2 }
+
+    public class C1TrueDBGrid : UserControl
+    {
+        internal readonly DataGridView View;
+        private readonly SplitCollection moSplits;
+        private readonly C1DataColumnCollection moColumns;
+        private readonly SelectedRowCollection moSelectedRows;
+        private readonly VScrollInfo moVScroll;
+        private bool mbAllowSort = true;
+        private bool mbExtendRightColumn;
+
+        public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
+
+        public C1TrueDBGrid()
+        {
+            View = new DataGridView
+            {
+                Dock = DockStyle.Fill,
+                AllowUserToAddRows = false,
+                SelectionMode = DataGridViewSelectionMode.FullRowSelect,
+                MultiSelect = true
+            };
+            Controls.Add(View);
+            moSplits = new SplitCollection(this);
+            moColumns = new C1DataColumnCollection(this);
+            moSelectedRows = new SelectedRowCollection(this);
+            moVScroll = new VScrollInfo(this);
+            // The grid's mouse and key events are this control's, as on the real grid.
+            View.MouseDown += (s, e) => OnMouseDown(e);
+            View.MouseMove += (s, e) => OnMouseMove(e);
+            View.MouseUp += (s, e) => OnMouseUp(e);
+            View.KeyUp += (s, e) => OnKeyUp(e);
+            View.DoubleClick += (s, e) => OnDoubleClick(e);
+            View.DataBindingComplete += (s, e) => ApplyColumnSettings();
+            View.CellValidating += View_CellValidating;
+        }
+
+        private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
+        {
+            if (BeforeColUpdate == null || !View.IsCurrentCellDirty) return;
+            var oArgs = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, View.Columns[e.ColumnIndex]));
+            BeforeColUpdate(this, oArgs);
+            if (oArgs.Cancel) e.Cancel = true;
+        }
+
+        private void ApplyColumnSettings()
+        {
+            foreach (DataGridViewColumn oColumn in View.Columns)
+                oColumn.SortMode = mbAllowSort ? DataGridViewColumnSortMode.Automatic : DataGridViewColumnSortMode.NotSortable;
+            if (mbExtendRightColumn && View.Columns.Count > 0)
+                View.Columns[View.Columns.Count - 1].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
+        }
+
+        public object DataSource
+        {
+            get { return View.DataSource; }
+            set { View.DataSource = value; ApplyColumnSettings(); }
+        }
+
+        public SplitCollection Splits => moSplits;
+        public C1DataColumnCollection Columns => moColumns;
+        public SelectedRowCollection SelectedRows => moSelectedRows;
+        public VScrollInfo VScrollBar => moVScroll;
+
+        public bool AllowSort
+        {
+            get { return mbAllowSort; }
+            set { mbAllowSort = value; ApplyColumnSettings(); }
+        }
+
+        public bool ExtendRightColumn
+        {
+            get { return mbExtendRightColumn; }
+            set { mbExtendRightColumn = value; ApplyColumnSettings(); }
+        }
+
+        public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.DottedCellBorder;
+        public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
+        /// <summary>The filter bar row is not drawn here; the setting is kept for the callers.</summary>
+        public bool FilterBar { get; set; }
+
+        public bool RecordSelectors
+        {
+            get { return View.RowHeadersVisible; }
+            set { View.RowHeadersVisible = value; }
+        }
+
+        public RowSizingEnum AllowRowSizing
+        {
+            get { return View.AllowUserToResizeRows ? RowSizingEnum.AllRows : RowSizingEnum.None; }
+            set { View.AllowUserToResizeRows = value != RowSizingEnum.None; }
+        }
+
+        public new BorderStyle BorderStyle
+        {
+            get { return View.BorderStyle; }
+            set { View.BorderStyle = value; }
+        }
+
+        public int RowHeight
+        {
+            get { return View.RowTemplate.Height; }
+            set
+            {
+                View.RowTemplate.Height = value;
+                foreach (DataGridViewRow oRow in View.Rows) oRow.Height = value;
+            }
+        }
+
+        internal int RowCount => View.Rows.Count;
+
+        public int FirstRow
+        {
+            get { return Math.Max(0, View.FirstDisplayedScrollingRowIndex); }
+            set
+            {
+                if (RowCount == 0) return;
+                View.FirstDisplayedScrollingRowIndex = Math.Max(0, Math.Min(value, RowCount - 1));
+            }
+        }
+
+        public int VisibleRows => View.DisplayedRowCount(false);
+
+        public int Row
+        {
+            get { return View.CurrentCell == null ? -1 : View.CurrentCell.RowIndex; }
+            set
+            {
+                if (value < 0 || value >= RowCount || View.Columns.Count == 0) return;
+                int nColumn = View.CurrentCell == null ? FirstVisibleColumn() : View.CurrentCell.ColumnIndex;
+                View.CurrentCell = View.Rows[value].Cells[nColumn];
+            }
+        }
+
+        /// <summary>The current row, given as its index.</summary>
+        public object Bookmark
+        {
+            get { return Row; }
+            set { Row = Convert.ToInt32(value); }
+        }
+
+        private int FirstVisibleColumn()
+        {
+            foreach (DataGridViewColumn oColumn in View.Columns)
+                if (oColumn.Visible) return oColumn.Index;
+            return 0;
+        }
+
+        /// <summary>The row under client y, or -1.</summary>
+        public int RowContaining(int y)
+        {
+            for (int i = View.FirstDisplayedScrollingRowIndex; i >= 0 && i < RowCount; i++)
+            {
+                Rectangle oRect = View.GetRowDisplayRectangle(i, true);
+                if (oRect.Height == 0) break;
+                if (y >= oRect.Top && y < oRect.Bottom) return i;
+            }
+            return -1;
+        }
+
+        public bool CellContaining(int x, int y, out int rowAt, out int colAt)
+        {
+            DataGridView.HitTestInfo oHit = View.HitTest(x, y);
+            rowAt = oHit.RowIndex;
+            colAt = oHit.ColumnIndex;
+            return oHit.Type == DataGridViewHitTestType.Cell;
+        }
+
+        public void ScrollGrid(int cols, int rows)
+        {
+            FirstRow = FirstRow + rows;
+            if (cols != 0 && View.Columns.Count > 0)
+                View.FirstDisplayedScrollingColumnIndex = Math.Max(0, Math.Min(View.FirstDisplayedScrollingColumnIndex + cols, View.Columns.Count - 1));
+        }
+
+        /// <summary>This grid shows no group rows, so there is none to expand or collapse.</summary>
+        public void ExpandGroupRow(int row) { }
+        public void CollapseGroupRow(int row) { }
+    }
+
+    public class VScrollInfo
+    {
+        private readonly C1TrueDBGrid moGrid;
+        internal VScrollInfo(C1TrueDBGrid oGrid) { moGrid = oGrid; }
+        public bool Visible => moGrid.View.Controls.OfType<VScrollBar>().Any(o => o.Visible);
+    }
+
+    public class SplitCollection : IEnumerable
+    {
+        private readonly Split moSplit;
+        internal SplitCollection(C1TrueDBGrid oGrid) { moSplit = new Split(oGrid); }
+        public int Count => 1;
+        public Split this[int index]
+        {
+            get
+            {
+                if (index != 0) throw new ArgumentOutOfRangeException(nameof(index));
+                return moSplit;
+            }
+        }
+        public IEnumerator GetEnumerator() { yield return moSplit; }
+    }
+
+    /// <summary>The grid's one split: all its columns, with the width the split is given.</summary>
+    public class Split
+    {
+        private readonly C1TrueDBGrid moGrid;
+        internal Split(C1TrueDBGrid oGrid)
+        {
+            moGrid = oGrid;
+            DisplayColumns = new C1DisplayColumnCollection(oGrid);
+            Rows = new ViewRowCollection(oGrid);
+        }
+        public string Name { get; set; } = "Split0";
+        public int SplitSize { get; set; }
+        public C1DisplayColumnCollection DisplayColumns { get; }
+        public ViewRowCollection Rows { get; }
+    }
+
+    public class ViewRowCollection
+    {
+        private readonly C1TrueDBGrid moGrid;
+        internal ViewRowCollection(C1TrueDBGrid oGrid) { moGrid = oGrid; }
+        public int Count => moGrid.RowCount;
+        public ViewRow this[int index] => new ViewRow();
+    }
+
+    public class ViewRow
+    {
+        public RowTypeEnum RowType => RowTypeEnum.DataRow;
+    }
+
+    public class C1DisplayColumnCollection : IEnumerable
+    {
+        private readonly C1TrueDBGrid moGrid;
+        internal C1DisplayColumnCollection(C1TrueDBGrid oGrid) { moGrid = oGrid; }
+        public int Count => moGrid.View.Columns.Count;
+        public C1DisplayColumn this[int index] => new C1DisplayColumn(moGrid, moGrid.View.Columns[index]);
+        public C1DisplayColumn this[string name] => new C1DisplayColumn(moGrid, C1DataColumnCollection.Find(moGrid, name));
+        public IEnumerator GetEnumerator()
+        {
+            foreach (DataGridViewColumn oColumn in moGrid.View.Columns)
+                yield return new C1DisplayColumn(moGrid, oColumn);
+        }
+    }
+
+    public class GridStyle
+    {
+        private readonly DataGridViewCellStyle moStyle;
+        internal GridStyle(DataGridViewCellStyle oStyle) { moStyle = oStyle; }
+        public Color BackColor { get { return moStyle.BackColor; } set { moStyle.BackColor = value; } }
+        public Color ForeColor { get { return moStyle.ForeColor; } set { moStyle.ForeColor = value; } }
+    }
+
+    public class C1DisplayColumn
+    {
+        private readonly C1TrueDBGrid moGrid;
+        private readonly DataGridViewColumn moColumn;
+        internal C1DisplayColumn(C1TrueDBGrid oGrid, DataGridViewColumn oColumn) { moGrid = oGrid; moColumn = oColumn; }
+        public string Name => moColumn.HeaderText;
+        public int Width { get { return moColumn.Width; } set { moColumn.Width = Math.Max(value, moColumn.MinimumWidth); } }
+        public bool Locked { get { return moColumn.ReadOnly; } set { moColumn.ReadOnly = value; } }
+        public GridStyle Style => new GridStyle(moColumn.DefaultCellStyle);
+        public GridStyle HeadingStyle => new GridStyle(moColumn.HeaderCell.Style);
+        public C1DataColumn DataColumn => new C1DataColumn(moGrid, moColumn);
+    }
+
+    public class C1DataColumnCollection
+    {
+        private readonly C1TrueDBGrid moGrid;
+        internal C1DataColumnCollection(C1TrueDBGrid oGrid) { moGrid = oGrid; }
+        public int Count => moGrid.View.Columns.Count;
+        public C1DataColumn this[int index] => new C1DataColumn(moGrid, moGrid.View.Columns[index]);
+        public C1DataColumn this[string name] => new C1DataColumn(moGrid, Find(moGrid, name));
+
+        /// <summary>A column by its data field or caption, ignoring case.</summary>
+        internal static DataGridViewColumn Find(C1TrueDBGrid oGrid, string sName)
+        {
+            foreach (DataGridViewColumn oColumn in oGrid.View.Columns)
+                if (string.Equals(oColumn.DataPropertyName, sName, StringComparison.OrdinalIgnoreCase) || string.Equals(oColumn.HeaderText, sName, StringComparison.OrdinalIgnoreCase) || string.Equals(oColumn.Name, sName, StringComparison.OrdinalIgnoreCase))
+                    return oColumn;
+            throw new ArgumentException("No column named " + sName);
+        }
+    }
+
+    public class C1DataColumn
+    {
+        private readonly C1TrueDBGrid moGrid;
+        private readonly DataGridViewColumn moColumn;
+        internal C1DataColumn(C1TrueDBGrid oGrid, DataGridViewColumn oColumn) { moGrid = oGrid; moColumn = oColumn; }
+        public string Caption => moColumn.HeaderText;
+        public string DataField => moColumn.DataPropertyName;
+        public object CellValue(int row) => moGrid.View.Rows[row].Cells[moColumn.Index].Value;
+
+        public SortDirEnum SortDirection
+        {
+            get
+            {
+                if (moGrid.View.SortedColumn != moColumn) return SortDirEnum.None;
+                return moGrid.View.SortOrder == SortOrder.Descending ? SortDirEnum.Descending : SortDirEnum.Ascending;
+            }
+            set
+            {
+                // The sort glyph only: the data itself is sorted by the caller's DataView.
+                moColumn.HeaderCell.SortGlyphDirection = value == SortDirEnum.Descending ? SortOrder.Descending : value == SortDirEnum.Ascending ? SortOrder.Ascending : SortOrder.None;
+            }
+        }
+    }
+
+    /// <summary>The selected rows, by row index.</summary>
+    public class SelectedRowCollection
+    {
+        private readonly C1TrueDBGrid moGrid;
+        private readonly List<int> manRows = new List<int>();
+        internal SelectedRowCollection(C1TrueDBGrid oGrid) { moGrid = oGrid; }
+
+        public int Count => manRows.Count;
+        public int this[int index] => manRows[index];
+        public int IndexOf(int row) => manRows.IndexOf(row);
+
+        public int Add(int row)
+        {
+            manRows.Add(row);
+            Show(row, true);
+            return manRows.Count - 1;
+        }
+
+        public void RemoveAt(int index)
+        {
+            int nRow = manRows[index];
+            manRows.RemoveAt(index);
+            Show(nRow, false);
+        }
+
+        public void Clear()
+        {
+            foreach (int nRow in manRows.ToArray()) Show(nRow, false);
+            manRows.Clear();
+        }
+
+        private void Show(int row, bool bSelected)
+        {
+            if (row >= 0 && row < moGrid.RowCount) moGrid.View.Rows[row].Selected = bSelected;
+        }
+    }
+
+    public class BeforeColUpdateEventArgs : EventArgs
+    {
+        public BeforeColUpdateEventArgs(C1DisplayColumn oColumn) { Column = oColumn; }
+        public C1DisplayColumn Column { get; }
+        public bool Cancel { get; set; }
+    }
+}
