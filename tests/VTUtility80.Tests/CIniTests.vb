@@ -1,0 +1,66 @@
+Public Class CIniTests
+
+    ''' Settings written into a database table through CIni come back, typed, in a new CIni on the
+    ''' same file; a key never written gives the caller's default.
+    <Fact>
+    Public Sub DatabaseSettingsWrittenAndReadBack()
+        Dim sPath As String = IO.Path.Combine(NewTempDir(), "Profile.mdb")
+        Dim oIni As New CIni(sPath, "Ini")
+        oIni.SaveData("Chart", "Bars", 250)
+        oIni.SaveData("Chart", "Title", "O'Neil ""daily""")
+        oIni.SaveData("Chart", "Log", True)
+        oIni.SaveData("Chart", "Scale", 1.25R)
+        oIni.SaveData("Chart", "Start", #3/4/2021 10:30:00 AM#)
+        oIni.SaveData("Chart", "Blob", New Byte() {1, 2, 255})
+        oIni.SaveData("Chart", "Bars", 300)
+        oIni.Dispose()
+
+        Dim oAgain As New CIni(sPath, "Ini")
+        Assert.Equal(300, oAgain.LoadData("chart", "BARS", 0))
+        Assert.Equal("O'Neil ""daily""", oAgain.LoadData("Chart", "Title", ""))
+        Assert.True(oAgain.LoadData("Chart", "Log", False))
+        Assert.Equal(1.25R, oAgain.LoadData("Chart", "Scale", 0R))
+        Assert.Equal(#3/4/2021 10:30:00 AM#, oAgain.LoadData("Chart", "Start", Date.MinValue))
+        Assert.Equal(New Byte() {1, 2, 255}, oAgain.LoadData("Chart", "Blob", New Byte() {}))
+        Assert.Equal(CIni.INI_VERSION, oAgain.LoadData("Default", "Version", ""))
+        Assert.Equal(42, oAgain.LoadData("Chart", "Missing", 42))
+        Assert.Equal("none", oAgain.LoadData("NoSection", "Title", "none"))
+
+        oAgain.DeleteSection("CHART")
+        oAgain.Reload()
+        Assert.Equal(7, oAgain.LoadData("Chart", "Bars", 7))
+        oAgain.Dispose()
+    End Sub
+
+    ''' The shared .ini file calls read and write like kernel32's profile functions.
+    <Fact>
+    Public Sub IniFileSettingsWrittenAndReadBack()
+        Dim sPath As String = IO.Path.Combine(NewTempDir(), "VelmeVik.ini")
+        IO.File.WriteAllText(sPath, "; comment" & vbCrLf & "[Paths]" & vbCrLf & "Data = ""C:\Data"" " & vbCrLf & vbCrLf & "[Other]" & vbCrLf & "A=1" & vbCrLf)
+
+        CIni.SaveStringToIni(sPath, "paths", "Logs", "C:\Logs")
+        CIni.SaveStringBooleanToIni(sPath, "New", "Enabled", True)
+        CIni.SaveStringToIni(sPath, "Other", "A", "2")
+
+        Assert.Equal("C:\Data", CIni.LoadStringFromIni(sPath, "PATHS", "data", "x"))
+        Assert.Equal("C:\Logs", CIni.LoadStringFromIni(sPath, "Paths", "Logs", "x"))
+        Assert.Equal("2", CIni.LoadStringFromIni(sPath, "Other", "A", "x"))
+        Assert.True(CIni.LoadStringBooleanFromIni(sPath, "New", "Enabled", False))
+        Assert.Equal("fallback", CIni.LoadStringFromIni(sPath, "Paths", "Missing", "fallback"))
+        Assert.Equal("fallback", CIni.LoadStringFromIni(IO.Path.Combine(NewTempDir(), "none.ini"), "Paths", "Data", "fallback"))
+
+        Dim oSection As SortedList = CIni.LoadSectionFromIni(sPath, "Paths", "")
+        Assert.Equal(New String() {"Data", "Logs"}, oSection.Keys.Cast(Of String).ToArray())
+
+        ' A long value needs the buffer to grow past its first 50 characters.
+        Dim sLong As String = New String("z"c, 120)
+        CIni.SaveStringToIni(sPath, "Other", "Long", sLong)
+        Assert.Equal(sLong, CIni.LoadStringFromIni(sPath, "Other", "Long", ""))
+
+        CIni.SaveSectionToIni("Other", "B=3" & Chr(0) & Chr(0), sPath)
+        Assert.Equal("x", CIni.LoadStringFromIni(sPath, "Other", "A", "x"))
+        Assert.Equal("3", CIni.LoadStringFromIni(sPath, "Other", "B", "x"))
+        Assert.StartsWith("; comment", IO.File.ReadAllText(sPath))
+    End Sub
+
+End Class
