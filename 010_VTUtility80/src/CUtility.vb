@@ -1,5 +1,80 @@
+Imports System.Diagnostics
+Imports VTBase80
+
 ''' <summary>
 ''' Formatting and program helpers that the parts call as VTUtility80.CUtility.
 ''' </summary>
 Public Class CUtility
+
+    ''' <summary>
+    ''' True when another copy of this program is already running.
+    ''' </summary>
+    Public Function PrevInstance() As Boolean
+        Dim oCurrent As Process = Process.GetCurrentProcess()
+        For Each oProcess As Process In Process.GetProcessesByName(oCurrent.ProcessName)
+            If oProcess.Id <> oCurrent.Id Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Plays a .wav file without waiting for it; a missing file plays nothing.
+    ''' </summary>
+    Public Shared Sub PlaySound(ByVal sPath As String)
+        If String.IsNullOrEmpty(sPath) OrElse Not IO.File.Exists(sPath) Then Exit Sub
+        Try
+            Dim oPlayer As New System.Media.SoundPlayer(sPath)
+            oPlayer.Play()
+        Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is IO.IOException
+            ' not a playable wave file, or no sound device
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A price with at least two and at most four decimals: 12.5 gives "12.50", 0.12345 gives
+    ''' "0.1235".
+    ''' </summary>
+    Public Shared Function FormatPrice(ByVal fPrice As Single) As String
+        Return CDbl(fPrice).ToString("0.00##")
+    End Function
+
+    Public Shared Function FormatVolume(ByVal fVolume As Single) As String
+        Return CDbl(fVolume).ToString("#,##0")
+    End Function
+
+    Public Shared Function FormatNumberEx(ByVal fValue As Single) As String
+        Return CDbl(fValue).ToString("#,##0.00")
+    End Function
+
+    ''' <summary>
+    ''' A bar's date as its periodicity shows it: the time for minute bars, seconds too for ticks,
+    ''' the date only for daily and longer bars.
+    ''' </summary>
+    Public Shared Function FormatDate(ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As String
+        Select Case nPeriodicity
+            Case enuPeriodicity.Tick, enuPeriodicity.Shares, enuPeriodicity.Range
+                Return dDate.ToString("MM/dd/yyyy HH:mm:ss")
+            Case enuPeriodicity.Minute
+                Return dDate.ToString("MM/dd/yyyy HH:mm")
+            Case Else
+                Return dDate.ToString("MM/dd/yyyy")
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The change of bar nRec's close from the bar before (nRec -1 means the last bar), in price
+    ''' and in percent of the earlier close. Both are 0 without two bars.
+    ''' </summary>
+    Public Shared Sub CalculateNetChange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByRef fNet As Single, ByRef fNetPct As Single)
+        fNet = 0
+        fNetPct = 0
+        If oDP Is Nothing Then Exit Sub
+        If nRec < 0 Then nRec = oDP.NumRec - 1
+        If nRec < 1 OrElse nRec >= oDP.NumRec Then Exit Sub
+        fNet = oDP.Close(nRec) - oDP.Close(nRec - 1)
+        If oDP.Close(nRec - 1) <> 0 Then
+            fNetPct = fNet / oDP.Close(nRec - 1) * 100
+        End If
+    End Sub
+
 End Class

@@ -32,6 +32,63 @@ Namespace Global.VTUtility80
         End Function
 
         ''' <summary>
+        ''' A field value, or vDefault when it is Null (DBNull or Nothing).
+        ''' </summary>
+        Public Function ScreenForNull(ByVal vValue As Object, ByVal vDefault As Object) As Object
+            If vValue Is Nothing OrElse IsDBNull(vValue) Then
+                Return vDefault
+            End If
+            Return vValue
+        End Function
+
+        ''' <summary>
+        ''' A name usable as a table name: each character other than a letter, digit or "_" becomes
+        ''' "_".
+        ''' </summary>
+        Public Function SafeTableName(ByVal sName As String) As String
+            Dim oName As New System.Text.StringBuilder
+            Dim sText As String = If(sName, "")
+            Dim nIt As Integer
+            For nIt = 0 To sText.Length - 1
+                If System.Char.IsLetterOrDigit(sText(nIt)) OrElse sText(nIt) = "_"c Then
+                    oName.Append(sText(nIt))
+                Else
+                    oName.Append("_"c)
+                End If
+            Next nIt
+            Return oName.ToString
+        End Function
+
+        ''' <summary>
+        ''' A date as Jet's #...# literals take it: month/day/year and the time.
+        ''' </summary>
+        Public Function DateFormatToUS(ByVal dDate As Date) As String
+            Return dDate.ToString("MM/dd/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>
+        ''' Drops a table (or linked table) when the database has it.
+        ''' </summary>
+        Public Sub DAODeleteTable(ByVal oDB As dao.Database, ByVal sTableName As String)
+            If DAOTableExists(oDB, sTableName) Then
+                oDB.TableDefs.Delete(sTableName)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Links table sSourceTable of the database file sSourcePath into oDB as sLinkName,
+        ''' replacing a link of that name.
+        ''' </summary>
+        Public Sub DAOCreateLinkedTable(ByVal oDB As dao.Database, ByVal sLinkName As String, ByVal sSourceTable As String, ByVal sSourcePath As String)
+            Dim oTableDef As dao.TableDef
+            DAODeleteTable(oDB, sLinkName)
+            oTableDef = oDB.CreateTableDef(sLinkName)
+            oTableDef.Connect = ";DATABASE=" & sSourcePath
+            oTableDef.SourceTableName = sSourceTable
+            oDB.TableDefs.Append(oTableDef)
+        End Sub
+
+        ''' <summary>
         ''' A number as SQL and stored strings need it: invariant culture, so 1234.5 never becomes
         ''' 1234,5.
         ''' </summary>

@@ -1,0 +1,23 @@
+''' <summary>
+''' The kinds of AI (probe) inputs: the signal direction an input stands for and how its value is
+''' measured.
+''' </summary>
+Public Module modAITypes
+
+    Public Enum enuAISignalType
+        None = 0
+        [Long] = 1
+        [Short] = 2
+    End Enum
+
+    ''' <summary>
+    ''' Value: a plain number; Bin: the index of the bin the value falls in; HT_NoBitOp: a true or
+    ''' false test that is not combined bitwise.
+    ''' </summary>
+    Public Enum enuAIMeasurementType
+        Value = 0
+        Bin = 1
+        HT_NoBitOp = 2
+    End Enum
+
+End Module
