@@ -22,7 +22,7 @@
     SYMBOLTYPE_INDEXES = enuSymbolTypeIndex
     [Option] = enuSymbolTypeOption
     Forex = enuSymbolTypeForex
-    Currency = enuSymbolTypeForex
+    Currency = enuSymbolTypeForexBase
 End Enum
 
 
