@@ -1,0 +1,65 @@
+''' <summary>
+''' A fixed price series for the tests: bars given as open/high/low/close rows.
+''' </summary>
+Friend Class FakeDP
+    Inherits CNSDPBase
+
+    Private ReadOnly mafBars(,) As Single
+
+    Public Sub New(ByVal afBars(,) As Single)
+        mafBars = afBars
+    End Sub
+
+    Public Overrides ReadOnly Property Symbol As String = "TEST"
+    Public Overrides ReadOnly Property Country As String = "US"
+    Public Overrides ReadOnly Property Exchange As String = "NASDAQ"
+    Public Overrides ReadOnly Property SymbolType As enuSymbolType = enuSymbolType.enuSymbolTypeStock
+    Public Overrides ReadOnly Property Periodicity As enuPeriodicity = enuPeriodicity.Daily
+    Public Overrides ReadOnly Property Compression As Short = 1
+    Public Overrides ReadOnly Property TickSize As Double = 0.01
+    Public Overrides Property OptionData As IOptionable
+    Public Overrides ReadOnly Property NumRec As Integer
+        Get
+            Return mafBars.GetLength(0)
+        End Get
+    End Property
+    Public Overrides ReadOnly Property [Date](ByVal nRec As Integer) As Date
+        Get
+            Return #1/2/2020#.AddDays(nRec)
+        End Get
+    End Property
+    Public Overrides ReadOnly Property Open(ByVal nRec As Integer) As Single
+        Get
+            Return mafBars(nRec, 0)
+        End Get
+    End Property
+    Public Overrides ReadOnly Property High(ByVal nRec As Integer) As Single
+        Get
+            Return mafBars(nRec, 1)
+        End Get
+    End Property
+    Public Overrides ReadOnly Property Low(ByVal nRec As Integer) As Single
+        Get
+            Return mafBars(nRec, 2)
+        End Get
+    End Property
+    Public Overrides ReadOnly Property Close(ByVal nRec As Integer) As Single
+        Get
+            Return mafBars(nRec, 3)
+        End Get
+    End Property
+    Public Overrides ReadOnly Property ATR(ByVal nRec As Integer) As Single
+        Get
+            Return 0
+        End Get
+    End Property
+    Public Overrides Function FindRecordByDate(ByVal dDate As Date) As Integer
+        Return CInt((dDate - #1/2/2020#).TotalDays)
+    End Function
+    Public Overrides Function GetDP(ByVal nType As enuDPConfirmation, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CNSDPBase
+        Return Me
+    End Function
+    Public Overrides Function GetDPEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CNSDPBase
+        Return Me
+    End Function
+End Class
