@@ -20,6 +20,27 @@ Public Class CGrid
 
     End Sub
 
+    ''' <summary>
+    ''' Takes over row selection on oGrid: its mouse and key events drive the selection, and
+    ''' sorting is allowed (when bAllowSort) except while a selection is being dragged.
+    ''' </summary>
+    Public Sub New(ByVal oGrid As C1TrueDBGrid, ByVal nMultiSelect As enuMultiSelect, ByVal bAllowSort As Boolean)
+        moGrid = oGrid
+        mnMultiSelect = nMultiSelect
+        mbAllowSort = bAllowSort
+        moGrid.AllowSort = bAllowSort
+        mcolSelection = New ArrayList
+        mcolSavedValues = New ArrayList
+        mcolNoSelectCols = New ArrayList
+        mnRowsPerSecond = 20
+        moTimer = New Timers.Timer
+        moTimer.SynchronizingObject = moGrid
+        AddHandler moGrid.MouseDown, AddressOf MouseDown
+        AddHandler moGrid.MouseMove, AddressOf MouseMove
+        AddHandler moGrid.MouseUp, AddressOf MouseUp
+        AddHandler moGrid.KeyUp, AddressOf KeyUp
+    End Sub
+
 #End Region
 #Region "************** ENUM UDT **************"
 

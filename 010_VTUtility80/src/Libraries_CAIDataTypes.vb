@@ -392,6 +392,37 @@ End Class
     Implements ISerializable
     Private moDataTable As System.Data.DataTable
 
+    Public Sub New(ByVal oDataTable As DataTable)
+        moDataTable = oDataTable
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the table from what GetObjectData stored: column names, column type names and
+    ''' each row's values.
+    ''' </summary>
+    Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
+        Dim aColNames As ArrayList = CType(oData.GetValue("ColNames", GetType(ArrayList)), ArrayList)
+        Dim aColTypes As ArrayList = CType(oData.GetValue("ColTypes", GetType(ArrayList)), ArrayList)
+        Dim aDataRows As ArrayList = CType(oData.GetValue("DataRows", GetType(ArrayList)), ArrayList)
+        Dim nColumn As Integer
+
+        moDataTable = New DataTable
+        For nColumn = 0 To aColNames.Count - 1
+            moDataTable.Columns.Add(CStr(aColNames(nColumn)), Type.GetType(CStr(aColTypes(nColumn)), True))
+        Next nColumn
+        For Each aoValues As Object() In aDataRows
+            moDataTable.Rows.Add(aoValues)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Writes the table to oStream in the form Deserialize reads.
+    ''' </summary>
+    Public Sub Serialize(ByRef oStream As Stream)
+        Dim oBF As New BinaryFormatter()
+        oBF.Serialize(oStream, Me)
+    End Sub
+
     Public ReadOnly Property DataTable() As DataTable
         Get
             Dim sNativeInfo As String = String.Empty
