@@ -32,6 +32,27 @@ Public Class CIniTests
         oAgain.Dispose()
     End Sub
 
+    ''' A section copied from another profile database arrives whole under its new name; the
+    ''' destination's earlier rows of that name are replaced.
+    <Fact>
+    Public Sub SectionCopiedFromAnotherDatabase()
+        Dim sDir As String = NewTempDir()
+        Dim oSource As New CIni(IO.Path.Combine(sDir, "Source.mdb"), "INI")
+        oSource.SaveData("Strategy", "Length", 14)
+        oSource.SaveData("Strategy", "Name", "RSI")
+        oSource.SaveData("Other", "Length", 99)
+        oSource.Dispose()
+
+        Dim oDest As New CIni(IO.Path.Combine(sDir, "Dest.mdb"), "INI")
+        oDest.SaveData("Copy", "Stale", True)
+        oDest.CopySection(IO.Path.Combine(sDir, "Source.mdb"), "Strategy", "Copy")
+        Assert.Equal(14, oDest.LoadData("Copy", "Length", 0))
+        Assert.Equal("RSI", oDest.LoadData("Copy", "Name", ""))
+        Assert.False(oDest.IsExistData("Copy", "Stale"))
+        Assert.False(oDest.IsExistSection("Other"))
+        oDest.Dispose()
+    End Sub
+
     ''' The shared .ini file calls read and write like kernel32's profile functions.
     <Fact>
     Public Sub IniFileSettingsWrittenAndReadBack()
