@@ -12,7 +12,7 @@ Public Class CPositionInfo
     Public Exchange As String
     Public SymbolType As enuSymbolType
     ' The option contract of an option leg.
-    Public Contract As IOptionContract
+    Public Contract As IOption
     ' Positive for a long leg, negative for a short one.
     Public Quantity As Single
     Public EntryPrice As Single
