@@ -132,4 +132,30 @@ Public Class COleConvertor
         End Property
     End Class
 
+    ''' <summary>
+    ''' An OLE picture of a cursor's image, as VB6 callers read a form's MouseIcon.
+    ''' </summary>
+    Public Shared Function IPictureDispFromCursor(ByVal oCursor As System.Windows.Forms.Cursor) As stdole.IPictureDisp
+        Dim oImage As New Bitmap(oCursor.Size.Width, oCursor.Size.Height)
+        Using oGraphics As Graphics = Graphics.FromImage(oImage)
+            oCursor.Draw(oGraphics, New Rectangle(Point.Empty, oCursor.Size))
+        End Using
+        Return CType(COleHost.PictureFromImage(oImage), stdole.IPictureDisp)
+    End Function
+
+    ''' <summary>
+    ''' AxHost holds the framework's conversion of an image to an OLE picture.
+    ''' </summary>
+    Private Class COleHost
+        Inherits System.Windows.Forms.AxHost
+
+        Private Sub New()
+            MyBase.New(Guid.Empty.ToString)
+        End Sub
+
+        Public Shared Function PictureFromImage(ByVal oImage As Image) As Object
+            Return GetIPictureDispFromPicture(oImage)
+        End Function
+    End Class
+
 End Class
