@@ -8,9 +8,11 @@ Imports System.Windows.Forms
 Public Module modAppUtils
 
     ''' <summary>
-    ''' The folder the program runs from, without a trailing separator (VB6's App.Path).
+    ''' The folder the program runs from, without a trailing separator (VB6's App.Path): the one the
+    ''' program set in gsAppPath at its start, else this process's folder.
     ''' </summary>
     Public Function AppPath() As String
+        If Not String.IsNullOrEmpty(VCheck.modGlobals.gsAppPath) Then Return VCheck.modGlobals.gsAppPath.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)
         Return AppDomain.CurrentDomain.BaseDirectory.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)
     End Function
 
