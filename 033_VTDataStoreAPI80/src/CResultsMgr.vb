@@ -24,6 +24,15 @@ Public Class CResultsMgr
     Private msStrategy As String
     Private moCache As CDataCache
 
+    ''' <summary>
+    ''' The strategy manager makes one per strategy with its profile's results database: that file
+    ''' becomes the shared results database (goDBResults), then the strategy's table is set up.
+    ''' </summary>
+    Public Sub New(ByVal sResultsPath As String, ByVal sStrategy As String)
+        OpenResultsDB(sResultsPath)
+        Initialize(sResultsPath, sStrategy)
+    End Sub
+
     Public Sub Dispose()
         Dim sAns As String
         sAns = String.Empty
@@ -38,7 +47,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -61,7 +70,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -103,7 +112,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -119,7 +128,7 @@ Public Class CResultsMgr
                 Exit Property
 
             Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+                LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
             End Try
         End Get
     End Property
@@ -160,7 +169,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -206,7 +215,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -234,7 +243,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -251,7 +260,7 @@ Public Class CResultsMgr
             sResultsTable = RESULTS_PREFIX & SafeTableName(sStrategy)
             ' The shared version opens its own connection from the given path and does not touch
             ' any instance cache.
-            dbResults = goDBEngine().OpenDatabase(sResultsPath)
+            dbResults = goDBEngine.OpenDatabase(sResultsPath)
 
             If DAOTableExists(dbResults, sResultsTable) Then
                 sSQL = "DROP TABLE [" & sResultsTable & "]"
@@ -264,7 +273,7 @@ Public Class CResultsMgr
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -335,7 +344,7 @@ Public Class CResultsMgr
             Exit Function
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Function
 
@@ -489,7 +498,7 @@ ErrHandler:
             Exit Sub
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Sub
 
@@ -510,7 +519,7 @@ ErrHandler:
             Exit Function
 
         Catch oEx As Exception When FilterNativeException(IntPtr.Zero, sAns)
-            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, ReThrow:=False)
+            LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sAns, False)
         End Try
     End Function
 

@@ -62,7 +62,7 @@ namespace DAO
         }
     }
 
-    public class Database
+    public partial class Database
     {
         private SqliteConnection moConnection;
         private readonly string msName;
@@ -224,7 +224,7 @@ namespace DAO
         }
     }
 
-    public class TableDef
+    public partial class TableDef
     {
         private readonly Database moDB;
 
@@ -290,9 +290,12 @@ namespace DAO
         public void Append(object Object)
         {
             var oDef = (TableDef)Object;
-            if (string.IsNullOrEmpty(oDef.Connect))
+            if (!string.IsNullOrEmpty(oDef.Connect))
+                moDB.AppendLink(oDef);
+            else if (oDef.Fields.Count > 0)
+                moDB.Execute(oDef.CreateSQL());
+            else
                 throw JetError.Make(3264, "No field defined--cannot append TableDef or Index.");
-            moDB.AppendLink(oDef);
             moList = null;
         }
 

@@ -10,7 +10,7 @@ using System.Text.RegularExpressions;
 
 namespace DAO
 {
-    internal static class JetSql
+    internal static partial class JetSql
     {
         internal const string DATE_FORMAT = "yyyy-MM-dd HH:mm:ss.FFF";
 
@@ -132,7 +132,7 @@ namespace DAO
                         break;
                 }
             }
-            string sSQL = oOut.ToString();
+            string sSQL = JoinedDelete(oOut.ToString());
 
             // SELECT TOP n ... -> SELECT ... LIMIT n
             Match m = Regex.Match(sSQL, @"^(\s*SELECT\s+(?:DISTINCT\s+)?)TOP\s+(\d+)\s+", RegexOptions.IgnoreCase);

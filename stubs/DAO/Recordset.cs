@@ -12,7 +12,7 @@ using Mono.Data.Sqlite;
 
 namespace DAO
 {
-    public class Recordset
+    public partial class Recordset
     {
         private const string ROWID = "__rowid";
         private const int EDIT_NONE = 0, EDIT_IN_PROGRESS = 1, EDIT_ADD = 2;
@@ -309,7 +309,7 @@ namespace DAO
         internal int VisibleOffset => mbUpdatable ? 1 : 0;
     }
 
-    public class Fields : IEnumerable
+    public partial class Fields : IEnumerable
     {
         private readonly Recordset moRecordset;
 
@@ -318,12 +318,13 @@ namespace DAO
             moRecordset = oRecordset;
         }
 
-        public int Count => moRecordset.Data.Columns.Count - moRecordset.VisibleOffset;
+        public int Count => moDefs != null ? moDefs.Count : moRecordset.Data.Columns.Count - moRecordset.VisibleOffset;
 
         public Field this[object Item]
         {
             get
             {
+                if (moDefs != null) return DefinedField(Item);
                 if (Item is string) return new Field(moRecordset, moRecordset.ColumnIndex((string)Item));
                 int n = Convert.ToInt32(Item);
                 if (n < 0 || n >= Count) throw JetError.Make(3265, "Item not found in this collection.");
@@ -337,7 +338,7 @@ namespace DAO
         }
     }
 
-    public class Field
+    public partial class Field
     {
         private readonly Recordset moRecordset;
         private readonly int mnColumn;
@@ -348,7 +349,7 @@ namespace DAO
             mnColumn = nColumn;
         }
 
-        public string Name => moRecordset.Data.Columns[mnColumn].ColumnName;
+        public string Name => moRecordset == null ? msDefName : moRecordset.Data.Columns[mnColumn].ColumnName;
 
         public object Value
         {
