@@ -181,6 +181,18 @@ Public Class CSeriesDP
     Public Overrides Sub RemoveCalculations(ByVal bIncludeNative As Boolean)
         Throw New NotSupportedException()
     End Sub
+    Public Overrides Sub AddCalculation(ByVal oCalculation As CCalculationsBase)
+        Throw New NotSupportedException()
+    End Sub
+    Public Overrides Sub RemoveCalculation(ByVal oCalculation As CCalculationsBase)
+        Throw New NotSupportedException()
+    End Sub
+    Public Overrides Function GetCalculation(ByVal sIdentifier As String) As CCalculationsBase
+        Throw New NotSupportedException()
+    End Function
+    Public Overrides Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
+        Throw New NotSupportedException()
+    End Function
     Public Overrides ReadOnly Property Symbol() As String
         Get
             Throw New NotSupportedException()
