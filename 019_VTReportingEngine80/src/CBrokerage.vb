@@ -245,7 +245,7 @@ Public Class CBrokerage
             ' The names must match the parameter fields defined in the report.
             oReport.SetParameterValue("BROKER", msBrokerage)
 
-            CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageAccounts, ACCOUNT_TITLE, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, enuReportTypes.enuPortfolioAccountSummary, ACCOUNT_TITLE, Nothing, bPrint, True)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
@@ -278,7 +278,7 @@ Public Class CBrokerage
             oReport.SetParameterValue("BROKER", msBrokerage)
             oReport.SetParameterValue("ACCOUNT_NAME", sAccountName)
 
-            CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageOpenPositions, OPEN_POSITION_TITLE, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, enuReportTypes.enuPortfolioOpenPositions, OPEN_POSITION_TITLE, Nothing, bPrint, True)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
@@ -315,7 +315,7 @@ Public Class CBrokerage
             oReport.SetParameterValue("BEGIN_DATE", dBeginDate)
             oReport.SetParameterValue("END_DATE", dEndDate)
 
-            CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageClosedPositions, CLOSED_POSITION_TITLE, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, enuReportTypes.enuPortfolioClosedPositions, CLOSED_POSITION_TITLE, Nothing, bPrint, True)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
@@ -348,7 +348,7 @@ Public Class CBrokerage
             oReport.SetParameterValue("BROKER", msBrokerage)
             oReport.SetParameterValue("ACCOUNT_NAME", sAccountName)
 
-            CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageClosedPositions, OPEN_ORDER_TITLE, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, enuReportTypes.enuPortfolioClosedPositions, OPEN_ORDER_TITLE, Nothing, bPrint, True)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
@@ -385,7 +385,7 @@ Public Class CBrokerage
             oReport.SetParameterValue("BEGIN_DATE", dBeginDate)
             oReport.SetParameterValue("END_DATE", dEndDate)
 
-            CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageTransactions, TRANSACTION_TITLE, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, enuReportTypes.enuPortfolioTransactionHistory, TRANSACTION_TITLE, Nothing, bPrint, True)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 
@@ -423,7 +423,7 @@ Public Class CBrokerage
             oReport.SetParameterValue("END_DATE", dEndDate)
             oReport.SetParameterValue("SCHEDULED_TYPE", sType)
 
-            CCrystalUtils.ShowReport(oReport, enuReportTypes.BrokerageScheduleD, SCHEDULE_D_TITLE, Nothing, bPrint, True)
+            CCrystalUtils.ShowReport(oReport, enuReportTypes.enuPortfolioScheduleD, SCHEDULE_D_TITLE, Nothing, bPrint, True)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sHistory)
 

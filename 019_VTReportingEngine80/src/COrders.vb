@@ -52,6 +52,14 @@ Public Class COrders
     ''' statistics then return 0 or Nothing.
     ''' </summary>
     Private maoOrderData() As COrderData
+
+    ''' <summary>
+    ''' The symbol and condition managers that the orders table is keyed and stored through.
+    ''' </summary>
+    Public Sub New()
+        moSymbolMgr = New CResultSymbolMgr
+        moConditionMgr = New CConditionManager
+    End Sub
 #Region "Public Methods"
     ''' <summary>
     ''' Drops the linked filter table from the results database; InitializeDB creates it again.
@@ -307,7 +315,7 @@ Public Class COrders
             'filtered order data
             sSymbolTable = "[" & modDBUtils.SQLFixup(moSymbolMgr.TableName) & "]"
             ' {0} is replaced by the filter table name through String.Format below.
-            sSQL = "Select [" & msTableName & "].[OrderData] From [" & msTableName & "] Where [" & msTableName & "].[SymbolIndex] In (Select " & sSymbolTable & ".[SymbolIndex] From " & sSymbolTable & " Inner Join [{0}] On " & sSymbolTable & ".[Symbol] = [{0}].[Symbol] Where " & sSymbolTable & ".[Country] = [{0}].[Country] AND       " & sSymbolTable & ".[Exchange] = [{0}].[Exchange] AND       " & sSymbolTable & ".[SymbolType] = [{0}].[Type] AND       " & sSymbolTable & ".[Periodicity] = " & nPeriodicity & " AND       " & sSymbolTable & ".[Compression] = " & nCompression & ")"
+            sSQL = "Select [" & msTableName & "].[OrderData] From [" & msTableName & "] Where [" & msTableName & "].[SymbolIndex] In (Select " & sSymbolTable & ".[SymbolIndex] From " & sSymbolTable & " Inner Join [{0}] On " & sSymbolTable & ".[Symbol] = [{0}].[Symbol] Where " & sSymbolTable & ".[Country] = [{0}].[Country] AND       " & sSymbolTable & ".[Exchange] = [{0}].[ExchangeName] AND       " & sSymbolTable & ".[SymbolType] = [{0}].[Type] AND       " & sSymbolTable & ".[Periodicity] = " & nPeriodicity & " AND       " & sSymbolTable & ".[Compression] = " & nCompression & ")"
             'get filtered order data from db
             sFilter = System.String.Format(sSQL, SYMBOLS_FILTER_TABLE)
             rsRecSet = goDBResults.OpenRecordset(sFilter, dao.RecordsetTypeEnum.dbOpenDynaset)
@@ -2141,7 +2149,7 @@ Public Class COrders
     Private Function FilterByOrderType(ByVal nOrderType As enuTradeTypes, ByVal aoOrderData() As COrderData) As COrderData()
         If aoOrderData Is Nothing Then Return Nothing
         'no order type specified
-        If nOrderType = enuTradeTypes.eAllTrades Then Return aoOrderData
+        If nOrderType = enuTradeTypes.enuBoth Then Return aoOrderData
 
         Dim aoSortList() As COrderRecord
         Dim nInd, nCount As Integer
@@ -2157,7 +2165,7 @@ Public Class COrders
                 nCount = 0
                 For Each oData In aoSortList
                     'note: different behavior => dont ignore buy and hold records. Remark: using this method, BH records will be filtered like a long strategy
-                    If oData.IsLong = (nOrderType = enuTradeTypes.eLongTrades) Then
+                    If oData.IsLong = (nOrderType = enuTradeTypes.enuLongs) Then
                         aoOrderData(nInd).aoOrders(nCount) = oData
                         nCount += 1
                     End If

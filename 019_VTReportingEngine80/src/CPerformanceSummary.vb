@@ -86,7 +86,7 @@ Public Class CPerformanceSummary
                     For nIndex = 0 To masStrategyNames.Length - 1
                         oOrders.Initialize(masStrategyNames(nIndex), mtSettings)
                         oOrders.LoadOrders(mnPeriodicity, mnCompression)
-                        bNoTrades = bNoTrades And (oOrders.NumOrders(enuTradeTypes.Both) <= 0)
+                        bNoTrades = bNoTrades And (oOrders.NumOrders(enuTradeTypes.enuBoth) <= 0)
                     Next
 
                     oOrders.Dispose()
@@ -132,7 +132,7 @@ Public Class CPerformanceSummary
 
             ' Every report type other than StrategySummary opens the symbol picker, and bPrint
             ' is not used on that path.
-            If nReportType = enuReportTypes.StrategySummary Then
+            If nReportType = enuReportTypes.enuStrategyPerformanceSummary Then
                 GenerateStrategySummary(bPrint)
             Else
                 GenerateSymbolSummary()
@@ -208,7 +208,7 @@ Public Class CPerformanceSummary
         oCrystal.SetParameterValue("SYMBOL", "ALL SYMBOLS")
         oCrystal.SetParameterValue("REPORT_ON", "Strategy")
 
-        ShowReport(oCrystal, enuReportTypes.PerformanceSummary, REPORT_TITLE, Nothing, bPrint, True)
+        ShowReport(oCrystal, enuReportTypes.enuStrategyPerformanceSummary, REPORT_TITLE, Nothing, bPrint, True)
     End Sub
 
 
@@ -267,9 +267,9 @@ Public Class CPerformanceSummary
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
 
-        SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, "All Strategies", "", False)
-        SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.OnlyLong, "All Strategies", "", False)
-        SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.OnlyShort, "All Strategies", "", False)
+        SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, "All Strategies", "", False)
+        SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, "All Strategies", "", False)
+        SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, "All Strategies", "", False)
 
 
         For nStrategyIndex = 0 To masStrategyNames.Length - 1
@@ -277,9 +277,9 @@ Public Class CPerformanceSummary
             oOrders.Initialize(sStrategyName, mtSettings)
             oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
-            SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, sStrategyName, "", False)
-            SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.OnlyLong, sStrategyName, "", False)
-            SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.OnlyShort, sStrategyName, "", False)
+            SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, sStrategyName, "", False)
+            SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, sStrategyName, "", False)
+            SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, sStrategyName, "", False)
         Next
 
         oOrders.Initialize(msBestStrategy, mtSettings)
@@ -287,9 +287,9 @@ Public Class CPerformanceSummary
 
         ' The best-strategy rows go to separate AVG tables, which keeps them out of the
         ' per-strategy listing above.
-        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.Both, msBestStrategy, "", False)
-        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.OnlyLong, msBestStrategy, "", False)
-        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.OnlyShort, msBestStrategy, "", False)
+        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.enuBoth, msBestStrategy, "", False)
+        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.enuLongs, msBestStrategy, "", False)
+        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.enuShorts, msBestStrategy, "", False)
 
         oOrders.Dispose()
     End Sub
@@ -314,9 +314,9 @@ Public Class CPerformanceSummary
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
 
-        SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, "All Strategies", sSymbol, True)
-        SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.OnlyLong, "All Strategies", sSymbol, True)
-        SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.OnlyShort, "All Strategies", sSymbol, True)
+        SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, "All Strategies", sSymbol, True)
+        SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, "All Strategies", sSymbol, True)
+        SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, "All Strategies", sSymbol, True)
 
 
         For nStrategyIndex = 0 To masStrategyNames.Length - 1
@@ -324,17 +324,17 @@ Public Class CPerformanceSummary
             oOrders.Initialize(sStrategyName, mtSettings)
             oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
-            SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.Both, sStrategyName, sSymbol, True)
-            SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.OnlyLong, sStrategyName, sSymbol, True)
-            SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.OnlyShort, sStrategyName, sSymbol, True)
+            SetupSummaryData(moStats.Tables("Perf_Summ_Both"), oOrders, enuTradeTypes.enuBoth, sStrategyName, sSymbol, True)
+            SetupSummaryData(moStats.Tables("Perf_Summ_Longs"), oOrders, enuTradeTypes.enuLongs, sStrategyName, sSymbol, True)
+            SetupSummaryData(moStats.Tables("Perf_Summ_Shorts"), oOrders, enuTradeTypes.enuShorts, sStrategyName, sSymbol, True)
         Next
 
         oOrders.Initialize(msBestStrategy, mtSettings)
         oOrders.LoadOrders(mnPeriodicity, mnCompression)
 
-        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.Both, msBestStrategy, sSymbol, True)
-        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.OnlyLong, msBestStrategy, sSymbol, True)
-        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.OnlyShort, msBestStrategy, sSymbol, True)
+        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Both"), oOrders, enuTradeTypes.enuBoth, msBestStrategy, sSymbol, True)
+        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Longs"), oOrders, enuTradeTypes.enuLongs, msBestStrategy, sSymbol, True)
+        SetupSummaryData(moStats.Tables("Perf_Summ_AVG_Shorts"), oOrders, enuTradeTypes.enuShorts, msBestStrategy, sSymbol, True)
 
         oOrders.Dispose()
     End Sub

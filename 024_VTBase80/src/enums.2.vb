@@ -13,6 +13,8 @@
     enuSymbolTypeFund
     enuSymbolTypeComposite
     enuSymbolTypeOption
+    ' An option on a future; after the last value above, so that none of them moves.
+    eSymbolTypeFuturesOption = 15
     enuSymbolTypeForex
     enuSymbolTypeForexBase
     enuSymbolTypeOptionableEquity

@@ -247,6 +247,14 @@ End Enum
     enuScanListMySymbols = 2
     enuScanListSpecific = 3
     enuScanListFocusList = 4
+    ' The names the orders' list filter uses (COrders.GetProfileFilter): the focus list, the
+    ' active (current) list, the watch lists (the user's own symbols), all scan lists, and the
+    ' list a simulation runs on.
+    eslFocusList = enuScanListFocusList
+    eslActiveList = enuScanListCurrent
+    eslWatchLists = enuScanListMySymbols
+    eslAllOmniScanLists = enuScanListAll
+    eslSimulationList = 5
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("773DC1F5-AD68-468D-93B1-06ECE03C4F03")> Public Enum enuSignals

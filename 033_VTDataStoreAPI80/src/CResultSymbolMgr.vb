@@ -194,7 +194,7 @@ Public Class CResultSymbolMgr
                    " INNER JOIN [" & sFilterTable & "]" & _
                      " ON [SymbolInfo].[Symbol]=[" & sFilterTable & "].[Symbol]" & _
                     " AND [SymbolInfo].[Country]=[" & sFilterTable & "].[Country]" & _
-                    " AND [SymbolInfo].[Exchange]=[" & sFilterTable & "].[Exchange]" & _
+                    " AND [SymbolInfo].[Exchange]=[" & sFilterTable & "].[ExchangeName]" & _
                     " AND [SymbolInfo].[SymbolType]=[" & sFilterTable & "].[Type]" & _
                    " WHERE [SymbolInfo].[Periodicity] = " & nPeriodicity & _
                    " AND       [SymbolInfo].[Compression] = " & nCompression & _
