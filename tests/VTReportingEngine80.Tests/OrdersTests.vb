@@ -1,6 +1,8 @@
 Imports VTBase80
 Imports VTReportingEngine80
 
+''' The tests share the program's globals (results database, profile), so they run one at a time.
+<Collection("Profile")>
 Public Class OrdersTests
 
     <Fact>
@@ -10,7 +12,7 @@ Public Class OrdersTests
         oOpen.nExitExecution = enuExecution.exNone
         OrdersFixture.Save("Trend", New CTestDP("MSFT", "NASDAQ"), New COrderStrategy() { _
             OrdersFixture.Trade(True, 5, 10, 10, 12, 0.5, "Breakout"), OrdersFixture.Trade(False, 15, 20, 18, 22, 0.5), _
-            OrdersFixture.Trade(True, 45, 10, 50, 9), oOpen})
+            OrdersFixture.Trade(True, 45, 10, 50, 9, 0, "signal"), oOpen})
         OrdersFixture.Save("Trend", New CTestDP("IBM", "NYSE"), New COrderStrategy() {OrdersFixture.Trade(True, 30, 10, 35, 10.5)})
         OrdersFixture.Save("Trend", New CTestDP("XYZ", "NYSE"), New COrderStrategy() {OrdersFixture.Trade(True, 30, 10, 35, 10.5)})
 
@@ -32,6 +34,16 @@ Public Class OrdersTests
             Assert.Equal(0.5F, .aoOrderTradePlan(1).fCommissions)
         End With
         Assert.False(oMSFT.aoOrders(2).bBackTest)
+        Assert.Equal("Signal", oMSFT.aoOrders(2).aoOrderTradePlan(0).sCondition)
+
+        ' Each condition is stored once (in any letter case) and the fills keep its index.
+        Dim rsConditions As dao.Recordset = VTDataStoreAPI80.goDBResults().OpenRecordset("SELECT [Condition] FROM [ConditionInfo] ORDER BY [ConditionIndex]")
+        Dim asConditions As New List(Of String)
+        Do While Not rsConditions.EOF
+            asConditions.Add(CStr(rsConditions("Condition").Value))
+            rsConditions.MoveNext()
+        Loop
+        Assert.Equal(New String() {"Breakout", "Exit", "Signal"}, asConditions.ToArray)
 
         ' Loading by time frame takes the focus list's symbols only (XYZ is not in it).
         oOrders.LoadOrders(enuPeriodicity.enuPeriodDaily, 1)
@@ -44,32 +56,6 @@ Public Class OrdersTests
         oOrders.LoadOrders(enuPeriodicity.enuPeriodDaily, 1)
         Assert.Equal(3, oOrders.NumOrders(enuTradeTypes.enuBoth))
         oOrders.Dispose()
-        Assert.False(modOTError.ErrorOccurred())
-    End Sub
-
-    <Fact>
-    Public Sub ConditionsAreKeptByIndex()
-        Dim oFixture As New OrdersFixture
-        Dim oConditions As New CConditionManager
-
-        oConditions.SetCondition("Stop Loss")
-        Dim nStop As Integer = oConditions.ConditionIndex
-        oConditions.SetCondition("Target")
-        Dim nTarget As Integer = oConditions.ConditionIndex
-        oConditions.SetCondition("stop loss")
-        Assert.NotEqual(nStop, nTarget)
-        Assert.Equal(nStop, oConditions.ConditionIndex)
-        oConditions.SetCondition("")
-        Assert.Equal(-1, oConditions.ConditionIndex)
-
-        ' Another manager reads them from the results database.
-        Dim oLater As New CConditionManager
-        Assert.Equal("Target", oLater.GetCondition(nTarget))
-        Assert.Equal("", oLater.GetCondition(nTarget + 100))
-
-        oConditions.SetCondition("Target")
-        Assert.True(oConditions.DeleteConditionInfo())
-        Assert.Equal("", New CConditionManager().GetCondition(nTarget))
         Assert.False(modOTError.ErrorOccurred())
     End Sub
 

@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 Imports VTBase80
 Imports VTReportingEngine80
 
+<Collection("Profile")>
 Public Class ReportTests
 
     ''' <summary>
