@@ -13,8 +13,6 @@
     enuSymbolTypeFund
     enuSymbolTypeComposite
     enuSymbolTypeOption
-    ' An option on a future; after the last value above, so that none of them moves.
-    eSymbolTypeFuturesOption = 15
     enuSymbolTypeForex
     enuSymbolTypeForexBase
     enuSymbolTypeOptionableEquity
@@ -25,6 +23,8 @@
     [Option] = enuSymbolTypeOption
     Forex = enuSymbolTypeForex
     Currency = enuSymbolTypeForexBase
+    ' An option on a future: a value of its own after the last one above.
+    eSymbolTypeFuturesOption = 15
 End Enum
 
 
