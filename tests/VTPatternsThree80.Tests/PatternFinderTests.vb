@@ -44,9 +44,9 @@ Public Class PatternFinderTests
         Dim oFall As CSeriesDP = Series(Enumerable.Range(0, 31).Select(Function(t) 150.0F - 0.05F * t * t))
         oFall.AddBar(110.6, 111.5, 110.3, 111.2)
         oFall.AddBar(111.2, 112, 110.8, 111.8)
-        Dim oRise As CSeriesDP = Series(Enumerable.Range(0, 31).Select(Function(t) 60.0F + 0.05F * t * t))
-        oRise.AddBar(108.2, 109.2, 108.0, 108.9)
-        oRise.AddBar(108.9, 109.8, 108.5, 109.5)
+        Dim oRise As CSeriesDP = Series(Enumerable.Range(0, 45).Select(Function(t) 60.0F + 0.05F * t * t))
+        oRise.AddBar(160.4, 161.4, 160.2, 161.1)
+        oRise.AddBar(161.1, 162, 160.7, 161.7)
 
         Dim atFall() As TResult = Find(New CPatternGap3, oFall)
         Dim atRise() As TResult = Find(New CPatternGap3, oRise)
@@ -54,7 +54,7 @@ Public Class PatternFinderTests
         Assert.True(Has(atFall, oFall, 32, "B", Sign.Bullish))
         Assert.Equal("Breakaway Gap", atFall.Last.sDescription)
         Assert.Equal(30, oFall.FindRecordByDate(atFall.Last.dStartDate))
-        Assert.True(Has(atRise, oRise, 32, "C", Sign.Bullish))
+        Assert.True(Has(atRise, oRise, 46, "C", Sign.Bullish))
         Assert.DoesNotContain(atRise, Function(t) Code(t) = "B")
     End Sub
 
