@@ -8,6 +8,11 @@ Public Module modAITypes
         None = 0
         [Long] = 1
         [Short] = 2
+        ' The names the voting engine (018) uses for these values:
+        aiLong = [Long]
+        enuAISignalTypeBuy = [Long]
+        aiShort = [Short]
+        enuAISignalTypeSell = [Short]
     End Enum
 
     ''' <summary>
@@ -18,6 +23,8 @@ Public Module modAITypes
         Value = 0
         Bin = 1
         HT_NoBitOp = 2
+        ' The names the voting engine (018) uses for these values:
+        aiBoolean = HT_NoBitOp
     End Enum
 
 End Module

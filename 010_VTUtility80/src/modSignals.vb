@@ -6,6 +6,12 @@ Public Module modSignals
         enuNone = 0
         enuLong = 1
         enuShort = -1
+        ' The names the voting engine (018) uses for these values:
+        None = enuNone
+        [Long] = enuLong
+        BuyBell = enuLong
+        [Short] = enuShort
+        DnBell = enuShort
     End Enum
 
     ''' <summary>

@@ -82,6 +82,24 @@ Public Enum enuDPCalculationType
     enuDPCalculationOptionPLCurve = 10
     enuDPCalculationWildersPivots = 11
     enuDPCalculationDynamicTarget = 12
+    ' The names the voting engine (018) uses for these values:
+    OTDPVolatility = enuDPCalculationTypeVolatility
+    ' Wilder's volatility is his average true range.
+    ATR = enuDPCalculationTypeVolatility
+    TMRAverageTrueRange = enuDPCalculationTypeVolatility
+    OTDPTrendLines = enuDPCalculationTypeTrendLines
+    OTDPZigZags = enuDPCalculationTypePivotPoints
+    CALC_ZIGZAGS = enuDPCalculationTypePivotPoints
+    FSMovingAvg = enuDPCalculationTypeSimpleMovAvg
+    OTDPMedian = enuDPCalculationTypeMedian
+    OTDPCOTData = enuDPCalculationTypeCOTNetLongData
+    OTDPPtAndFigure = enuDPCalculationTypePointAndFigure
+    OTDPSWLevels = enuDPCalculationSWLevels
+    enuSwingLevels = enuDPCalculationSWLevels
+    OTEquityCurve = enuDPCalculationEquityCurve
+    OTOptionP_LCurves = enuDPCalculationOptionPLCurve
+    OTWildersPivots = enuDPCalculationWildersPivots
+    OTDynamicTarget = enuDPCalculationDynamicTarget
 End Enum
 
 <Guid("AD41D70B-814E-4AC6-B89E-04E21589BB99")> _
@@ -93,6 +111,14 @@ Public Enum enuDPConfirmation
     enuDPConfirmationSubGroup = 4
     ' The names the other parts use for these values:
     Current = enuDPConfirmationTimeFrame
+    ' The names the voting engine (018) uses for these values:
+    ' The same symbol in another time frame:
+    None = enuDPConfirmationTimeFrame
+    enuNone = enuDPConfirmationTimeFrame
+    dfcNone = enuDPConfirmationTimeFrame
+    UnConfirmed = enuDPConfirmationTimeFrame
+    DP_EOD_ONLY = enuDPConfirmationTimeFrame
+    enuUseMarketPeriodicity = enuDPConfirmationTimeFrame
 End Enum
 
 <Guid("33A73A0A-3B78-41F8-9523-2EE2FBEE3552")> _
@@ -302,6 +328,10 @@ Public Enum enuFieldType
     enuFieldTypeSingle
     enuFieldTypeDouble
     enuFieldTypeBinary
+    ' The names the voting engine (018) uses for these values:
+    enuBoolean = enuFieldTypeBoolean
+    enuLong = enuFieldTypeLong
+    enuDouble = enuFieldTypeDouble
 End Enum
 
 <Guid("68F03E18-4D17-4103-A11B-CBC9184673F9")> _
@@ -370,6 +400,8 @@ Public Enum enuGlobalCurrencyIndicator
     GLOBAL_CURRENCY_INDICATOR_USD = enuGlobalCurrencyBase
     GLOBAL_CURRENCY_INDICATOR_NOT_USD = enuGlobalCurrencyCounter
     GLOBAL_CURRENCY_INDICATOR_OTHER = enuGlobalCurrencyNotPresent
+    ' The names the voting engine (018) uses for these values:
+    enuGlobalCurrencyUSD = enuGlobalCurrencyBase
 End Enum
 
 ''' <summary>
@@ -510,6 +542,9 @@ Public Enum enuLineStyle
     enuLineStyleDashDot
     enuLineStyleDashDotDot
     enuLineStyleLast = 4
+    ' The names the voting engine (018) uses for these values:
+    clSolid = enuLineStyleSolid
+    clDash = enuLineStyleDash
 End Enum
 
 <Guid("902CD288-376A-45CB-95E5-B27ECA9D4F97")> _
@@ -546,6 +581,10 @@ Public Enum enuMode
     ModeAnalysis = REAL_MODE
     ModeBacktest = LAB_MODE
     ModeGame = GAME_MODE
+    ' The names the voting engine (018) uses for these values:
+    ' The optimizer's master process, with and without its own analysis:
+    OptimizeMasterOn = 12
+    OptimizeMasterOff = 13
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -698,6 +737,8 @@ Public Enum enuNSTimeZone
     enuTZNewZealand
     enuTZTonga
     enuTZLast = enuTZTonga
+    ' The names the voting engine (018) uses for these values:
+    TZ_Default = enuTZSystem
 End Enum
 
 <Guid("469B4167-72F1-40dd-952C-39160D7546F9")> _
@@ -706,6 +747,8 @@ Public Enum enuNTBCalcPrice
     enuClose = 1        ' only calculate break above/below the CLOSE of the main line
     enuHighLow = 2      ' calculate OVER above the main line high and BELOW below the main line low
     enuOpenHighLowClose = 3
+    ' The names the voting engine (018) uses for these values:
+    Open = enuOpenHighLowClose
 End Enum
 
 <Guid("B23BE212-C9F1-4C85-9C75-0CD82C32276F")> _
@@ -716,6 +759,19 @@ Public Enum enuNeuralNetworkPass
     enuCollectDataFinalize = 3
     enuTrain = 4
     enuTrainPerSymbol = 5
+    ' The names the voting engine (018) uses for these values:
+    nnPassNone = enuAnalyze
+    enuNone = enuAnalyze
+    nnPassInfluential = enuCollectDataInitialize
+    nnPassData = enuCollectData
+    nnPassTrain = enuCollectDataFinalize
+    nnPassRerun = enuTrain
+    ' Passes of their own: confirmation, and the optimizer's coarse, fine and final passes.
+    nnPassConfirm = 6
+    CoarseOptimizationCalculate = 7
+    CoarseOptimizationAnalyze = 8
+    FineOptimizationAnalyze = 9
+    Final = 10
 End Enum
 
 <Guid("2C840640-85E3-4ff5-B92A-72A85060B9E7")> _

@@ -111,6 +111,12 @@ Public Enum enuAITrain
 	enuAITrainResumeTraining = 1
 	'2 = Full Retraining from Scratch.
 	enuAITrainFull = 2
+	' The names the voting engine (018) uses for these values:
+	TrainNotCompleted = enuAITrainNone
+	TrainCompleted = enuAITrainResumeTraining
+	TrainPending = enuAITrainFull
+	GA_NN = enuAITrainFull
+	LGDS_Dynamic = enuAITrainResumeTraining
 End Enum
 
 'others...
@@ -125,6 +131,10 @@ Public Enum enuBadTicksFilter
 	enuDefault = 2
 	enuVT7 = 3
 	enuOT2008 = 4
+	' The names the voting engine (018) uses for these values:
+	btfDefault = enuDefault
+	btfVT = enuVT7
+	btfOT2008 = enuOT2008
 End Enum
 <System.Runtime.InteropServices.Guid("34AC1DAD-A335-444B-A8CD-D29B0E96F623")> _
 Public Enum enuChartSpeed
@@ -154,6 +164,10 @@ Public Enum enuCalculationType
 	enuCalculationTypeAPR = 2
 	enuCalculationTypeNetProfit
 	enuCalculationTypeAvgPerTrade
+	' The names the voting engine (018) uses for these values:
+	ptMaxProfit = enuCalculationTypeNetProfit
+	' Net profit less the profit of holding the market over the same bars.
+	enuDetrendedMarketTimingPerformance = 5
 End Enum
 
 <System.Runtime.InteropServices.Guid("065B0372-E0C4-44CD-ABC4-53353A919E08")> _

@@ -92,6 +92,16 @@ Imports System.IO
         enuVirtual = 1
         enuOrder = 2
         enuBoth = 3
+        ' The names the voting engine (018) uses for these values:
+        enuConditionType_VIRTUAL = enuVirtual
+        Condition = enuVirtual
+        enuConditionType_ORDER = enuOrder
+        Action = enuOrder
+        ' The kinds of steps: a loss stop, and the entry, re-entry and exit conditions of a plan.
+        enuConditionType_STOP = 4
+        clEntryCondition = 5
+        clReEntryCondition = 6
+        clExitCondition = 7
     End Enum
 
     ''' <summary>
@@ -104,6 +114,10 @@ Imports System.IO
         enuIndicator = 1
         enuSystem = 2
         enuVBA = 3
+        ' The names the voting engine (018) uses for these values:
+        VirtualType_Stop = enuStop
+        VBA = enuVBA
+        VirtualType_StrategyVBA = enuVBA
     End Enum 'enumVirtualType
 
     Property ConditionType() As enuConditionType

@@ -15,6 +15,15 @@ Public Interface ITradePlanTemplate
         enuStocksFutures
         enuOptions
         enuSpreads
+        ' The names the voting engine (018) uses for these values:
+        General = enuStocksFutures
+        Options = enuOptions
+        Opt = enuOptions
+        eTargetOption = enuOptions
+        Spread = enuSpreads
+        eTargetPair = enuSpreads
+        ' One child plan for each leg:
+        clChildPerLeg = 3
     End Enum
     Property TemplateName() As String
     Property Target() As enuTemplateTarget

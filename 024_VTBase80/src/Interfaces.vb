@@ -551,6 +551,15 @@ Public Interface IOrder
         enuSell
         enuSellShort
         enuCover
+        ' The names the voting engine (018) uses for these values:
+        BuyLong = enuBuy
+        enuOrderAction_BUY = enuBuy
+        Sell = enuSell
+        ExitLong = enuSell
+        SellShort = enuSellShort
+        Sell_to_Open = enuSellShort
+        enuOrderAction_SHRT = enuSellShort
+        ExitShort = enuCover
     End Enum
 
     <Guid("3F2270B2-2B38-431D-A841-F857BB767AE3")> _
@@ -560,6 +569,10 @@ Public Interface IOrder
         enuOffsetUnitPercent
         enuOffsetUnitPoints
         enuOffsetVirtualLevel
+        ' The names the voting engine (018) uses for these values:
+        OffsetUnit_Dollars = enuOffsetUnitPoints
+        ' An offset counted in bars:
+        BARS = 5
     End Enum
 
     ''' <summary>
@@ -575,6 +588,21 @@ Public Interface IOrder
         enuSpread
         enuSpreadA
         enuSpreadB
+        ' The names the voting engine (018) uses for these values:
+        enuOrderClass_NONE = enuStockFuture
+        STRATEGY_ORDER = enuStockFuture
+        OptionCall = enuCall
+        clOptionCall = enuCall
+        DATA_PTR = enuCall
+        enuOrderClass_OPTION_LEG = enuCall
+        OptionPut = enuPut
+        clOptionPut = enuPut
+        CHANNEL_ORDER = enuPut
+        enuOrderClass_OPTION_STRATEGY_LEG = enuPut
+        enuOrderClass_PAIR_LEG1 = enuSpreadA
+        PAIRED_ORDER = enuSpreadA
+        enuOrderClass_PAIR_LEG2 = enuSpreadB
+        OPTION_ORDER = enuSpreadB
     End Enum
 
     ''' <summary>
@@ -600,6 +628,11 @@ Public Interface IOrder
         enuOrderStopped
         enuOrderSubmitted
         enuOrderPendingCancel
+        ' The names the voting engine (018) uses for these values:
+        None = enuOrderNotSubmitted
+        OrderEvent_Submitted = enuOrderSubmitted
+        OrderEvent_Filled = enuOrderExecuted
+        OrderEvent_Error = enuOrderRejected
     End Enum
 
     ''' <summary>
@@ -646,6 +679,18 @@ Public Interface IOrder
         enuTTOOrder
         enuLimitStop
         enuBarOpen
+        ' The names the voting engine (018) uses for these values:
+        MARKET_ON_OPEN = enuMarketOpen
+        MARKET_ON_CLOSE = enuMarketClose
+        enuOrderType_STOPENTRY = enuStopMarket
+        STOP_ON_MARKET = enuStopMarket
+        ' Order types of the trade plans with no broker order of their own:
+        Virtual = 36
+        [WHEN] = 37
+        DELAYED_ENTRY = 38
+        MARKET_IF_TOUCHED = 39
+        RANGE_BREAKOUT_STOP_MARKET_ON_OPEN = 40
+        RANGE_BREAKOUT_STOP_LIMIT_ON_OPEN = 41
     End Enum
 
     ''' <summary>

@@ -9,4 +9,18 @@
     enuClose
     enuVolume
     enuOpenInterest
+    ' The names the voting engine (018) uses for these values:
+    Open = enuOpen
+    Opn = enuOpen
+    PR_OPEN = enuOpen
+    Hgh = enuHigh
+    PR_HIGH = enuHigh
+    Low = enuLow
+    PR_LOW = enuLow
+    Close = enuClose
+    Cls = enuClose
+    PriceClose = enuClose
+    PR_CLOSE = enuClose
+    PR_VOLUME = enuVolume
+    PR_OPENINT = enuOpenInterest
 End Enum

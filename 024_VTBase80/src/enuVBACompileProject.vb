@@ -22,4 +22,13 @@
     enuCompileSetups
     enuCompileOptionTargets
     enuCompileTradeScopes
+    ' The names the voting engine (018) uses for these values:
+    vbcTradePlan = enuCompileTradePlans
+    enuVBACPStrategy = enuCompileStrategies
+    TS_pSTRA = enuCompileStrategies
+    kStrategyPrivate = enuCompileStrategies
+    Studies = enuCompileColorCharts
+    AutomationScript = enuCompileOuterloop
+    FitnessFunctions = enuCompileSetups
+    ReportingScript = enuCompileLists
 End Enum

@@ -7,4 +7,9 @@
     enuMedium
     enuHighest2
     enuHighest1
+    ' The names the voting engine (018) uses for these values:
+    NotifyPriorityNone = enuLowest
+    ciVTBase80_NotifyPriorityMedium = enuMedium
+    Strategy = enuMedium
+    SCRIPT_NotifyBeforeCollections = enuHighest1
 End Enum

@@ -5,6 +5,9 @@
     enuPeak = &H0
     enuValley = &H1
     enuAny = &H2
+    ' The names the voting engine (018) uses for these values:
+    PIVOT_TOP = enuPeak
+    PIVOT_BOTTOM = enuValley
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("9CCD7873-6E99-44D5-BD21-FD145A9D236B")> Public Enum enuPatternDirection

@@ -10,6 +10,13 @@ Public Enum enuSpreadOperation
     Multiplication
     DivisionAB
     DivisionBA
+    ' The names the voting engine (018) uses for these values:
+    nsoAdd = Addition
+    nsoSubtract = SubtractionAB
+    nsoInverseSubtract = SubtractionBA
+    nsoMultiply = Multiplication
+    nsoDivide = DivisionAB
+    nsoInverseDivide = DivisionBA
 End Enum
 '-------------------------------------------------------------------------------
 

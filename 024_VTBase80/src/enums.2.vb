@@ -25,6 +25,23 @@
     Currency = enuSymbolTypeForexBase
     ' An option on a future: a value of its own after the last one above.
     eSymbolTypeFuturesOption = 15
+    ' The names the voting engine (018) uses for these values:
+    stCommodity = enuSymbolTypeCommodity
+    stIndex = enuSymbolTypeIndex
+    stFuture = enuSymbolTypeFuture
+    stFutureOption = eSymbolTypeFuturesOption
+    stForex = enuSymbolTypeForex
+    CURRENCY_SPOT = enuSymbolTypeForex
+    Spread = enuSymbolTypeStockSpread
+    ' Values of their own after the last one above: a pair trader's relationship, and series that are not traded.
+    Relationship = 16
+    CORREL2 = Relationship
+    CACHE = 17
+    BARRONS = 18
+    ECONOMIC = 19
+    INDICATOR = 20
+    nsyPRICELEVEL = 21
+    GSPCPeriod = 22
 End Enum
 
 

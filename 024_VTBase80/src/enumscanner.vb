@@ -11,6 +11,16 @@ End Enum
     enuTermShort = 0
     enuTermMedium = 1
     enuTermLong = 2
+    ' The names the voting engine (018) uses for these values:
+    [Short] = enuTermShort
+    ShortTerm = enuTermShort
+    enuShortTerm = enuTermShort
+    TERM_REGULAR = enuTermShort
+    Medium = enuTermMedium
+    MediumTerm = enuTermMedium
+    [Long] = enuTermLong
+    LongTerm = enuTermLong
+    None = enuTermNone
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("91BF1B04-2BC3-46FC-9F09-FBCD9586F746")> Public Enum enuTrackType

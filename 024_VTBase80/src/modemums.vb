@@ -11,6 +11,17 @@ Imports VB = Microsoft.VisualBasic
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    ' The names the voting engine (018) uses for these values:
+    enuBoolean = enuParamTypeBoolean
+    enuEnum = enuParamTypeEnum
+    ciParamTypeBoolean = enuParamTypeBoolean
+    ciParamTypeString = enuParamTypeString
+    ptSingle = enuParamTypeFloat
+    ptInteger = enuParamTypeInteger
+    ptBoolean = enuParamTypeBoolean
+    ' A resolution in percent and an amount of money: not optimized.
+    eParamTypeResolutionPercent = 7
+    eParamTypeAmount = 8
 End Enum
 
 ''' <summary>
@@ -49,6 +60,35 @@ End Enum
     Shares = enuPeriodVolume
     Candle = -7
     MonthlyDW = -8
+    ' The names the voting engine (018) uses for these values:
+    PERIOD_INVALID = enuPeriodInvalid
+    PERIOD_NONE = enuPeriodInvalid
+    Per_None = enuPeriodInvalid
+    Per_Null = enuPeriodInvalid
+    Per_Nothing = enuPeriodAll
+    Sequential = enuPeriodAll
+    PERIOD_TICK = enuPeriodTicks
+    pdTICK = enuPeriodTicks
+    pdtyTick = enuPeriodTicks
+    PERIOD_MINUTE = enuPeriodMinutes
+    pdtyMinute = enuPeriodMinutes
+    Intraday = enuPeriodMinutes
+    nspIntraday = enuPeriodMinutes
+    PERIOD_DAILY = enuPeriodDaily
+    pdDAILY = enuPeriodDaily
+    nptDAILY = enuPeriodDaily
+    Per_Day = enuPeriodDaily
+    enuPeriodicityfromActive = enuPeriodDaily
+    PERIOD_WEEKLY = enuPeriodWeekly
+    nptWEEKLY = enuPeriodWeekly
+    pdVOLUME = enuPeriodVolume
+    pdRANGE = enuPeriodRange
+    nptRangeBar = enuPeriodRange
+    pdTHREELINEBREAK = enuPeriodThreeLineBreak
+    pdRENKO = enuPeriodRenko
+    nptRenko = enuPeriodRenko
+    pdPOINTANDFIGURE = enuPeriodPointAndFigure
+    nptPointAndFigure = enuPeriodPointAndFigure
 End Enum
 
 ''' <summary>
@@ -82,6 +122,16 @@ End Enum
     enuPlotTypeTradePlans
     enuPlotTypeMeasurement
     enuNumPlotTypes
+    ' The names the voting engine (018) uses for these values:
+    ' The strategy manager draws on a trade system plot and hands it on to its blocks:
+    TradeSystemPlot = enuPlotTypeSystem
+    enuLineChart = enuPlotTypeSystem
+    eTracePlot = enuPlotTypeSystem
+    ciNone = enuPlotTypeNone
+    ciPlotSystem = enuPlotTypeSystem
+    ciPlotIndicators = enuPlotTypeIndicator
+    ciPlotMeasurement = enuPlotTypeMeasurement
+    ciStrategy = enuNumPlotTypes + 1
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("791B88BB-5DA0-4FD9-8C14-0B6BF4CA3CCF")> Public Enum enuPlotScale 'scale units or natural units - select ie custom or price or volume from scale thing at left corne of the dc (sketch of little custom icon), dc is arrowed with lots of options for sizin and scaling, -Xin which you can select price etc - MiscTab in drawing tools
@@ -140,6 +190,11 @@ End Enum
     ATR = enuPriceUnitATR
     Percent = enuPriceUnitPercent
     Shares = enuPriceUnitPoints
+    ' The names the voting engine (018) uses for these values:
+    ptPriceUnits = enuPriceUnitPoints
+    puPoints = enuPriceUnitPoints
+    puPercent = enuPriceUnitPercent
+    puATR = enuPriceUnitATR
 End Enum
 
 ''' <summary>
@@ -242,6 +297,16 @@ End Enum
     enuTradeScopeBool = 16
     enuEndEnum = 16
     enuAny = 17
+    ' The names the voting engine (018) uses for these values:
+    ciVBAIndicatorScript = enuIndicator
+    ciVBASystemScript = enuSystem
+    ciVBAStopScript = enuStop
+    ciVTBase80_VBAScriptTypeStop = enuStop
+    ciVBAFilterScript = enuFilter
+    ciVBAMeasurementScript = enuMeasurement
+    TradePlans = enuTradePlans
+    ' A strategy's own scripts:
+    Strategy = 18
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("8E926723-CA2F-4375-8ABC-AABC921E580D")> Public Enum enumShutdownMethod
@@ -389,6 +454,8 @@ End Enum
     enuSystemClassTrend
     enuSystemClassPattern
     enuSystemClassDivergence
+    ' The names the voting engine (018) uses for these values:
+    TradePlan = 5
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("63A36ED4-53D7-43D0-A54A-F4BCE0706F56")> Public Enum enuSystemPalette

@@ -29,6 +29,8 @@ namespace C1.Win.C1TrueDBGrid
         private bool mbExtendRightColumn;
 
         public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
+        /// <summary>Raised as each data cell is painted; a handler that sets Handled draws the cell itself.</summary>
+        public event OwnerDrawCellEventHandler OwnerDrawCell;
 
         public C1TrueDBGrid()
         {
@@ -52,6 +54,15 @@ namespace C1.Win.C1TrueDBGrid
             View.DoubleClick += (s, e) => OnDoubleClick(e);
             View.DataBindingComplete += (s, e) => ApplyColumnSettings();
             View.CellValidating += View_CellValidating;
+            View.CellPainting += View_CellPainting;
+        }
+
+        private void View_CellPainting(object sender, DataGridViewCellPaintingEventArgs e)
+        {
+            if (OwnerDrawCell == null || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            var oArgs = new OwnerDrawCellEventArgs(e.Graphics, e.CellBounds, new GridStyle(e.CellStyle), Convert.ToString(e.FormattedValue), e.RowIndex, e.ColumnIndex);
+            OwnerDrawCell(this, oArgs);
+            e.Handled = oArgs.Handled;
         }
 
         private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
@@ -368,5 +379,22 @@ namespace C1.Win.C1TrueDBGrid
         public BeforeColUpdateEventArgs(C1DisplayColumn oColumn) { Column = oColumn; }
         public C1DisplayColumn Column { get; }
         public bool Cancel { get; set; }
+    }
+
+    public delegate void OwnerDrawCellEventHandler(object sender, OwnerDrawCellEventArgs e);
+
+    public class OwnerDrawCellEventArgs : EventArgs
+    {
+        internal OwnerDrawCellEventArgs(Graphics oGraphics, Rectangle oCellRect, GridStyle oStyle, string sText, int nRow, int nCol)
+        {
+            Graphics = oGraphics; CellRect = oCellRect; Style = oStyle; Text = sText; Row = nRow; Col = nCol;
+        }
+        public Graphics Graphics { get; }
+        public Rectangle CellRect { get; }
+        public GridStyle Style { get; }
+        public string Text { get; }
+        public int Row { get; }
+        public int Col { get; }
+        public bool Handled { get; set; }
     }
 }
