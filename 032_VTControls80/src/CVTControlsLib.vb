@@ -52,17 +52,29 @@ Public Class CVTControlsLib
 
     End Function
 
+    Public Sub ResetError()
+        Dim sNativeInfo As String = String.Empty
+
+        Try
+            VTBase80.modOTError.ResetError()
+        Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+
+    End Sub
+
     Public Sub TestErrorHandling(bErrorHasBeenSolved As Boolean)
         Const sUnhandled As String = "CVTControls.TestErrorHandling"
         Dim sNativeInfo As String = String.Empty
 
         Try
-            ' The inner Catch takes the raised error, so the method returns normally for either
+            ' The inner Catch logs the raised error, so the method returns normally for either
             ' flag value. The error number is -1 when bErrorHasBeenSolved is True and -2
             ' otherwise.
             Try
                 Err.Raise(TIIf(bErrorHasBeenSolved, -1, -2), sUnhandled, "Testing error handling")
             Catch exTest As Exception
+                LogError(exTest, Err.Number, Err.Description, False)
             End Try
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
