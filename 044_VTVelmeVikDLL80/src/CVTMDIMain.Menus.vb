@@ -43,11 +43,13 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
-        NotJoined("mnuExchangeEditClick", "040 VTExchangeMgr80")
+        Dim oExchangeMgr As New VTExchangeMgr80.CExchangeMgr(goGlobals.ConfigDatabasePath)
+        oExchangeMgr.EditExchanges(CType(moUI, IWin32Window))
     End Sub
 
     Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
-        NotJoined("mnuHolidayEditClick", "040 VTExchangeMgr80")
+        Dim oExchangeMgr As New VTExchangeMgr80.CExchangeMgr(goGlobals.ConfigDatabasePath)
+        oExchangeMgr.EditHolidays(CType(moUI, IWin32Window))
     End Sub
 
     Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
@@ -312,19 +314,23 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
-        NotJoined("mnuTestErrorHandlingExchangeMgrSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTExchangeMgr80.CExchangeMgrLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingExchangeMgrUnSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrUnSolvedClick
-        NotJoined("mnuTestErrorHandlingExchangeMgrUnSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTExchangeMgr80.CExchangeMgrLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingGraphsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsSolvedClick
-        NotJoined("mnuTestErrorHandlingGraphsSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTGraphs80.COTGraphsLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingGraphsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsUnsolvedClick
-        NotJoined("mnuTestErrorHandlingGraphsUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTGraphs80.COTGraphsLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
@@ -352,11 +358,13 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
-        NotJoined("mnuTestErrorHandlingControlsSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTControls80.CVTControlsLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingControlsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsUnsolvedClick
-        NotJoined("mnuTestErrorHandlingControlsUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTControls80.CVTControlsLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
