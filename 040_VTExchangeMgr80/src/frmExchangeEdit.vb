@@ -8,6 +8,7 @@ Friend Class frmExchangeEdit
 
     Private ReadOnly moMgr As CExchangeMgr
     Private moShown As CExchange
+    Private mbFilling As Boolean
 
     Friend WithEvents lstExchanges As New ListBox
     Friend txtName As New TextBox
@@ -92,7 +93,8 @@ Friend Class frmExchangeEdit
     End Sub
 
     Private Sub FillList(ByVal oSelect As CExchange)
-        moShown = Nothing
+        ' The list's own selection changes while it is refilled are not the user's.
+        mbFilling = True
         lstExchanges.Items.Clear()
         For Each oExchange As CExchange In moMgr.Exchanges
             lstExchanges.Items.Add(oExchange)
@@ -102,6 +104,7 @@ Friend Class frmExchangeEdit
         ElseIf lstExchanges.Items.Count > 0 Then
             lstExchanges.SelectedIndex = 0
         End If
+        mbFilling = False
         ShowExchange(CType(lstExchanges.SelectedItem, CExchange))
     End Sub
 
@@ -145,9 +148,11 @@ Friend Class frmExchangeEdit
 
     Private Sub lstExchanges_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lstExchanges.SelectedIndexChanged
         Dim oSelected As CExchange = CType(lstExchanges.SelectedItem, CExchange)
-        If oSelected Is moShown Then Exit Sub
+        If mbFilling OrElse oSelected Is moShown Then Exit Sub
         If Not ApplyExchange() Then
+            mbFilling = True
             lstExchanges.SelectedItem = moShown
+            mbFilling = False
             Exit Sub
         End If
         ' The list shows the names, which may have changed.
