@@ -108,8 +108,8 @@ Public Class CVTControlsLib
             ' Same value as TEXTURESIZE in modMain; the texel coordinates below are divided by it.
             nSize = 256
 
-            ' The slot must already hold a CTexturedSquare, because array elements start as
-            ' Nothing.
+            ' Array elements start as Nothing: the slot gets its CTexturedSquare the first time.
+            If gaoTexture(nStyle) Is Nothing Then gaoTexture(nStyle) = New CTexturedSquare
             With gaoTexture(nStyle)
                 .mnBitmapSize = nSize
                 ' Same value as TEXTURETRANSPARENCY in modMain; keep the two in step.
