@@ -11,7 +11,7 @@ Imports VTUtility80.modSignals
 Imports System.Runtime.InteropServices
 Imports System.Xml
 Imports VTWeb80
-Imports VTEXCHANGEMANAGER80.CEData.ServerStats
+Imports VTExchangeMgr80.CEData.ServerStats
 Imports VTPatternEngine80
 Imports VTPatternEngine80.modPatterns
 Imports vtVotingEngine80.ATSTATS
