@@ -539,6 +539,19 @@ Public Interface IOrder
         enuBelowLowPrior
         enuBelowOpen ' For Open orders later
         enuAboveOpen     ' For Open orders later
+        ' The same members under the names the order helpers and broker clients use.
+        AL = enuAboveClose
+        AH = enuAboveHigh
+        BL = enuBelowClose
+        BH = enuBelowLow
+        AFP = enuAbovePriorFill
+        BFP = enuBelowPriorFill
+        ACPB = enuAboveClosePrior
+        AHPB = enuAboveHighPrior
+        BCPB = enuBelowClosePrior
+        BLPB = enuBelowLowPrior
+        BO = enuBelowOpen
+        AO = enuAboveOpen
     End Enum
 
     <Guid("860C0CAE-7A1A-4BE7-BFB2-7F31F58C9C9B")> _
@@ -551,6 +564,14 @@ Public Interface IOrder
         enuSell
         enuSellShort
         enuCover
+        ' The same members under the names the order helpers and broker clients use.
+        None = enuNoAction
+        Buy = enuBuy
+        Sell = enuSell
+        [Short] = enuSellShort
+        SellShort = enuSellShort
+        Cover = enuCover
+        BuyToCover = enuCover
     End Enum
 
     <Guid("3F2270B2-2B38-431D-A841-F857BB767AE3")> _
@@ -560,6 +581,12 @@ Public Interface IOrder
         enuOffsetUnitPercent
         enuOffsetUnitPoints
         enuOffsetVirtualLevel
+        ' The same members under the names the order helpers and broker clients use.
+        ActualValue = enuOffsetUnitNone
+        ATR = enuOffsetUnitATR
+        Percent = enuOffsetUnitPercent
+        Points = enuOffsetUnitPoints
+        Level = enuOffsetVirtualLevel
     End Enum
 
     ''' <summary>
@@ -575,6 +602,13 @@ Public Interface IOrder
         enuSpread
         enuSpreadA
         enuSpreadB
+        ' The same members under the names the order helpers and broker clients use.
+        Equity = enuStockFuture
+        CallOption = enuCall
+        PutOption = enuPut
+        Spread = enuSpread
+        SpreadA = enuSpreadA
+        SpreadB = enuSpreadB
     End Enum
 
     ''' <summary>
@@ -600,6 +634,26 @@ Public Interface IOrder
         enuOrderStopped
         enuOrderSubmitted
         enuOrderPendingCancel
+        ' The same members under the names the order helpers and broker clients use.
+        OENTEVT_NONE = enuOrderNotSubmitted
+        OENTEVT_ACKED = enuOrderAcknowleged
+        OENTEVT_LIVE = enuOrderLive
+        OENTEVT_FILLED = enuOrderExecuted
+        OENTEVT_CANCELD = enuOrderCanceled
+        OENTEVT_REJECTED = enuOrderRejected
+        OENTEVT_ENTER = enuOrderEnter
+        OENTEVT_REMOVE = enuOrderRemoved
+        OENTEVT_CNR = enuOrderCancelRejected
+        OENTEVT_RPLP = enuOrderReplacePlaced
+        OENTEVT_RPLR = enuOrderReplaceRejected
+        OENTEVT_STOPPED = enuOrderStopped
+        OENTEVT_SUBMIT = enuOrderSubmitted
+        OENTEVT_PENDCANCEL = enuOrderPendingCancel
+        AckReceived = enuOrderAcknowleged
+        ExecReceivedPending = enuOrderLive
+        ExecReceivedPartialyFilled = enuOrderExecuting
+        ExecReceivedFilled = enuOrderExecuted
+        ExecReceivedRejected = enuOrderRejected
     End Enum
 
     ''' <summary>
@@ -646,6 +700,49 @@ Public Interface IOrder
         enuTTOOrder
         enuLimitStop
         enuBarOpen
+        ' Order types of the MB Trading client that the list above lacks.
+        RelativeMarket
+        PercentTrailingStop
+        TrailingStopLimit
+        ' The same members under the names the order helpers and broker clients use.
+        ORDTYP_NOORDER = enuNoOrder
+        ORDTYP_AON = enuAON
+        ORDTYP_LIMITCLOSE = enuCondOrdLimit
+        ORDTYP_MARKETCLOSE = enuCondOrdMarket
+        ORDTYP_DS = enuDiscretionary
+        ORDTYP_HIDDEN = enuHidden
+        ORDTYP_LIMIT = enuLimit
+        ORDTYP_LIMITONCLOSE = enuLimitClose
+        ORDTYP_LIMITONOPEN = enuLimitOpen
+        ORDTYP_LIMITTRAIL = enuLimitTrail
+        ORDTYP_LIMITTTO = enuLimitTTO
+        ORDTYP_MARKET = enuMarket
+        ORDTYP_MARKETONCLOSE = enuMarketClose
+        ORDTYP_MARKETONOPEN = enuMarketOpen
+        ORDTYP_MARKETTRAIL = enuMarketTrail
+        ORDTYP_MARKETTTO = enuMarketTTO
+        ORDTYP_NORMAL = enuNormal
+        ORDTYP_NOW = enuNOW
+        ORDTYP_PARTIAL = enuPartial
+        ORDTYP_PEGGEDTONASDAQ = enuPNP
+        ORDTYP_RESERVE = enuReserve
+        ORDTYP_RD = enuReserveDisc
+        ORDTYP_RESERVETTO = enuReserveTTO
+        ORDTYP_RP = enuReservePEG
+        ORDTYP_STOPLIMIT = enuStopLimit
+        ORDTYP_STOPMARKET = enuStopMarket
+        ORDTYP_STOPTTO = enuStopTTO
+        ORDTYP_STOPTRAIL = enuStopTrail
+        ORDTYP_THRU = enuThru
+        ORDTYP_TRAILINGSTOP = enuTrailingStop
+        ORDTYP_TIMETOORDER = enuTTOOrder
+        ORDTYP_BOO = enuBarOpen
+        Market = enuMarket
+        Limit = enuLimit
+        [Stop] = enuStopMarket
+        StopLimit = enuStopLimit
+        MarketClose = enuCondOrdMarket
+        MarketOnClose = enuMarketClose
     End Enum
 
     ''' <summary>
@@ -660,6 +757,18 @@ Public Interface IOrder
         enuGTC
         enuIOC
         enuOPG
+        ' Fill or kill, a time in force of the MB Trading client.
+        FillOrKill
+        ' The same members under the names the order helpers and broker clients use.
+        None = enuNone
+        Day = enuDay
+        DayNB = enuDayNB
+        Day_plus = enuDayPlus
+        GTC = enuGTC
+        GoodTillCancel = enuGTC
+        IOC = enuIOC
+        RightNow = enuIOC
+        OPG = enuOPG
     End Enum
 
     Property AccountName() As String

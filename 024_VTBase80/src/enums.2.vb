@@ -17,6 +17,16 @@
     enuSymbolTypeForexBase
     enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionableEquityV2
+    ' The same members under the names the order helpers use.
+    EQ = enuSymbolTypeStock
+    OP = enuSymbolTypeOption
+    CX = enuSymbolTypeCommodity
+    IX = enuSymbolTypeIndex
+    FU = enuSymbolTypeFuture
+    FX = enuSymbolTypeForex
+    BC = enuSymbolTypeComposite
+    BD = enuSymbolTypeFund
+    [Option] = enuSymbolTypeOption
 End Enum
 
 

@@ -33,6 +33,8 @@ End Enum
     enuPeriodQuarterly = 5
     enuPeriodYearly = 6
     enuPeriodAll = 255
+    ' The same member under the name the order helpers use.
+    None = enuPeriodInvalid
 End Enum
 
 ''' <summary>

@@ -31,7 +31,7 @@ Partial Public Class COrder
     ''' with the option contract. The first field that differs decides the result. TimeLimit and
     ''' StopLossType are never compared, so orders that differ only there compare as 0.
     ''' </summary>
-    Public Function CompareTo(ByVal oObject As Object) As Integer
+    Public Function CompareTo(ByVal oObject As Object) As Integer Implements IComparable.CompareTo
         Dim nResult As Integer = 0
 
         Dim sDetails As String = String.Empty
@@ -739,10 +739,10 @@ Partial Public Class COrder
     End Property
 
     ''' <summary>
-    ''' TimeLimit is reachable only within this assembly, not through IOrder. It is read from the
+    ''' TimeLimit is reachable within this assembly and through IOrder. It is read from the
     ''' binary stream but is not compared, cloned or copied.
     ''' </summary>
-    Friend Property [TimeLimit]() As Integer
+    Friend Property [TimeLimit]() As Integer Implements IOrder.TimeLimit
         Get
             Return mnTimeLimit
         End Get

@@ -1,6 +1,6 @@
 Imports System.Threading
 Imports VTBase80
-Imports VTBase80.IOrder
+Imports enuOrderEvent = VTBase80.IOrder.enuOrderEvent
 
 ''' <summary>
 ''' Inherits MarshalByRefObject so callers in another AppDomain get a proxy to this single store
@@ -22,6 +22,11 @@ Public Class COrderCollection
     Private moOrdersLock As ReaderWriterLockSlim
 
 #End Region
+
+    Public Sub New()
+        mcolOrders = New Dictionary(Of String, IOrder)
+        moOrdersLock = New ReaderWriterLockSlim
+    End Sub
 
 #Region " IOrderCollection Implementation "
 
@@ -279,7 +284,7 @@ Public Class COrderCollection
                             StrComp(IOrder.UnderlyerExchange, sExchange, CompareMethod.Text) = 0 AndAlso _
                             IOrder.UnderlyerSymbolType = nSymbolType AndAlso _
                             IOrder.ExecutionDate >= dStartDate AndAlso _
-                            IOrder.OrderEvent = enuOrderEvent._042Action_Fill _
+                            IOrder.OrderEvent = enuOrderEvent.enuOrderExecuted _
                             Select IOrder).ToList
         Finally
             moOrdersLock.ExitReadLock()
@@ -352,7 +357,7 @@ Public Class COrderCollection
     ''' <summary>
     ''' Get returns Nothing for an unknown order number instead of throwing.
     ''' </summary>
-    Default Private Property IOrderCollection_Item(ByVal sOrderNumber As String) As IOrder Implements IOrderCollection.Item
+    Private Property IOrderCollection_Item(ByVal sOrderNumber As String) As IOrder Implements IOrderCollection.Order
         Get
             moOrdersLock.EnterReadLock()
 

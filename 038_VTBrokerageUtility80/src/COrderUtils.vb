@@ -136,7 +136,7 @@ Public Class COrderUtils
 		Dim oPlanOrder As ITradePlanOrder
 
 		Try
-			If oCondition.ConditionType = ITradeCondition.enuConditionType.Virtual Then
+			If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Then
 				For Each oPlanOrder In oCondition.Orders
 					If IsStopOrder(oPlanOrder.OrderType) Then
 						If oPlanOrder.StopOffsetUnit = IOrder.enuOffsetUnit.Level Then
@@ -167,7 +167,7 @@ Public Class COrderUtils
 		Dim oPlanOrder As ITradePlanOrder
 
 		Try
-			If oCondition.ConditionType = ITradeCondition.enuConditionType.Virtual Then
+			If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Then
 				For Each oPlanOrder In oCondition.Orders
 					If oPlanOrder.LegID = nLegID Then
 

@@ -24,6 +24,7 @@ namespace DAO
         private DataTable moData;
         private int mnPos;
         private int mnEditMode;
+        private bool mbDeleted;
         private readonly Dictionary<string, object> moBuffer = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         private readonly Fields moFields;
 
@@ -84,6 +85,7 @@ namespace DAO
             moData = oTable;
             mnPos = 0;
             mnEditMode = EDIT_NONE;
+            mbDeleted = false;
         }
 
         /// <summary>The .NET type of a Jet column type (as declared in CREATE TABLE), or null when unknown.</summary>
@@ -161,10 +163,34 @@ namespace DAO
         public void MoveNext()
         {
             if (EOF) throw JetError.Make(3021, "No current record.");
-            mnPos += 1;
+            // After Delete the next row already stands at the deleted row's place.
+            if (mbDeleted) mbDeleted = false;
+            else mnPos += 1;
         }
 
-        public void MoveFirst() { mnPos = 0; }
+        /// <summary>Deletes the current row from its table; MoveNext then goes to the row after it.</summary>
+        public void Delete()
+        {
+            CheckUpdatable();
+            DataRow oRow = Current;
+            try
+            {
+                using (var oCmd = moDB.Connection.CreateCommand())
+                {
+                    oCmd.CommandText = "DELETE FROM [" + msTable + "] WHERE rowid = @id";
+                    oCmd.Parameters.AddWithValue("@id", Convert.ToInt64(oRow[ROWID]));
+                    oCmd.ExecuteNonQuery();
+                }
+            }
+            catch (SqliteException e)
+            {
+                throw JetError.From(e, msTable);
+            }
+            moData.Rows.Remove(oRow);
+            mbDeleted = true;
+        }
+
+        public void MoveFirst() { mnPos = 0; mbDeleted = false; }
 
         public void Close()
         {
