@@ -62,6 +62,10 @@ Public MustInherit Class COTDPBase
 
 #Region "Calculations"
 
+    Public MustOverride Sub AddCalculation(ByVal oCalculation As CCalculationsBase)
+    Public MustOverride Sub RemoveCalculation(ByVal oCalculation As CCalculationsBase)
+    Public MustOverride Function GetCalculation(ByVal sIdentifier As String) As CCalculationsBase
+    Public MustOverride Function GetDPCalculation(ByVal nType As enuDPCalculationType, ByVal nTerm As enuTerm, ByRef afParam() As Single) As CCalculationsBase
     Public MustOverride Function CalculationExist(ByVal sIdentifier As String) As Boolean
     Public MustOverride Sub UpdateCalculations(ByVal lStartRec As Integer)
     Public MustOverride Sub RemoveCalculations(ByVal bIncludeNative As Boolean)
