@@ -66,6 +66,9 @@ End Enum
 Public Enum enuCommissionReference
     enuShareContract = 1
     enuTrade = 2
+    ' The same members under the names the brokerage engine uses.
+    cmRefTrade = enuTrade
+    cmRefShares = enuShareContract
 End Enum
 
 <Guid("F1BBF97F-C325-419A-850E-A49B3A84408A")> _
@@ -531,6 +534,19 @@ Public Enum enuMode
     REMOTE_MODE = 9
     SIMULATION_MODE = 10
     HOT_STRATEGY_FINDER_MODE = 11
+    ' The same members under the names the brokerage engine uses.
+    normal = REAL_MODE
+    RealTime = REAL_MODE
+    RealTime_Trade = REAL_MODE
+    RealTime_NoTrade = MARKET_MODE
+    Lab = LAB_MODE
+    game = GAME_MODE
+    SIM = SIMULATION_MODE
+    mdSim = SIMULATION_MODE
+    EndOfDay = AUTO_MODE
+    RecoveryBackfill = STARTUP_MODE
+    ELITEREPLAY = REMOTE_MODE
+    HTMLView = WELCOME_MODE
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -683,6 +699,9 @@ Public Enum enuNSTimeZone
     enuTZNewZealand
     enuTZTonga
     enuTZLast = enuTZTonga
+    ' The same members under the names the brokerage engine uses.
+    ntzUseDefault = enuTZSystem
+    NSTimeZoneProfile = enuTZSystem
 End Enum
 
 <Guid("469B4167-72F1-40dd-952C-39160D7546F9")> _

@@ -163,6 +163,8 @@ Public Enum enuCalculationMethod
 	''' </summary>
 	enuCalculationMethodNet
 	enuCalculationMethodPercent
+    ' The same members under the names the brokerage engine uses.
+    cmCalcFlatAmount = enuCalculationMethodNet
 End Enum
 <System.Runtime.InteropServices.Guid("9F94837A-DBC5-4EDF-8DAE-7B68BD3CB50D")> _
 Public Enum enuBrokerHistory

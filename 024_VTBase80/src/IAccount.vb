@@ -37,6 +37,8 @@ Public Interface IAccount
         enuDeposit = 1
         enuWithdrawal = 2
         enuFee = 3
+        ' The same members under the names the brokerage engine uses.
+        acCapital = enuDeposit
     End Enum
 
     <Guid("5FD7C5C0-91E3-4490-B520-CE4DAD71830C")> _

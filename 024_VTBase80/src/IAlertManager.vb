@@ -53,6 +53,15 @@ Public Interface IAlertManager
 
 #End Region
 
+        ' The same members under the names the brokerage engine uses.
+        Ranking = ALERT_NewSignal
+        Signal = ALERT_NewSignalAnySymbol
+        Signal_AllSymbols = ALERT_NewSignalAnySymbol
+        SignalPercent = ALERT_NewSignalAnySymbol
+        Pattern = ALERT_NewPattern
+        Pattern_Symbol = ALERT_NewPattern
+        Pattern_AllSymbols = ALERT_NewPatternAnySymbol
+        PatternProbability = ALERT_NewPatternAnySymbol
     End Enum
 
     ''' <summary>
@@ -67,6 +76,11 @@ Public Interface IAlertManager
         Alert_Active
         Alert_Triggered
         Alert_Expired
+        ' The same members under the names the brokerage engine uses.
+        NotSet = Alert_Active
+        Enabled = Alert_Active
+        Fired = Alert_Triggered
+        Expired = Alert_Expired
     End Enum
 
 

@@ -101,6 +101,8 @@ Public Interface IOTUtility
     enuIndicators = 1
     enuStops = 2
     enuSystems = 3
+      ' The same members under the names the brokerage engine uses.
+      Stops = enuStops
   End Enum
 
   ''' <summary>

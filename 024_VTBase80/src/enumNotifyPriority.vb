@@ -7,4 +7,6 @@
     enuMedium
     enuHighest2
     enuHighest1
+    ' The same members under the names the brokerage engine uses.
+    High = enuHighest2
 End Enum

@@ -27,6 +27,30 @@
     BC = enuSymbolTypeComposite
     BD = enuSymbolTypeFund
     [Option] = enuSymbolTypeOption
+    ' The same members under the names the brokerage engine uses.
+    Invalid = enuSymbolTypeInvalid
+    Stock = enuSymbolTypeStock
+    Group = enuSymbolTypeGroup
+    Index = enuSymbolTypeIndex
+    StockSpread = enuSymbolTypeStockSpread
+    Commodity = enuSymbolTypeCommodity
+    Future = enuSymbolTypeFuture
+    FutureSpread = enuSymbolTypeFutureSpread
+    Fund = enuSymbolTypeFund
+    Composite = enuSymbolTypeComposite
+    Forex = enuSymbolTypeForex
+    Futures = enuSymbolTypeFuture
+    enFutures = enuSymbolTypeFuture
+    Stocks = enuSymbolTypeStock
+    Funds2 = enuSymbolTypeGroup
+    Funds3 = enuSymbolTypeIndex
+    Spot = enuSymbolTypeFund
+    Cash = enuSymbolTypeCommodity
+    ShortInterest = enuSymbolTypeStockSpread
+    Currency = enuSymbolTypeForexBase
+    Other = enuSymbolTypeOption
+    Composite1 = enuSymbolTypeComposite
+    Composite2 = enuSymbolTypeOptionableEquity
 End Enum
 
 

@@ -10,6 +10,9 @@
     enuPatternPower3 = 3
     enuPatternPower4 = 4
     enuPatternPower5 = 5
+    ' The same members under the names the brokerage engine uses.
+    NoSupport = enuPatternPowerOff
+    Disabled = enuPatternPowerOff
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("B83D1E4C-78D2-4818-AC88-6D68B6B7B5EB")> Public Enum enuReleaseType
@@ -30,6 +33,12 @@ End Enum
     Both
     SigLong
     SigShort
+    ' The same members under the names the brokerage engine uses.
+    LongOnly = SigLong
+    ShortOnly = SigShort
+    eSigAlertDirection_Both = Both
+    eSigAlertDirection_LongOnly = SigLong
+    eSigAlertDirection_ShortOnly = SigShort
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("02D6AB79-C1D3-4A68-8EEA-111A498307C1")> Public Enum enuSystemSignalsMethod
@@ -46,4 +55,15 @@ End Enum
     enuDataSingle
     enuDataInteger
     enuDataString
+End Enum
+
+''' <summary>
+''' The kinds of new signal a signal alert listens for, as bits of its AlertSignalType.
+''' </summary>
+Public Enum enuSignalAlertTypes
+    eSigAlertType_BufferedFollow = 1
+    eSigAlertType_Follow = 2
+    eSigAlertType_Reinforce = 4
+    eSigAlertType_PendingExit = 8
+    eSigAlertType_FinalExit = 16
 End Enum

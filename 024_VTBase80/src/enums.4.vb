@@ -24,6 +24,13 @@
     enuTradesStatsReport
     enuConsensusReport
     enuPatternReport
+    ' The same members under the names the brokerage engine uses.
+    ReportAccountBalance = enuPortfolioAccountSummary
+    ReportOpenPositions = enuPortfolioOpenPositions
+    ReportClosePositions = enuPortfolioClosedPositions
+    ReportOpenOrders = enuPortfolioOrdersPending
+    ReportScheduleD = enuPortfolioScheduleD
+    ReportTransactions = enuPortfolioTransactionHistory
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("5092FAFE-05DD-4E59-BFC3-A7B5CD863BED")> Public Enum enuService

@@ -35,6 +35,10 @@ End Enum
     enuPeriodAll = 255
     ' The same member under the name the order helpers use.
     None = enuPeriodInvalid
+    ' The same members under the names the brokerage engine uses.
+    OneDay = enuPeriodDaily
+    OneMinute = enuPeriodMinutes
+    Volume = enuPeriodVolume
 End Enum
 
 ''' <summary>
@@ -166,6 +170,10 @@ End Enum
     enuEOD
     enuRT
     enuTest
+    ' The same members under the names the brokerage engine uses.
+    EOD = enuEOD
+    ETF = enuRT
+    SPT = enuTest
 End Enum
 
 ''' <summary>
@@ -176,6 +184,8 @@ End Enum
     enuStocks
     enuFutures
     enuFunds
+    ' The same members under the names the brokerage engine uses.
+    Futures = enuFutures
 End Enum
 
 
@@ -222,6 +232,8 @@ End Enum
     enuTradeScopeBool = 16
     enuEndEnum = 16
     enuAny = 17
+    ' The same members under the names the brokerage engine uses.
+    enumVBAScriptType_TradePlan = enuTradePlans
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("8E926723-CA2F-4375-8ABC-AABC921E580D")> Public Enum enumShutdownMethod
@@ -272,6 +284,30 @@ End Enum
     enuSignalsPendingLong = 4096
     enuSignalsPendingShort = 8192
     enuSignalsPendingExit = 2048
+    ' The same members under the names the brokerage engine uses.
+    enNone = enuSignalsNone
+    EnterLong = enuSignalsLong
+    EnterShort = enuSignalsShort
+    EOD = enuSignalsExit
+    FollowLong = enuSignalsTradingLong
+    FollowShort = enuSignalsTradingShort
+    BufferedFollowLong = enuSignalsPendingLong
+    BufferedFollowShort = enuSignalsPendingShort
+    PendingExitLong = enuSignalsPendingExit
+    ReinforceLong1 = enuSignalsReinforcingLong
+    ReinforceShort1 = enuSignalsReinforcingShort
+    ChangeDirectonMask = enuSignalsLong Or enuSignalsShort
+    ' Signals the alert managers tell apart that the list above lacks, on bits of their own.
+    Buy_Area = 65536
+    Sell_Area = 131072
+    PartialBuy = 262144
+    PartialSell = 524288
+    BreakOut = 1048576
+    Divergence = 2097152
+    AreaMask = Buy_Area Or Sell_Area
+    BoundaryMask = PartialBuy Or PartialSell
+    BreakOutMask = BreakOut
+    Target = Divergence
 End Enum
 
 

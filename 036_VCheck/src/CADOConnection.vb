@@ -17,6 +17,31 @@ Namespace Global.VTUtility80
             msPath = oMatch.Groups(1).Value.Trim().Trim(""""c)
         End Sub
 
+        ''' <summary>A connection that Open(connection string) opens later.</summary>
+        Public Sub New()
+        End Sub
+
+        ''' <summary>Opens the database that the connection string's Data Source names.</summary>
+        Public Sub Open(ByVal connectionString As String)
+            Dim oMatch As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(connectionString, "Data Source=([^;]*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            msPath = oMatch.Groups(1).Value.Trim().Trim(""""c)
+            Open()
+        End Sub
+
+        ''' <summary>The connection string (its Data Source) of this connection.</summary>
+        Public ReadOnly Property Connection() As System.Data.Common.DbConnectionStringBuilder
+            Get
+                Dim oBuilder As New System.Data.Common.DbConnectionStringBuilder
+                oBuilder.Add("Data Source", msPath)
+                Return oBuilder
+            End Get
+        End Property
+
+        ''' <summary>The rows of a query, read forward only.</summary>
+        Public Function GetDataReaderEx(ByVal sSQL As String) As System.Data.Common.DbDataReader
+            Return GetDataTable(sSQL, "").CreateDataReader()
+        End Function
+
         ''' <summary>Opens the database file; a missing file raises the engine's error.</summary>
         Public Sub Open()
             moDB = VCheck.modGlobals.goDBEngine.OpenDatabase(msPath, False, False)

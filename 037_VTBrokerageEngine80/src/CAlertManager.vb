@@ -346,7 +346,7 @@ Public Class CAlertManager
         Dim oAlert As VTBase80.IAlert
 
         'import pending alerts from portfolio.pmd
-        Dim oDB As dao.Database = goDBEngine().OpenDatabase(sPortfolioDBPath)
+        Dim oDB As dao.Database = goDBEngine.OpenDatabase(sPortfolioDBPath)
         Dim sSQL As String = "Select * From [Alerts]"
         Dim oRS As dao.Recordset = oDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenForwardOnly)
         Dim oSymbol As VTBase80.INSSymbol
@@ -481,7 +481,7 @@ Public Class CAlertManager
         oCADOConnection = Nothing
     End Sub
 
-    Public Function AddTrendlineAlertEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase80.enuSymbolType, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByVal dCreationDate As Date, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByRef bPriceAbove As Boolean) As Integer
+    Public Function AddTrendlineAlertEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase80.enuSymbolType, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByVal dCreationDate As Date, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByRef bPriceAbove As Boolean) As Integer Implements VTBase80.IAlertManager.AddTrendlineAlertEx
         Dim sCallStack As String = String.Empty
 
         Try
@@ -492,7 +492,7 @@ Public Class CAlertManager
 
     End Function
 
-    Public Sub EditTrendlineAlert(ByVal nAlertID As Integer, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByVal bAutoPriceCalc As Boolean, ByRef bPriceAbove As Boolean)
+    Public Sub EditTrendlineAlert(ByVal nAlertID As Integer, ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal nNumBands As Short, ByRef nAlertBand As Short, ByVal bAutoPriceCalc As Boolean, ByRef bPriceAbove As Boolean) Implements VTBase80.IAlertManager.EditTrendlineAlert
         Dim sCallStack As String = String.Empty
 
         Try

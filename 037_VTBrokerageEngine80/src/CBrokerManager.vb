@@ -89,6 +89,16 @@ Public Class CBrokerManager
 
 #End Region ' Declarations		
 
+    ''' <summary>
+    ''' The program makes the brokerage engine at its start (by its name, into goBrokerManager)
+    ''' and then calls Initialize. The licence object is made and checked first, because the
+    ''' clients Initialize adds depend on it.
+    ''' </summary>
+    Public Sub New()
+        mcolBrokers = New CBrokerClientCollection
+        InitializeSecurity()
+    End Sub
+
 #Region " Interface VTBase80.IBrokerManager "
 
     ''' <summary>
@@ -1831,7 +1841,7 @@ Public Class CBrokerManager
     ''' <param name="nType">The type of VBA content that changes.</param>
     ''' <remarks></remarks>
     Public Sub DelegatesUpdated(ByVal nType As enuVBACompileProject) _
-     Implements IBrokerManager.DelegatesUpdated
+     Implements IOTVBAScriptNotify.DelegatesUpdated
 
         Dim sNativeException As String = String.Empty
 

@@ -138,7 +138,7 @@ Public Class CBrokerSettings
 
     Friend Function GetDefaultBroker() As String
         Dim oIni As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
-        Dim oRS As OleDb.OleDbDataReader
+        Dim oRS As Common.DbDataReader
         Dim sBroker As String = Nothing
         Dim sSQL As String
         Dim bStaticBroker As Boolean
@@ -181,7 +181,7 @@ Public Class CBrokerSettings
 
         Try
             Dim sSQL As String
-            Dim oRS As OleDb.OleDbDataReader
+            Dim oRS As Common.DbDataReader
 
             sSQL = "Select [Name] From [Brokers]"
             oRS = moBrokerageDB.GetDataReaderEx(sSQL)
@@ -208,7 +208,7 @@ Public Class CBrokerSettings
     End Function
 
     Friend Function GetBroker(ByVal sName As String) As String
-        Dim oRS As OleDb.OleDbDataReader
+        Dim oRS As Common.DbDataReader
         Dim sBroker As String = Nothing
         Dim sSQL As String
 
@@ -239,7 +239,7 @@ Public Class CBrokerSettings
     Friend Sub GetBrokerInfo(ByVal sName As String, ByRef sUserID As String, ByRef sPassword As String, ByRef sHost As String, _
                              ByRef nPort As Integer, ByRef nClientID As Integer, ByRef nTimeout As Integer, _
                              ByRef fMaxLeverage As Single, ByRef sForexSpotCode As String, ByRef sForexContributor As String)
-        Dim oRS As OleDb.OleDbDataReader
+        Dim oRS As Common.DbDataReader
         Dim sSQL As String
 
         sSQL = "Select * From [Brokers] Where [Name] = '" & SQLFixup(sName) & "'"
@@ -268,6 +268,14 @@ Public Class CBrokerSettings
     End Sub
 
     ' PRIVATE CONSTRUCTORS/DESTRUCTORS
+    ''' <summary>
+    ''' Opens the brokerage database at sDBPath and makes its Brokers table when missing.
+    ''' </summary>
+    Public Sub New(ByVal sDBPath As String)
+        moBrokerageDB = New CADOConnection
+        moBrokerageDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDBPath)
+        CreateTables()
+    End Sub
 
     ' PRIVATE CONSTANTS
 

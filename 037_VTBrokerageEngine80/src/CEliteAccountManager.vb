@@ -9,7 +9,7 @@ Friend Class CEliteAccountManager
 #End Region 'Creators/Destructors
 
 #Region "Properties and Methods"
-    Friend Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As Boolean
+    Default Friend Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As Boolean
         Get
             Dim oIni As VCheck.CIni
 

@@ -513,7 +513,7 @@ Public Class COTUtility
 
     Public Function SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, _
                                 ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, _
-                                ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean
+                                ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.SelectGraph
 
         Dim sError As String = String.Empty
 
@@ -785,7 +785,7 @@ Public Class COTUtility
     ''' <summary>
     ''' This is read from the global security object, not from the signal watch.
     ''' </summary>
-    Public ReadOnly Property ProUser() As Boolean
+    Public ReadOnly Property ProUser() As Boolean Implements IOTUtility.ProUser
 
         Get
             Dim sError As String = String.Empty
@@ -807,7 +807,7 @@ Public Class COTUtility
 
     End Property
 
-    Public ReadOnly Property CustNum() As Integer
+    Public ReadOnly Property CustNum() As Integer Implements IOTUtility.CustNum
 
         Get
             Dim sError As String = String.Empty

@@ -5,9 +5,9 @@ Imports VTBase80
 Imports VTUtility80
 
 ''' <summary>
-''' ComClass exposes only Public members to COM, which here are the events. The Friend queries stay
-''' internal. COM clients are bound to these three GUIDs, so changing them breaks registered
-''' clients.
+''' ComClass exposes the Public members to COM: the events and the licence queries, which the
+''' program's other parts call. COM clients are bound to these three GUIDs, so changing them
+''' breaks registered clients.
 ''' </summary>
 <ComClass("F8F944CF-53E5-46D6-91BB-257C1B199AEA", "E92B285A-7EE6-4A2B-809F-190D0E54DE77", "63E800A7-04FE-4BDC-8165-34880E168E2C")>
 Public Class CSecurity
@@ -123,7 +123,7 @@ Public Class CSecurity
     ''' Asks the host to authorize every system id and then every module, each with its own random
     ''' key. Calling it again repeats every check and discards all earlier system results.
     ''' </summary>
-    Friend Sub Initialize()
+    Public Sub Initialize()
 
         Dim abKey(127) As Byte
         Dim nIndex As Integer
@@ -478,7 +478,7 @@ Public Class CSecurity
     ''' Re-checks a single library id without touching any other flag. A Nothing library is reported
     ''' under the name "Unknown".
     ''' </summary>
-    Friend Sub SystemsAuthorization(ByVal oLibrary As VTBase80.CLibraryBase, ByVal nLibraryID As Integer, ByVal sSysFile As String)
+    Public Sub SystemsAuthorization(ByVal oLibrary As VTBase80.CLibraryBase, ByVal nLibraryID As Integer, ByVal sSysFile As String)
 
         Dim sName As String
 
@@ -533,7 +533,7 @@ Public Class CSecurity
 
     End Sub
 
-    Friend ReadOnly Property CustomerNumber() As Integer
+    Public ReadOnly Property CustomerNumber() As Integer
         Get
             ' Read from the file at msPath on every access, with nothing cached.
             Dim sValue As String = VCheck.CIni.LoadStringFromIni(msPath, "KEYS_LNG", "1", "0")
@@ -549,7 +549,7 @@ Public Class CSecurity
     ''' Key "2" of KEYS_STR, read on every access. An empty string comes back when the key is
     ''' absent.
     ''' </summary>
-    Friend ReadOnly Property UserName() As String
+    Public ReadOnly Property UserName() As String
         Get
             Return VCheck.CIni.LoadStringFromIni(msPath, "KEYS_STR", "2", "")
         End Get
@@ -559,13 +559,13 @@ Public Class CSecurity
     ''' Key "1" of KEYS_STR, the same key number CustomerNumber reads from KEYS_LNG. An empty string
     ''' comes back when the key is absent.
     ''' </summary>
-    Friend ReadOnly Property Company() As String
+    Public ReadOnly Property Company() As String
         Get
             Return VCheck.CIni.LoadStringFromIni(msPath, "KEYS_STR", "1", "")
         End Get
     End Property
 
-    Friend Function AuthorizedEditFlowchart() As Boolean
+    Public Function AuthorizedEditFlowchart() As Boolean
         Return (mbAuthorizedStrategyBuilder)
     End Function
 
@@ -573,57 +573,57 @@ Public Class CSecurity
     ''' True when the strategy builder flag or any one of the six ARM3/ARM4 asset flags is set. The
     ''' CPRM3 and CPRM4 flags do not take part.
     ''' </summary>
-    Friend Function AuthorizedRunAdvancedStrategies() As Boolean
+    Public Function AuthorizedRunAdvancedStrategies() As Boolean
         Return (mbAuthorizedStrategyBuilder Or _
                 mbAuthorizedARM3Stocks Or mbAuthorizedARM3Futures Or mbAuthorizedARM3Funds Or _
                 mbAuthorizedARM4Stocks Or mbAuthorizedARM4Futures Or mbAuthorizedARM4Funds) 'CPRM3/4 ARM3/4
     End Function
 
-    Friend Function AuthorizedPatterns() As Boolean
+    Public Function AuthorizedPatterns() As Boolean
         Return (mbAuthorizedPatterns)
     End Function
 
-    Friend Function AuthorizedCPRM3() As Boolean
+    Public Function AuthorizedCPRM3() As Boolean
         Return (mbAuthorizedCPRM3)
     End Function
 
-    Friend Function AuthorizedCPRM4() As Boolean
+    Public Function AuthorizedCPRM4() As Boolean
         Return (mbAuthorizedCPRM4)
     End Function
 
-    Friend Function AuthorizedARM2Stocks() As Boolean
+    Public Function AuthorizedARM2Stocks() As Boolean
         Return (mbAuthorizedARM2Stocks)
     End Function
 
-    Friend Function AuthorizedARM2Futures() As Boolean
+    Public Function AuthorizedARM2Futures() As Boolean
         Return (mbAuthorizedARM2Futures)
     End Function
 
-    Friend Function AuthorizedARM2Funds() As Boolean
+    Public Function AuthorizedARM2Funds() As Boolean
         Return (mbAuthorizedARM2Funds)
     End Function
 
-    Friend Function AuthorizedARM3Stocks() As Boolean
+    Public Function AuthorizedARM3Stocks() As Boolean
         Return (mbAuthorizedARM3Stocks)
     End Function
 
-    Friend Function AuthorizedARM3Futures() As Boolean
+    Public Function AuthorizedARM3Futures() As Boolean
         Return (mbAuthorizedARM3Futures)
     End Function
 
-    Friend Function AuthorizedARM3Funds() As Boolean
+    Public Function AuthorizedARM3Funds() As Boolean
         Return (mbAuthorizedARM3Funds)
     End Function
 
-    Friend Function AuthorizedARM4Stocks() As Boolean
+    Public Function AuthorizedARM4Stocks() As Boolean
         Return (mbAuthorizedARM4Stocks)
     End Function
 
-    Friend Function AuthorizedARM4Futures() As Boolean
+    Public Function AuthorizedARM4Futures() As Boolean
         Return (mbAuthorizedARM4Futures)
     End Function
 
-    Friend Function AuthorizedARM4Funds() As Boolean
+    Public Function AuthorizedARM4Funds() As Boolean
         Return (mbAuthorizedARM4Funds)
     End Function
 
@@ -632,7 +632,7 @@ Public Class CSecurity
     ''' and Cash use the Futures flag. The other listed types use the Stocks flag, and any unlisted
     ''' type returns False. Results come from goSecurity, not from this instance.
     ''' </summary>
-    Friend Function AuthorizedARM2(ByVal nSymbolType As VTBase80.enuSymbolType) As Boolean
+    Public Function AuthorizedARM2(ByVal nSymbolType As VTBase80.enuSymbolType) As Boolean
         Select Case nSymbolType
             Case enuSymbolType.Stocks : Return (goSecurity.AuthorizedARM2Stocks())
             Case enuSymbolType.Funds2 : Return (goSecurity.AuthorizedARM2Stocks())
@@ -656,7 +656,7 @@ Public Class CSecurity
     ''' <summary>
     ''' Same asset-type mapping as AuthorizedARM2, applied to the ARM3 flags.
     ''' </summary>
-    Friend Function AuthorizedARM3(ByVal nSymbolType As VTBase80.enuSymbolType) As Boolean
+    Public Function AuthorizedARM3(ByVal nSymbolType As VTBase80.enuSymbolType) As Boolean
         Select Case nSymbolType
             Case enuSymbolType.Stocks : Return (goSecurity.AuthorizedARM3Stocks())
             Case enuSymbolType.Funds2 : Return (goSecurity.AuthorizedARM3Stocks())
@@ -678,7 +678,7 @@ Public Class CSecurity
     ''' <summary>
     ''' Same asset-type mapping as AuthorizedARM2, applied to the ARM4 flags.
     ''' </summary>
-    Friend Function AuthorizedARM4(ByVal nSymbolType As VTBase80.enuSymbolType) As Boolean
+    Public Function AuthorizedARM4(ByVal nSymbolType As VTBase80.enuSymbolType) As Boolean
         Select Case nSymbolType
             Case enuSymbolType.Stocks : Return (goSecurity.AuthorizedARM4Stocks())
             Case enuSymbolType.Funds2 : Return (goSecurity.AuthorizedARM4Stocks())
@@ -704,7 +704,7 @@ Public Class CSecurity
     ''' needs the RT flag, so Futures with SPT needs both. EOD and any other mode add no
     ''' requirement.
     ''' </summary>
-    Friend Function AuthorizedProfile(ByVal nProfileType As enuProfileType, ByVal nProfileMode As enuProfileMode) As Boolean
+    Public Function AuthorizedProfile(ByVal nProfileType As enuProfileType, ByVal nProfileMode As enuProfileMode) As Boolean
 
         If (nProfileType = enuProfileType.Futures) Then
             If (Not AuthorizedFutures()) Then Return (False)
@@ -719,130 +719,130 @@ Public Class CSecurity
         Return (True)
     End Function
 
-    Friend Function AuthorizedFutures() As Boolean
+    Public Function AuthorizedFutures() As Boolean
         Return (mbAuthorizedFutures)
     End Function
 
-    Friend Function AuthorizedRT() As Boolean
+    Public Function AuthorizedRT() As Boolean
         Return (mbAuthorizedRT)
     End Function
 
-    Friend Function AuthorizedPRO() As Boolean
+    Public Function AuthorizedPRO() As Boolean
         Return (mbAuthorizedPRO)
     End Function
 
-    Friend Function AuthorizedGXTrader() As Boolean
+    Public Function AuthorizedGXTrader() As Boolean
         Return (mbAuthorizedGXTrader)
     End Function
 
-    Friend Function AuthorizedGroupTrader() As Boolean
+    Public Function AuthorizedGroupTrader() As Boolean
         Return (mbAuthorizedGroupTrader)
     End Function
 
-    Friend Function AuthorizedGroupTrader3() As Boolean
+    Public Function AuthorizedGroupTrader3() As Boolean
         Return (mbAuthorizedGroupTrader3)
     End Function
 
-    Friend Function AuthorizedBrokerage() As Boolean
+    Public Function AuthorizedBrokerage() As Boolean
         Return (mbAuthorizedBrokerage)
     End Function
 
-    Friend Function AuthorizedFuturesTradeCalculator() As Boolean
+    Public Function AuthorizedFuturesTradeCalculator() As Boolean
         Return (mbAuthorizedFuturesTradeCalculator)
     End Function
 
-    Friend Function AuthorizedTradeScope() As Boolean
+    Public Function AuthorizedTradeScope() As Boolean
         Return (mbAuthorizedTradeScope)
     End Function
 
-    Friend Function AuthorizedTradeOnAdvancedChartTypes() As Boolean
+    Public Function AuthorizedTradeOnAdvancedChartTypes() As Boolean
         Return (mbAuthorizedTradeOnAdvancedChartTypes)
     End Function
 
-    Friend Function AuthorizedTradeProcessorClient() As Boolean
+    Public Function AuthorizedTradeProcessorClient() As Boolean
         Return (mbAuthorizedTradeProcessorClient)
     End Function
 
-    Friend Function AuthorizedTradeProcessorServer() As Boolean
+    Public Function AuthorizedTradeProcessorServer() As Boolean
         Return (mbAuthorizedTradeProcessorServer)
     End Function
 
-    Friend Function AuthorizedEliteTrader() As Boolean
+    Public Function AuthorizedEliteTrader() As Boolean
         Return (mbAuthorizedEliteTrader)
     End Function
 
-    Friend Function AuthorizedFOLIOfn() As Boolean
+    Public Function AuthorizedFOLIOfn() As Boolean
         Return (mbAuthorizedFOLIOfn)
     End Function
 
-    Friend Function AuthorizedFulcrum() As Boolean
+    Public Function AuthorizedFulcrum() As Boolean
         Return (mbAuthorizedFulcrum)
     End Function
 
-    Friend Function AuthorizedFulcrumBlock() As Boolean
+    Public Function AuthorizedFulcrumBlock() As Boolean
         Return (mbAuthorizedFulcrumBlock)
     End Function
 
-    Friend Function AuthorizedNSP31() As Boolean
+    Public Function AuthorizedNSP31() As Boolean
         Return (mbAuthorizedNSP31)
     End Function
 
-    Friend Function AuthorizedNSP33() As Boolean
+    Public Function AuthorizedNSP33() As Boolean
         Return (mbAuthorizedNSP33)
     End Function
 
-    Friend Function AuthorizedNSP35() As Boolean
+    Public Function AuthorizedNSP35() As Boolean
         Return (mbAuthorizedNSP35)
     End Function
 
-    Friend Function AuthorizedNSP41() As Boolean
+    Public Function AuthorizedNSP41() As Boolean
         Return (mbAuthorizedNSP41)
     End Function
 
-    Friend Function AuthorizedHotStrategyFinder() As Boolean
+    Public Function AuthorizedHotStrategyFinder() As Boolean
         Return (mbAuthorizedHotStrategyFinder)
     End Function
 
-    Friend Function AuthorizedSeasonality() As Boolean
+    Public Function AuthorizedSeasonality() As Boolean
         Return (mbAuthorizedSeasonality)
     End Function
 
-    Friend Function AuthorizedMoneyZone() As Boolean
+    Public Function AuthorizedMoneyZone() As Boolean
         Return (mbAuthorizedMoneyZone)
     End Function
 
-    Friend Function AuthorizedMoneyZone2() As Boolean
+    Public Function AuthorizedMoneyZone2() As Boolean
         Return (mbAuthorizedMoneyZone2)
     End Function
 
-    Friend Function AuthorizedOptionsModule() As Boolean
+    Public Function AuthorizedOptionsModule() As Boolean
         Return (mbAuthorizedOptionsModule)
     End Function
 
-    Friend Function AuthorizedOptionsModule2() As Boolean
+    Public Function AuthorizedOptionsModule2() As Boolean
         Return (mbAuthorizedOptionsModule2)
     End Function
 
-    Friend Function AuthorizedDalrizaInternal() As Boolean
+    Public Function AuthorizedDalrizaInternal() As Boolean
         Return (mbAuthorizedDalrizaInternal)
     End Function
 
-    Friend Function AuthorizedPairTrader() As Boolean
+    Public Function AuthorizedPairTrader() As Boolean
         Return (mbAuthorizedPairTrader)
     End Function
 
-    Friend Function AuthorizedDynamicTarget() As Boolean
+    Public Function AuthorizedDynamicTarget() As Boolean
         Return (mbAuthorizedDynamicTarget)
     End Function
 
-    Friend Function AuthorizedRecurring() As Boolean
+    Public Function AuthorizedRecurring() As Boolean
         Return (mbAuthorizedRecurring)
     End Function
 
     ''' <summary>
     ''' Returns the result of the AuthorizeXPress check made in Initialize.
     ''' </summary>
-    Friend Function OTXpress() As Boolean
+    Public Function OTXpress() As Boolean
         Return (mbOTXpress)
     End Function
 
@@ -850,7 +850,7 @@ Public Class CSecurity
     ''' Precondition: Initialize has run. For the default branch, nLibraryID must also lie between 0
     ''' and the highest id initialized. Otherwise indexing mabSystemAuthorized throws.
     ''' </summary>
-    Friend Function AuthorizedSystem(nLibraryID As Integer) As Boolean
+    Public Function AuthorizedSystem(nLibraryID As Integer) As Boolean
 
         ' Id 199 never reads the table. It is True when any ARM2 asset flag is set.
         If (nLibraryID = 199) Then 'Combine ARM2 Systems

@@ -3,7 +3,6 @@ Imports VTUtility80
 Imports dao
 Imports System.Runtime.InteropServices
 Imports VTBrokerageUI80
-Imports VTBase80.IAlertManager
 
 ''' <summary>
 ''' Keeps the in-memory alert and watch list collections in step with the Alerts and WatchList
@@ -409,7 +408,7 @@ Imports VTBase80.IAlertManager
         Try
             If Not mcolAlerts.Contains(nAlertID) Then Exit Sub
             Dim oAlert As CVTAlert
-            oAlert = mcolAlerts.Item(nAlertID)
+            oAlert = mcolAlerts.Item(CObj(nAlertID))
             ' The alert is written back and AlertsChanged is raised only when the state actually
             ' changes. An unknown ID is ignored.
             If Not oAlert.Acknowledged Then
@@ -484,7 +483,7 @@ Imports VTBase80.IAlertManager
     Public Function GetAlert(ByVal nAlertID As Integer) As CVTAlert
         Dim sHandler As String = String.Empty
         Try
-            GetAlert = mcolAlerts.Item(nAlertID)
+            GetAlert = mcolAlerts.Item(CObj(nAlertID))
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)
@@ -558,7 +557,7 @@ Imports VTBase80.IAlertManager
             If Not mcolAlerts.Contains(nAlertID) Then Return
 
             Dim oAlert As CVTAlert
-            oAlert = mcolAlerts.Item(nAlertID)
+            oAlert = mcolAlerts.Item(CObj(nAlertID))
 
             ' Without automatic calculation, the caller's side of the line is applied before the
             ' line is edited. With it, the computed side is passed back afterwards.
@@ -591,11 +590,11 @@ Imports VTBase80.IAlertManager
         Try
             If Not mcolAlerts.Contains(nAlertID) Then Exit Sub
             Dim oAlert As CVTAlert
-            oAlert = mcolAlerts.Item(nAlertID)
+            oAlert = mcolAlerts.Item(CObj(nAlertID))
             ' The row is deleted, the alert leaves the collection, and live data notifications are
             ' stopped. An unknown ID does nothing.
             DeleteAlert(oAlert)
-            mcolAlerts.Remove(nAlertID)
+            mcolAlerts.Remove(CObj(nAlertID))
             moDataManager.UnNotify(oAlert.Symbol, oAlert.Country, _
                                    oAlert.Exchange, oAlert.SymbolType, _
                                    oAlert)

@@ -23,9 +23,14 @@ Public Class CDBUtils
     Private Sub New()
     End Sub
 
+    ''' <summary>
+    ''' The Brokerage folder is made when missing, so the database can be created in it.
+    ''' </summary>
     Public Shared ReadOnly Property BrokerageDBPath() As String
         Get
-            Return modAppUtils.AppPath & BROKERAGE_DB
+            Dim sPath As String = modAppUtils.AppPath & BROKERAGE_DB
+            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+            Return sPath
         End Get
     End Property
 

@@ -21,6 +21,16 @@ namespace DAO
         dbOpenDynamic = 16
     }
 
+    /// <summary>Options of OpenRecordset; the rows are read into memory either way.</summary>
+    public enum RecordsetOptionEnum
+    {
+        dbDenyWrite = 1,
+        dbDenyRead = 2,
+        dbReadOnly = 4,
+        dbAppendOnly = 8,
+        dbSeeChanges = 512
+    }
+
     /// <summary>Jet errors come as COMException, with the number in the HRESULT and at the end of HelpLink, as DAO gives them.</summary>
     internal static class JetError
     {

@@ -192,6 +192,9 @@ namespace DAO
 
         public void MoveFirst() { mnPos = 0; mbDeleted = false; }
 
+        /// <summary>To the last row (every row is already read, so RecordCount is complete either way).</summary>
+        public void MoveLast(int Options = 0) { mnPos = moData.Rows.Count - 1; mbDeleted = false; }
+
         public void Close()
         {
             moData = null;
