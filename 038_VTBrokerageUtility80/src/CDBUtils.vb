@@ -24,12 +24,16 @@ Public Class CDBUtils
     End Sub
 
     ''' <summary>
-    ''' The Brokerage folder is made when missing, so the database can be created in it.
+    ''' The Brokerage folder and an empty brokerage database are made when missing; UpdateDB
+    ''' then gives the database its tables.
     ''' </summary>
     Public Shared ReadOnly Property BrokerageDBPath() As String
         Get
             Dim sPath As String = modAppUtils.AppPath & BROKERAGE_DB
-            IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+            If Not IO.File.Exists(sPath) Then
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sPath))
+                VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+            End If
             Return sPath
         End Get
     End Property
