@@ -298,12 +298,12 @@ End Enum
     ReinforceShort1 = enuSignalsReinforcingShort
     ChangeDirectonMask = enuSignalsLong Or enuSignalsShort
     ' Signals the alert managers tell apart that the list above lacks, on bits of their own.
-    Buy_Area = 65536
-    Sell_Area = 131072
-    PartialBuy = 262144
-    PartialSell = 524288
-    BreakOut = 1048576
-    Divergence = 2097152
+    Buy_Area = 2097152
+    Sell_Area = 4194304
+    PartialBuy = 8388608
+    PartialSell = 16777216
+    BreakOut = 33554432
+    Divergence = 67108864
     AreaMask = Buy_Area Or Sell_Area
     BoundaryMask = PartialBuy Or PartialSell
     BreakOutMask = BreakOut
