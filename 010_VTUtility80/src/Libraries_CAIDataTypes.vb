@@ -302,6 +302,12 @@ Public Class CAIResult
     Private mnBin As Integer
     Private mbBoolOperator As Boolean
 
+    Public Sub New(ByVal bSystem As Boolean, ByVal fValue As Single, Optional ByVal bCondition As Boolean = False)
+        mbSystem = bSystem
+        mfValue = fValue
+        mbCondition = bCondition
+    End Sub
+
     Public Property SystemBased() As Boolean
         Get
             Dim sNativeInfo As String = String.Empty
@@ -385,6 +391,37 @@ End Class
 <Serializable()> Public Class CBinaryDataTable
     Implements ISerializable
     Private moDataTable As System.Data.DataTable
+
+    Public Sub New(ByVal oDataTable As DataTable)
+        moDataTable = oDataTable
+    End Sub
+
+    ''' <summary>
+    ''' Rebuilds the table from what GetObjectData stored: column names, column type names and
+    ''' each row's values.
+    ''' </summary>
+    Protected Sub New(ByVal oData As SerializationInfo, ByVal oContext As StreamingContext)
+        Dim aColNames As ArrayList = CType(oData.GetValue("ColNames", GetType(ArrayList)), ArrayList)
+        Dim aColTypes As ArrayList = CType(oData.GetValue("ColTypes", GetType(ArrayList)), ArrayList)
+        Dim aDataRows As ArrayList = CType(oData.GetValue("DataRows", GetType(ArrayList)), ArrayList)
+        Dim nColumn As Integer
+
+        moDataTable = New DataTable
+        For nColumn = 0 To aColNames.Count - 1
+            moDataTable.Columns.Add(CStr(aColNames(nColumn)), Type.GetType(CStr(aColTypes(nColumn)), True))
+        Next nColumn
+        For Each aoValues As Object() In aDataRows
+            moDataTable.Rows.Add(aoValues)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Writes the table to oStream in the form Deserialize reads.
+    ''' </summary>
+    Public Sub Serialize(ByRef oStream As Stream)
+        Dim oBF As New BinaryFormatter()
+        oBF.Serialize(oStream, Me)
+    End Sub
 
     Public ReadOnly Property DataTable() As DataTable
         Get

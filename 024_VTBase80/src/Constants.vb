@@ -94,6 +94,8 @@ Public Enum enuDPConfirmation
     enuDPConfirmationSector = 2
     enuDPConfirmationGroup = 3
     enuDPConfirmationSubGroup = 4
+    ' The names the other parts use for these values:
+    Current = enuDPConfirmationTimeFrame
 End Enum
 
 <Guid("33A73A0A-3B78-41F8-9523-2EE2FBEE3552")> _
@@ -367,6 +369,10 @@ Public Enum enuGlobalCurrencyIndicator
     enuGlobalCurrencyBase
     enuGlobalCurrencyCounter
     enuGlobalCurrencyNotPresent
+    ' The names the other parts use for these values:
+    GLOBAL_CURRENCY_INDICATOR_USD = enuGlobalCurrencyBase
+    GLOBAL_CURRENCY_INDICATOR_NOT_USD = enuGlobalCurrencyCounter
+    GLOBAL_CURRENCY_INDICATOR_OTHER = enuGlobalCurrencyNotPresent
 End Enum
 
 ''' <summary>
@@ -429,6 +435,8 @@ Public Enum enuGraphType
     enuGraphTypeTarget
     enuGraphTypeInsideRange
     enuGraphTypeOutsideRange
+    ' The names the other parts use for these values:
+    IGraphEx = enuGraphTypeChart
 End Enum
 
 <Guid("D87FBFDA-D6F9-4716-AC44-7520CF1AB987")> _
@@ -486,6 +494,9 @@ End Enum
 Public Enum enuLineFlags As Short
     B = 22
     BF = 38
+    ' The names the other parts use for these values:
+    RectFrame = B
+    FillRect = BF
 End Enum
 
 ''' <summary>
@@ -534,6 +545,10 @@ Public Enum enuMode
     REMOTE_MODE = 9
     SIMULATION_MODE = 10
     HOT_STRATEGY_FINDER_MODE = 11
+    ' The names the other parts use for these values:
+    ModeAnalysis = REAL_MODE
+    ModeBacktest = LAB_MODE
+    ModeGame = GAME_MODE
     ' The same members under the names the brokerage engine uses.
     normal = REAL_MODE
     RealTime = REAL_MODE
@@ -728,6 +743,11 @@ Public Enum enuOptionType
     enuWeekly
     enuRegular
     enuQuarterly
+    ' The names the other parts use for these values:
+    NONE = enuUnknown
+    Weekly = enuWeekly
+    Monthly = enuRegular
+    Quarterly = enuQuarterly
 End Enum
 
 ''' <summary>
@@ -864,6 +884,8 @@ Public Enum enuPCDDrawMode
     enuDrawMergePenNot
     enuDrawMergePen
     enuDrawWhite
+    ' The names the other parts use for these values:
+    XorPen = enuDrawXorPen
 End Enum
 
 ''' <summary>
@@ -904,4 +926,6 @@ Public Enum enuPCDGraphMode
     enuGraphModeTarget
     enuGraphModeInRange
     enuGraphModeOutRange
+    ' The names the other parts use for these values:
+    Preview = enuGraphModeNone
 End Enum

@@ -163,6 +163,9 @@ Public Enum enuCalculationMethod
 	''' </summary>
 	enuCalculationMethodNet
 	enuCalculationMethodPercent
+    ' The names the other parts use for these values:
+    enuFixedAmount = enuCalculationMethodNet
+    enuPercentOfPrice = enuCalculationMethodPercent
     ' The same members under the names the brokerage engine uses.
     cmCalcFlatAmount = enuCalculationMethodNet
 End Enum

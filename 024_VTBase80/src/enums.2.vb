@@ -17,6 +17,9 @@
     enuSymbolTypeForexBase
     enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionableEquityV2
+    ' The names the other parts use for these values:
+    SYMBOLTYPE_STOCKS = enuSymbolTypeStock
+    SYMBOLTYPE_INDEXES = enuSymbolTypeIndex
     ' The same members under the names the order helpers use.
     EQ = enuSymbolTypeStock
     OP = enuSymbolTypeOption

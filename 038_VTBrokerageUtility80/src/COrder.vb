@@ -440,7 +440,7 @@ Partial Public Class COrder
         If mnSymbolType = CLng(enuSymbolType.Option) Then
             ' A new COption is created only when no option reference is held after the assignment
             ' above.
-            If moOption Is Nothing Then moOption = New VTBase80.COption
+            If moOption Is Nothing Then moOption = New VTUtility80.COption
             moOption.CopyProperties(oOrderSource.OptionContract)
         End If
     End Sub
@@ -503,7 +503,7 @@ Partial Public Class COrder
         ' The option payload follows only for option orders, and it replaces any option this order
         ' held. For other symbol types moOption is left unchanged.
         If mnSymbolType = CLng(enuSymbolType.Option) Then
-            moOption = New VTBase80.COption
+            moOption = New VTUtility80.COption
             moOption.FromBinary(oReader)
         End If
     End Sub
