@@ -23,4 +23,13 @@ Public Class CProfile
         Return goTradePeriodMgr.GetReference("", goTradePeriodMgr.DefaultCountry, goTradePeriodMgr.DefaultExchange, nPeriodicity, nCompression)
     End Function
 
+    ''' <summary>
+    ''' A period at a periodicity and compression, its base the same.
+    ''' </summary>
+    Public Shared Function GetPeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
+        Dim oPeriod As New CPeriod
+        oPeriod.Initialize(nPeriodicity, nCompression)
+        Return oPeriod
+    End Function
+
 End Class

@@ -77,4 +77,19 @@ Public Class CUtility
         End If
     End Sub
 
+    ''' <summary>
+    ''' The periodicities and compressions of the timeframes the strategy manager (goVote) holds,
+    ''' in its order. False, and the arrays untouched, when it holds none.
+    ''' </summary>
+    Public Function LoadPCs(ByRef ePCs() As enuPeriodicity, ByRef nPCs() As Short) As Boolean
+        If goVote Is Nothing OrElse goVote.NumPeriods = 0 Then Return False
+        ReDim ePCs(goVote.NumPeriods - 1)
+        ReDim nPCs(goVote.NumPeriods - 1)
+        For i As Integer = 0 To goVote.NumPeriods - 1
+            ePCs(i) = goVote.Period(i).Periodicity
+            nPCs(i) = goVote.Period(i).Compression
+        Next
+        Return True
+    End Function
+
 End Class

@@ -16,6 +16,7 @@ Public Interface IStrategyManager
     Sub ClearPeriods()
     Sub AddPeriod(ByVal oPeriod As CPeriod)
     ReadOnly Property NumPeriods() As Integer
+    ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod
     Function LoadStrategies(ByVal sProfilePath As String, ByVal nProfileMode As enuProfileMode, ByVal oSymbol As INSSymbol, ByVal bValidateStrategySymbols As Boolean) As String
     Function NumStrategies() As Integer
     Function Strategy(ByVal nIndex As Integer) As String
