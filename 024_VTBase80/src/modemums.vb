@@ -49,6 +49,12 @@ End Enum
     Shares = enuPeriodVolume
     Candle = -7
     MonthlyDW = -8
+    ' The same member under the name the order helpers use.
+    None = enuPeriodInvalid
+    ' The same members under the names the brokerage engine uses.
+    OneDay = enuPeriodDaily
+    OneMinute = enuPeriodMinutes
+    Volume = enuPeriodVolume
 End Enum
 
 ''' <summary>
@@ -186,6 +192,10 @@ End Enum
     enuTest
     ' The names the other parts use for these values:
     ProfileModeTest = enuTest
+    ' The same members under the names the brokerage engine uses.
+    EOD = enuEOD
+    ETF = enuRT
+    SPT = enuTest
 End Enum
 
 ''' <summary>
@@ -196,6 +206,8 @@ End Enum
     enuStocks
     enuFutures
     enuFunds
+    ' The same members under the names the brokerage engine uses.
+    Futures = enuFutures
 End Enum
 
 
@@ -242,6 +254,8 @@ End Enum
     enuTradeScopeBool = 16
     enuEndEnum = 16
     enuAny = 17
+    ' The same members under the names the brokerage engine uses.
+    enumVBAScriptType_TradePlan = enuTradePlans
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("8E926723-CA2F-4375-8ABC-AABC921E580D")> Public Enum enumShutdownMethod
@@ -308,6 +322,30 @@ End Enum
     IndicatorSellSignal = 262144
     PauseUpSignal = 524288
     PauseDownSignal = 1048576
+    ' The same members under the names the brokerage engine uses.
+    enNone = enuSignalsNone
+    EnterLong = enuSignalsLong
+    EnterShort = enuSignalsShort
+    EOD = enuSignalsExit
+    FollowLong = enuSignalsTradingLong
+    FollowShort = enuSignalsTradingShort
+    BufferedFollowLong = enuSignalsPendingLong
+    BufferedFollowShort = enuSignalsPendingShort
+    PendingExitLong = enuSignalsPendingExit
+    ReinforceLong1 = enuSignalsReinforcingLong
+    ReinforceShort1 = enuSignalsReinforcingShort
+    ChangeDirectonMask = enuSignalsLong Or enuSignalsShort
+    ' Signals the alert managers tell apart that the list above lacks, on bits of their own.
+    Buy_Area = 2097152
+    Sell_Area = 4194304
+    PartialBuy = 8388608
+    PartialSell = 16777216
+    BreakOut = 33554432
+    Divergence = 67108864
+    AreaMask = Buy_Area Or Sell_Area
+    BoundaryMask = PartialBuy Or PartialSell
+    BreakOutMask = BreakOut
+    Target = Divergence
 End Enum
 
 

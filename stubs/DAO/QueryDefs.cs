@@ -10,12 +10,6 @@ using Mono.Data.Sqlite;
 
 namespace DAO
 {
-    public enum RecordsetOptionEnum
-    {
-        dbReadOnly = 4,
-        dbFailOnError = 128
-    }
-
     public partial class Database
     {
         internal const string QUERYDEFS_TABLE = "MSysQueryDefs";
