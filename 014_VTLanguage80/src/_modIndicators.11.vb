@@ -235,7 +235,7 @@ Partial Public Module _modIndicators
         Try
             ' Seasonality is computed only for futures. Any other symbol type gets the failure
             ' flag and a zero series.
-            If (SymbolData.SymbolType = enuSymbolType.FUTURES) Then
+            If (SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                 If (moSeasonality.GetEntryFilterData(SymbolData, moIndicators, afValues, afFilter, bFiltered)) Then
                     ' Unlike Maximum, Minimum and WilliamsPercentR, the CleanData result is
                     ' ignored here, so a cleaning problem does not raise the failure flag.
@@ -273,7 +273,7 @@ Partial Public Module _modIndicators
             ' symbol is not futures. For example, a call with 26 leaves 26 in ParameterValue(0)
             ' until the next call.
             moCOTIndex.ParameterValue(0) = CSng(nPeriods)
-            If (SymbolData.SymbolType = enuSymbolType.FUTURES) Then
+            If (SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                 ' Only afValues is returned. The filter array and flag that come back with it are
                 ' not used by callers of this function.
                 If (moCOTIndex.GetEntryFilterData(SymbolData, moIndicators, afValues, afFilter, bFiltered)) Then
@@ -310,7 +310,7 @@ Partial Public Module _modIndicators
 
         Try
             ' Same futures-only rule as SeasonalityFutures and COTIndex.
-            If (SymbolData.SymbolType = enuSymbolType.FUTURES) Then
+            If (SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture) Then
                 If moNetLongs.GetEntryFilterData(SymbolData, moIndicators, afValues, afFilter, bFiltered) Then
                     ' The CleanData result is ignored, so only a failed GetEntryFilterData or a
                     ' non-futures symbol raises the flag.

@@ -26,7 +26,7 @@ Partial Public Module _modIndicators
 
         ' scratch is read only after a True return. On False it is replaced wholesale below, so
         ' whatever the call left in it is discarded.
-        If moIndicators.indMarketBreadth(CEnum.mc_IND_MB_MCO, nExchange, SymbolData, scratch, nBegin, nEnd) Then
+        If moIndicators.indMarketBreadth(VTBase80.CIndicatorLibBase.enuMarketBreadthIndicator.McClellanOscillator, nExchange, SymbolData, scratch, nBegin, nEnd) Then
 
             ' The CleanData return value is ignored here, unlike in the math functions, so a
             ' cleaning problem does not set the failure flag.
@@ -60,7 +60,7 @@ Partial Public Module _modIndicators
 
         ' Same steps as MB_McClellanOscillator, but with the summation index selector. The caller
         ' chooses the exchange.
-        If (moIndicators.indMarketBreadth(CEnum.mc_IND_MB_MSI, nExchange, SymbolData, scratch, nBegin, nEnd)) Then
+        If (moIndicators.indMarketBreadth(VTBase80.CIndicatorLibBase.enuMarketBreadthIndicator.McClellanSummationIndex, nExchange, SymbolData, scratch, nBegin, nEnd)) Then
 
             VTIndi80.CIndicatorLib.CleanData(scratch)
 
@@ -88,7 +88,7 @@ Partial Public Module _modIndicators
         ' AndAlso skips the moving average when the breadth lookup fails. The nBegin and nEnd set
         ' by the first call bound the average, so the two calls must stay in this order. The
         ' exchange is fixed to NYSE, and nPeriods only sets the averaging length.
-        If moIndicators.indMarketBreadth(CEnum.mc_IND_MB_PCRE, CEnum.enuMarketBreadthExchangeEX.NYSE, SymbolData, scratch, nBegin, nEnd) AndAlso _
+        If moIndicators.indMarketBreadth(VTBase80.CIndicatorLibBase.enuMarketBreadthIndicator.PutCallRatioEquities, VTBase80.CIndicatorLibBase.enuMarketBreadthExchange.NYSE, SymbolData, scratch, nBegin, nEnd) AndAlso _
             moIndicators.indSimpleMovAvg(nBegin, nEnd, scratch, nPeriods, scratch1) Then
 
             ' Only the smoothed series is cleaned and returned. The raw ratio left in scratch is
@@ -121,7 +121,7 @@ Partial Public Module _modIndicators
         Dim scratch As Single()
         Dim scratch1 As Single()
 
-        If (moIndicators.indMarketBreadth(CEnum.mc_IND_MB_PCRI, CEnum.enuMarketBreadthExchangeEX.NYSE, SymbolData, scratch, nBegin, nEnd)) Then
+        If (moIndicators.indMarketBreadth(VTBase80.CIndicatorLibBase.enuMarketBreadthIndicator.PutCallRatioIndexes, VTBase80.CIndicatorLibBase.enuMarketBreadthExchange.NYSE, SymbolData, scratch, nBegin, nEnd)) Then
             ' Same two steps as MB_PutCallRatioEquities, nested instead of joined with AndAlso.
             ' Either failure produces the same zero-filled NumRec array and flag.
             If (moIndicators.indSimpleMovAvg(nBegin, nEnd, scratch, nPeriods, scratch1)) Then
@@ -155,7 +155,7 @@ Partial Public Module _modIndicators
         Dim scratch As Single()
         Dim scratch1 As Single()
 
-        If (moIndicators.indMarketBreadth(CEnum.mc_IND_MB_PCRT, CEnum.enuMarketBreadthExchangeEX.NYSE, SymbolData, scratch, nBegin, nEnd)) Then
+        If (moIndicators.indMarketBreadth(VTBase80.CIndicatorLibBase.enuMarketBreadthIndicator.PutCallRatioTotal, VTBase80.CIndicatorLibBase.enuMarketBreadthExchange.NYSE, SymbolData, scratch, nBegin, nEnd)) Then
             ' Same nesting as MB_PutCallRatioIndexes, with the total put/call selector.
             If (moIndicators.indSimpleMovAvg(nBegin, nEnd, scratch, nPeriods, scratch1)) Then
 
@@ -189,7 +189,7 @@ Partial Public Module _modIndicators
         Dim scratch As Single()
 
         ' This series takes no period and is not smoothed, and the exchange is fixed to NYSE.
-        If (moIndicators.indMarketBreadth(CEnum.mc_IND_MB_VIX, CEnum.enuMarketBreadthExchangeEX.NYSE, SymbolData, scratch, nBegin, nEnd)) Then
+        If (moIndicators.indMarketBreadth(VTBase80.CIndicatorLibBase.enuMarketBreadthIndicator.VolatilityIndex, VTBase80.CIndicatorLibBase.enuMarketBreadthExchange.NYSE, SymbolData, scratch, nBegin, nEnd)) Then
 
             VTIndi80.CIndicatorLib.CleanData(scratch)
 

@@ -31,7 +31,7 @@ Partial Public Module _modIndicators
     '///////////////////////////////////////////////////////////////////////////////////////////////
 
     <CProperty("CALLV", "VTOptionSupportTwo80.CCallVolume", _
-               "Plugins", "", "Call Volume", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function CallVolume() As Single()
+               "Plugins", "", "Call Volume", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function CallVolume() As Single()
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
@@ -44,7 +44,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("PUTV", "VTOptionSupportTwo80.CPutVolume", _
-               "Plugins", "", "Put Volume", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function PutVolume() As Single()
+               "Plugins", "", "Put Volume", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function PutVolume() As Single()
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
@@ -55,7 +55,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("CALLOI", "VTOptionSupportTwo80.CCallOI", _
-               "Plugins", "", "Call Open Interest", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function CallOpenInterest() As Single()
+               "Plugins", "", "Call Open Interest", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function CallOpenInterest() As Single()
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
@@ -66,7 +66,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("PUTOI", "VTOptionSupportTwo80.CPutOI", _
-               "Plugins", "", "Put Open Interest", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function PutOpenInterest() As Single()
+               "Plugins", "", "Put Open Interest", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function PutOpenInterest() As Single()
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
@@ -77,7 +77,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("PCRATIO", "VTOptionSupportTwo80.CPutCallRatio", _
-               "Plugins", "", "Put Call Ratio", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function PutCallRatio() As Single()
+               "Plugins", "", "Put Call Ratio", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function PutCallRatio() As Single()
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
@@ -87,7 +87,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    Private Function PluginData(ByVal sIndicatorName As String, ByVal bLong As Boolean, ByVal afParam() As Single) As Single()
+    Private Function PluginData(ByVal sIndicatorName As String, ByVal bLong As Boolean, ByVal ParamArray afParam() As Single) As Single()
         Dim sProgID As String
 
         ' The lookup uses the display name, which must match the key in mcolIndicators exactly.
@@ -170,9 +170,9 @@ Partial Public Module _modIndicators
                 '// note that this only provides Single or String values.
 
                 For i = 0 To IndicatorBase.NumParameters - 1
-                    If IndicatorBase.ParameterType(i) = enuParamType.ParamString Then
+                    If IndicatorBase.ParameterType(i) = enuParamType.enuParamTypeString Then
                         IndicatorBase.ParameterValueString(i) = atParam(i).sValue
-                    ElseIf IndicatorBase.ParameterType(i) = enuParamType.ParamEnumerate Then
+                    ElseIf IndicatorBase.ParameterType(i) = enuParamType.enuParamTypeEnum Then
                         IndicatorBase.ParameterValueEnum(i) = atParam(i).sValue
                     Else
                         IndicatorBase.ParameterValue(i) = atParam(i).nValue
@@ -201,7 +201,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("AfterTime", "", _
-               "Time", "9, 30", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function AfterTime(ByVal nHour As Integer, ByVal nMinutes As Integer) As Single()
+               "Time", "9, 30", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function AfterTime(ByVal nHour As Integer, ByVal nMinutes As Integer) As Single()
         Dim tsCompare As TimeSpan
         Dim tsDate As TimeSpan
         Dim anTime() As Single
@@ -240,7 +240,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BeforeTime", "", _
-        "Time", "9, 30", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BeforeTime(ByVal nHour As Integer, ByVal nMinutes As Integer) As Single()
+        "Time", "9, 30", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BeforeTime(ByVal nHour As Integer, ByVal nMinutes As Integer) As Single()
         Dim tsCompare As TimeSpan
         Dim tsDate As TimeSpan
         Dim anTime() As Single
@@ -272,7 +272,7 @@ Partial Public Module _modIndicators
 
 
     <CProperty("AfterSessionOpen", "", _
-               "Time", "0, 30", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function AfterSessionOpen(ByVal nHourAfter As Integer, ByVal nMinutesAfter As Integer) As Single()
+               "Time", "0, 30", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function AfterSessionOpen(ByVal nHourAfter As Integer, ByVal nMinutesAfter As Integer) As Single()
         Dim tpSymbol As INSTradePeriodPC
         Dim tsCompare As TimeSpan
         Dim tsCurrentDate As TimeSpan
@@ -286,7 +286,7 @@ Partial Public Module _modIndicators
         Try
             ' The daily period with compression 1 gives the session boundaries whatever the
             ' chart's own periodicity is.
-            tpSymbol = SymbolData.TradePeriod(enuPeriodicity.ptDay, 1)
+            tpSymbol = SymbolData.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
 
             tsCompare = New TimeSpan(nHourAfter, nMinutesAfter, 0)
 
@@ -318,7 +318,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BeforeSessionClose", "", _
-        "Time", "0, 30", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BeforeSessionClose(ByVal nHourPrior As Integer, ByVal nMinutePrior As Integer) As Single()
+        "Time", "0, 30", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BeforeSessionClose(ByVal nHourPrior As Integer, ByVal nMinutePrior As Integer) As Single()
         Dim tpSymbol As INSTradePeriodPC
         Dim tsCompare As TimeSpan
         Dim tsCurrentDate As TimeSpan
@@ -330,7 +330,7 @@ Partial Public Module _modIndicators
         Dim sNativeExceptionInfo As String = String.Empty
 
         Try
-            tpSymbol = SymbolData.TradePeriod(enuPeriodicity.ptDay, 1)
+            tpSymbol = SymbolData.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
 
             tsCompare = New TimeSpan(nHourPrior, nMinutePrior, 0)
 
@@ -361,7 +361,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BarYear", "", _
-              "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarYear() As Single()
+              "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarYear() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -386,7 +386,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BarMonth", "", _
-              "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarMonth() As Single()
+              "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarMonth() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -411,7 +411,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BarDayOfMonth", "", _
-             "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarDayOfMonth() As Single()
+             "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarDayOfMonth() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -436,7 +436,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BarDayOfWeek", "", _
-         "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarDayOfWeek() As Single()
+         "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarDayOfWeek() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -462,7 +462,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BarDayOfYear", "", _
-     "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarDayOfYear() As Single()
+     "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarDayOfYear() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -488,7 +488,7 @@ Partial Public Module _modIndicators
     End Function
 
     <CProperty("BarHour", "", _
-        "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarHour() As Single()
+        "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarHour() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -516,7 +516,7 @@ Partial Public Module _modIndicators
 
 
     <CProperty("BarMinute", "", _
-         "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function BarMinute() As Single()
+         "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function BarMinute() As Single()
         Dim i As Integer
         Dim adtDate() As DateTime
         Dim anData() As Single
@@ -542,7 +542,7 @@ Partial Public Module _modIndicators
 
 
     <CProperty("NumBarsSinceOpen", "", _
-        "Time", "", "", "", CProperty.enuLongsShorts.Short, , , , ), COTLanguageFunctions()> Public Function NumBarsSinceOpen() As Single()
+        "Time", "", "", "", CProperty.enuLongsShorts.Short), COTLanguageFunctions()> Public Function NumBarsSinceOpen() As Single()
         Dim i As Integer
         Dim nDay As Integer
         Dim tpDay As INSTradePeriodPC
@@ -557,7 +557,7 @@ Partial Public Module _modIndicators
                 ' The chart's own periodicity and compression are used, so the TBO conversion
                 ' below uses the same spacing as .TBO(i).
                 tpCurrent = .TradePeriod(.Periodicity, .Compression)
-                tpDay = .TradePeriod(enuPeriodicity.ptDay, 1)
+                tpDay = .TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
 
                 adtDate = .ArrDate
 

@@ -55,7 +55,7 @@ Partial Public Module _modIndicators
 			
 			' CSI is only computed for futures. For any other symbol type the failure flag is
 			' raised and a zero series of one value per bar is returned.
-			If (SymbolData.SymbolType = enuSymbolType.eFutures) Then
+			If (SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture) Then
 				If (moIndicators.indCommoditySelectionIndex(nStart, nEnd, afHigh, afLow, afClose, fltMargin, fltFactor, nPeriods, fCommission, xData)) Then
 					' A False from CleanData still returns the cleaned array, but the run is
 					' marked as failed. The failure flag and the returned data are independent.

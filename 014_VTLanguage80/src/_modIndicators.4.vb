@@ -16,12 +16,6 @@ Imports VTLanguage80._modMain.enuCOTType
 
 Partial Public Module _modIndicators
 
-    ''' <summary>
-    ''' Every array overload below calls through this field, so it must be assigned before any
-    ''' script function here runs. If it is Nothing, the call throws inside the Try and the function
-    ''' returns Nothing instead of an array.
-    ''' </summary>
-    Private moIndicators As CIndicatorLibBase                                   'The indicator objects
 
 #Region "GapCounterDown functions"
 

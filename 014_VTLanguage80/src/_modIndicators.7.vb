@@ -478,7 +478,7 @@ Partial Public Module _modIndicators
         Dim sBtTrace As String = String.Empty
 
         Try    
-            ' This overload always uses the RelativeMbp unit. Scripts that need another unit must
+            ' This overload always uses the enuUnitPrice unit (the ratio of the closes). Scripts that need another unit must
             ' call the overload that takes nUnit.
             Return RelativeStrength(SymbolData.ArrClose, nPeriods, sRefSymbol)
 
@@ -506,7 +506,7 @@ Partial Public Module _modIndicators
             ' GetClose(sRefSymbol) is evaluated as an argument, so the reference symbol's closes
             ' are fetched before the library runs. Their length is not checked against afData, and
             ' nIdx2 comes from afData only.
-            If moIndicators.indRelativeStrength(nSymbolId, nIdx2, nPeriods, VTBase80.enuUnitType.RelativeMbp, afData, GetClose(sRefSymbol), afRes) = True Then
+            If moIndicators.indRelativeStrength(nSymbolId, nIdx2, nPeriods, VTBase80.enuUnitType.enuUnitPrice, afData, GetClose(sRefSymbol), afRes) = True Then
                 If VTIndi80.CIndicatorLib.CleanData(afRes) = False Then
                     _SetVBAFailure(True)
                 End If
@@ -557,7 +557,7 @@ Partial Public Module _modIndicators
             nIdx2 = afData.Length
 
             ' Same call as the three-argument form, but using the caller's nUnit instead of
-            ' RelativeMbp.
+            ' enuUnitPrice.
             If moIndicators.indRelativeStrength(nSymbolId, nIdx2, nPeriods, nUnit, afData, GetClose(sRefSymbol), afRes) = True Then
                 If VTIndi80.CIndicatorLib.CleanData(afRes) = False Then
                     _SetVBAFailure(True)

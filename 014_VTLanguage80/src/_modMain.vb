@@ -43,15 +43,15 @@ Public Module _modMain
     ''' </summary>
     Friend Function GetDataArray(ByVal nField As enuField) As Single()
       Select Case nField
-        Case enuField.kOpen
+        Case enuField.enuFieldOpen
           Return Me.afOpen
-        Case enuField.kHigh
+        Case enuField.enuFieldHigh
           Return Me.afHigh
-        Case enuField.kLow
+        Case enuField.enuFieldLow
           Return Me.afLow
-        Case enuField.kClose
+        Case enuField.enuFieldClose
           Return Me.afClose
-        Case enuField.kvolume
+        Case enuField.enuFieldVolume
           Return Me.afVolume
         Case Else
           Return Nothing
@@ -60,15 +60,15 @@ Public Module _modMain
 
     Friend Sub SetDataArray(ByVal nField As enuField, ByRef afData() As Single)
       Select Case nField
-        Case enuField.kOpen
+        Case enuField.enuFieldOpen
           Me.afOpen = afData
-        Case enuField.kHigh
+        Case enuField.enuFieldHigh
           Me.afHigh = afData
-        Case enuField.kLow
+        Case enuField.enuFieldLow
           Me.afLow = afData
-        Case enuField.kClose
+        Case enuField.enuFieldClose
           Me.afClose = afData
-        Case enuField.kvolume
+        Case enuField.enuFieldVolume
           Me.afVolume = afData
       End Select
     End Sub
@@ -484,7 +484,7 @@ Public Module _modMain
   Public Function GetOpen(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
     Dim sStack As String = String.Empty
     Try
-      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kOpen)
+      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.enuFieldOpen)
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
@@ -505,7 +505,7 @@ Public Module _modMain
   Public Function GetHigh(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
     Dim sStack As String = String.Empty
     Try
-      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kHigh)
+      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.enuFieldHigh)
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
@@ -526,7 +526,7 @@ Public Module _modMain
   Public Function GetLow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
     Dim sStack As String = String.Empty
     Try
-      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kLow)
+      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.enuFieldLow)
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
@@ -547,7 +547,7 @@ Public Module _modMain
   Public Function GetClose(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
     Dim sStack As String = String.Empty
     Try
-      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kClose)
+      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.enuFieldClose)
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
@@ -568,7 +568,7 @@ Public Module _modMain
   Public Function GetVolume(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Single()
     Dim sStack As String = String.Empty
     Try
-      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.kvolume)
+      Return GetData(sSymbol, sCountry, sExchange, CType(-1, enuSymbolType), enuField.enuFieldVolume)
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try
@@ -677,15 +677,15 @@ Public Module _modMain
         If ofDPEx IsNot Nothing Then
           Dim afData() As Single
           Select Case nField
-            Case enuField.kOpen
+            Case enuField.enuFieldOpen
               afData = ofDPEx.ArrOpen
-            Case enuField.kHigh
+            Case enuField.enuFieldHigh
               afData = ofDPEx.ArrHigh
-            Case enuField.kLow
+            Case enuField.enuFieldLow
               afData = ofDPEx.ArrLow
-            Case enuField.kClose
+            Case enuField.enuFieldClose
               afData = ofDPEx.ArrClose
-            Case enuField.kvolume
+            Case enuField.enuFieldVolume
               afData = ofDPEx.ArrVolume
             Case Else
               'To prevent the compiler from complaining about a variable not being initialized
