@@ -23,6 +23,8 @@
     [Option] = enuSymbolTypeOption
     Forex = enuSymbolTypeForex
     Currency = enuSymbolTypeForexBase
+    ' An option on a future: a value of its own after the last one above.
+    eSymbolTypeFuturesOption = 15
 End Enum
 
 
