@@ -4,7 +4,7 @@ Imports VTBase80
 ''' Helpers the strategy blocks share to carry records, signals and series from one data pack to
 ''' another (another symbol, periodicity or compression).
 ''' </summary>
-Public Class CStrategyBlockUtils
+Partial Public Class CStrategyBlockUtils
 
     ''' <summary>
     ''' The record of oDPTo that record nRec of oDPFrom falls on, by date; -1 when there is none.
