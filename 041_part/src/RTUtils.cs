@@ -7,7 +7,7 @@ using VTBase80;
 using VTUtility80;
 
 /// <summary>
-/// Static helpers shared by the real-time feed: system clock setting, timer disposal, trace level
+/// Static helpers shared by the real-time feed: the server's clock, timer disposal, trace level
 /// checks, logging passthroughs and futures contract chain building.
 /// </summary>
 public class RTUtils
@@ -37,34 +37,33 @@ public class RTUtils
     [DllImport("kernel32.dll", EntryPoint = "GetSystemTime", SetLastError = true)]
     private static extern void Win32GetSystemTime(ref SystemTime st);
 
-    [DllImport("kernel32.dll", EntryPoint = "SetSystemTime", SetLastError = true)]
-    private static extern bool Win32SetSystemTime(ref SystemTime st);
-
     private static TraceSwitch gtsDebugRealTime = new TraceSwitch("DebugRealTime", "RealTime Tracing");
 
+    // How far the server's clock is ahead of this machine's.
+    private static System.TimeSpan gtsServerTimeOffset = System.TimeSpan.Zero;
+
     /// <summary>
-    /// Converts to UTC first because SetSystemTime takes UTC. DayOfWeek is left at zero and the
-    /// boolean result of the call is ignored.
+    /// The feed keeps to the server's time. This machine's clock is never changed: the difference
+    /// is kept, and Now gives the server's time from then on.
     /// </summary>
     public void SetSystemTime(System.DateTime dSystemTime)
     {
         try
         {
-            System.DateTime dt = dSystemTime.ToUniversalTime();
-            RTUtils.SystemTime sd = new RTUtils.SystemTime();
-            sd.Year = (ushort)dt.Year;
-            sd.Month = (ushort)dt.Month;
-            sd.Day = (ushort)dt.Day;
-            sd.Hour = (ushort)dt.Hour;
-            sd.Minute = (ushort)dt.Minute;
-            sd.Second = (ushort)dt.Second;
-            sd.Millisecond = (ushort)dt.Millisecond;
-            Win32SetSystemTime(ref sd);
+            gtsServerTimeOffset = dSystemTime - System.DateTime.Now;
         }
         catch (System.Exception oException)
         {
             modOTError.LogError(oException, oException.GetHashCode(), oException.Message, oException.StackTrace, true);
         }
+    }
+
+    /// <summary>
+    /// The server's time (this machine's clock and the difference SetSystemTime found).
+    /// </summary>
+    public static System.DateTime Now
+    {
+        get { return System.DateTime.Now + gtsServerTimeOffset; }
     }
 
     /// <summary>
@@ -99,7 +98,7 @@ public class RTUtils
         try
         {
             CUtility oUtil = new CUtility();
-            return oUtil.GetDirectoryCommonApplicationData() + "\\DALRIZA.INI";
+            return System.IO.Path.Combine(oUtil.GetDirectoryCommonApplicationData(), "DALRIZA.INI");
         }
         catch (System.Exception oException)
         {

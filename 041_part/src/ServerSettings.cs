@@ -27,6 +27,14 @@ internal class ServerSettings
         this.msPrefix = sPrefix;
     }
 
+    /// <summary>
+    /// The port of a server given without one.
+    /// </summary>
+    public int DefaultRemotePort
+    {
+        get { return mnDefaultRemotePort; }
+    }
+
     public virtual void LoadFromIniFile(string sIniFile)
     {
         int i;

@@ -109,14 +109,14 @@ namespace VTRTManager80
     public const int LOCK_TIMEOUT = 5000;
 
     /// <summary>
-    /// Creates a COM object by ProgID. Throws if the ProgID is not registered, so callers must
-    /// handle the failure.
+    /// Creates the object of a ProgID: with no COM registry here, the program's class whose ProgId
+    /// attribute or full name fits. Throws if there is none, so callers must handle the failure.
     /// </summary>
     public static System.Object COMCreateObject(string sProgID)
     {
       System.Type oObjectType;
 
-      oObjectType = System.Type.GetTypeFromProgID(sProgID);
+      oObjectType = modCreateObject.FindProgIdType(sProgID);
       if (oObjectType != null)
       {
         return System.Activator.CreateInstance(oObjectType);

@@ -167,7 +167,7 @@ namespace VTRTManager80
         {
           return false;
         }
-        return moRTObject.get_Connected(nServiceType);
+        return moRTObject[nServiceType];
       }
       catch (Exception e)
       {
@@ -227,7 +227,7 @@ namespace VTRTManager80
 
           // The assembly is loaded from the application folder when sAssembly is non-empty;
           // otherwise sObject is treated as a COM ProgID.
-          oHandle = System.Activator.CreateInstanceFrom(modAppUtils.AppPath + "\\" + sAssembly, sObject);
+          oHandle = System.Activator.CreateInstanceFrom(modAppUtils.AppPath() + "\\" + sAssembly, sObject);
           moRTObject = (IOTRealTimeV2)(oHandle.Unwrap());
         }
         else

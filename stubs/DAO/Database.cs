@@ -21,6 +21,18 @@ namespace DAO
         dbOpenDynamic = 16
     }
 
+    /// <summary>Options of OpenRecordset; the rows are read into memory either way.</summary>
+    public enum RecordsetOptionEnum
+    {
+        dbForwardOnly = 256
+    }
+
+    /// <summary>Locking of OpenRecordset; SQLite locks the file while it writes either way.</summary>
+    public enum LockTypeEnum
+    {
+        dbPessimistic = 2
+    }
+
     /// <summary>Jet errors come as COMException, with the number in the HRESULT and at the end of HelpLink, as DAO gives them.</summary>
     internal static class JetError
     {
