@@ -206,6 +206,7 @@ namespace VTNaneXX80
           lock (moLock)
           {
             // Symbols opened before the connection get their interest now.
+            mqueInterest.Clear();
             foreach (Symbol oSymbol in mdicSymbols.Values)
             {
               if (!(oSymbol is ContinuousContract))
@@ -587,13 +588,17 @@ namespace VTNaneXX80
           }
 
           System.DateTime dEnd = mbUseRequestEndDate ? dEndDateTime : RTUtils.Now;
+          // The chain runs on past the end, so that it holds the contract in front after the last
+          // rollover; it is cut after the contract of the end date.
           List<FutureContractInfo> listContracts = RTUtils.GetNecessaryContracts(oContinuous.SymbolId, oContinuous.TradingMonths,
             oContinuous.ContractExpirationRule, oContinuous.ContractRolloverRule, oContinuous.ContractFirstNoticeRule,
-            TradePeriod(oContinuous.SymbolId, oContinuous.Country, oContinuous.Exchange), dStartDatetime, dEnd);
-          if (listContracts == null || listContracts.Count == 0)
+            TradePeriod(oContinuous.SymbolId, oContinuous.Country, oContinuous.Exchange), dStartDatetime, dEnd.AddYears(1));
+          FutureContractInfo oLast = listContracts == null ? null : RTUtils.GetContractForDate(listContracts, dEnd);
+          if (oLast == null)
           {
             return false;
           }
+          listContracts = listContracts.GetRange(0, listContracts.IndexOf(oLast) + 1);
           oContinuous.SetRequestInfo(nPeriodicity, nCompression, listContracts, dStartDatetime, dEnd);
           List<DataRequest> listRequests = new List<DataRequest>();
           for (int i = 0; i < listContracts.Count; i++)
@@ -604,6 +609,10 @@ namespace VTNaneXX80
             if (dFrom < dStartDatetime)
             {
               dFrom = dStartDatetime;
+            }
+            if (dFrom > dTo)
+            {
+              continue;
             }
             string sContract = listContracts[i].Symbol;
             Symbol oContract = new FutureContract(0, "", sContract, sContract.ToUpperInvariant(), oContinuous.Country, oContinuous.Exchange,
