@@ -66,6 +66,9 @@ End Enum
 Public Enum enuCommissionReference
     enuShareContract = 1
     enuTrade = 2
+    ' The same members under the names the brokerage engine uses.
+    cmRefTrade = enuTrade
+    cmRefShares = enuShareContract
 End Enum
 
 <Guid("F1BBF97F-C325-419A-850E-A49B3A84408A")> _
@@ -546,6 +549,19 @@ Public Enum enuMode
     ModeAnalysis = REAL_MODE
     ModeBacktest = LAB_MODE
     ModeGame = GAME_MODE
+    ' The same members under the names the brokerage engine uses.
+    normal = REAL_MODE
+    RealTime = REAL_MODE
+    RealTime_Trade = REAL_MODE
+    RealTime_NoTrade = MARKET_MODE
+    Lab = LAB_MODE
+    game = GAME_MODE
+    SIM = SIMULATION_MODE
+    mdSim = SIMULATION_MODE
+    EndOfDay = AUTO_MODE
+    RecoveryBackfill = STARTUP_MODE
+    ELITEREPLAY = REMOTE_MODE
+    HTMLView = WELCOME_MODE
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -698,6 +714,9 @@ Public Enum enuNSTimeZone
     enuTZNewZealand
     enuTZTonga
     enuTZLast = enuTZTonga
+    ' The same members under the names the brokerage engine uses.
+    ntzUseDefault = enuTZSystem
+    NSTimeZoneProfile = enuTZSystem
 End Enum
 
 <Guid("469B4167-72F1-40dd-952C-39160D7546F9")> _
