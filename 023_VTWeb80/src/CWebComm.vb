@@ -25,6 +25,13 @@ Imports System.Windows.Forms
     Private moOTWebService As VTWeb80.OTWebService.OTWebService
     Private mbCheckedMessages As Boolean
 
+    ''' <summary>
+    ''' The web service client, at the address of the web settings (web.ini [WebService] URL).
+    ''' </summary>
+    Public Sub New()
+        moOTWebService = New VTWeb80.OTWebService.OTWebService
+    End Sub
+
     Public Sub Dispose() Implements System.IDisposable.Dispose
         Dim sStackTrace As String = String.Empty
         Try
@@ -60,7 +67,7 @@ Imports System.Windows.Forms
             Dim result As IAsyncResult = moOTWebService.BeginCheckCDKeys(asCDKeys, lComputerID, abValid, OT_SITE_KEY, Nothing, Nothing)
             WaitForResult(result, TimeSpan.FromSeconds(TIME_OUT_LONG))
             If result.IsCompleted = True Then
-                Return moOTWebService.EndCheckRegCodes(result, abValid)
+                Return moOTWebService.EndCheckCDKeys(result, abValid)
             End If
         Catch ex As Exception
             LogException(ex, False)

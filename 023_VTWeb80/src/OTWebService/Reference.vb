@@ -11,6 +11,302 @@ Imports System.Xml.Serialization
 Namespace OTWebService
     
     ''' <summary>
+    ''' The client of the web service: SOAP 1.1 (document/literal) over HTTP. Its address is the
+    ''' setting [WebService] URL of web.ini in the program's folder. CWebComm makes the calls
+    ''' through the Begin/End pairs; SoapHttpClientProtocol reads each call's message (names,
+    ''' order and types of its parts, which parts come back) from the synchronous method of the
+    ''' same name, so each call has one.
+    ''' </summary>
+    <System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Web.Services.WebServiceBindingAttribute(Name:="OTWebServiceSoap", [Namespace]:="http://tempuri.org/")>  _
+    Partial Public Class OTWebService
+        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+        
+        Private Const WEB_INI As String = "\web.ini"
+        Private Const INI_SECTION As String = "WebService"
+        Private Const INI_ITEM_URL As String = "URL"
+        
+        Public Sub New()
+            MyBase.New
+            Me.Url = VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & WEB_INI, INI_SECTION, INI_ITEM_URL, "")
+        End Sub
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/CheckRegCodes", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function CheckRegCodes(ByVal asRegCodes() As String, ByVal lCustNum As Integer, ByVal lComputerID As Integer, ByRef abValid() As Boolean, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("CheckRegCodes", New Object() {asRegCodes, lCustNum, lComputerID, abValid, sSiteKey})
+            abValid = CType(results(1),Boolean())
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginCheckRegCodes(ByVal asRegCodes() As String, ByVal lCustNum As Integer, ByVal lComputerID As Integer, ByVal abValid() As Boolean, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("CheckRegCodes", New Object() {asRegCodes, lCustNum, lComputerID, abValid, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndCheckRegCodes(ByVal asyncResult As System.IAsyncResult, ByRef abValid() As Boolean) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            abValid = CType(results(1),Boolean())
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/CheckCDKeys", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function CheckCDKeys(ByVal asCDKeys() As String, ByVal lComputerID As Integer, ByRef abValid() As Boolean, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("CheckCDKeys", New Object() {asCDKeys, lComputerID, abValid, sSiteKey})
+            abValid = CType(results(1),Boolean())
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginCheckCDKeys(ByVal asCDKeys() As String, ByVal lComputerID As Integer, ByVal abValid() As Boolean, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("CheckCDKeys", New Object() {asCDKeys, lComputerID, abValid, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndCheckCDKeys(ByVal asyncResult As System.IAsyncResult, ByRef abValid() As Boolean) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            abValid = CType(results(1),Boolean())
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/DoSubscriptionCheck", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function DoSubscriptionCheck(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal sCDKey As String, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("DoSubscriptionCheck", New Object() {sDalrizaID, sDalrizaPW, sCDKey, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginDoSubscriptionCheck(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal sCDKey As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("DoSubscriptionCheck", New Object() {sDalrizaID, sDalrizaPW, sCDKey, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndDoSubscriptionCheck(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/HasBrokerageAgreement", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function HasBrokerageAgreement(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("HasBrokerageAgreement", New Object() {sDalrizaID, sDalrizaPW, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginHasBrokerageAgreement(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("HasBrokerageAgreement", New Object() {sDalrizaID, sDalrizaPW, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndHasBrokerageAgreement(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/HasOmniPilotAgreement", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function HasOmniPilotAgreement(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("HasOmniPilotAgreement", New Object() {sDalrizaID, sDalrizaPW, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginHasOmniPilotAgreement(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("HasOmniPilotAgreement", New Object() {sDalrizaID, sDalrizaPW, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndHasOmniPilotAgreement(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/SetDataFeed", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function SetDataFeed(ByVal nCustNum As Integer, ByVal sData1 As String, ByVal sData2 As String, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("SetDataFeed", New Object() {nCustNum, sData1, sData2, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginSetDataFeed(ByVal nCustNum As Integer, ByVal sData1 As String, ByVal sData2 As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("SetDataFeed", New Object() {nCustNum, sData1, sData2, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndSetDataFeed(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/LoginUser", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function LoginUser(ByVal sProvider As String, ByVal sUserId As String, ByVal sServiceType As String, ByVal sProduct As String, ByVal sProductVersion As String, ByVal sAPIVersion As String, ByVal sOSVersion As String, ByVal sComputerId As String, ByVal sStreamServer As String, ByVal sHistoryServer As String, ByVal sCompositeServer As String, ByVal sMisc As String, ByVal sSiteKey As String) As Date
+            Dim results() As Object = Me.Invoke("LoginUser", New Object() {sProvider, sUserId, sServiceType, sProduct, sProductVersion, sAPIVersion, sOSVersion, sComputerId, sStreamServer, sHistoryServer, sCompositeServer, sMisc, sSiteKey})
+            Return CType(results(0),Date)
+        End Function
+        
+        Public Function BeginLoginUser(ByVal sProvider As String, ByVal sUserId As String, ByVal sServiceType As String, ByVal sProduct As String, ByVal sProductVersion As String, ByVal sAPIVersion As String, ByVal sOSVersion As String, ByVal sComputerId As String, ByVal sStreamServer As String, ByVal sHistoryServer As String, ByVal sCompositeServer As String, ByVal sMisc As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("LoginUser", New Object() {sProvider, sUserId, sServiceType, sProduct, sProductVersion, sAPIVersion, sOSVersion, sComputerId, sStreamServer, sHistoryServer, sCompositeServer, sMisc, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndLoginUser(ByVal asyncResult As System.IAsyncResult) As Date
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Date)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/LogoutUser", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Sub LogoutUser(ByVal sProvider As String, ByVal sUserId As String, ByVal dLoginDate As Date, ByVal nNumSymbols As Integer, ByVal anSymbolTypes() As Short, ByVal anPeriodicities() As Short, ByVal anCompressions() As Short, ByVal sSiteKey As String)
+            Me.Invoke("LogoutUser", New Object() {sProvider, sUserId, dLoginDate, nNumSymbols, anSymbolTypes, anPeriodicities, anCompressions, sSiteKey})
+        End Sub
+        
+        Public Function BeginLogoutUser(ByVal sProvider As String, ByVal sUserId As String, ByVal dLoginDate As Date, ByVal nNumSymbols As Integer, ByVal anSymbolTypes() As Short, ByVal anPeriodicities() As Short, ByVal anCompressions() As Short, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("LogoutUser", New Object() {sProvider, sUserId, dLoginDate, nNumSymbols, anSymbolTypes, anPeriodicities, anCompressions, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Sub EndLogoutUser(ByVal asyncResult As System.IAsyncResult)
+            Me.EndInvoke(asyncResult)
+        End Sub
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetOmniDataSettings", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetOmniDataSettings(ByRef asItems() As String, ByRef asValues() As String, ByVal sSiteKey As String) As Integer
+            Dim results() As Object = Me.Invoke("GetOmniDataSettings", New Object() {asItems, asValues, sSiteKey})
+            asItems = CType(results(1),String())
+            asValues = CType(results(2),String())
+            Return CType(results(0),Integer)
+        End Function
+        
+        Public Function BeginGetOmniDataSettings(ByVal asItems() As String, ByVal asValues() As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("GetOmniDataSettings", New Object() {asItems, asValues, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndGetOmniDataSettings(ByVal asyncResult As System.IAsyncResult, ByRef asItems() As String, ByRef asValues() As String) As Integer
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            asItems = CType(results(1),String())
+            asValues = CType(results(2),String())
+            Return CType(results(0),Integer)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetOmniDataCorrections", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetOmniDataCorrections(ByVal dSinceDate As Date, ByRef dMostRecentPostedDate As Date, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As Short, ByRef asSymbol() As String, ByRef anPeriodicity() As Short, ByRef anCompression() As Short, ByVal sSiteKey As String) As Integer
+            Dim results() As Object = Me.Invoke("GetOmniDataCorrections", New Object() {dSinceDate, dMostRecentPostedDate, asCountry, asExchange, anSymbolType, asSymbol, anPeriodicity, anCompression, sSiteKey})
+            dMostRecentPostedDate = CType(results(1),Date)
+            asCountry = CType(results(2),String())
+            asExchange = CType(results(3),String())
+            anSymbolType = CType(results(4),Short())
+            asSymbol = CType(results(5),String())
+            anPeriodicity = CType(results(6),Short())
+            anCompression = CType(results(7),Short())
+            Return CType(results(0),Integer)
+        End Function
+        
+        Public Function BeginGetOmniDataCorrections(ByVal dSinceDate As Date, ByVal dMostRecentPostedDate As Date, ByVal asCountry() As String, ByVal asExchange() As String, ByVal anSymbolType() As Short, ByVal asSymbol() As String, ByVal anPeriodicity() As Short, ByVal anCompression() As Short, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("GetOmniDataCorrections", New Object() {dSinceDate, dMostRecentPostedDate, asCountry, asExchange, anSymbolType, asSymbol, anPeriodicity, anCompression, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndGetOmniDataCorrections(ByVal asyncResult As System.IAsyncResult, ByRef dMostRecentPostedDate As Date, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As Short, ByRef asSymbol() As String, ByRef anPeriodicity() As Short, ByRef anCompression() As Short) As Integer
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            dMostRecentPostedDate = CType(results(1),Date)
+            asCountry = CType(results(2),String())
+            asExchange = CType(results(3),String())
+            anSymbolType = CType(results(4),Short())
+            asSymbol = CType(results(5),String())
+            anPeriodicity = CType(results(6),Short())
+            anCompression = CType(results(7),Short())
+            Return CType(results(0),Integer)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/SetTradeType", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function SetTradeType(ByVal nCustNum As Integer, ByVal bAutomatic As Boolean, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("SetTradeType", New Object() {nCustNum, bAutomatic, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginSetTradeType(ByVal nCustNum As Integer, ByVal bAutomatic As Boolean, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("SetTradeType", New Object() {nCustNum, bAutomatic, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndSetTradeType(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/SetOrderExecutionByProductEx", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function SetOrderExecutionByProductEx(ByVal dOrderDate As Date, ByVal nCustNum As Integer, ByVal sBroker As String, ByVal sProduct As String, ByVal sAccount As String, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("SetOrderExecutionByProductEx", New Object() {dOrderDate, nCustNum, sBroker, sProduct, sAccount, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginSetOrderExecutionByProductEx(ByVal dOrderDate As Date, ByVal nCustNum As Integer, ByVal sBroker As String, ByVal sProduct As String, ByVal sAccount As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("SetOrderExecutionByProductEx", New Object() {dOrderDate, nCustNum, sBroker, sProduct, sAccount, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndSetOrderExecutionByProductEx(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/SendEmail", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function SendEmail(ByVal nCustNum As Integer, ByVal sFrom As String, ByVal sFromName As String, ByVal sTo As String, ByVal sToName As String, ByVal sSubject As String, ByVal sBody As String, ByVal bHighPriority As Boolean, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("SendEmail", New Object() {nCustNum, sFrom, sFromName, sTo, sToName, sSubject, sBody, bHighPriority, sSiteKey})
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginSendEmail(ByVal nCustNum As Integer, ByVal sFrom As String, ByVal sFromName As String, ByVal sTo As String, ByVal sToName As String, ByVal sSubject As String, ByVal sBody As String, ByVal bHighPriority As Boolean, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("SendEmail", New Object() {nCustNum, sFrom, sFromName, sTo, sToName, sSubject, sBody, bHighPriority, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndSendEmail(ByVal asyncResult As System.IAsyncResult) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetCustInfoEx", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetCustInfoEx(ByVal sDalrizaID As String, ByVal sPassword As String, ByRef nCustNum As Integer, ByRef bGXTrader As Boolean, ByRef sDalrizaPW As String, ByRef sName As String, ByRef asCDKeys() As String, ByVal sSiteKey As String) As Boolean
+            Dim results() As Object = Me.Invoke("GetCustInfoEx", New Object() {sDalrizaID, sPassword, nCustNum, bGXTrader, sDalrizaPW, sName, asCDKeys, sSiteKey})
+            nCustNum = CType(results(1),Integer)
+            bGXTrader = CType(results(2),Boolean)
+            sDalrizaPW = CType(results(3),String)
+            sName = CType(results(4),String)
+            asCDKeys = CType(results(5),String())
+            Return CType(results(0),Boolean)
+        End Function
+        
+        Public Function BeginGetCustInfoEx(ByVal sDalrizaID As String, ByVal sPassword As String, ByVal nCustNum As Integer, ByVal bGXTrader As Boolean, ByVal sDalrizaPW As String, ByVal sName As String, ByVal asCDKeys() As String, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("GetCustInfoEx", New Object() {sDalrizaID, sPassword, nCustNum, bGXTrader, sDalrizaPW, sName, asCDKeys, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndGetCustInfoEx(ByVal asyncResult As System.IAsyncResult, ByRef nCustNum As Integer, ByRef bGXTrader As Boolean, ByRef sDalrizaPW As String, ByRef sName As String, ByRef asCDKeys() As String) As Boolean
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            nCustNum = CType(results(1),Integer)
+            bGXTrader = CType(results(2),Boolean)
+            sDalrizaPW = CType(results(3),String)
+            sName = CType(results(4),String)
+            asCDKeys = CType(results(5),String())
+            Return CType(results(0),Boolean)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/GetRegList", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function GetRegList(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByRef anItemCodes() As Integer, ByVal sSiteKey As String) As Integer
+            Dim results() As Object = Me.Invoke("GetRegList", New Object() {sDalrizaID, sDalrizaPW, anItemCodes, sSiteKey})
+            anItemCodes = CType(results(1),Integer())
+            Return CType(results(0),Integer)
+        End Function
+        
+        Public Function BeginGetRegList(ByVal sDalrizaID As String, ByVal sDalrizaPW As String, ByVal anItemCodes() As Integer, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("GetRegList", New Object() {sDalrizaID, sDalrizaPW, anItemCodes, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndGetRegList(ByVal asyncResult As System.IAsyncResult, ByRef anItemCodes() As Integer) As Integer
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            anItemCodes = CType(results(1),Integer())
+            Return CType(results(0),Integer)
+        End Function
+        
+        <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/NewMessageCount", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
+        Public Function NewMessageCount(ByVal nCustNum As Integer, ByVal nMessageType As Integer, ByVal sSiteKey As String) As Integer
+            Dim results() As Object = Me.Invoke("NewMessageCount", New Object() {nCustNum, nMessageType, sSiteKey})
+            Return CType(results(0),Integer)
+        End Function
+        
+        Public Function BeginNewMessageCount(ByVal nCustNum As Integer, ByVal nMessageType As Integer, ByVal sSiteKey As String, ByVal callback As System.AsyncCallback, ByVal asyncState As Object) As System.IAsyncResult
+            Return Me.BeginInvoke("NewMessageCount", New Object() {nCustNum, nMessageType, sSiteKey}, callback, asyncState)
+        End Function
+        
+        Public Function EndNewMessageCount(ByVal asyncResult As System.IAsyncResult) As Integer
+            Dim results() As Object = Me.EndInvoke(asyncResult)
+            Return CType(results(0),Integer)
+        End Function
+
+    End Class
+    
+    ''' <summary>
     ''' Handlers get CheckRegCodesCompletedEventArgs. Check e.Error and e.Cancelled first, because
     ''' every result property throws when either is set.
     ''' </summary>
