@@ -179,6 +179,19 @@ namespace VTNaneXX80
             // The feed keeps to the streaming server's clock.
             moUtils.SetSystemTime(dServerTime);
             oStream.Start("RTNanexx streaming", OnStreamLine, () => Notify(c => c.OnDisconnect(enuErrorCode.enuErrorDisconnectedFromStreamingServer)));
+            lock (moLock)
+            {
+              // Symbols opened before the connection get their interest now.
+              mqueInterest.Clear();
+              foreach (Symbol oSymbol in mdicSymbols.Values)
+              {
+                if (!(oSymbol is ContinuousContract))
+                {
+                  QueueInterest(oSymbol);
+                }
+              }
+              SendInterest();
+            }
           }
           else
           {
@@ -203,19 +216,6 @@ namespace VTNaneXX80
         {
           Notify(c => c.OnLogon(enuErrorCode.enuSuccess));
           Notify(c => c.OnConnect());
-          lock (moLock)
-          {
-            // Symbols opened before the connection get their interest now.
-            mqueInterest.Clear();
-            foreach (Symbol oSymbol in mdicSymbols.Values)
-            {
-              if (!(oSymbol is ContinuousContract))
-              {
-                QueueInterest(oSymbol);
-              }
-            }
-            SendInterest();
-          }
         }
         else
         {
@@ -738,6 +738,7 @@ namespace VTNaneXX80
       double fVolume = Dbl(a[7]);
       if (fVolume > 0)
       {
+        oSymbol.ServerSymbol.LastTime = Time(a[2]);
         oSymbol.ServerSymbol.Last = Dbl(a[6]);
         oSymbol.ServerSymbol.High = Dbl(a[4]);
         oSymbol.ServerSymbol.Low = Dbl(a[5]);
@@ -758,19 +759,29 @@ namespace VTNaneXX80
     }
 
     /// <summary>
-    /// A trade further from the last one than the bad tick level (SSBadTickLevel, in percent) is
-    /// dropped; a new session high or low comes with the trade.
+    /// A trade further from the last one of its session than the bad tick level (SSBadTickLevel,
+    /// in percent) is dropped. The first trade of a day opens a session; a new session high or low
+    /// comes with the trade.
     /// </summary>
     private void PublishTrade(Symbol oSymbol, System.DateTime dTime, double fPrice, double fSize, double fVolume)
     {
       ServerSymbol oServer = oSymbol.ServerSymbol;
-      if (oServer.Last > 0 && Math.Abs(fPrice - oServer.Last) * 100 > moStreamSettings.BadTickLevel * oServer.Last)
+      bool bNewSession = dTime.Date != oServer.LastTime.Date;
+      if (!bNewSession && oServer.Last > 0 && Math.Abs(fPrice - oServer.Last) * 100 > moStreamSettings.BadTickLevel * oServer.Last)
       {
         RTUtils.TraceWarning("{0}: bad tick {1} after {2} dropped.", oSymbol.SymbolId, fPrice, oServer.Last);
         return;
       }
       List<enuField> listFields = new List<enuField> { enuField.enuFieldLast, enuField.enuFieldTradeSize, enuField.enuFieldTradeTime, enuField.enuFieldVolume };
       List<object> listValues = new List<object> { fPrice, fSize, dTime, fVolume };
+      if (bNewSession)
+      {
+        oServer.High = 0;
+        oServer.Low = 0;
+        listFields.Add(enuField.enuFieldOpen);
+        listValues.Add(fPrice);
+      }
+      oServer.LastTime = dTime;
       if (fPrice > oServer.High || oServer.High == 0)
       {
         oServer.High = fPrice;

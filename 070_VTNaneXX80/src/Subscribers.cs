@@ -34,12 +34,14 @@ internal static class NanexxTypesAPI
 
 /// <summary>
 /// A symbol as the streaming server knows it: its id there and its name, and the session's last,
-/// high and low trade prices seen from it (for the bad tick check and the high/low fields).
+/// high and low trade prices seen from it and the last trade's time (for the bad tick check, a new
+/// session and the high/low fields).
 /// </summary>
 internal class ServerSymbol
 {
     public readonly int Id;
     public readonly string Name;
+    public System.DateTime LastTime;
     public double Last;
     public double High;
     public double Low;

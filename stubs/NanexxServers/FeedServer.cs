@@ -18,7 +18,7 @@ namespace NanexxServers
     /// "time,symbol,Q,bid,bidsize,ask,asksize" for a quote, time as yyyy-MM-dd HH:mm:ss[.fff];
     /// lines starting with # are skipped. Ticks before the start time count as played when the
     /// server starts (they are the history); the others are played one every interval while a client
-    /// is logged on. The server's time is the time of the last tick played.
+    /// has interest in a symbol. The server's time is the time of the last tick played.
     ///
     /// The protocol is text lines. From the client: LOGON user password | SET symbol interest
     /// (1 trades, 2 quotes) | DEL id | HIST reqid symbol periodicity compression start end|- numrecs.
@@ -172,7 +172,7 @@ namespace NanexxServers
                 Thread.Sleep(mnIntervalMs);
                 lock (moLock)
                 {
-                    if (mnPlayed >= mlistTicks.Count || !mlistClients.Any(c => c.LoggedOn)) continue;
+                    if (mnPlayed >= mlistTicks.Count || !mlistClients.Any(c => c.Interests.Count > 0)) continue;
                     Tick t = mlistTicks[mnPlayed++];
                     Play(t);
                     SymbolState st = mlistStates[t.Id - 1];
@@ -305,7 +305,7 @@ namespace NanexxServers
             int nNumRecs = int.Parse(a[7], CultureInfo.InvariantCulture);
             if (nPeriodicity < 0 || nPeriodicity > 4 || (nPeriodicity > 1 && nCompression != 1))
             {
-                oClient.Send("HERR {0} periodicity {1} compression {2} not served", sReq, nPeriodicity, nCompression);
+                oClient.Send("HERR {0} unsupported periodicity {1} compression {2}", sReq, nPeriodicity, nCompression);
                 return;
             }
 
