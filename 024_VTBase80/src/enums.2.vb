@@ -20,9 +20,42 @@
     ' The names the other parts use for these values:
     SYMBOLTYPE_STOCKS = enuSymbolTypeStock
     SYMBOLTYPE_INDEXES = enuSymbolTypeIndex
+    ' The same members under the names the order helpers use.
+    EQ = enuSymbolTypeStock
+    OP = enuSymbolTypeOption
+    CX = enuSymbolTypeCommodity
+    IX = enuSymbolTypeIndex
+    FU = enuSymbolTypeFuture
+    FX = enuSymbolTypeForex
+    BC = enuSymbolTypeComposite
+    BD = enuSymbolTypeFund
     [Option] = enuSymbolTypeOption
+    ' The same members under the names the brokerage engine uses.
+    Invalid = enuSymbolTypeInvalid
+    Stock = enuSymbolTypeStock
+    Group = enuSymbolTypeGroup
+    Index = enuSymbolTypeIndex
+    StockSpread = enuSymbolTypeStockSpread
+    Commodity = enuSymbolTypeCommodity
+    Future = enuSymbolTypeFuture
+    FutureSpread = enuSymbolTypeFutureSpread
+    Fund = enuSymbolTypeFund
+    Composite = enuSymbolTypeComposite
     Forex = enuSymbolTypeForex
+    Futures = enuSymbolTypeFuture
+    enFutures = enuSymbolTypeFuture
+    Stocks = enuSymbolTypeStock
+    Funds2 = enuSymbolTypeGroup
+    Funds3 = enuSymbolTypeIndex
+    Spot = enuSymbolTypeFund
+    Cash = enuSymbolTypeCommodity
+    ShortInterest = enuSymbolTypeStockSpread
     Currency = enuSymbolTypeForexBase
+    ' An option on a future: a value of its own after the last one above.
+    eSymbolTypeFuturesOption = 15
+    Other = enuSymbolTypeOption
+    Composite1 = enuSymbolTypeComposite
+    Composite2 = enuSymbolTypeOptionableEquity
 End Enum
 
 

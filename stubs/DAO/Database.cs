@@ -24,7 +24,13 @@ namespace DAO
     /// <summary>Options of OpenRecordset; the rows are read into memory either way.</summary>
     public enum RecordsetOptionEnum
     {
-        dbForwardOnly = 256
+        dbDenyWrite = 1,
+        dbDenyRead = 2,
+        dbReadOnly = 4,
+        dbAppendOnly = 8,
+        dbFailOnError = 128,
+        dbForwardOnly = 256,
+        dbSeeChanges = 512
     }
 
     /// <summary>Locking of OpenRecordset; SQLite locks the file while it writes either way.</summary>
@@ -74,7 +80,7 @@ namespace DAO
         }
     }
 
-    public class Database
+    public partial class Database
     {
         private SqliteConnection moConnection;
         private readonly string msName;
@@ -236,7 +242,7 @@ namespace DAO
         }
     }
 
-    public class TableDef
+    public partial class TableDef
     {
         private readonly Database moDB;
 
@@ -302,9 +308,12 @@ namespace DAO
         public void Append(object Object)
         {
             var oDef = (TableDef)Object;
-            if (string.IsNullOrEmpty(oDef.Connect))
+            if (!string.IsNullOrEmpty(oDef.Connect))
+                moDB.AppendLink(oDef);
+            else if (oDef.Fields.Count > 0)
+                moDB.Execute(oDef.CreateSQL());
+            else
                 throw JetError.Make(3264, "No field defined--cannot append TableDef or Index.");
-            moDB.AppendLink(oDef);
             moList = null;
         }
 

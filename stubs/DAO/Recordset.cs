@@ -12,7 +12,7 @@ using Mono.Data.Sqlite;
 
 namespace DAO
 {
-    public class Recordset
+    public partial class Recordset
     {
         private const string ROWID = "__rowid";
         private const int EDIT_NONE = 0, EDIT_IN_PROGRESS = 1, EDIT_ADD = 2;
@@ -24,6 +24,7 @@ namespace DAO
         private DataTable moData;
         private int mnPos;
         private int mnEditMode;
+        private bool mbDeleted;
         private readonly Dictionary<string, object> moBuffer = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         private readonly Fields moFields;
 
@@ -84,6 +85,7 @@ namespace DAO
             moData = oTable;
             mnPos = 0;
             mnEditMode = EDIT_NONE;
+            mbDeleted = false;
         }
 
         /// <summary>The .NET type of a Jet column type (as declared in CREATE TABLE), or null when unknown.</summary>
@@ -161,10 +163,37 @@ namespace DAO
         public void MoveNext()
         {
             if (EOF) throw JetError.Make(3021, "No current record.");
-            mnPos += 1;
+            // After Delete the next row already stands at the deleted row's place.
+            if (mbDeleted) mbDeleted = false;
+            else mnPos += 1;
         }
 
-        public void MoveFirst() { mnPos = 0; }
+        /// <summary>Deletes the current row from its table; MoveNext then goes to the row after it.</summary>
+        public void Delete()
+        {
+            CheckUpdatable();
+            DataRow oRow = Current;
+            try
+            {
+                using (var oCmd = moDB.Connection.CreateCommand())
+                {
+                    oCmd.CommandText = "DELETE FROM [" + msTable + "] WHERE rowid = @id";
+                    oCmd.Parameters.AddWithValue("@id", Convert.ToInt64(oRow[ROWID]));
+                    oCmd.ExecuteNonQuery();
+                }
+            }
+            catch (SqliteException e)
+            {
+                throw JetError.From(e, msTable);
+            }
+            moData.Rows.Remove(oRow);
+            mbDeleted = true;
+        }
+
+        public void MoveFirst() { mnPos = 0; mbDeleted = false; }
+
+        /// <summary>To the last row (every row is already read, so RecordCount is complete either way).</summary>
+        public void MoveLast(int Options = 0) { mnPos = moData.Rows.Count - 1; mbDeleted = false; }
 
         public void Close()
         {
@@ -309,7 +338,7 @@ namespace DAO
         internal int VisibleOffset => mbUpdatable ? 1 : 0;
     }
 
-    public class Fields : IEnumerable
+    public partial class Fields : IEnumerable
     {
         private readonly Recordset moRecordset;
 
@@ -318,12 +347,13 @@ namespace DAO
             moRecordset = oRecordset;
         }
 
-        public int Count => moRecordset.Data.Columns.Count - moRecordset.VisibleOffset;
+        public int Count => moDefs != null ? moDefs.Count : moRecordset.Data.Columns.Count - moRecordset.VisibleOffset;
 
         public Field this[object Item]
         {
             get
             {
+                if (moDefs != null) return DefinedField(Item);
                 if (Item is string) return new Field(moRecordset, moRecordset.ColumnIndex((string)Item));
                 int n = Convert.ToInt32(Item);
                 if (n < 0 || n >= Count) throw JetError.Make(3265, "Item not found in this collection.");
@@ -337,7 +367,7 @@ namespace DAO
         }
     }
 
-    public class Field
+    public partial class Field
     {
         private readonly Recordset moRecordset;
         private readonly int mnColumn;
@@ -348,7 +378,7 @@ namespace DAO
             mnColumn = nColumn;
         }
 
-        public string Name => moRecordset.Data.Columns[mnColumn].ColumnName;
+        public string Name => moRecordset == null ? msDefName : moRecordset.Data.Columns[mnColumn].ColumnName;
 
         public object Value
         {
