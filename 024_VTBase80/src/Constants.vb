@@ -66,6 +66,9 @@ End Enum
 Public Enum enuCommissionReference
     enuShareContract = 1
     enuTrade = 2
+    ' The same members under the names the brokerage engine uses.
+    cmRefTrade = enuTrade
+    cmRefShares = enuShareContract
 End Enum
 
 <Guid("F1BBF97F-C325-419A-850E-A49B3A84408A")> _
@@ -581,6 +584,19 @@ Public Enum enuMode
     ModeAnalysis = REAL_MODE
     ModeBacktest = LAB_MODE
     ModeGame = GAME_MODE
+    ' The same members under the names the brokerage engine uses.
+    normal = REAL_MODE
+    RealTime = REAL_MODE
+    RealTime_Trade = REAL_MODE
+    RealTime_NoTrade = MARKET_MODE
+    Lab = LAB_MODE
+    game = GAME_MODE
+    SIM = SIMULATION_MODE
+    mdSim = SIMULATION_MODE
+    EndOfDay = AUTO_MODE
+    RecoveryBackfill = STARTUP_MODE
+    ELITEREPLAY = REMOTE_MODE
+    HTMLView = WELCOME_MODE
     ' The names the voting engine (018) uses for these values:
     ' The optimizer's master process, with and without its own analysis:
     OptimizeMasterOn = 12
@@ -737,6 +753,9 @@ Public Enum enuNSTimeZone
     enuTZNewZealand
     enuTZTonga
     enuTZLast = enuTZTonga
+    ' The same members under the names the brokerage engine uses.
+    ntzUseDefault = enuTZSystem
+    NSTimeZoneProfile = enuTZSystem
     ' The names the voting engine (018) uses for these values:
     TZ_Default = enuTZSystem
 End Enum

@@ -7,6 +7,8 @@
     enuMedium
     enuHighest2
     enuHighest1
+    ' The same members under the names the brokerage engine uses.
+    High = enuHighest2
     ' The names the voting engine (018) uses for these values:
     NotifyPriorityNone = enuLowest
     ciVTBase80_NotifyPriorityMedium = enuMedium
