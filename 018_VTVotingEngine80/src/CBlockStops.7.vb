@@ -19,12 +19,6 @@ Partial Public Class CBlockStops
     Implements IDisposable, System.Runtime.Serialization.ISerializable
 
 #Region "    Variables"
-    ''' <summary>
-    ''' When False, entries skip the intraday time boundary and the range data loading.
-    ''' </summary>
-    Private mbUseEntries As Boolean
-    Private mtEntryExecution As TypeEntryExecution
-    Private mtExitExecution As TypeExitExecution
 #End Region
 
 #Region "    Private Functions"

@@ -71,6 +71,9 @@ Partial Public Class CBlockStops
     Private matExits() As tCachedExits
     Private mnNumCachedExits As Integer
     Private mbCacheExits As Boolean
+    ''' <summary>
+    ''' When False, entries skip the intraday time boundary and the range data loading.
+    ''' </summary>
     Private mbUseEntries As Boolean
     Private mcolStops As SortedList
     Private mbReversingSignals As Boolean

@@ -14,7 +14,6 @@ Partial Public Class CBlockTradePlans
 
 #Region "Constants"
     Private Const BLOCK_NAME As String = "TradePlans"
-    Private Const MIN_QUANTITY As Single = 0.000001F
 #End Region
 
 #Region "Private Members"

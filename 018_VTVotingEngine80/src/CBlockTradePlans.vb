@@ -12,7 +12,6 @@ Partial Public Class CBlockTradePlans
 
 #Region " DECLARATIONS "
 
-    Const MIN_QUANTITY As Single = 0.000001!
 
     Private msStrategyPath As String
     Private msStrategyDisplayName As String

@@ -677,7 +677,7 @@ Partial Public Class CDP
         End Get
     End Property
 
-    Public Overrides ReadOnly Property TBO(ByVal nRec As Integer) As Integer
+    Public Overrides Property TBO(ByVal nRec As Integer) As Integer
         Get
             Dim sMsg As String = String.Empty
 
@@ -697,6 +697,19 @@ Partial Public Class CDP
             End Try
 
         End Get
+        Set(ByVal Value As Integer)
+            ' Acquired before the Try so that a timeout never reaches ReleaseWriterLock for a lock that
+            ' was not taken.
+            moDataLock.AcquireWriterLock(TIMEOUT)
+            Try
+                'Set this record's TBO
+                malTBO(nRec) = Value
+                'Set the Dirty flag
+                mbDirty = True
+            Finally
+                moDataLock.ReleaseWriterLock()
+            End Try
+        End Set
     End Property
 
 #End Region

@@ -8,70 +8,7 @@ Imports VTUtility80.modUtilityMain
 Partial Public Class CDP
   Inherits COTDPBase
 
-  ''' <summary>
-  ''' Lock waits are in milliseconds, so this is 10 seconds; a wait that runs out makes
-  ''' ReaderWriterLock throw instead of going on without the lock.
-  ''' </summary>
-  Private Const TIMEOUT As Integer = 10000
-
-  Private msSymbol As String
-  Private msCountry As String
-  Private msExchange As String
-  Private mnSymbolType As enuSymbolType
-  Private mdTickSize As Double
-  Private moPeriod As IPeriod
-  Private moTradePeriodPC As INSTradePeriodPC
-  Private moDPMgr As IOTDPMgr
-  Private moCOTCmdtyData As VTBase80.CCOTCommodityDataBase
-  Private moSeasonalityData As VTBase80.CSeasonalityBase
-  Private moDataLock As Threading.ReaderWriterLock
-
-
-  ''' <summary>
-  ''' Count of valid records in the parallel arrays below; every loop and index in this class stays
-  ''' below it, and 0 means no data.
-  ''' </summary>
-  Private mlNumRec As Integer
-
-  ''' <summary>
-  ''' The price, date, open interest and TBO arrays are parallel, so the same index is the same bar
-  ''' in each.
-  ''' </summary>
-  Private mafOpen() As Single
-  Private mafHigh() As Single
-  Private mafLow() As Single
-  Private mafClose() As Single
-  Private mafVolume() As Single
-  Private madDate() As Date
-  Private mafOpenInt() As Single
-  Private malTBO() As Integer
-  Private mbDirty As Boolean
-
-  'for calculation object storage
-  Private mcolCalculations As SortedList
-
-  ''' <summary>
-  ''' Keyed by PCKey, so there is at most one child per offset, periodicity and compression.
-  ''' </summary>
-  Private mcolChildDPs As Dictionary(Of String, CDP)  'stores any child data pointers created off this one.
-
   Private mnReserved As Integer
-
-  Public Overloads Overrides WriteOnly Property TBO(ByVal nRec As Integer) As Integer
-    Set(ByVal Value As Integer)
-      ' Acquired before the Try so that a timeout never reaches ReleaseWriterLock for a lock that
-      ' was not taken.
-      moDataLock.AcquireWriterLock(TIMEOUT)
-      Try
-        'Set this record's TBO
-        malTBO(nRec) = Value
-        'Set the Dirty flag
-        mbDirty = True
-      Finally
-        moDataLock.ReleaseWriterLock()
-      End Try
-    End Set
-  End Property
 
   ''' <summary>
   ''' Returns the cached trade period, which is Nothing until SetSymbol has run.

@@ -7,14 +7,6 @@ Partial Public Class CDP
     Implements IDisposable
 
 
-    ''' <summary>
-    ''' Milliseconds to wait for the write lock before AcquireWriterLock throws.
-    ''' </summary>
-    Private Const TIMEOUT As Int32 = 10000 '10 seconds.
-    ''' <summary>
-    ''' Initial capacity of a continuous contract series before it doubles on demand.
-    ''' </summary>
-    Private Const DEF_CC_DP_SIZE As Int32 = 200
 
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     'Class members

@@ -186,7 +186,7 @@ Partial Public Class CStrategyManager
         End Try
     End Sub
 
-    Public Overrides Sub SaveSettings(Optional ByVal sPath As String = "", Optional ByVal bReSave As Boolean = False)
+    Public Overrides Sub SaveSettings(ByVal sPath As String, ByVal bReSave As Boolean)
         Dim sNativeStack As String = String.Empty
         Try
             Dim oIni As CIni
@@ -279,7 +279,7 @@ Partial Public Class CStrategyManager
                         End If
                         ' Settings are saved on every OK, even when nothing changed. Cancel
                         ' saves nothing.
-                        SaveSettings()
+                        SaveSettings("", False)
                     End If
 
                 End With

@@ -8,7 +8,6 @@ Imports VTBase80.modConst
 Imports VTBase80.IGlobalEvents
 Imports VTBase80.IStrategyManager
 Imports VTBase80.IStrategyBlock
-Imports VTBase80.IOrder
 Imports VTBase80.IOrderTradePlan
 Imports VTBase80.CGlobals
 Imports VTUtility80.modSignals

@@ -13,7 +13,7 @@ Imports VTGraphs80
 Imports System.Data.OleDb
 Imports VTBase80
 
-<ComClass("1D02AEDD-7EA9-45CA-8C09-E3DEC5FF9391", "D550C216-17AB-4E36-8B5A-AB3D7C07244E")>
+<Guid("1D02AEDD-7EA9-45CA-8C09-E3DEC5FF9391")>
 Partial Public Class CStrategyManager
     Inherits CStrategyBlockBase
     Implements CStrategyManager._CStrategyManager, IStrategyManager
