@@ -1908,7 +1908,7 @@ Partial Public Class CBlockGASignals
         ' With no child signals every bar is a candidate. Otherwise only bars with a voted
         ' signal on this side are tested.
         bInTrade = oSignals.NumChildSignals <= 0
-        oSignals.VotedSignals(nPeriodicity, oDP.Compression, anVoteNowRec, anVoteNowSig, Nothing, Nothing)
+        oSignals.VotedSignals(nPeriodicity, CType(oDP, CNSDPBase).Compression, anVoteNowRec, anVoteNowSig, Nothing, Nothing)
 
         'PO Benefits section
         '    'machine learning section
@@ -2073,7 +2073,7 @@ Partial Public Class CBlockGASignals
                         (afConstraintsShort(6, rr) <= Single.MinValue) Or (afConstraintsShort(6, rr) >= Single.MaxValue)
 
                 If bValidData = False Then
-                    asInfo(0, c) = oDP.Symbol
+                    asInfo(0, c) = CType(oDP, CNSDPBase).Symbol
                     asInfo(1, c) = oDP.Date(rr)
                     If bGetVoted Then
                         anSignalType(c) = CType(anVotedSig.GetValue(r), Integer)

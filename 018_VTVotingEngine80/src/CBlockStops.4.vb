@@ -62,7 +62,7 @@ Partial Public Class CBlockStops
         Dim sStop As String
         Dim sStopType As String
         Dim bHasToReturn As Boolean
-        Dim oReader As OleDb.OleDbDataReader
+        Dim oReader As System.Data.Common.DbDataReader
         Dim oStopsTable As DataTable
         Dim oDataView As DataView
         Dim dvParameters As DataView
@@ -482,12 +482,12 @@ Partial Public Class CBlockStops
         Dim iOptimizeBy As enuCalculationType
 
         iOptimizeBy = CType(oIni.LoadData("General", "OptimizeBy", CInt(enuCalculationType.ptMaxProfit)), enuCalculationType)
-        mtEntryExecution.mnExecution = CType(oIni.LoadData("Execution", "EntryExecution", CInt(enumEntryExecution.enuStopMarket)), enumEntryExecution)
+        mtEntryExecution.mnExecution = CType(oIni.LoadData("Execution", "EntryExecution", CInt(enumEntryExecution.enuStopMarketDisabled)), enumEntryExecution)
         'For backwards compatibility
         If mtEntryExecution.mnExecution = enumEntryExecution.enuStopMarketDisabled Then mtEntryExecution.mnExecution = enumEntryExecution.enuMarketOnClose
         ' Falls back to the General OptimizeBy setting, which itself defaults to max profit.
         mtEntryExecution.mnOptimizeBy = CType(oIni.LoadData("Execution", "OptimizeEntryBy", CInt(iOptimizeBy)), enuCalculationType)
-        mtEntryExecution.mnEnterTrades = CType(oIni.LoadData("Execution", "EnterTrades", CInt(enumEnterTrades.enuLong)), enumEnterTrades)
+        mtEntryExecution.mnEnterTrades = CType(oIni.LoadData("Execution", "EnterTrades", CInt(enumEnterTrades.enuLongs)), enumEnterTrades)
         mtEntryExecution.msName = "Entry_" & mtEntryExecution.mnExecution.ToString & "_" & mtEntryExecution.mnEnterTrades.ToString
 
         mtEntryExecution.mnNumParam = mdtEntryParameters.Rows.Count

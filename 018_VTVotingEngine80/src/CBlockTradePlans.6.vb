@@ -456,7 +456,6 @@ PROC_ERR:
     Friend Sub SaveTemplateData(ByVal oConn As CADOConnection, ByVal oTemplate As ITradePlanTemplate, ByVal sUniqueID As String)
         Dim sSQL As String
         Dim anTradePlanData() As Byte
-        Dim oCmd As OleDbCommand
 
         ' Delete all previous analysis rows.
         ClearPlans(oConn, sUniqueID)
@@ -466,19 +465,13 @@ PROC_ERR:
         ' Insert specified analysis data
         If anTradePlanData Is Nothing OrElse oTemplate.TemplateName Is Nothing Then Exit Sub
 
-        sSQL = "Insert Into " & TradePlanTableName(sUniqueID) & " ([TemplateBase], [TradePlanData]) Values(@TemplateBase, @TradePlanData)"
-        oCmd = New OleDbCommand(sSQL, oConn.Connection)
-        ' OleDb binds parameters by position, not by name, so they must be added in the same
-        ' order as the placeholders in the INSERT.
-        oCmd.Parameters.Add("@TemplateBase", OleDbType.WChar, 255, "TemplateBase")
-        oCmd.Parameters.Add("@TradePlanData", OleDbType.Binary, anTradePlanData.Length, "TradePlanData")
-        oCmd.Parameters.Item("@TemplateBase").Value = oTemplate.TemplateName
-        oCmd.Parameters.Item("@TradePlanData").Value = anTradePlanData
-
-        oCmd.Transaction = oConn.Connection.BeginTransaction()
-        oCmd.ExecuteNonQuery()
-        oCmd.Transaction.Commit()
-        oCmd.Dispose()
+        ' OLE DB can't be had here: the row goes in through the connection's recordset, the
+        ' template name and the binary data as the row's values.
+        Dim dtPlan As New DataTable
+        dtPlan.Columns.Add("TemplateBase", GetType(String))
+        dtPlan.Columns.Add("TradePlanData", GetType(Byte()))
+        dtPlan.Rows.Add(oTemplate.TemplateName, anTradePlanData)
+        oConn.Update(dtPlan, "Select [TemplateBase], [TradePlanData] From " & TradePlanTableName(sUniqueID))
 
     End Sub
 
@@ -560,7 +553,7 @@ PROC_ERR:
     End Sub
 
     Private Sub LoadTradePlanData(ByVal sUniqueID As String, ByVal oConn As CADOConnection, ByRef sTemplateBase As String, ByRef anTradePlanData() As Byte)
-        Dim oRS As OleDbDataReader
+        Dim oRS As System.Data.Common.DbDataReader
         Dim anBytes() As Byte
         Dim dwBufferIndex As Integer
         Dim dwDataIndex As Integer

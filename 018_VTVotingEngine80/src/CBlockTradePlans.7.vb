@@ -129,7 +129,7 @@ Partial Public Class CBlockTradePlans
     ''' kept. The old plan rows are discarded, and the plans are rebuilt from the named template.
     ''' </summary>
     Private Sub UpdateTo2006PR4K(ByVal oConn As CADOConnection, ByRef sVersion As String)
-        Dim oRecSet As System.Data.OleDb.OleDbDataReader
+        Dim oRecSet As System.Data.Common.DbDataReader
         Dim oTradePlanTemplate As ITradePlanTemplate
         Dim sSQL As String
         Dim sTemplateName As String = Nothing

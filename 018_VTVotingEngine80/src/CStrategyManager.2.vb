@@ -162,20 +162,15 @@ Partial Public Class CStrategyManager
                             oProgressForm.Refresh()
                             'open database
                             oDB = goDBEngine.OpenDatabase(sStrategy, False, False, Nothing)
-                            'open ADOConn
-                            oADOConn = New OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & oDB.Name)
-                            oADOConn.Open()
+                            ' OLE DB (Jet) can't be had here; the blocks open the file through CADOConnection.
+                            oADOConn = Nothing
                             'load strategy
                             oOldStrategy = New CStrategyMain
                             oOldStrategy.UniqueID = Path.GetFileNameWithoutExtension(sStrategy)
-                            ' Loaded with a DAO database and an ADO connection on the same file
-                            ' (oDB.Name). Both are released, with garbage collection and a DAO
-                            ' cache refresh in between, before SaveSettings writes the file.
+                            ' Loaded with the DAO database of the file (oDB.Name). It is released,
+                            ' with garbage collection and a DAO cache refresh in between, before
+                            ' SaveSettings writes the file.
                             oOldStrategy.LoadSettings(sStrategy, msProfilePath, AppPath & "\Results\" & msProfileName & ".otr", "", oDB, oADOConn)
-                            'release connection
-                            oADOConn.Close()
-                            oADOConn.Dispose()
-                            oADOConn = Nothing
                             'force garbage collection
                             CVotingEngineLib.ForceGCShared()
                             'let Access recover resources too

@@ -33,7 +33,7 @@ Partial Public Class CStrategyManager
 
     Private Function ValidateStrategy(ByVal sUniqueID As String, ByVal oConnection As CADOConnection, Optional ByVal bSilent As Boolean = False) As Boolean
         Try
-            Dim oSystemsReader As System.Data.OleDb.OleDbDataReader
+            Dim oSystemsReader As System.Data.Common.DbDataReader
             Dim sSystemName As String
             Dim strStrategy As String, strSQL As String
             Dim bAllHere As Boolean, bEnabled As Boolean
@@ -60,7 +60,7 @@ Partial Public Class CStrategyManager
                     bEnabled = oSystemsReader.GetBoolean(2)
                     If bEnabled = True Then
                         bAllHere = False
-                        strStrategy = oConnection.Connection.DataSource.ToString
+                        strStrategy = oConnection.Connection("Data Source").ToString
                         msBadSystemNames = msBadSystemNames & sSystemName & ", "
                         Log("[Info] System Missing: " & sSystemName & " is enabled in block(" & sUniqueID & ") of Strategy(" & strStrategy & ") can not be located.")
                     End If
@@ -191,7 +191,7 @@ Partial Public Class CStrategyManager
                 sStrategy = IO.Path.GetFileNameWithoutExtension(sStrategyPath)
                 ' Stops the whole load, leaving remaining strategies unprocessed, when no DAO
                 ' engine is available.
-                If goDBEngine() Is Nothing Then Exit Sub
+                If goDBEngine Is Nothing Then Exit Sub
                 nStep = 3
 
                 If IsStrategyEnabled(sStrategy) Then
@@ -200,10 +200,8 @@ Partial Public Class CStrategyManager
 
                     oDB = goDBEngine.OpenDatabase(sStrategyPath)
 
-                    ' The DAO Database and this OleDb connection are open on the same file at
-                    ' once. Mode=Share Deny None allows the second open.
-                    oADOConnection = New OleDb.OleDbConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & oDB.Name)
-                    oADOConnection.Open()
+                    ' OLE DB (Jet) can't be had here; the blocks open the file through CADOConnection.
+                    oADOConnection = Nothing
 
                     ' Paths already in colValidStrategies skip ValidateStrategySystems and count
                     ' as valid. Only strategies not yet in that list have their rule blocks
@@ -232,11 +230,8 @@ Partial Public Class CStrategyManager
 
                     End If
 
-                    ' Both handles on the strategy file are closed before its scripts are cleaned
-                    ' and the strategy is disabled.
-                    oADOConnection.Close()
-                    oADOConnection.Dispose()
-                    oADOConnection = Nothing
+                    ' The strategy file is closed before its scripts are cleaned and the
+                    ' strategy is disabled.
 
 
                     oDB.Close()
@@ -264,7 +259,7 @@ Partial Public Class CStrategyManager
                   vbTab & "Strategy=" & sStrategy & ", " & _
                         "BestStrategy Saved=" & sBestStrategy & ", " & _
                         "BestStrategy Current=" & BestStrategy & vbCrLf & _
-                  vbTab & "oDB-" & oDB.Name & vbTab & "ADO-" & oADOConnection.ConnectionString)
+                  vbTab & "oDB-" & oDB.Name)
 
             Throw (e)
         End Try

@@ -487,7 +487,7 @@ Partial Public Class CStrategyManager
 
 #Region "    Interface Property Get Methods "
 
-    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod
+    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod Implements VTUtility80.IStrategyManager.Period
         Get
             Dim sMsg As String = String.Empty
             Try

@@ -111,7 +111,7 @@ Partial Friend Class CVotingSignals
         nNumSources = oBin.ReadInt32()
         ReDim asSources(nNumSources - 1)
         For nI = 0 To nNumSources - 1
-          asSources(nI) = StringFromBinary(oBin)
+          asSources(nI) = VTDataStoreAPI80.CResultsMgr.StringFromBinary(oBin)
         Next nI
 
         'The orders
@@ -158,6 +158,54 @@ Partial Friend Class CVotingSignals
         Next nI
       End If
     End Sub
+
+    '**********************************************************************************
+    'Description : Copy this timeframe's signals into another (new) TypeSignals. The
+    '              tick count and the stats always go; the vote line with its scores,
+    '              sources and orders with bVote, the tracks with bTracks and the
+    '              filters with bFilter. Arrays are copied, not shared.
+    '**********************************************************************************
+    Public Sub CopyTo(ByVal tDest As TypeSignals, ByVal bTracks As Boolean, ByVal bVote As Boolean, ByVal bFilter As Boolean)
+      Dim nI As Integer
+
+      tDest.nPeriodicity = nPeriodicity
+      tDest.nCompression = nCompression
+      tDest.nTickCount = nTickCount
+      tDest.tStats = tStats
+
+      If bVote Then
+        If tVoteLine.colDynamicStats IsNot Nothing Then tVoteLine.CopyTo(tDest.tVoteLine)
+        If anLongScore IsNot Nothing Then tDest.anLongScore = DirectCast(anLongScore.Clone(), Short())
+        If anShortScore IsNot Nothing Then tDest.anShortScore = DirectCast(anShortScore.Clone(), Short())
+        tDest.nNumSources = nNumSources
+        If asSources IsNot Nothing Then tDest.asSources = DirectCast(asSources.Clone(), String())
+        tDest.nNumOrders = nNumOrders
+        If aoOrders IsNot Nothing Then tDest.aoOrders = DirectCast(aoOrders.Clone(), COrderStrategy())
+      End If
+
+      If bTracks Then
+        tDest.nNumTracks = nNumTracks
+        ReDim tDest.atTracks(nNumTracks - 1)
+        For nI = 0 To nNumTracks - 1
+          atTracks(nI).CopyTo(tDest.atTracks(nI))
+          tDest.atTracks(nI).bForced = atTracks(nI).bForced
+        Next nI
+      End If
+
+      If bFilter Then
+        tDest.tVotedFilter = CopyFilter(tVotedFilter)
+        tDest.nNumFilters = nNumFilters
+        ReDim tDest.atFilters(nNumFilters - 1)
+        For nI = 0 To nNumFilters - 1
+          tDest.atFilters(nI) = CopyFilter(atFilters(nI))
+        Next nI
+      End If
+    End Sub
+
+    Private Shared Function CopyFilter(ByVal tFilter As TypeFilter) As TypeFilter
+      If tFilter.abLongs Is Nothing Then Return tFilter
+      Return New TypeFilter(tFilter.sName, tFilter.sShortName, tFilter.nNumRec, tFilter.abLongs, tFilter.abShorts)
+    End Function
 
   End Class
 

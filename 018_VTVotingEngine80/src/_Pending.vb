@@ -1,16 +1,4 @@
 ' TEMPORARY scaffolding to reach body errors
-Public Class CBlockVoting
-  Public Enum enuVoteMethod
-    enuBestRank
-  End Enum
-End Class
-Public Class CBlockSystemRanking
-  Public Enum enuOrderMethod
-    enuTopScore
-  End Enum
-End Class
-Public Class CStrategyMain
-End Class
 Public Class ctlAIEditor
 End Class
 Public Class CSecurity

@@ -11,6 +11,8 @@ Public Interface INSStops
         enuClose
         enuEntry
         enuOpen
+        ' The names the voting engine (018) uses for these values:
+        ptCalcExitNextOpen = enuOpen
     End Enum
     <System.Runtime.InteropServices.Guid("FE4AB6A8-7DF4-4DC0-B1A0-F5845D096C56")> _
     Structure TypeExitInfo

@@ -411,6 +411,15 @@ End Enum
     BoundaryMask = PartialBuy Or PartialSell
     BreakOutMask = BreakOut
     Target = Divergence
+    ' The names the voting engine (018) uses for these values:
+    [Long] = enuSignalsLong
+    clLongOpen = enuSignalsLong
+    [Short] = enuSignalsShort
+    clShortOpen = enuSignalsShort
+    X = enuSignalsExit
+    enuExitRecord = enuSignalsExit
+    ' The end of the current position of a trade plan step:
+    clCurrentPos = 2097152
 End Enum
 
 

@@ -6,7 +6,7 @@ Namespace Global.VTUtility80
     ''' It stands here, beside modDBUtils, and works through the same DAO engine as CIni, so both
     ''' read and write the same file with the same SQL.
     ''' </summary>
-    Public Class CADOConnection
+    Partial Public Class CADOConnection
         Implements IDisposable
 
         Private msPath As String

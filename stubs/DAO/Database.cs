@@ -63,8 +63,23 @@ namespace DAO
         }
     }
 
+    public enum IdleEnum
+    {
+        dbFreeLocks = 1,
+        dbRefreshCache = 8
+    }
+
     public class DBEngine
     {
+        /// <summary>
+        /// Jet writes pending changes and drops its read cache here. Every change of this engine is
+        /// written to its file when it is made and every read goes to the file, so there is
+        /// nothing left to write or refresh.
+        /// </summary>
+        public void Idle(IdleEnum Action = IdleEnum.dbFreeLocks)
+        {
+        }
+
         public Database OpenDatabase(string Name, object Options = null, object ReadOnly = null, object Connect = null)
         {
             if (!File.Exists(Name))
