@@ -25,6 +25,11 @@ Public Module modAITypes
         HT_NoBitOp = 2
         ' The names the voting engine (018) uses for these values:
         aiBoolean = HT_NoBitOp
+        ' The names the voting engine (018) uses for these values:
+        aiValue = Value
+        aiRange = Bin
+        ' A value the GA cuts into zones:
+        aiZone = 3
     End Enum
 
 End Module

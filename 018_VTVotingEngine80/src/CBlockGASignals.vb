@@ -1815,7 +1815,7 @@ Partial Public Class CBlockGASignals
         afConstraints(5, nRec) = WildersRisk(bLong, nRec, nBarsInTrade, DirectCast(oDP, COTDPBase))
         ' Row 6 is computed only for the VBA-target fitness type. For any other fitness it
         ' stays 0.
-        If moGeneticAlgorithm.FitnessType <> enuFitnessType.nnVBATarget Then Exit Sub
+        If moGeneticAlgorithm.FitnessType <> CGeneticAlgorithm.enuFitnessType.nnVBATarget Then Exit Sub
         afConstraints(6, nRec) = VBATarget(bLong, nRec, nBarsInTrade, DirectCast(oDP, COTDPBase), msVBARootName)
 
     End Sub

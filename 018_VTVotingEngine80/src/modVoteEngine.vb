@@ -147,4 +147,56 @@ Public Module modVoteEngine
         Return (nSignal And enumSignalMasks.enuSigActive) <> 0 AndAlso (nSignal And &H3000000) = 0
     End Function
 
+    ''' <summary>The arrays of the zig-zag calculation: its peaks and its valleys.</summary>
+    Public Enum enuZigZagArrays
+        ZIGZAG_TOPS = 0
+        ZIGZAG_BOTTOMS = 1
+    End Enum
+
+    ''' <summary>An order's execution (TradeExecution bits); NONE for one never executed.</summary>
+    Public Enum enuOrderExecution
+        NONE = 0
+    End Enum
+
+    ''' <summary>The symbol types as the data settings name them.</summary>
+    Public Class NSConst
+        Public Enum enuSymbolType
+            SYMBOL_TYPE_STOCK = VTBase80.enuSymbolType.enuSymbolTypeStock
+            SYMBOL_TYPE_INDEX = VTBase80.enuSymbolType.enuSymbolTypeIndex
+            SYMBOL_TYPE_FUTURE = VTBase80.enuSymbolType.enuSymbolTypeFuture
+            SYMBOL_TYPE_MUTUAL_FUND = VTBase80.enuSymbolType.enuSymbolTypeFund
+        End Enum
+    End Class
+
+    ''' <summary>The mouse button and shift key of a click (the values a chart passes).</summary>
+    Public Const vbLeftButton As Short = 1
+    Public Const vbShiftMask As Short = 1
+
+    ''' <summary>
+    ''' The installation lacks something the engine can't run without: the message is logged,
+    ''' shown and flagged as an error.
+    ''' </summary>
+    Public Sub CriticalError(ByVal sMessage As String)
+        Log("[Critical] " & sMessage)
+        SetErrorOccurred(True)
+        MsgBox(sMessage, MsgBoxStyle.Critical)
+    End Sub
+
+    ''' <summary>Logs how long a step took since nBeginTicks (DateTime ticks) when optimization tracing is on.</summary>
+    Public Sub TraceTiming(ByVal nBeginTicks As Long, ByVal sText As String)
+        If gtsOptimize.TraceInfo Then
+            Log(sText & (New TimeSpan(Now.Ticks - nBeginTicks)).TotalMilliseconds.ToString("0") & " ms")
+        End If
+    End Sub
+
+    ''' <summary>Raises the current error again, with the module and procedure it passed through.</summary>
+    Public Sub RaiseError(ByVal sModule As String, ByVal sProcedure As String)
+        Err.Raise(Err.Number, sModule & "." & sProcedure, Err.Description)
+    End Sub
+
+    ''' <summary>The order of two dates, as Date.Compare.</summary>
+    Public Function CompareDates(ByVal dDate1 As Date, ByVal dDate2 As Date) As Integer
+        Return Date.Compare(dDate1, dDate2)
+    End Function
+
 End Module

@@ -103,6 +103,9 @@ Public Enum enuDPCalculationType
     OTOptionP_LCurves = enuDPCalculationOptionPLCurve
     OTWildersPivots = enuDPCalculationWildersPivots
     OTDynamicTarget = enuDPCalculationDynamicTarget
+    ' The names the voting engine (018) uses for these values:
+    ' The voting priority of the strategies' signals (no calculation gives it):
+    votingPriority = 13
 End Enum
 
 <Guid("AD41D70B-814E-4AC6-B89E-04E21589BB99")> _

@@ -17,6 +17,8 @@ namespace C1.Win.C1TrueDBGrid
     public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3 }
     public enum SortDirEnum { None = 0, Ascending = 1, Descending = 2 }
     public enum RowTypeEnum { DataRow = 0, CollapsedGroupRow = 1, ExpandedGroupRow = 2 }
+    public enum DirectionAfterEnterEnum { MoveNone = 0, MoveRight = 1, MoveDown = 2, MoveLeft = 3, MoveUp = 4 }
+    public enum MultiSelectEnum { None = 0, Simple = 1, Extended = 2 }
 
     public class C1TrueDBGrid : UserControl
     {
@@ -57,9 +59,14 @@ namespace C1.Win.C1TrueDBGrid
             View.CellPainting += View_CellPainting;
         }
 
+        internal bool IsOwnerDraw(DataGridViewColumn oColumn)
+        {
+            return OwnerDrawColumns.Contains(oColumn.DataPropertyName ?? "") || OwnerDrawColumns.Contains(oColumn.HeaderText ?? "") || OwnerDrawColumns.Contains(oColumn.Name ?? "");
+        }
+
         private void View_CellPainting(object sender, DataGridViewCellPaintingEventArgs e)
         {
-            if (OwnerDrawCell == null || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            if (OwnerDrawCell == null || e.RowIndex < 0 || e.ColumnIndex < 0 || !IsOwnerDraw(View.Columns[e.ColumnIndex])) return;
             var oArgs = new OwnerDrawCellEventArgs(e.Graphics, e.CellBounds, new GridStyle(e.CellStyle), Convert.ToString(e.FormattedValue), e.RowIndex, e.ColumnIndex);
             OwnerDrawCell(this, oArgs);
             e.Handled = oArgs.Handled;
@@ -102,6 +109,51 @@ namespace C1.Win.C1TrueDBGrid
         {
             get { return mbExtendRightColumn; }
             set { mbExtendRightColumn = value; ApplyColumnSettings(); }
+        }
+
+        /// <summary>The columns whose cells the OwnerDrawCell handlers draw.</summary>
+        internal readonly HashSet<string> OwnerDrawColumns = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+        /// <summary>Images the cells may show, by index.</summary>
+        public List<Image> Images { get; } = new List<Image>();
+        /// <summary>Grouping is not offered here; the caption is kept for the callers.</summary>
+        public string GroupByCaption { get; set; } = "";
+        /// <summary>The saved layout of the real grid; this grid lays its columns out from its data.</summary>
+        public string PropBag { get; set; } = "";
+        public PreviewInfo PreviewInfo { get; } = new PreviewInfo();
+        public PrintInfo PrintInfo { get; } = new PrintInfo();
+        public bool WrapCellPointer { get; set; }
+        public DirectionAfterEnterEnum DirectionAfterEnter { get; set; } = DirectionAfterEnterEnum.MoveRight;
+
+        public bool AllowUpdate
+        {
+            get { return !View.ReadOnly; }
+            set { View.ReadOnly = !value; }
+        }
+
+        public bool AllowColMove
+        {
+            get { return View.AllowUserToOrderColumns; }
+            set { View.AllowUserToOrderColumns = value; }
+        }
+
+        public bool AllowColSelect { get; set; } = true;
+
+        public bool AllowRowSelect
+        {
+            get { return View.SelectionMode == DataGridViewSelectionMode.FullRowSelect; }
+            set { View.SelectionMode = value ? DataGridViewSelectionMode.FullRowSelect : DataGridViewSelectionMode.CellSelect; }
+        }
+
+        public MultiSelectEnum MultiSelect
+        {
+            get { return View.MultiSelect ? MultiSelectEnum.Extended : MultiSelectEnum.None; }
+            set { View.MultiSelect = value != MultiSelectEnum.None; }
+        }
+
+        /// <summary>Binds the grid to a data source (a data view or table); the member and hold flag are not needed here.</summary>
+        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
+        {
+            DataSource = dataSource;
         }
 
         public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.DottedCellBorder;
@@ -266,7 +318,7 @@ namespace C1.Win.C1TrueDBGrid
         internal C1DisplayColumnCollection(C1TrueDBGrid oGrid) { moGrid = oGrid; }
         public int Count => moGrid.View.Columns.Count;
         public C1DisplayColumn this[int index] => new C1DisplayColumn(moGrid, moGrid.View.Columns[index]);
-        public C1DisplayColumn this[string name] => new C1DisplayColumn(moGrid, C1DataColumnCollection.Find(moGrid, name));
+        public C1DisplayColumn this[string name] => new C1DisplayColumn(moGrid, C1DataColumnCollection.Find(moGrid, name), name);
         public IEnumerator GetEnumerator()
         {
             foreach (DataGridViewColumn oColumn in moGrid.View.Columns)
@@ -286,13 +338,35 @@ namespace C1.Win.C1TrueDBGrid
     {
         private readonly C1TrueDBGrid moGrid;
         private readonly DataGridViewColumn moColumn;
+        private readonly string msName;
         internal C1DisplayColumn(C1TrueDBGrid oGrid, DataGridViewColumn oColumn) { moGrid = oGrid; moColumn = oColumn; }
+        /// <summary>A column by name; a setting made before the grid is bound applies to the column of that name once it is.</summary>
+        internal C1DisplayColumn(C1TrueDBGrid oGrid, DataGridViewColumn oColumn, string sName) { moGrid = oGrid; moColumn = oColumn; msName = sName; }
+        private string Key => moColumn == null ? msName : (string.IsNullOrEmpty(moColumn.DataPropertyName) ? moColumn.HeaderText : moColumn.DataPropertyName);
         public string Name => moColumn.HeaderText;
         public int Width { get { return moColumn.Width; } set { moColumn.Width = Math.Max(value, moColumn.MinimumWidth); } }
         public bool Locked { get { return moColumn.ReadOnly; } set { moColumn.ReadOnly = value; } }
         public GridStyle Style => new GridStyle(moColumn.DefaultCellStyle);
         public GridStyle HeadingStyle => new GridStyle(moColumn.HeaderCell.Style);
         public C1DataColumn DataColumn => new C1DataColumn(moGrid, moColumn);
+        /// <summary>True when the grid's OwnerDrawCell handlers draw this column's cells.</summary>
+        public bool OwnerDraw
+        {
+            get { return moColumn == null ? moGrid.OwnerDrawColumns.Contains(msName) : moGrid.IsOwnerDraw(moColumn); }
+            set { if (value) moGrid.OwnerDrawColumns.Add(Key); else moGrid.OwnerDrawColumns.Remove(Key); }
+        }
+    }
+
+    public class PreviewInfo
+    {
+        public Point Location { get; set; }
+        public Size Size { get; set; }
+        public double ZoomFactor { get; set; } = 100;
+    }
+
+    public class PrintInfo
+    {
+        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
     }
 
     public class C1DataColumnCollection
