@@ -447,11 +447,12 @@ Partial Public Class CBlockTradePlans
 	Private Function GetPositionInfo(ByVal oData As CTradePlanData) As CPositionInfo()
 		If oData.colPositions.Count > 0 Then
 			Dim i As Integer, oPosition As CTradePlanPosition
-			ReDim GetPositionInfo(oData.colPositions.Count - 1)
+			Dim aoPositionInfo(oData.colPositions.Count - 1) As CPositionInfo
 			For i = 0 To oData.colPositions.Count - 1
 				oPosition = oData.colPositions.Values(i)
-				GetPositionInfo(i) = CreatePositionInfo(oPosition, oData)
+				aoPositionInfo(i) = CreatePositionInfo(oPosition, oData)
 			Next
+			Return aoPositionInfo
 		End If
 	End Function
 

@@ -19,7 +19,7 @@ Partial Public Class CBlockTradePlans
 
 #Region "Trade Plans Plotting"
     Private Sub PlotTradeStep(oData As CTradePlanData, oSystemPlot As CSystemPlotBase, oDisplaySettings As INSDisplaySettings)
-        Dim anLongScore(), anShortScore() As Integer
+        Dim anLongScore(), anShortScore() As Short
         Dim nLineColor As Integer
         Dim nPlotEndRec As Integer
         Dim nSide As enuSignals

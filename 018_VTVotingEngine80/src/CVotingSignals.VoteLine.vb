@@ -39,7 +39,7 @@ Partial Friend Class CVotingSignals
       If lNumRec > 0 And Not anSig Is Nothing Then
         .tVoteLine.Update(mbVotePassed, False, lStartRec, lNumRec, anSig, 0)
       Else
-        .tVoteLine.Update(mbVotePassed, False, 0, Nothing, Nothing, 0)
+        .tVoteLine.Update(mbVotePassed, False, 0, CType(Nothing, Integer()), CType(Nothing, Integer()), 0)
       End If
       SetScores(tVotedSignals, lStartRec + lNumRec, anLongScore, anShortScore)
     End With

@@ -21,13 +21,6 @@ Public Class CSecurity
  Public Sub SystemsAuthorization(o As VTBase80.CLibraryBase, n As Integer, s As String)
  End Sub
 End Class
-Namespace Global.VTConsensusMatrixSolver80
-Public Class CMatrix
-  Public Enum enuTargetType
-    a
-  End Enum
-End Class
-End Namespace
 Namespace Global.VTUtility80
 Public Class ctlCurvePlot
 End Class

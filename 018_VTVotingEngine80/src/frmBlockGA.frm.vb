@@ -197,7 +197,7 @@ Partial Friend Class frmBlockGA
       Dim bMayHaveTrainingData As Boolean
       Dim bMayHaveWFOData As Boolean
 
-            moGA.CheckKBs(bMayHaveTrainingData, bMayHaveWFOData)
+            moGA.CheckKBs(bMayHaveTrainingData, bMayHaveWFOData, bHasWFOData)
 
       Dim bEnableDisableGenesTab As Boolean
 

@@ -40,10 +40,10 @@ Public Module modTypeLibUtils
         Try
             aoTypes = Assembly.LoadFrom(sPath).GetTypes()
         Catch ex As ReflectionTypeLoadException
-            Log("GetObjectsByBaseTypeNET: " & sPath & ": " & ex.LoaderExceptions(0).Message)
+            VTBase80.modOTError.Log("GetObjectsByBaseTypeNET: " & sPath & ": " & ex.LoaderExceptions(0).Message)
             Return False
         Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is BadImageFormatException OrElse TypeOf ex Is TypeLoadException
-            Log("GetObjectsByBaseTypeNET: " & sPath & ": " & ex.Message)
+            VTBase80.modOTError.Log("GetObjectsByBaseTypeNET: " & sPath & ": " & ex.Message)
             Return False
         End Try
 

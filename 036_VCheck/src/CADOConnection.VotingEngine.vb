@@ -36,9 +36,9 @@ Namespace Global.VTUtility80
             Return GetDataReaderEx(sSQL)
         End Function
 
-        ''' <summary>The rows of a query as a view.</summary>
-        Public Function GetDataView(ByVal sSQL As String) As DataView
-            Return GetDataTable(sSQL, "").DefaultView
+        ''' <summary>The rows of a query as a view of a table named sTableName.</summary>
+        Public Function GetDataView(ByVal sSQL As String, ByVal sTableName As String) As DataView
+            Return GetDataTable(sSQL, sTableName).DefaultView
         End Function
 
         ''' <summary>FieldTypeCheck for a field that needs no auto increment and no default.</summary>
