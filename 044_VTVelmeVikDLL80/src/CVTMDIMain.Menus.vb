@@ -146,6 +146,15 @@ Partial Public Class CVTMDIMain
 
 #Region "Tools menu"
 
+    Private Const RT_MANAGER_PROGID As String = "VTRTManager50.RTManager"
+    Private Const RT_FEED_PROGID As String = "VTNaneXX80.RTNanexx"
+    Private Const RT_CONNECT_TIMEOUT As Short = 30
+
+    ''' <summary>
+    ''' The real-time manager (VTRTManager80.RTManager) while the data feed is connected.
+    ''' </summary>
+    Private moRTManager As Object
+
     ''' <summary>
     ''' The Tools menu opens: its items follow the data feed's state (043 VTRTManager80) once that
     ''' part is joined.
@@ -165,12 +174,30 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuToolsMoneyZoneClick", "035/029 MoneyZone")
     End Sub
 
+    ''' <summary>
+    ''' Connect to Datafeed: the real-time manager (043, created by its ProgId) loads the feed adapter
+    ''' (VTNaneXX80.RTNanexx, by its ProgId too), which connects to the feed's servers that
+    ''' [DalrizaRT] of DALRIZA.INI names. Its events come to CRTFeedEvents on this thread. Connected
+    ''' already, it connects anew (the manager takes Initialize once after CreateObject).
+    ''' </summary>
     Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
-        NotJoined("mnuToolsInitializeDatafeedClick", "043 VTRTManager80")
+        If moRTManager IsNot Nothing Then mnuToolsDisconnectClick()
+        moRTManager = CreateObject(RT_MANAGER_PROGID)
+        moRTManager.CreateObject("", RT_FEED_PROGID)
+        moRTManager.EventsSubscribe(New CRTFeedEvents)
+        Log("Connecting to the data feed ({0})", moRTManager.VendorName)
+        moRTManager.Initialize("", "", "", RT_CONNECT_TIMEOUT)
     End Sub
 
+    ''' <summary>
+    ''' Disconnect from Datafeed: the feed is closed and the manager let go.
+    ''' </summary>
     Public Sub mnuToolsDisconnectClick() Implements IVTMDIMain.mnuToolsDisconnectClick
-        NotJoined("mnuToolsDisconnectClick", "043 VTRTManager80")
+        If moRTManager Is Nothing Then Exit Sub
+        moRTManager.EventsUnsubscribe()
+        moRTManager.DestroyObject()
+        moRTManager = Nothing
+        Log("Disconnected from the data feed")
     End Sub
 
     Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick

@@ -1,0 +1,48 @@
+Imports System.IO
+
+''' <summary>
+''' Tools > Connect to Datafeed and Disconnect from Datafeed through the running program, against the
+''' feed's stand-in servers that DALRIZA.INI names (in the machine's shared data folder, a temp
+''' folder here).
+''' </summary>
+<Collection("Program")>
+<TestCaseOrderer("VelmeVik80.Tests.ExitLastOrderer", "VelmeVik80.Tests")>
+Public Class DataFeedTests
+    Private ReadOnly P As ProgramFixture
+
+    Public Sub New(ByVal oFixture As ProgramFixture)
+        P = oFixture
+    End Sub
+
+    Private Function LogText() As String
+        Return File.ReadAllText(Path.Combine(P.AppDir, "VelmeVik.Log"))
+    End Function
+
+    <Fact>
+    Public Sub ToolsConnectsTheDataFeedAndDisconnects()
+        Dim sDir As String = Path.Combine(P.AppDir, "Feed")
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Directory.CreateDirectory(sDir)
+        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), "2025-11-04 09:30:10,IBM,T,100,100" & vbLf)
+        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), Date.MinValue, 50)
+            oServer.Start(0)
+            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
+            File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
+            Try
+                P.UI(Sub() P.Core.mnuToolsInitializeDatafeedClick())
+                Dim dEnd As Date = Now.AddSeconds(15)
+                Do Until LogText().Contains("Data feed connected")
+                    If Now > dEnd Then Throw New TimeoutException("The data feed did not connect: " & LogText())
+                    Threading.Thread.Sleep(50)
+                Loop
+                Assert.Contains("Connecting to the data feed (Nanex)", LogText())
+                Assert.Contains("Data feed logon: enuSuccess", LogText())
+
+                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
+                Assert.Contains("Disconnected from the data feed", LogText())
+            Finally
+                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            End Try
+        End Using
+    End Sub
+End Class
