@@ -3,16 +3,9 @@ Imports System.IO
 ''' <summary>
 ''' Tools > Connect to Datafeed and Disconnect from Datafeed through the running program, against the
 ''' feed's stand-in servers that DALRIZA.INI names (in the machine's shared data folder, a temp
-''' folder here).
+''' folder here). Part of the program's tests, so that it runs before the Exit test.
 ''' </summary>
-<Collection("Program")>
-<TestCaseOrderer("VelmeVik80.Tests.ExitLastOrderer", "VelmeVik80.Tests")>
-Public Class DataFeedTests
-    Private ReadOnly P As ProgramFixture
-
-    Public Sub New(ByVal oFixture As ProgramFixture)
-        P = oFixture
-    End Sub
+Partial Public Class ProgramTests
 
     Private Function LogText() As String
         Return File.ReadAllText(Path.Combine(P.AppDir, "VelmeVik.Log"))
