@@ -102,6 +102,7 @@ Partial Public Class CVTMDIMain
             Exit Sub
         End If
         CloseProfile()
+        ApplyDataCorrections()
 
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(sProfile)
         goProfileIni = New CIni(sProfile, INI_TABLE)

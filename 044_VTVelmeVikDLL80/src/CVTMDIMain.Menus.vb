@@ -221,10 +221,6 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuHelpForumClick", "help files and web pages")
     End Sub
 
-    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        NotJoined("mnuHelpRegistrationClick", "037 CSecurity (licence check)")
-    End Sub
-
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
         NotJoined("mnuHelpAboutClick", "039 VTCore80 frmAbout")
     End Sub
