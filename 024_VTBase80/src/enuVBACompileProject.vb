@@ -22,4 +22,25 @@
     enuCompileSetups
     enuCompileOptionTargets
     enuCompileTradeScopes
+    ' The same members under the names the script IDE (028 CIDE) uses: the groups, then the
+    ' single projects.
+    enuNone = enuCompileInvalid
+    enuAllTemplates = enuCompileAll
+    enuCustomProjects = enuCompileAllUserDefined
+    enuTemplates = enuCompileAllUserDefinedGlobal
+    enuListTemplates = enuCompileAllLists
+    enuStrategyTemplates = enuCompileAllStrategies
+    enuColorChartsTemplates = enuCompileAllColorCharts
+    enuTradePlansTemplates = enuCompileAllTradePlans
+    enuSetupsTemplates = enuCompileAllSetups
+    enuGlobalAndOmniPilot = enuCompileGlobal
+    enuOmniPilotOnly = enuCompileOuterloop
+    enuCustomProject = enuCompileUserDefined
+    enuListTemplate = enuCompileLists
+    enuStrategyTemplate = enuCompileStrategies
+    enuColorChartsTempl = enuCompileColorCharts
+    TradePlansTemplates = enuCompileTradePlans
+    SetupsTemplates = enuCompileSetups
+    enuOptionsTargets = enuCompileOptionTargets
+    TradeScopesTemplates = enuCompileTradeScopes
 End Enum

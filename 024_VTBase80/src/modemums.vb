@@ -256,6 +256,21 @@ End Enum
     enuAny = 17
     ' The same members under the names the brokerage engine uses.
     enumVBAScriptType_TradePlan = enuTradePlans
+    ' The same members under the names the script IDE (028 CIDE) uses.
+    enuNone = enuInvalid
+    enuIndicators = enuIndicator
+    enuSystems = enuSystem
+    enuStops = enuStop
+    enuStrategyFloat = enuFloatFunc
+    enuStrategyBool = enuBoolFunc
+    enuTechnicalFormula = enuTechFormula
+    enuColorCharts = enuColorChartsFunc
+    enuNamedFormula = enuNamedFormulas
+    enuFilters = enuFilter
+    enuMeasurements = enuMeasurement
+    enuSetups = enuSetupFunc
+    enuOptionsTargets = enuOptionTarget
+    enuAllScriptTypes = enuAny
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("8E926723-CA2F-4375-8ABC-AABC921E580D")> Public Enum enumShutdownMethod
