@@ -9,4 +9,7 @@
     enuHighest1
     ' The same members under the names the brokerage engine uses.
     High = enuHighest2
+    ' The lowest and highest priority, the bounds the script IDE (028 CIDE) notifies between.
+    First = enuLowest
+    Last = enuHighest1
 End Enum

@@ -114,6 +114,24 @@ Public Class CIDE
     ''' </summary>
     Private mcolProjectsCleanup As Specialized.StringCollection
 
+    ''' <summary>
+    ''' Creates the program's IDE (goIDE): its editor form, the listener that shows the scripts'
+    ''' DebugMsg output there, and the build stats file, which lives in the Temp directory with the
+    ''' builds it describes (a full build or a version change deletes it with them).
+    ''' </summary>
+    Public Sub New()
+        msStatsFile = AppPath() & VBA_DIRECTORY & VBA_TEMPDIRECTORY & "\VBAStats.ini"
+        mcolVBCompilers = New SortedList(Of String, CVBCompiler)(StringComparer.CurrentCultureIgnoreCase)
+        mcolCompileNotification = New Hashtable
+        mcolNotify = New SortedList(Of Integer, IOTVBAScriptNotify)
+        moHashNameLineTable = New Dictionary(Of String, SortedList(Of Integer, Integer))(StringComparer.OrdinalIgnoreCase)
+        mcolProjectsCleanup = New Specialized.StringCollection
+        mfrmIDE = New frmIDE
+        moListener = New CListener(mfrmIDE)
+        VTLanguage80._modMain._Initialize(moListener)
+        goIDE = Me
+    End Sub
+
     '******************************************************************************
     '* Method:      InitCompileGlobals
     '* ClassName:   CIDE
@@ -326,7 +344,7 @@ Public Class CIDE
             '******************************************************************************
             '*  Notify as deleted
             '******************************************************************************
-            For nPriority = enumNotifyPriority.Last To enumNotifyPriority.First Step -1
+            For nPriority = enumNotifyPriority.Last To enumNotifyPriority.First Step CType(-1, enumNotifyPriority)
                 For Each oNotification In mcolNotify.Values
                     If oNotification.VBAScriptNotifyPriority = nPriority Then
                         oNotification.VBAScriptDeleted(nScriptType, sProgID)
@@ -632,7 +650,7 @@ Public Class CIDE
             Dim nTicksStart As Long = Now.Ticks
 
             sErrorLog = ""
-            goMouse.Busy()
+            VCheck.modGlobals.goMouse.Busy()
 
             ' A full build first clears the temp directory and the stats file. The compiler list
             ' is passed so that DLLs still loaded by a compiler are kept. With the stats file
@@ -685,7 +703,7 @@ Public Class CIDE
             End If
 
 
-            goMouse.Done()
+            VCheck.modGlobals.goMouse.Done()
             goProcess.ProcessMajor = ""
 
             TraceTiming(nTicksStart, "Total build time: ")
@@ -1854,7 +1872,7 @@ Public Class CIDE
             goProcess.ProcessMajor = ""
 
             '  Fire "changed" events in reverse order
-            For i = enumNotifyPriority.Last To enumNotifyPriority.First Step -1
+            For i = enumNotifyPriority.Last To enumNotifyPriority.First Step CType(-1, enumNotifyPriority)
                 For Each oRuntimeNotify In mcolNotify.Values
                     If oRuntimeNotify.VBAScriptNotifyPriority = i Then
                         oRuntimeNotify.DelegatesUpdated(nCompileType)
@@ -1894,7 +1912,7 @@ Public Class CIDE
                 asAssembly(i) = GetVBAProgID(asScriptFiles(i), anScriptTypes(i))
             Next i
             '  Fire "changed" events in reverse order
-            For nPriority = enumNotifyPriority.Last To enumNotifyPriority.First Step -1
+            For nPriority = enumNotifyPriority.Last To enumNotifyPriority.First Step CType(-1, enumNotifyPriority)
                 For Each oNotification In mcolNotify.Values
                     If oNotification.VBAScriptNotifyPriority = nPriority Then
                         oNotification.VBAScriptChanged(anScriptTypes, asAssembly)
@@ -1902,7 +1920,7 @@ Public Class CIDE
                 Next
             Next nPriority
             '  Fire the final "changed" call in reverse order
-            For nPriority = enumNotifyPriority.Last To enumNotifyPriority.First Step -1
+            For nPriority = enumNotifyPriority.Last To enumNotifyPriority.First Step CType(-1, enumNotifyPriority)
                 For Each oNotification In mcolNotify.Values
                     If oNotification.VBAScriptNotifyPriority = nPriority Then
                         oNotification.VBAScriptChangedFinalCall()
@@ -2395,6 +2413,24 @@ Public Class CIDE
         Finally
         End Try
     End Function
+    ''' <summary>
+    ''' The scripts a build's error log names ("FileName: x; Line: n; description" lines), one entry
+    ''' each, with its first error's line and description.
+    ''' </summary>
+    Public Shared Function GetFailedFileVBAErrorMsg(ByVal sErrorLog As String) As VBAErrorMsg()
+        Dim colErrors As New List(Of VBAErrorMsg)
+        If sErrorLog Is Nothing Then Return colErrors.ToArray
+        For Each oMatch As Match In Regex.Matches(sErrorLog, "^\s*" & sERRORFILENAME & sERRORVALUESEP & "\s*([^" & sERRORITEMSEP & "\r\n]*)" & sERRORITEMSEP & "\s*(?:" & sERRORLINE & sERRORVALUESEP & "?\s*(\d+)[" & sERRORITEMSEP & ",]?)?\s*(.*?)\s*$", RegexOptions.Multiline)
+            Dim sName As String = oMatch.Groups(1).Value.Trim
+            If sName.Length = 0 OrElse colErrors.Exists(Function(t) String.Equals(t.sName, sName, StringComparison.OrdinalIgnoreCase)) Then Continue For
+            Dim tError As VBAErrorMsg
+            tError.sName = sName
+            If oMatch.Groups(2).Success Then tError.nLine = CInt(oMatch.Groups(2).Value)
+            tError.sDescription = oMatch.Groups(3).Value
+            colErrors.Add(tError)
+        Next
+        Return colErrors.ToArray
+    End Function
     '******************************************************************************
     '* Method:      GetInstance
     '* ClassName:   CIDE
@@ -2612,13 +2648,13 @@ Public Class CIDE
                 ' "\Indicators". The second is the full parent path with the parent folder as
                 ' project, such as "\ColorCharts\P". The third is the full parent path with the
                 ' grandparent folder as project, such as "\Strategies\P\Float".
-                If StrComp("\" & sCurrentDirectory, GetScriptDirectory(nScriptType, ""), vbTextCompare) = 0 OrElse StrComp(System.IO.Path.GetDirectoryName(sPath), sDirectories & GetScriptDirectory(nScriptType, sCurrentDirectory), vbTextCompare) = 0 _
-                    OrElse StrComp(System.IO.Path.GetDirectoryName(sPath), sDirectories & GetScriptDirectory(nScriptType, sCurrentDirectory2), vbTextCompare) = 0 Then
+                If SamePath("\" & sCurrentDirectory, GetScriptDirectory(nScriptType, "")) OrElse SamePath(System.IO.Path.GetDirectoryName(sPath), sDirectories & GetScriptDirectory(nScriptType, sCurrentDirectory)) _
+                    OrElse SamePath(System.IO.Path.GetDirectoryName(sPath), sDirectories & GetScriptDirectory(nScriptType, sCurrentDirectory2)) Then
                     Return nScriptType
                 End If
             Next
             ' Parsed copies in Temp get no type. This check comes before the file is read.
-            If StrComp(System.IO.Path.GetDirectoryName(sPath), sDirectories & VBA_TEMPDIRECTORY, vbTextCompare) = 0 Then
+            If SamePath(System.IO.Path.GetDirectoryName(sPath), sDirectories & VBA_TEMPDIRECTORY) Then
                 Return enumVBAScriptType.enuNone
             End If
 
@@ -2874,7 +2910,7 @@ Public Class CIDE
                 Dim nProject As Integer
                 For nProject = 0 To sProjects.Length - 1
                     ' Temp is skipped, so parsed copies are never listed.
-                    If StrComp(sProjects(nProject), AppPath() & VBA_DIRECTORY & VBA_TEMPDIRECTORY, vbTextCompare) <> 0 Then
+                    If Not SamePath(sProjects(nProject), AppPath() & VBA_DIRECTORY & VBA_TEMPDIRECTORY) Then
                         ' Only files directly inside each top-level folder are found here. Lists
                         ' and strategies sit one level deeper and are added below.
                         sProjectScripts = GetScriptFiles(sProjects(nProject), True)
@@ -3264,7 +3300,7 @@ Public Class CIDE
         ' A directory counts as global only when it equals a type folder built with an empty
         ' project name. When nothing matches, the function falls off the end and returns False.
         For nScriptType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuTradeScopeBool
-            If StrComp(sDirectory, sRoot & GetScriptDirectory(nScriptType, ""), vbTextCompare) = 0 Then
+            If SamePath(sDirectory, sRoot & GetScriptDirectory(nScriptType, "")) Then
                 Return True
             End If
         Next
@@ -3297,13 +3333,13 @@ Public Class CIDE
         ' gives "\Lists\", and neither equals a real folder path. That is why Temp, Strategies and
         ' Lists are checked separately below.
         For nScriptType = enumVBAScriptType.enuIndicators To enumVBAScriptType.enuTradeScopeBool
-            If StrComp(sDirectory, sPrefix & GetScriptDirectory(nScriptType, ""), vbTextCompare) = 0 Then Return True
+            If SamePath(sDirectory, sPrefix & GetScriptDirectory(nScriptType, "")) Then Return True
         Next
         '  Is directory the temp directory
-        If StrComp(sDirectory, AppPath() & VBA_DIRECTORY & VBA_TEMPDIRECTORY, vbTextCompare) = 0 Then Return True
+        If SamePath(sDirectory, AppPath() & VBA_DIRECTORY & VBA_TEMPDIRECTORY) Then Return True
         '  Starts with strategy or list directory
-        If StrComp(sDirectory, sPrefix & VBA_STRATEGIES, vbTextCompare) = 0 Then Return True
-        If StrComp(sDirectory, sPrefix & VBA_LISTS, vbTextCompare) = 0 Then Return True
+        If SamePath(sDirectory, sPrefix & VBA_STRATEGIES) Then Return True
+        If SamePath(sDirectory, sPrefix & VBA_LISTS) Then Return True
         '   Returns True if the script is in a reserved directory.
         Return False
     End Function
@@ -3609,7 +3645,7 @@ Public Class CIDE
             ' A parser exception is logged together with the full script text and returned as a
             ' parse error instead of being rethrown, so one bad script does not stop the other
             ' files.
-            LogError(New ApplicationException("Parsing errors: " & sScriptFunctionName, ex), Err.Number, Err.Description, True, True)
+            LogError(New ApplicationException("Parsing errors: " & sScriptFunctionName, ex), Err.Number, Err.Description, True)
             sError = sError & TL("Internal compiler error: " & ex.Message) & vbCrLf
             Return False
         End Try
@@ -3891,7 +3927,7 @@ Public Class CIDE
 
             asScripts = GetScriptFilesForProject(nCompileType, sProject)
             For nScript = 0 To asScripts.Length - 1
-                asToks = Split(asScripts(nScript), "\")
+                asToks = Split(asScripts(nScript).Replace("/"c, "\"c), "\")
                 ' Only files whose names start with the project name between single or double
                 ' underscores are deleted, ignoring case. For example, for project "Abc",
                 ' "_ABC_x.txt" and "__abc__y.txt" are deleted and "x.txt" stays.
@@ -3980,8 +4016,8 @@ Public Class CIDE
         ' is 6, so the middle part is "\Indicators" and the result is "C:\App\VBA\Temp\Trend.txt".
         ' A nested path such as "...\VBA\Strategies\P\Float\x.txt" also collapses to
         ' "...\VBA\Temp\x.txt". The path must contain "\VBA\".
-        nName = sFullPath.LastIndexOf("\"c)
-        nPath = InStr(sFullPath, VBA_DIRECTORY & "\", CompareMethod.Text) - 1
+        nName = sFullPath.LastIndexOfAny(New Char() {"\"c, "/"c})
+        nPath = InStr(sFullPath.Replace("/"c, "\"c), VBA_DIRECTORY & "\", CompareMethod.Text) - 1
 
         sFileName = sFullPath.Substring(nPath + VBA_DIRECTORY.Length, nName - nPath - VBA_DIRECTORY.Length)
         sParsedPath = sFullPath.Replace(sFileName, VBA_TEMPDIRECTORY)

@@ -81,6 +81,15 @@ Namespace Global.Editor
       mnExcludedUserType = nExcludedUserType
     End Sub
 
+    ''' <summary>
+    ''' The function's short name, the one scripts may call it by (e.g. "SMA").
+    ''' </summary>
+    Public ReadOnly Property Name() As String
+      Get
+        Return msName
+      End Get
+    End Property
+
   End Class
 
 End Namespace
