@@ -139,6 +139,11 @@ Public Class frmIDE
         tvwScripts.ExpandAll()
         tvwScripts.EndUpdate()
         If msCurrentFile.Length > 0 AndAlso Not IO.File.Exists(msCurrentFile) Then OpenScript("")
+        ' The IDE opens on a script: the first one listed when none is shown yet.
+        If msCurrentFile.Length = 0 AndAlso tvwScripts.Nodes.Count > 0 Then
+            tvwScripts.SelectedNode = tvwScripts.Nodes(0).Nodes(0)
+            OpenScript(CStr(tvwScripts.Nodes(0).Nodes(0).Tag))
+        End If
     End Sub
 
     ''' <summary>The scripts listed, by full path.</summary>

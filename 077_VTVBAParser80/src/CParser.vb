@@ -131,7 +131,8 @@ Public Class CParser
         Dim sElement As String = If(mbArrayResult, oReturnType.GetElementType, oReturnType).FullName
         colOut.Add(New KeyValuePair(Of String, Integer)("Option Strict Off", 1))
         colOut.Add(New KeyValuePair(Of String, Integer)("Public Module " & sModuleName, 1))
-        colOut.Add(New KeyValuePair(Of String, Integer)(sProcDeclaration, 1))
+        ' A module's functions can't be declared Overloads; the forms of a name overload all the same.
+        colOut.Add(New KeyValuePair(Of String, Integer)(Regex.Replace(sProcDeclaration, "\bOverloads\s+", "", RegexOptions.IgnoreCase), 1))
         colOut.Add(New KeyValuePair(Of String, Integer)("Dim NumRec As Integer = SymbolData.NumRec", 1))
         If mbArrayResult Then
             colOut.Add(New KeyValuePair(Of String, Integer)("Dim " & RESULT & "(NumRec - 1) As " & sElement, 1))
