@@ -38,8 +38,17 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditVotePCsClick", "018 VTVotingEngine80")
     End Sub
 
+    ''' <summary>
+    ''' The script IDE (028 VTVBA80), made on first use with the shipped scripts (AppPath\VBA) built; it
+    ''' opens on a script. The Pro licence (037 CSecurity.AuthorizedPRO) is not in the program yet and
+    ''' so not granted: the scripts open read-only.
+    ''' </summary>
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
-        NotJoined("mnuEditVBAClick", "028 VTVBA80 CIDE")
+        If VTVBA80.goIDE Is Nothing Then
+            Dim oIDE As New VTVBA80.CIDE
+            If IO.Directory.Exists(IO.Path.Combine(msAppPath, "VBA")) Then oIDE.InitCompileGlobals()
+        End If
+        VTVBA80.goIDE.ShowIDE(False)
     End Sub
 
     Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick

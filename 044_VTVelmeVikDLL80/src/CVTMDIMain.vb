@@ -46,6 +46,7 @@ Partial Public Class CVTMDIMain
         goGlobals.ConfigDatabasePath = IO.Path.Combine(msAppPath, PROGRAM_DB)
         goGlobals.goIni = New CIni(goGlobals.ConfigDatabasePath, INI_TABLE)
         goMainWindow = moUI.GetIWindowInfo()
+        goProcess = New CProcessStatus
         goBrokerManager = CreateBrokerManager()
 
         ' Profiles live in the PROFILES folder of the program's folder.
