@@ -149,6 +149,26 @@ Public Class ProgramTests
         Assert.Equal(240, Ini.LoadData("frmDirectX_1", "Height", 0))
     End Sub
 
+    ''' Edit > VBA makes the script IDE, builds the shipped scripts (AppPath\VBA) and opens the IDE on
+    ''' a script; without the Pro licence it is read-only.
+    <Fact>
+    Public Sub EditVBAOpensTheScriptIDEOnAScript()
+        Dim sScripts As String = IO.Path.Combine(P.AppDir, "VBA", "Indicators")
+        IO.Directory.CreateDirectory(sScripts)
+        IO.File.WriteAllText(IO.Path.Combine(sScripts, "Range.txt"), "#Indicator" & vbCrLf & "Return High - Low")
+
+        P.UI(Sub() P.Core.mnuEditVBAClick())
+        Dim asIDE() As String = P.UI(Function()
+                                           Dim frmIDE As Form = Application.OpenForms.Cast(Of Form).First(Function(f) f.Name = "frmIDE")
+                                           Dim oEditor As RichTextBox = CType(frmIDE.GetType.GetMethod("GetEditor").Invoke(frmIDE, Nothing), RichTextBox)
+                                           Dim asResult() As String = {frmIDE.Visible.ToString, frmIDE.Text, oEditor.Text, oEditor.ReadOnly.ToString}
+                                           frmIDE.Close()
+                                           Return asResult
+                                       End Function)
+        Assert.Equal({"True", "OmniLanguage - Range", "#Indicator" & vbCrLf & "Return High - Low", "True"}, asIDE)
+        Assert.Single(IO.Directory.GetFiles(IO.Path.Combine(P.AppDir, "VBA", "Temp"), "tmpVBA*.dll"))
+    End Sub
+
     <Fact>
     Public Sub ExitAsksWhenConfirmCloseIsOnAndClosesWhenTheUserSaysYes()
         ' Asked: No keeps the program running.
