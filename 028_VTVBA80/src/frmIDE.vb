@@ -79,16 +79,18 @@ Public Class frmIDE
         splEditor.Dock = System.Windows.Forms.DockStyle.Fill
         splEditor.Panel1.Controls.Add(txtEditor)
         splEditor.Panel2.Controls.Add(tabMessages)
-        splEditor.SplitterDistance = 420
 
         splMain.Dock = System.Windows.Forms.DockStyle.Fill
         splMain.Panel1.Controls.Add(tvwScripts)
         splMain.Panel2.Controls.Add(splEditor)
-        splMain.SplitterDistance = 220
 
         Controls.Add(splMain)
         Controls.Add(tlbMain)
         ResumeLayout(False)
+        PerformLayout()
+        ' The split sizes once the form has its size: the list narrow, the editor above the messages.
+        splMain.SplitterDistance = 220
+        splEditor.SplitterDistance = 420
     End Sub
 
     Private Shared Function NewMessageBox() As System.Windows.Forms.TextBox
@@ -124,9 +126,9 @@ Public Class frmIDE
         tvwScripts.BeginUpdate()
         tvwScripts.Nodes.Clear()
         For Each sFile As String In asFiles
-            Dim sFolder As String = IO.Path.GetDirectoryName(sFile)
-            If sFolder.StartsWith(sRoot, StringComparison.OrdinalIgnoreCase) Then sFolder = sFolder.Substring(sRoot.Length)
-            sFolder = sFolder.TrimStart("\"c, "/"c)
+            Dim sFolder As String = IO.Path.GetDirectoryName(sFile).Replace("/"c, "\"c)
+            If sFolder.StartsWith(sRoot.Replace("/"c, "\"c), StringComparison.OrdinalIgnoreCase) Then sFolder = sFolder.Substring(sRoot.Length)
+            sFolder = sFolder.TrimStart("\"c)
             Dim oFolder As System.Windows.Forms.TreeNode
             If tvwScripts.Nodes.ContainsKey(sFolder) Then
                 oFolder = tvwScripts.Nodes(sFolder)
