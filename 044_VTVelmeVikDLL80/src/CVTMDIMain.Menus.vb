@@ -38,16 +38,27 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditVotePCsClick", "018 VTVotingEngine80")
     End Sub
 
+    ''' <summary>
+    ''' The script IDE (028 VTVBA80), made on first use with the shipped scripts (AppPath\VBA) built; it
+    ''' opens on a script. The Pro licence (037 CSecurity.AuthorizedPRO) is not in the program yet and
+    ''' so not granted: the scripts open read-only.
+    ''' </summary>
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
-        NotJoined("mnuEditVBAClick", "028 VTVBA80 CIDE")
+        If VTVBA80.goIDE Is Nothing Then
+            Dim oIDE As New VTVBA80.CIDE
+            If IO.Directory.Exists(IO.Path.Combine(msAppPath, "VBA")) Then oIDE.InitCompileGlobals()
+        End If
+        VTVBA80.goIDE.ShowIDE(False)
     End Sub
 
     Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
-        NotJoined("mnuExchangeEditClick", "040 VTExchangeMgr80")
+        Dim oExchangeMgr As New VTExchangeMgr80.CExchangeMgr(goGlobals.ConfigDatabasePath)
+        oExchangeMgr.EditExchanges(CType(moUI, IWin32Window))
     End Sub
 
     Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
-        NotJoined("mnuHolidayEditClick", "040 VTExchangeMgr80")
+        Dim oExchangeMgr As New VTExchangeMgr80.CExchangeMgr(goGlobals.ConfigDatabasePath)
+        oExchangeMgr.EditHolidays(CType(moUI, IWin32Window))
     End Sub
 
     Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
@@ -248,10 +259,6 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuHelpForumClick", "help files and web pages")
     End Sub
 
-    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        NotJoined("mnuHelpRegistrationClick", "037 CSecurity (licence check)")
-    End Sub
-
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
         NotJoined("mnuHelpAboutClick", "039 VTCore80 frmAbout")
     End Sub
@@ -339,19 +346,23 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
-        NotJoined("mnuTestErrorHandlingExchangeMgrSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTExchangeMgr80.CExchangeMgrLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingExchangeMgrUnSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrUnSolvedClick
-        NotJoined("mnuTestErrorHandlingExchangeMgrUnSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTExchangeMgr80.CExchangeMgrLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingGraphsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsSolvedClick
-        NotJoined("mnuTestErrorHandlingGraphsSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTGraphs80.COTGraphsLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingGraphsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsUnsolvedClick
-        NotJoined("mnuTestErrorHandlingGraphsUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTGraphs80.COTGraphsLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
@@ -379,11 +390,13 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
-        NotJoined("mnuTestErrorHandlingControlsSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTControls80.CVTControlsLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingControlsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsUnsolvedClick
-        NotJoined("mnuTestErrorHandlingControlsUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTControls80.CVTControlsLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
