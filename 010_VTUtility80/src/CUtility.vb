@@ -9,11 +9,31 @@ Public Class CUtility
     ''' <summary>
     ''' True when another copy of this program is already running.
     ''' </summary>
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
     Public Function PrevInstance() As Boolean
+        Dim sProgram As String = IO.Path.GetFileNameWithoutExtension(Reflection.Assembly.GetCallingAssembly().Location)
         Dim oCurrent As Process = Process.GetCurrentProcess()
-        For Each oProcess As Process In Process.GetProcessesByName(oCurrent.ProcessName)
-            If oProcess.Id <> oCurrent.Id Then Return True
+        For Each oProcess As Process In Process.GetProcesses()
+            If oProcess.Id <> oCurrent.Id AndAlso RunsProgram(oProcess, sProgram) Then Return True
         Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Windows names a process after its program; Mono names it after the runtime, and the
+    ''' process's command line names the program.
+    ''' </summary>
+    Private Shared Function RunsProgram(ByVal oProcess As Process, ByVal sProgram As String) As Boolean
+        Try
+            If String.Equals(oProcess.ProcessName, sProgram, StringComparison.OrdinalIgnoreCase) Then Return True
+            Dim sCommandLine As String = "/proc/" & oProcess.Id & "/cmdline"
+            If Not IO.File.Exists(sCommandLine) Then Return False
+            For Each sArgument As String In IO.File.ReadAllText(sCommandLine).Split(ChrW(0))
+                If sArgument.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(IO.Path.GetFileNameWithoutExtension(sArgument), sProgram, StringComparison.OrdinalIgnoreCase) Then Return True
+            Next
+        Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is InvalidOperationException
+            ' the process ended while it was read
+        End Try
         Return False
     End Function
 
