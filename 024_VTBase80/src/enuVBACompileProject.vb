@@ -22,6 +22,27 @@
     enuCompileSetups
     enuCompileOptionTargets
     enuCompileTradeScopes
+    ' The same members under the names the script IDE (028 CIDE) uses: the groups, then the
+    ' single projects.
+    enuNone = enuCompileInvalid
+    enuAllTemplates = enuCompileAll
+    enuCustomProjects = enuCompileAllUserDefined
+    enuTemplates = enuCompileAllUserDefinedGlobal
+    enuListTemplates = enuCompileAllLists
+    enuStrategyTemplates = enuCompileAllStrategies
+    enuColorChartsTemplates = enuCompileAllColorCharts
+    enuTradePlansTemplates = enuCompileAllTradePlans
+    enuSetupsTemplates = enuCompileAllSetups
+    enuGlobalAndOmniPilot = enuCompileGlobal
+    enuOmniPilotOnly = enuCompileOuterloop
+    enuCustomProject = enuCompileUserDefined
+    enuListTemplate = enuCompileLists
+    enuStrategyTemplate = enuCompileStrategies
+    enuColorChartsTempl = enuCompileColorCharts
+    TradePlansTemplates = enuCompileTradePlans
+    SetupsTemplates = enuCompileSetups
+    enuOptionsTargets = enuCompileOptionTargets
+    TradeScopesTemplates = enuCompileTradeScopes
     ' The names the voting engine (018) uses for these values:
     vbcTradePlan = enuCompileTradePlans
     enuVBACPStrategy = enuCompileStrategies

@@ -9,6 +9,9 @@
     enuHighest1
     ' The same members under the names the brokerage engine uses.
     High = enuHighest2
+    ' The lowest and highest priority, the bounds the script IDE (028 CIDE) notifies between.
+    First = enuLowest
+    Last = enuHighest1
     ' The names the voting engine (018) uses for these values:
     NotifyPriorityNone = enuLowest
     ciVTBase80_NotifyPriorityMedium = enuMedium
