@@ -236,7 +236,6 @@ Partial Public Class CBlockTradePlans
         Try
             Dim sStategyFilePath As String
             Dim bPrevLoaded As Boolean
-            Dim oCustomSymbolInfo As CustomSymbolInfo
             Dim sOrigStrategyUniqueID As String
             Dim sStrategy As String
             Dim sUniqueID As String

@@ -275,7 +275,7 @@ Partial Public Class CStrategyManager
                         If bChanged Then
                             ' Existing orders for the profile are deleted whenever any group
                             ' setting changed.
-                            COrders.DeleteAllOrders(sProfileName, "")
+                            VTReportingEngine80.COrders.DeleteAllOrders(sProfileName, "")
                         End If
                         ' Settings are saved on every OK, even when nothing changed. Cancel
                         ' saves nothing.

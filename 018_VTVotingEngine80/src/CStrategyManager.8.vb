@@ -426,7 +426,7 @@ Partial Public Class CStrategyManager
         Dim oOrders() As COrderStrategy
         Dim nCount As Integer
 
-        nCount = CType(oSignals, CVoteLineBase).GetOrders(nPeriodicity, nCompression, oOrders)
+        nCount = oSignals.GetOrders(nPeriodicity, nCompression, oOrders)
         If nCount = 0 Then Exit Sub
 
         For nIndex = 0 To nCount - 1
@@ -452,7 +452,7 @@ Partial Public Class CStrategyManager
         Dim oStrategy As CStrategyBlockBase
         Dim oStrategySigs As CVotingSignalsBase
 
-        nOrders = CType(oSignals, CVoteLineBase).GetOrders(oDP.Periodicity, oDP.Compression, oOrders)
+        nOrders = oSignals.GetOrders(oDP.Periodicity, oDP.Compression, oOrders)
         If nOrders = 0 Then Exit Sub
 
         oOrder = oOrders(oOrders.Length - 1)

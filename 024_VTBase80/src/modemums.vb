@@ -518,6 +518,7 @@ End Enum
     enuSystemClassDivergence
     ' The names the voting engine (018) uses for these values:
     TradePlan = 5
+    enuStopsClass = 6
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("63A36ED4-53D7-43D0-A54A-F4BCE0706F56")> Public Enum enuSystemPalette

@@ -22,4 +22,30 @@ Public Module modSDKWrapper
         End Get
     End Property
 
+    Private ReadOnly mcolWrappers As New SortedList(Of String, String)(StringComparer.OrdinalIgnoreCase)
+    Private mdLastModified As Date = Date.MinValue
+
+    ''' <summary>
+    ''' Adds (or replaces) the script function CCreateWrapper wrote for the SDK plug-in sProgID;
+    ''' dDllModified is the plug-in DLL's last write time, the newest of which is Modified.
+    ''' </summary>
+    Public Sub AddToModule(ByVal sWrapper As String, ByVal sProgID As String, ByVal dDllModified As Date)
+        mcolWrappers(sProgID) = sWrapper
+        If dDllModified > mdLastModified Then mdLastModified = dDllModified
+    End Sub
+
+    ''' <summary>The SDKWrapper module's text: every function added, in ProgId order.</summary>
+    Public ReadOnly Property ModuleCode() As String
+        Get
+            Return "Public Module SDKWrapper" & vbCrLf & String.Join(vbCrLf, mcolWrappers.Values) & "End Module" & vbCrLf
+        End Get
+    End Property
+
+    ''' <summary>The newest last write time of the SDK plug-ins added (Date.MinValue when none).</summary>
+    Public ReadOnly Property Modified() As Date
+        Get
+            Return mdLastModified
+        End Get
+    End Property
+
 End Module
