@@ -128,7 +128,7 @@ End Class
 
 
 Public Class CAIProbe
-    Private moAIResults As CAIResults
+    Private moAIResults As New CAIResults
     ' AI rule number
     Private mnRule As Integer
     ' AI Rule Record

@@ -25,9 +25,13 @@ Public Module modAITypes
         HT_NoBitOp = 2
         ' The names the voting engine (018) uses for these values:
         aiBoolean = HT_NoBitOp
-        ' The names the voting engine (018) uses for these values:
         aiValue = Value
         aiRange = Bin
+        ' and, in the GA block's form, by how many states each has (on/off, three, the bins):
+        enuScale = HT_NoBitOp
+        enuPercent = Bin
+        enuPrice = Value
+        enuValue = Value
         ' A value the GA cuts into zones:
         aiZone = 3
     End Enum

@@ -1,6 +1,4 @@
 ' TEMPORARY scaffolding to reach body errors
-Public Class ctlAIEditor
-End Class
 Public Class CSecurity
  Public Function AuthorizedARM3(n As VTBase80.enuSymbolType) As Boolean
  End Function
@@ -21,7 +19,3 @@ Public Class CSecurity
  Public Sub SystemsAuthorization(o As VTBase80.CLibraryBase, n As Integer, s As String)
  End Sub
 End Class
-Namespace Global.VTUtility80
-Public Class ctlCurvePlot
-End Class
-End Namespace
