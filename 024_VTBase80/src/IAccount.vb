@@ -39,6 +39,10 @@ Public Interface IAccount
         enuFee = 3
         ' The same members under the names the brokerage engine uses.
         acCapital = enuDeposit
+        ' The names of the paper client: cash added, and cash taken (assets bought, interest paid).
+        ttAdditiveTransaction = enuDeposit
+        ttAssetTransaction = enuWithdrawal
+        ttTradeInterest = enuFee
     End Enum
 
     <Guid("5FD7C5C0-91E3-4490-B520-CE4DAD71830C")> _

@@ -572,6 +572,8 @@ Public Interface IOrder
         SellShort = enuSellShort
         Cover = enuCover
         BuyToCover = enuCover
+        oaSell = enuSell
+        oaBuyToCover = enuCover
     End Enum
 
     <Guid("3F2270B2-2B38-431D-A841-F857BB767AE3")> _
@@ -654,6 +656,8 @@ Public Interface IOrder
         ExecReceivedPartialyFilled = enuOrderExecuting
         ExecReceivedFilled = enuOrderExecuted
         ExecReceivedRejected = enuOrderRejected
+        oeOrderCancelled = enuOrderCanceled
+        oeOrderFilled = enuOrderExecuted
     End Enum
 
     ''' <summary>
@@ -743,6 +747,12 @@ Public Interface IOrder
         StopLimit = enuStopLimit
         MarketClose = enuCondOrdMarket
         MarketOnClose = enuMarketClose
+        MarketOnOpen = enuMarketOpen
+        TrailingStop = enuTrailingStop
+        vtOrdTypeLimit = enuLimit
+        vtOrdTypeMarketOnClose = enuMarketClose
+        ' The paper client's order that closes a position at once, a market order.
+        otClosePosition = enuMarket
     End Enum
 
     ''' <summary>
@@ -769,6 +779,10 @@ Public Interface IOrder
         IOC = enuIOC
         RightNow = enuIOC
         OPG = enuOPG
+        GoodTillCanceled = enuGTC
+        ImmediateOrCancel = enuIOC
+        itfGoodTillCancel = enuGTC
+        vtOrdTIFDay = enuDay
     End Enum
 
     Property AccountName() As String

@@ -56,6 +56,9 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' The same members under the names the paper client uses.
+    Options = enuSymbolTypeOption
+    symtStock = enuSymbolTypeStock
 End Enum
 
 

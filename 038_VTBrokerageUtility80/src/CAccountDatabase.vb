@@ -80,6 +80,23 @@ Public Class CAccountDatabase
     End Sub
 
     ''' <summary>
+    ''' Deletes the stored account of that name.
+    ''' </summary>
+    Public Sub Remove(ByVal sAccountName As String)
+        Dim oRS As dao.Recordset = moDB.OpenRecordset(modCommGlobal.ACCOUNTS_TABLE)
+
+        Try
+            Do While Not oRS.EOF
+                If StrComp(CStr(oRS.Fields("Broker").Value), msBroker, CompareMethod.Text) = 0 AndAlso _
+                   StrComp(CStr(oRS.Fields("AccountName").Value), sAccountName, CompareMethod.Text) = 0 Then oRS.Delete()
+                oRS.MoveNext()
+            Loop
+        Finally
+            oRS.Close()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The database belongs to the caller and stays open.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -162,10 +162,11 @@ namespace DAO
 
         public void MoveNext()
         {
+            // After Delete the next row already stands at the deleted row's place (past the end
+            // when the last row was deleted).
+            if (mbDeleted) { mbDeleted = false; return; }
             if (EOF) throw JetError.Make(3021, "No current record.");
-            // After Delete the next row already stands at the deleted row's place.
-            if (mbDeleted) mbDeleted = false;
-            else mnPos += 1;
+            mnPos += 1;
         }
 
         /// <summary>Deletes the current row from its table; MoveNext then goes to the row after it.</summary>

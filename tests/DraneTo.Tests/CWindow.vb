@@ -1,0 +1,46 @@
+''' Works the program's windows as a user does: finds their fields by label, buttons by caption,
+''' and fills a dialog when it shows.
+Public Class CWindow
+
+    Public Shared Function Find(Of TControl As Control)(ByVal oParent As Control, ByVal sText As String) As TControl
+        For Each oControl As Control In oParent.Controls
+            If TypeOf oControl Is TControl AndAlso (sText Is Nothing OrElse oControl.Text = sText) Then Return CType(oControl, TControl)
+            Dim oFound As TControl = Find(Of TControl)(oControl, sText)
+            If oFound IsNot Nothing Then Return oFound
+        Next
+        Return Nothing
+    End Function
+
+    Public Shared Function FieldAfter(ByVal oParent As Control, ByVal sLabel As String) As Control
+        Dim oLabel As Label = Find(Of Label)(oParent, sLabel)
+        Return oLabel.Parent.Controls(oLabel.Parent.Controls.IndexOf(oLabel) + 1)
+    End Function
+
+    ''' The open window of that type.
+    Public Shared Function Open(Of TForm As Form)() As TForm
+        For Each oForm As Form In Application.OpenForms
+            If TypeOf oForm Is TForm AndAlso oForm.Visible Then Return CType(oForm, TForm)
+        Next
+        Return Nothing
+    End Function
+
+    ''' The next time a TForm dialog shows, fill it and press its OK button.
+    Public Shared Sub WhenShown(Of TForm As Form)(ByVal fnFill As Action(Of TForm))
+        Dim fnIdle As EventHandler = Nothing
+        fnIdle = Sub(sender, e)
+                     Dim oForm As TForm = Open(Of TForm)()
+                     If oForm Is Nothing Then Exit Sub
+                     RemoveHandler Application.Idle, fnIdle
+                     fnFill(oForm)
+                     CType(oForm.AcceptButton, Button).PerformClick()
+                 End Sub
+        AddHandler Application.Idle, fnIdle
+    End Sub
+
+    ''' The first list of the page with that caption, its first row selected.
+    Public Shared Sub SelectFirst(ByVal oForm As Form, ByVal sPage As String)
+        Dim oList As ListView = Find(Of ListView)(Find(Of TabPage)(oForm, sPage), Nothing)
+        oList.Items(0).Selected = True
+    End Sub
+
+End Class
