@@ -83,6 +83,16 @@ namespace TordeRex
         string OrderNumber { get; }
         string Symbol { get; }
         MiroliaAccount Account { get; }
+        // The order as Submit or Replace gave it (codes of enumOrderValue), the route it went to
+        // and the shares filled so far.
+        int BuySell { get; }
+        int Quantity { get; }
+        int SharesFilled { get; }
+        double Price { get; }
+        double StopPrice { get; }
+        int OrderType { get; }
+        int TimeInForce { get; }
+        string Market { get; }
     }
 
     [ComImport, Guid("2397E987-F7AC-4EF1-8959-93299079FEE9"), TypeLibType((short) 0x1040)]
@@ -269,6 +279,9 @@ namespace TordeRex
         /// </summary>
         [DispId(0x1a)]
         bool IsAllowableTif([In] int lTif);
+
+        // Properties callers read; the declarations above list methods only.
+        string Name { get; }
     }
 
     [ComImport, TypeLibType((short) 0x1040), Guid("A6049C98-6E53-4911-8B99-5B10C34563B9")]

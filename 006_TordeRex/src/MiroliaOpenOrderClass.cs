@@ -9,5 +9,13 @@ namespace TordeRex {
 		public virtual extern string OrderNumber { get; }
 		public virtual extern string Symbol { get; }
 		public virtual extern MiroliaAccount Account { get; }
+		public virtual extern int BuySell { get; }
+		public virtual extern int Quantity { get; }
+		public virtual extern int SharesFilled { get; }
+		public virtual extern double Price { get; }
+		public virtual extern double StopPrice { get; }
+		public virtual extern int OrderType { get; }
+		public virtual extern int TimeInForce { get; }
+		public virtual extern string Market { get; }
 	}
 }

@@ -16,5 +16,6 @@ namespace TordeRex {
 		public virtual extern bool IsAllowableVolType([System.Runtime.InteropServices.In] int lVolType);
 		[System.Runtime.InteropServices.DispId(26), System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.InternalCall)]
 		public virtual extern bool IsAllowableTif([System.Runtime.InteropServices.In] int lTif);
+		public virtual extern string Name { get; }
 	}
 }

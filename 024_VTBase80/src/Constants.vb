@@ -562,6 +562,10 @@ Public Enum enuMode
     RecoveryBackfill = STARTUP_MODE
     ELITEREPLAY = REMOTE_MODE
     HTMLView = WELCOME_MODE
+    ' The same members under the names the MB Trading client uses.
+    Live = REAL_MODE
+    Simulator = SIMULATION_MODE
+    DailySimulator = EndOfDay
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _

@@ -59,6 +59,10 @@
     ' The same members under the names the paper client uses.
     Options = enuSymbolTypeOption
     symtStock = enuSymbolTypeStock
+    ' The same members under the names the MB Trading client uses.
+    EquityOption = enuSymbolTypeOption
+    FuturesOption = eSymbolTypeFuturesOption
+    ForexCrossRate = enuSymbolTypeForex
 End Enum
 
 

@@ -910,7 +910,7 @@ Partial Public Class CMBClient
     ''' </summary>
     Public Function CloseSubPosition(
         ByVal oSubPosition As IPosition,
-        ByRef sError As String) As Boolean
+        ByRef sError As String) As Boolean Implements IBrokerClient.CloseSubPosition
 
         Dim oPosition As IPositionManager
         Dim oOrderDetails As VTBase80.IBrokerClient.TypePlaceOrderDetails
@@ -1289,7 +1289,7 @@ Partial Public Class CMBClient
                 ' Today's date at the requested local hour and minute, with seconds dropped. For
                 ' example, 14:35:50 becomes today 14:35:00 and is then converted to UTC for
                 ' Submit.
-                tOrderDetails.dTriggerTime = goTradePeriodMgr.TimeZoneMgr.ConvertDateToUTC(tOrderDetails.dTriggerTime)
+                tOrderDetails.dTriggerTime = goTradePeriodMgr.TimeZoneMgr.ConvertDateToUTC(tOrderDetails.dTriggerTime, enuNSTimeZone.enuTZSystem, True)
             Else
                 ' Without a trigger, Submit receives the default Date value.
                 tOrderDetails.dTriggerTime = Nothing
@@ -1526,7 +1526,7 @@ Partial Public Class CMBClient
 
     Public Sub ProcessEntirePortfolio(
         ByVal nPeriodicity As enuPeriodicity,
-        ByVal nCompression As Short)
+        ByVal nCompression As Short) Implements IBrokerClient.ProcessEntirePortfolio
 
         Dim sNativeError As String = String.Empty
 
@@ -1792,7 +1792,7 @@ Partial Public Class CMBClient
     ''' flags and collections therefore happen on the synchronization control's thread, in the order
     ''' the events were queued. When moThreadSynch is Nothing the event is dropped.
     ''' </summary>
-    Private Sub moMBCommManager_OnHealthUpdate(ByVal nIndex As TelleRo.enumServerIndex, ByVal nState As MBTQUOTELib.enumConnectionState)
+    Private Sub moMBCommManager_OnHealthUpdate(ByVal nIndex As TelleRo.enumServerIndex, ByVal nState As MBTQUOTELib.enumConnectionState) Handles moMBCommManager.OnHealthUpdate
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1808,7 +1808,7 @@ Partial Public Class CMBClient
     ''' Forwarded whatever the disconnect state is. The queued handler calls Disconnect, whose own
     ''' guard stops a nested run.
     ''' </summary>
-    Private Sub moMBCommManager_OnCriticalShutdown()
+    Private Sub moMBCommManager_OnCriticalShutdown() Handles moMBCommManager.OnCriticalShutdown
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1829,7 +1829,7 @@ Partial Public Class CMBClient
     ''' a logged-in flag during teardown. A handler queued just before Disconnect started can still
     ''' run after it.
     ''' </summary>
-    Private Sub moMBQuotesClient_OnConnect(ByVal lErrorCode As Integer)
+    Private Sub moMBQuotesClient_OnConnect(ByVal lErrorCode As Integer) Handles moMBQuotesClient.OnConnect
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1846,7 +1846,7 @@ Partial Public Class CMBClient
     ''' Close events are forwarded even while mbDisconnecting is set, so the close handlers always
     ''' get to clear the flags.
     ''' </summary>
-    Private Sub moMBQuotesClient_OnClose(ByVal lErrorCode As Integer)
+    Private Sub moMBQuotesClient_OnClose(ByVal lErrorCode As Integer) Handles moMBQuotesClient.OnClose
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1858,7 +1858,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBQuotesClient_OnLogonSucceed()
+    Private Sub moMBQuotesClient_OnLogonSucceed() Handles moMBQuotesClient.OnLogonSucceed
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1875,7 +1875,7 @@ Partial Public Class CMBClient
 
 #Region " MIROLIA Order Client Events "
 
-    Private Sub moMBOrderClient_OnConnect(ByVal lErrorCode As Integer)
+    Private Sub moMBOrderClient_OnConnect(ByVal lErrorCode As Integer) Handles moMBOrderClient.OnConnect
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1888,7 +1888,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnClose(ByVal lErrorCode As Integer)
+    Private Sub moMBOrderClient_OnClose(ByVal lErrorCode As Integer) Handles moMBOrderClient.OnClose
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1900,7 +1900,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnLogonSucceed()
+    Private Sub moMBOrderClient_OnLogonSucceed() Handles moMBOrderClient.OnLogonSucceed
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1913,7 +1913,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnAccountLoaded(ByVal oMBAccount As TordeRex.MiroliaAccount)
+    Private Sub moMBOrderClient_OnAccountLoaded(ByVal oMBAccount As TordeRex.MiroliaAccount) Handles moMBOrderClient.OnAccountLoaded
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1926,7 +1926,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnBalanceUpdate(ByVal oMBAccount As TordeRex.MiroliaAccount)
+    Private Sub moMBOrderClient_OnBalanceUpdate(ByVal oMBAccount As TordeRex.MiroliaAccount) Handles moMBOrderClient.OnBalanceUpdate
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1939,7 +1939,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnDefaultAccountChanged(ByVal oMBAccount As TordeRex.MiroliaAccount)
+    Private Sub moMBOrderClient_OnDefaultAccountChanged(ByVal oMBAccount As TordeRex.MiroliaAccount) Handles moMBOrderClient.OnDefaultAccountChanged
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1952,7 +1952,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnSubmit(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder)
+    Private Sub moMBOrderClient_OnSubmit(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder) Handles moMBOrderClient.OnSubmit
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1965,7 +1965,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnAcknowledge(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder)
+    Private Sub moMBOrderClient_OnAcknowledge(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder) Handles moMBOrderClient.OnAcknowledge
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1978,7 +1978,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnExecute(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder)
+    Private Sub moMBOrderClient_OnExecute(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder) Handles moMBOrderClient.OnExecute
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1991,7 +1991,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnReplacePlaced(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder)
+    Private Sub moMBOrderClient_OnReplacePlaced(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder) Handles moMBOrderClient.OnReplacePlaced
         Dim sNativeError As String = String.Empty
 
         Try
@@ -2004,7 +2004,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnReplaceRejected(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder)
+    Private Sub moMBOrderClient_OnReplaceRejected(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder) Handles moMBOrderClient.OnReplaceRejected
         Dim sNativeError As String = String.Empty
 
         Try
@@ -2017,7 +2017,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnRemove(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder)
+    Private Sub moMBOrderClient_OnRemove(ByVal oMBOpenOrder As TordeRex.MiroliaOpenOrder) Handles moMBOrderClient.OnRemove
         Dim sNativeError As String = String.Empty
 
         Try
@@ -2030,7 +2030,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnHistoryAdded(ByVal oMBHistOrder As TordeRex.MiroliaOrderHistory)
+    Private Sub moMBOrderClient_OnHistoryAdded(ByVal oMBHistOrder As TordeRex.MiroliaOrderHistory) Handles moMBOrderClient.OnHistoryAdded
         Dim sNativeError As String = String.Empty
 
         Try
@@ -2043,7 +2043,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnPositionAdded(ByVal oMBPosition As TordeRex.MiroliaPosition)
+    Private Sub moMBOrderClient_OnPositionAdded(ByVal oMBPosition As TordeRex.MiroliaPosition) Handles moMBOrderClient.OnPositionAdded
         Dim sNativeError As String = String.Empty
 
         Try
@@ -2056,7 +2056,7 @@ Partial Public Class CMBClient
         End Try
     End Sub
 
-    Private Sub moMBOrderClient_OnPositionUpdated(ByVal oMBPosition As TordeRex.MiroliaPosition)
+    Private Sub moMBOrderClient_OnPositionUpdated(ByVal oMBPosition As TordeRex.MiroliaPosition) Handles moMBOrderClient.OnPositionUpdated
         Dim sNativeError As String = String.Empty
 
         Try
@@ -3143,18 +3143,17 @@ Partial Public Class CMBClient
 #Region " MB Trading Startup/Shutdown Functions "
 
     ''' <summary>
-    ''' Detects the desktop software by whether its settings key exists under HKCU, opened
-    ''' read-only. A filtered exception is logged and the result is False.
+    ''' Detects the desktop software by whether its settings key exists. Without a Windows
+    ''' registry the desktop keeps that key as a settings file under the user's application data
+    ''' (SOFTWARE is left out of its path). A filtered exception is logged and the result is False.
     ''' </summary>
     Public Function IsMBInstalled() As Boolean
         Dim sNativeError As String = String.Empty
 
         Try
-            Dim objInst As RegistryKey
             Dim sKey As String = "SOFTWARE\MBTrading\MIROLIA Desktop\SettingsGlobal"
-            objInst = Registry.CurrentUser.OpenSubKey(sKey, False)
 
-            Return objInst IsNot Nothing
+            Return IO.File.Exists(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), sKey.Substring(sKey.IndexOf("\"c) + 1).Replace("\"c, IO.Path.DirectorySeparatorChar) & ".ini"))
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
             'Log the following error...
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeError)

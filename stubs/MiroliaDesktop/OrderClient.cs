@@ -92,6 +92,7 @@ namespace MiroliaDesktop
                 }
                 var oOrder = new DesktopOrder(Desktop.NextOrderNumber(), oAccount, bstrSymbol, lBuySell);
                 oOrder.Change(lVolume, lOrdType, lTif, dPrice, dStopPrice, dPriceOther);
+                oOrder.Market = bstrMarket;
                 Desktop.Orders.Add(oOrder);
                 pbstrRetMsg = oOrder.OrderNumber;
                 string sReject = DesktopOrder.Fault(lBuySell, lVolume, lOrdType, dPrice, dStopPrice, dPriceOther)

@@ -127,6 +127,14 @@ namespace MiroliaDesktop
         public string OrderNumber { get; private set; }
         public string Symbol { get; private set; }
         public MiroliaAccount Account { get { return moAccount; } }
+        public int BuySell { get { return mnBuySell; } }
+        public int Quantity { get { return mnQuantity; } }
+        public int SharesFilled { get { return mnFilled; } }
+        public double Price { get { return mdPrice; } }
+        public double StopPrice { get { return mdStopPrice; } }
+        public int OrderType { get { return mnOrdType; } }
+        public int TimeInForce { get { return mnTif; } }
+        public string Market { get; internal set; }
 
         internal void Change(int nQuantity, int nOrdType, int nTif, double dPrice, double dStopPrice, double dPriceOther)
         {
@@ -245,9 +253,21 @@ namespace MiroliaDesktop
         public string Name { get; private set; }
 
         public bool IsExchangeSupported(string bstrExchange) { throw Desktop.NotHere(); }
-        public bool IsAllowableOrderType(int lOrdType) { throw Desktop.NotHere(); }
         public bool IsAllowableVolType(int lVolType) { throw Desktop.NotHere(); }
-        public bool IsAllowableTif(int lTif) { throw Desktop.NotHere(); }
+
+        /// <summary>
+        /// Every route takes the order types the desktop fills (market, limit, stop, stop limit,
+        /// trailing stop) and its four times in force.
+        /// </summary>
+        public bool IsAllowableOrderType(int lOrdType)
+        {
+            return lOrdType >= (int)enumOrderValue.ovMarket && lOrdType <= (int)enumOrderValue.ovTrailingStop;
+        }
+
+        public bool IsAllowableTif(int lTif)
+        {
+            return lTif >= (int)enumOrderValue.ovDay && lTif <= (int)enumOrderValue.ovFOK;
+        }
     }
 
     /// <summary>
