@@ -697,7 +697,7 @@ Public Class CTranscendClient
     ''' Closes one sub-position with a market Day order on the default route for its closeable
     ''' quantity. Returns True once the order is queued, not when it fills.
     ''' </summary>
-    Public Function CloseSubPosition(ByVal oSubPosition As VTBase80.IPosition, ByRef sError As String) As Boolean
+    Public Function CloseSubPosition(ByVal oSubPosition As VTBase80.IPosition, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.CloseSubPosition
         Dim sNatvError As String = String.Empty
         Dim sLocalError As String
         Dim nSymbolAction As VTBase80.IOrder.enuOrderAction
@@ -861,7 +861,7 @@ Public Class CTranscendClient
         sError = VCheck.modLocalize.TL("Account deletion is not supported in Transcend.") : Return False
     End Function
 
-    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
+    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.DeleteAllAccounts
         Dim sNatvError As String = String.Empty
         Try
             sError = VCheck.modLocalize.TL("Account deletion is not supported in Transcend.")
@@ -1222,7 +1222,7 @@ Public Class CTranscendClient
 
     End Sub
 
-    Public Overloads Sub ProcessEntirePortfolio(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short)
+    Public Overloads Sub ProcessEntirePortfolio(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) Implements VTBase80.IBrokerClient.ProcessEntirePortfolio
         Dim sNatvError As String = String.Empty
         Try
 
