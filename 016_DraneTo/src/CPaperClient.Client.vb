@@ -263,11 +263,6 @@ Partial Public Class CPaperClient
             sOrderToken = TL("Account '%1' does not exist.", tOrderDetails.sAccountName)
             Return False
         End If
-        If tOrderDetails.nPeriodicity = 0 Then
-            tOrderDetails.nPeriodicity = VTBase80.enuPeriodicity.enuPeriodDaily
-            tOrderDetails.nCompression = 1
-        End If
-
         oOrder = CreateOrder(tOrderDetails, Nothing, 0, Date.MinValue, dNow)
         If oOrder Is Nothing Then
             sOrderToken = TL("The entered symbol '%1' could not be found.", tOrderDetails.sSymbol)
@@ -970,7 +965,7 @@ Partial Public Class CPaperClient
             If StrComp(oManager.Symbol, sSymbol, CompareMethod.Text) = 0 AndAlso StrComp(oManager.Country, sCountry, CompareMethod.Text) = 0 AndAlso _
                StrComp(oManager.Exchange, sExchange, CompareMethod.Text) = 0 AndAlso oManager.SymbolType = nSymbolType Then
                 For Each oPosition As VTBase80.IPosition In oManager.Positions
-                    oDP = moDataManager.GetDP(oManager.Symbol, oManager.Country, oManager.Exchange, oManager.SymbolType, If(oPosition.Periodicity = 0, VTBase80.enuPeriodicity.enuPeriodDaily, oPosition.Periodicity), If(oPosition.Compression = 0, 1S, oPosition.Compression))
+                    oDP = moDataManager.GetDP(oManager.Symbol, oManager.Country, oManager.Exchange, oManager.SymbolType, oPosition.Periodicity, oPosition.Compression)
                     If oDP IsNot Nothing AndAlso oDP.NumRec > 0 AndAlso oPosition.OptionContract Is Nothing Then
                         moDataManager.GetLastBarInfo(oDP, True, nBar, dDate, dPrice)
                         oPosition.LastPrice = dPrice
