@@ -121,6 +121,58 @@ Partial Public Class CFixServer
 
     Private mnNumMessagesToLogMax As Integer
     Private mnNumMessagesToLog As Integer
+    Private ReadOnly mbLoadSeqNumbers As Boolean
+
+    ''' <summary>
+    ''' sConfigName names the instance and its kind: LOGSERVER writes to files the log lines that
+    ''' other instances queue (sRootLogPath, sLogDir); any other name connects to the FIX server at
+    ''' sFIXIP:nFIXPort and logs on as sUserID (NEXACONNECT is the counterparty's connection, kept
+    ''' up in its trading hours). bFileLog gives the connection such a log. bLoadSeqNumbers starts
+    ''' the session from the sequence numbers saved in sRootPath\Database\. The session's own
+    ''' values are read from sRootPath\FIXServer.ini, section sConfigName: FIXVersion (4.2),
+    ''' SenderCompID (GXTRADER), SenderSubID (the user), TargetCompID (the configuration's name),
+    ''' OnBehalfOfCompID, Password (the session's) and HeartbeatInterval (30 seconds).
+    ''' </summary>
+    Public Sub New(ByVal sConfigName As String, ByVal sRootPath As String, ByVal sRootLogPath As String, ByVal sLogDir As String, ByVal bFileLog As Boolean, ByVal sFIXIP As String, ByVal nFIXPort As Integer, ByVal sUserID As String, ByVal sPassword As String, ByVal bRepLogin As Boolean, ByVal bLoadSeqNumbers As Boolean)
+        Dim sIniFile As String = sRootPath & "FIXServer.ini"
+
+        msConfigName = sConfigName
+        ROOTPATH = sRootPath
+        ROOTLOGPATH = sRootLogPath
+        msLogDir = sLogDir
+        mbFileLog = bFileLog
+        FIXIP = sFIXIP
+        manFIXPORT = New Integer() {nFIXPort}
+        mbLoadSeqNumbers = bLoadSeqNumbers
+        If sConfigName = "LOGSERVER" Then
+            mnDOTYPE = enuDoType.enuFileLog
+        Else
+            mnDOTYPE = enuDoType.enuTCPConnect
+        End If
+
+        FIXVERSION = VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "FIXVersion", "4.2")
+        SENDERCOMPANYID = VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "SenderCompID", "GXTRADER")
+        SENDERSUBID = VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "SenderSubID", If(sUserID, ""))
+        TARGETCOMPID = VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "TargetCompID", sConfigName)
+        ONBEHALFOFCOMPID = VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "OnBehalfOfCompID", "")
+        PASSWORD = VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "Password", "")
+        HEARTBEATINTERVAL = CInt(VCheck.CIni.LoadStringFromIni(sIniFile, sConfigName, "HeartbeatInterval", "30"))
+        CANADACLIENTID = ""
+        mnSocketSendTimeout = 10000
+        mnSocketReceiveTimeout = 60000
+
+        mdStarted = Now
+        mbAllowConnect = True
+        moLockConnections = New ReaderWriterLockSlim
+        mcolConnections = New SortedList(Of String, CFixConnection)
+        moRcvdLock = New ReaderWriterLockSlim
+        moRcvdSignal = New AutoResetEvent(False)
+        moLogLock = New ReaderWriterLockSlim
+        moLogSignal = New AutoResetEvent(False)
+        madMessageLoopSpeed = New TimeSpan(9) {}
+
+        Init(sUserID, sPassword, bRepLogin, bLoadSeqNumbers)
+    End Sub
 
     Private Sub Init(ByVal sUserID As String, ByVal sPassword As String, ByVal bRepLogin As Boolean, ByVal bLoadSeqNumbers As Boolean)
         Dim oUserTB As DAO.Recordset
@@ -352,6 +404,9 @@ Partial Public Class CFixServer
                 Finally
                     moLockConnections.ExitWriteLock()
                 End Try
+                If mbLoadSeqNumbers Then
+                    LoadSeqNumbers(oConnection)
+                End If
             ElseIf mnDOTYPE = enuDoType.enuTCPListenMulti Then
             ElseIf mnDOTYPE = enuDoType.enuTCPGateway Then
             End If
@@ -524,11 +579,10 @@ CleanupAllConnections:
                             oConnection.SendMsg(New CMessage5_Logout(CMessage.enuSendTo.enuConnection, oConnection.ConnectionID))
                         Catch ex As Exception
                             'I need to keep going here, Catch/Ignore any errors
-                        Finally
-                            'make sure to save the connection State on the way out
-                            SaveSeqNumbers(oConnection)
                         End Try
                     End If
+                    'make sure to save the connection State on the way out
+                    SaveSeqNumbers(oConnection)
                 Next
             Catch ex As Exception
                 'throw away we have already exited and stopped the thread. Nothing to do
@@ -1369,6 +1423,20 @@ Connect_Exit:
 
         'save the filename information
         System.IO.File.WriteAllText(sDBFile, oConnection.SendSeqNumber & "|" & oConnection.ReadSeqNumber)
+    End Sub
+
+    ''' <summary>
+    ''' Reads back what SaveSeqNumbers wrote; without a file the numbers stay as they are.
+    ''' </summary>
+    Private Sub LoadSeqNumbers(ByVal oConnection As CFixConnection)
+        Dim sDBFile As String = ROOTPATH & "Database\" & msConfigName & ".txt"
+        Dim asNumbers() As String
+
+        If System.IO.File.Exists(sDBFile) Then
+            asNumbers = System.IO.File.ReadAllText(sDBFile).Split("|"c)
+            oConnection.SendSeqNumber = CInt(asNumbers(0))
+            oConnection.ReadSeqNumber = CInt(asNumbers(1))
+        End If
     End Sub
 
     Friend ReadOnly Property DoType() As enuDoType

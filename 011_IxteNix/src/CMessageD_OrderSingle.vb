@@ -10,6 +10,17 @@ Imports VTTradePlanEngine80
 Public Class CMessageD_OrderSingle
     Inherits CMessage
 
+    ''' <summary>
+    ''' A new order to send; the body is the one CreateMsg makes of the same values.
+    ''' </summary>
+    Public Sub New(ByVal nSendToType As enuSendTo, ByVal sSendTo As String, ByVal sCustomerAccount As String, ByVal sOrderID As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal sSecurityType As String, ByVal dOptFutExpiration As Date, ByVal bOptCall As Boolean, ByVal dOptStrikePrice As Double, ByVal nOrderQuantity As Integer, ByVal sOrderDirection As String, ByVal sOrderType As Char, ByVal sTIF As Char, ByVal dGoodTillDate As Date, ByVal dLimitPrice As Double, ByVal dStopPrice As Double, ByVal sOrderRoute As String, ByVal sExecInstructions As String, ByVal bHidden As Boolean, ByVal dUTCTransactionTime As Date)
+        MyBase.New(nSendToType, sSendTo, CreateMsg(sCustomerAccount, sOrderID, sSymbol, sCountry, sExchange, sSecurityType, dOptFutExpiration, bOptCall, dOptStrikePrice, nOrderQuantity, sOrderDirection, sOrderType, sTIF, dGoodTillDate, dLimitPrice, dStopPrice, sOrderRoute, sExecInstructions, bHidden, dUTCTransactionTime))
+    End Sub
+
+    Friend Sub New(ByVal sMessage As String, ByVal bReceived As Boolean)
+        MyBase.New(sMessage, bReceived)
+    End Sub
+
     Public Overrides ReadOnly Property MsgType() As String
         Get
             Dim strNativeExceptionInfo As String = String.Empty

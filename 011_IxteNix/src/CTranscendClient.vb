@@ -123,6 +123,20 @@ Public Class CTranscendClient
     End Sub
 
     ''' <summary>
+    ''' The services the brokerage engine hands every broker client. Nothing connects until Connect.
+    ''' </summary>
+    Public Sub New(ByVal oDataManager As VTBase80.IDataManager, ByVal oAnalyzeManager As VTBase80.IAnalyzeManager, ByVal oOTUtility As VTBase80.IOTUtility, ByVal oSWLiveTradeServer As CSWLiveTradeServerAPI, ByVal oNotifyManager As CNotificationManager, ByVal oBrokerageDB As Database, ByVal oThreadSynch As VTUtility80.frmThreadSynch)
+        moDataManager = oDataManager
+        moAnalyzeManager = oAnalyzeManager
+        moOTUtility = oOTUtility
+        moSWLiveTradeServer = oSWLiveTradeServer
+        moNotifyManager = oNotifyManager
+        moBrokerageDB = oBrokerageDB
+        moThreadSynch = oThreadSynch
+        mdelMonitorReconnect = New del_MonitorReconnect(AddressOf MonitorReconnect)
+    End Sub
+
+    ''' <summary>
     ''' Signs in and loads one session. Order matters: the delegates, the collections and the
     ''' message thread must exist before any CFixServer is created, because server replies are
     ''' dispatched through those delegates into those collections. Returns True only after login has
@@ -252,6 +266,9 @@ Public Class CTranscendClient
                         If Not WaitSignal(TimeSpan.FromSeconds(TIIf(nGateway = 0, Timeout, 5)), mbGatewayResponse_Received) Then
                             VTBase80.modOTError.Log(String.Format("Gateway {0}:{1} not available.", sGateway, nCurrentGatewayPort))
                         End If
+                        ' The gateway's own session is done once it has answered or the wait is
+                        ' over.
+                        moFixServer.Shutdown(False)
                     End If
                     nGateway += 1
                 Loop Until mbGatewayResponse_Received OrElse sGateway.Length <= 0 OrElse nCurrentGatewayPort = 0
@@ -697,7 +714,7 @@ Public Class CTranscendClient
     ''' Closes one sub-position with a market Day order on the default route for its closeable
     ''' quantity. Returns True once the order is queued, not when it fills.
     ''' </summary>
-    Public Function CloseSubPosition(ByVal oSubPosition As VTBase80.IPosition, ByRef sError As String) As Boolean
+    Public Function CloseSubPosition(ByVal oSubPosition As VTBase80.IPosition, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.CloseSubPosition
         Dim sNatvError As String = String.Empty
         Dim sLocalError As String
         Dim nSymbolAction As VTBase80.IOrder.enuOrderAction
@@ -861,7 +878,7 @@ Public Class CTranscendClient
         sError = VCheck.modLocalize.TL("Account deletion is not supported in Transcend.") : Return False
     End Function
 
-    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
+    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.DeleteAllAccounts
         Dim sNatvError As String = String.Empty
         Try
             sError = VCheck.modLocalize.TL("Account deletion is not supported in Transcend.")
@@ -1222,7 +1239,7 @@ Public Class CTranscendClient
 
     End Sub
 
-    Public Overloads Sub ProcessEntirePortfolio(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short)
+    Public Overloads Sub ProcessEntirePortfolio(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) Implements VTBase80.IBrokerClient.ProcessEntirePortfolio
         Dim sNatvError As String = String.Empty
         Try
 
@@ -1778,7 +1795,7 @@ Public Class CTranscendClient
 
                 'load positions
                 oGXTAccount.GetOpenClosedPositions(oOpenPositions, oHistPositions)
-                For Each oGXTPosition In oHistPositions.Values
+                For Each oGXTPosition In oOpenPositions.Values
                     oPosition = PositionGXTToNS(oGXTPosition)
                     If Not oPosition Is Nothing Then
                         oPositionManager = mcolOpenPositions.Position(oPosition.AccountName, oPosition.UnderlyerSymbol, oPosition.UnderlyerCountry, oPosition.UnderlyerExchange, oPosition.UnderlyerSymbolType)
@@ -1797,7 +1814,7 @@ Public Class CTranscendClient
                 Next oGXTPosition
 
                 'Load Historical Positions
-                For Each oGXTPosition In oOpenPositions.Values
+                For Each oGXTPosition In oHistPositions.Values
                     oPosition = PositionGXTToNS(oGXTPosition)
                     If Not oPosition Is Nothing Then
                         ' History is keyed by ManagerID, so each historical position is added only

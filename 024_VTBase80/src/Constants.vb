@@ -562,6 +562,10 @@ Public Enum enuMode
     RecoveryBackfill = STARTUP_MODE
     ELITEREPLAY = REMOTE_MODE
     HTMLView = WELCOME_MODE
+    ' The same members under the names the GXTrader (Transcend) client uses.
+    enuModeSimulation = SIMULATION_MODE
+    enuModeRealTime = REAL_MODE
+    enuModeEndOfDay = AUTO_MODE
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _

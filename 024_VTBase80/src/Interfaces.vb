@@ -572,6 +572,8 @@ Public Interface IOrder
         SellShort = enuSellShort
         Cover = enuCover
         BuyToCover = enuCover
+        ' The same member under the name the GXTrader (Transcend) client uses.
+        enuBuyToCover = enuCover
     End Enum
 
     <Guid("3F2270B2-2B38-431D-A841-F857BB767AE3")> _
@@ -654,6 +656,16 @@ Public Interface IOrder
         ExecReceivedPartialyFilled = enuOrderExecuting
         ExecReceivedFilled = enuOrderExecuted
         ExecReceivedRejected = enuOrderRejected
+        ' The same members under the names the GXTrader (Transcend) client uses.
+        enuSubmitted = enuOrderSubmitted
+        enuAccepted = enuOrderAcknowleged
+        enuPartFilled = enuOrderExecuting
+        enuFilled = enuOrderExecuted
+        enuCancelling = enuOrderPendingCancel
+        enuCancelled = enuOrderCanceled
+        enuReplacing = enuOrderReplacePlaced
+        enuDone = enuOrderRejected
+        enuComplianceHold = enuOrderStopped
     End Enum
 
     ''' <summary>
@@ -743,6 +755,13 @@ Public Interface IOrder
         StopLimit = enuStopLimit
         MarketClose = enuCondOrdMarket
         MarketOnClose = enuMarketClose
+        ' The same members under the names the GXTrader (Transcend) client uses: its market order
+        ' goes at the opening, and orders on the bid or the offer are limit orders at that price.
+        enuStop = enuStopMarket
+        enuDalrizaMarket = enuMarketOpen
+        enuDalrizaMOC = enuMarketClose
+        enuBid = enuLimit
+        enuOffer = enuLimit
     End Enum
 
     ''' <summary>
@@ -759,6 +778,8 @@ Public Interface IOrder
         enuOPG
         ' Fill or kill, a time in force of the MB Trading client.
         FillOrKill
+        ' At the close, a time in force of the GXTrader (Transcend) client.
+        enuOnClose
         ' The same members under the names the order helpers and broker clients use.
         None = enuNone
         Day = enuDay

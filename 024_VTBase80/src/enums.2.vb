@@ -56,6 +56,12 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' The same members under the names the GXTrader (Transcend) client uses.
+    enuStock = enuSymbolTypeStock
+    enuOption = enuSymbolTypeOption
+    enuFuture = enuSymbolTypeFuture
+    enuFXSpot = enuSymbolTypeForex
+    enuMutualFund = enuSymbolTypeFund
 End Enum
 
 

@@ -55,6 +55,8 @@ End Enum
     OneDay = enuPeriodDaily
     OneMinute = enuPeriodMinutes
     Volume = enuPeriodVolume
+    ' The same member under the name the GXTrader (Transcend) client uses.
+    enuDay = enuPeriodDaily
 End Enum
 
 ''' <summary>

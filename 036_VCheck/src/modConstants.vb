@@ -3,6 +3,10 @@ Imports System.Runtime.InteropServices
 Public Module modConstants
 
     Public Const PRODUCT As String = "VelmeVik"
+    ''' <summary>
+    ''' en-US, for numbers written to or read from a protocol or file whatever the user's culture.
+    ''' </summary>
+    Public ReadOnly goUSCulture As Globalization.CultureInfo = Globalization.CultureInfo.GetCultureInfo("en-US")
     Public Const PRODUCT_NAME_FULL_SHORT As String = "VCheck"
     ''' <summary>
     ''' A relative path with no leading backslash, so combining it with a base folder keeps the
