@@ -63,6 +63,12 @@
     EquityOption = enuSymbolTypeOption
     FuturesOption = eSymbolTypeFuturesOption
     ForexCrossRate = enuSymbolTypeForex
+    ' The same members under the names the GXTrader (Transcend) client uses.
+    enuStock = enuSymbolTypeStock
+    enuOption = enuSymbolTypeOption
+    enuFuture = enuSymbolTypeFuture
+    enuFXSpot = enuSymbolTypeForex
+    enuMutualFund = enuSymbolTypeFund
 End Enum
 
 
