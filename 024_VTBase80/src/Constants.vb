@@ -600,6 +600,14 @@ Public Enum enuMode
     RecoveryBackfill = STARTUP_MODE
     ELITEREPLAY = REMOTE_MODE
     HTMLView = WELCOME_MODE
+    ' The same members under the names the MB Trading client uses.
+    Live = REAL_MODE
+    Simulator = SIMULATION_MODE
+    DailySimulator = EndOfDay
+    ' The same members under the names the GXTrader (Transcend) client uses.
+    enuModeSimulation = SIMULATION_MODE
+    enuModeRealTime = REAL_MODE
+    enuModeEndOfDay = AUTO_MODE
     ' The names the voting engine (018) uses for these values:
     ' The optimizer's master process, with and without its own analysis:
     OptimizeMasterOn = 12

@@ -66,6 +66,8 @@ End Enum
     OneDay = enuPeriodDaily
     OneMinute = enuPeriodMinutes
     Volume = enuPeriodVolume
+    ' The same member under the name the GXTrader (Transcend) client uses.
+    enuDay = enuPeriodDaily
     ' The names the voting engine (018) uses for these values:
     PERIOD_INVALID = enuPeriodInvalid
     PERIOD_NONE = enuPeriodInvalid
