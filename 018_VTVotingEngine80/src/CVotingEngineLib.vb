@@ -64,6 +64,23 @@ Public Module CVotingEngineLib
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Starts the voting engine in the program folder sAppPath: checks the type library reader,
+    ''' names the log the plug-in libraries write to, then loads the indicators, stops, filters,
+    ''' systems, measurements and strategy blocks from AppPath\Dlls, \Plugins and \SDK (and the
+    ''' scripts), in that order. colPaths counts the plug-ins each plug-in file gave.
+    ''' </summary>
+    Public Sub Initialize(ByVal sAppPath As String, ByVal sLogFileName As String, ByVal colPaths As SortedList)
+        ValidateTLIIsInstalled()
+        SetLogFileName(sLogFileName)
+        InitializeIndicators(sAppPath, colPaths)
+        InitializeStops(sAppPath, colPaths)
+        InitializeFilters(sAppPath, colPaths)
+        InitializeSystems(sAppPath, colPaths)
+        InitializeMeasurements(sAppPath, colPaths)
+        InitializeStrategyBlocks(sAppPath, colPaths)
+    End Sub
+
     ''' <summary>Frees what the blocks released, before a strategy file is written again.</summary>
     Public Sub ForceGCShared()
         GC.Collect()

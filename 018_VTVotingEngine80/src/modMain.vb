@@ -6,7 +6,7 @@
 ''' Globals variables, constants for the VTOverCenter API
 ''' </summary>
 ''' <remarks></remarks>
-Module modMain
+Public Module modMain
 #Region "Public Global Variables"
     ''' <summary>
     ''' These handles stay Nothing until something assigns them, and every caller in the process
