@@ -94,12 +94,12 @@ Public Class CBlockClassicOTVoting
         Return New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Mode=Share Deny None;Persist Security Info=False;Data Source=" & sPath, "")
     End Function
 
-    Protected Overrides Sub ReadSettings(ByVal oIni As CIni)
+    Protected Friend Overrides Sub ReadSettings(ByVal oIni As CIni)
         Dim oConn As CADOConnection
 
         mnAdvisorCutOff = oIni.LoadData("General", "AdvisorCutOff", 0)
         moVote.UniqueID = msUniqueID
-        moVote.LoadSettings(msSettingsPath, msSettingsPath, "", "")
+        moVote.ReadSettings(oIni)
 
         oConn = Connect(msSettingsPath)
         oConn.Open()
@@ -111,12 +111,12 @@ Public Class CBlockClassicOTVoting
         oConn.Close()
     End Sub
 
-    Protected Overrides Sub WriteSettings(ByVal oIni As CIni)
+    Protected Friend Overrides Sub WriteSettings(ByVal oIni As CIni)
         Dim oConn As CADOConnection
 
         oIni.SaveData("General", "AdvisorCutOff", mnAdvisorCutOff)
         moVote.UniqueID = msUniqueID
-        moVote.SaveSettings(oIni.DatabasePath, True)
+        moVote.WriteSettings(oIni)
 
         If mdtSystems Is Nothing Then mdtSystems = NewSystemsTable()
         oConn = Connect(oIni.DatabasePath)

@@ -419,16 +419,16 @@ Partial Public Class CBlockStops
 
                 ' The table name is bracketed because it starts with msUniqueID. Every save
                 ' statement selects all columns of one of the block's tables.
-                sSQL = "SELECT * FROM [" & msUniqueID & "_Stops] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_Stops] ORDER BY Stop ASC"
                 oConn.Update(CADOConnection.CopyAdd(mdtStops), sSQL)
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_Parameters] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_Parameters] ORDER BY Stop ASC, Parameter ASC"
                 oConn.Update(CADOConnection.CopyAdd(mdtParameters), sSQL)
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_EntryParameters] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_EntryParameters] ORDER BY EntryRule ASC, Parameter ASC"
                 oConn.Update(CADOConnection.CopyAdd(mdtEntryParameters), sSQL)
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_ReEntryParameters] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_ReEntryParameters] ORDER BY ReEntryRule ASC, Parameter ASC"
                 oConn.Update(CADOConnection.CopyAdd(mdtReEntryParameters), sSQL)
 
                 SaveINISettings(oIni)
@@ -437,16 +437,16 @@ Partial Public Class CBlockStops
                 Dim sSQL As String
 
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_Stops] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_Stops] ORDER BY Stop ASC"
                 oConn.Update(mdtStops, sSQL)
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_Parameters] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_Parameters] ORDER BY Stop ASC, Parameter ASC"
                 oConn.Update(mdtParameters, sSQL)
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_EntryParameters] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_EntryParameters] ORDER BY EntryRule ASC, Parameter ASC"
                 oConn.Update(mdtEntryParameters, sSQL)
 
-                sSQL = "SELECT * FROM [" & msUniqueID & "_ReEntryParameters] ORDER BY Name ASC"
+                sSQL = "SELECT * FROM [" & msUniqueID & "_ReEntryParameters] ORDER BY ReEntryRule ASC, Parameter ASC"
                 oConn.Update(mdtReEntryParameters, sSQL)
 
                 SaveINISettings(oIni)

@@ -71,12 +71,12 @@ Public Class CBlockSystemRanking
         End Set
     End Property
 
-    Protected Overrides Sub ReadSettings(ByVal oIni As CIni)
+    Protected Friend Overrides Sub ReadSettings(ByVal oIni As CIni)
         mnOrderMethod = CType(oIni.LoadData("General", "RateSystemsBy", CInt(enuOrderMethod.enuTopScore)), enuOrderMethod)
         mnNumSystems = oIni.LoadData("General", "NumSystems", 0)
     End Sub
 
-    Protected Overrides Sub WriteSettings(ByVal oIni As CIni)
+    Protected Friend Overrides Sub WriteSettings(ByVal oIni As CIni)
         oIni.SaveData("General", "RateSystemsBy", CInt(mnOrderMethod))
         oIni.SaveData("General", "NumSystems", mnNumSystems)
     End Sub

@@ -87,12 +87,12 @@ Public Class CBlockVoting
         End Set
     End Property
 
-    Protected Overrides Sub ReadSettings(ByVal oIni As CIni)
+    Protected Friend Overrides Sub ReadSettings(ByVal oIni As CIni)
         mnVoteMethod = CType(oIni.LoadData("General", "FilterMethod", CInt(enuVoteMethod.enuBestRank)), enuVoteMethod)
         mnTolerance = oIni.LoadData("General", "Tolerance", 0)
     End Sub
 
-    Protected Overrides Sub WriteSettings(ByVal oIni As CIni)
+    Protected Friend Overrides Sub WriteSettings(ByVal oIni As CIni)
         oIni.SaveData("General", "FilterMethod", CInt(mnVoteMethod))
         oIni.SaveData("General", "Tolerance", mnTolerance)
     End Sub

@@ -15,9 +15,9 @@ Public MustInherit Class CVotingBlockBase
     Protected msSettingsPath As String = ""
 
     ''' <summary>Reads the block's values from its section of the ini table.</summary>
-    Protected MustOverride Sub ReadSettings(ByVal oIni As CIni)
+    Protected Friend MustOverride Sub ReadSettings(ByVal oIni As CIni)
     ''' <summary>Writes the block's values to its section of the ini table.</summary>
-    Protected MustOverride Sub WriteSettings(ByVal oIni As CIni)
+    Protected Friend MustOverride Sub WriteSettings(ByVal oIni As CIni)
 
     Public Overrides ReadOnly Property Symbol() As String
         Get

@@ -1,7 +1,8 @@
 // Stand-in for Microsoft DAO (Jet), which can't be had here: turns the Jet SQL that the callers send
 // into SQLite SQL. Only the forms the callers use: DELETE *, LIKE with * and ? wildcards, #date#
 // literals, double-quoted strings, & concatenation, Jet column types in CREATE TABLE (text compares
-// without case, as Jet does), SELECT TOP n, INSERT INTO ... IN 'file', and index names per table.
+// without case and a Yes/No column holds No, as Jet does), SELECT TOP n, INSERT INTO ... IN 'file',
+// and index names per table.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -102,6 +103,8 @@ namespace DAO
             sCode = Regex.Replace(sCode, @"\b(TEXT|CHAR|VARCHAR)\b(\s*\(\s*\d+\s*\))?", "TEXT$2 COLLATE NOCASE", RegexOptions.IgnoreCase);
             sCode = Regex.Replace(sCode, @"\bLONGBINARY\b", "BLOB", RegexOptions.IgnoreCase);
             sCode = Regex.Replace(sCode, @"\b(COUNTER|AUTOINCREMENT)\b", "INTEGER", RegexOptions.IgnoreCase);
+            // A Jet Yes/No column is never Null: a row added without it holds No.
+            sCode = Regex.Replace(sCode, @"\b(BIT|YESNO|LOGICAL)\b(?![^,()]*\bDEFAULT\b)", "$1 DEFAULT 0", RegexOptions.IgnoreCase);
             return sCode;
         }
 

@@ -28,6 +28,7 @@ Public Class CEngineFolder
         VCheck.modGlobals.gsAppPath = AppPath
         modOTError.InitError(AppPath, "VotingEngine.Log")
         goProcess = New CProcessStatus
+        If modUtilityMain.goMainWindow Is Nothing Then modUtilityMain.goMainWindow = New VTBase80.frmBase
         Security = New VTBrokerageEngine80.CSecurity
         Security.Initialize()
         VTVotingEngine80.modMain.goSecurity = Security
@@ -40,6 +41,51 @@ Public Class CEngineFolder
         End Get
     End Property
 
+    ''' <summary>
+    ''' A new profile AppPath\Profiles\sName.vtp opened as the program opens one (its database and
+    ''' INI table in the globals).
+    ''' </summary>
+    Public Function NewProfile(ByVal sName As String) As String
+        Directory.CreateDirectory(Path.Combine(AppPath, "Profiles"))
+        Directory.CreateDirectory(Path.Combine(AppPath, "Results"))
+        Dim sProfile As String = AppPath & "\Profiles\" & sName & ".vtp"
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sProfile, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+        modUtilityMain.goGlobals.gdbProfile = VCheck.modGlobals.goDBEngine.OpenDatabase(sProfile)
+        modUtilityMain.goProfileIni = New VCheck.CIni(sProfile, "INI")
+        Return sProfile
+    End Function
+
+    ''' <summary>
+    ''' A new strategy AppPath\Strategies\sName.ots: the systems block "Systems" running the
+    ''' shipped MA crossover system, feeding the stops block "Orders", as the strategy maker
+    ''' lays a strategy out (its voting tree), then loaded once so each block makes its tables.
+    ''' </summary>
+    Public Function NewStrategy(ByVal sName As String) As String
+        Directory.CreateDirectory(Path.Combine(AppPath, "Strategies"))
+        Dim sPath As String = AppPath & "\Strategies\" & sName & ".ots"
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+
+        Dim oTree As New CVotingTree
+        Dim oSystems As New CBlockClassicOTVoting
+        oSystems.UniqueID = "Systems"
+        Dim oOrders As New CBlockStops
+        oOrders.UniqueID = "Orders"
+        oTree.AddBlock(oSystems, Nothing)
+        oTree.AddBlock(oOrders, New String() {"Systems"})
+        oTree.Root = "Orders"
+        oTree.Save(sPath, "_VotingTree", "")
+
+        Dim oStrategy As New CStrategyMain
+        oStrategy.UniqueID = sName
+        oStrategy.LoadSettings(sPath, "", AppPath & "\Results\Maker.otr", "")
+        Dim oBlock As CBlockClassicOTVoting = oStrategy.GetClassicOTVotingBlock
+        oBlock.AddSystem("MA Crossover", "MA Crossover", True)
+        oStrategy.SaveSettings(sPath, False)
+        CType(oStrategy, IDisposable).Dispose()
+        Return sPath
+    End Function
+
     Public Function LogText() As String
         Dim sLog As String = Path.Combine(AppPath, "VotingEngine.Log")
         Return If(File.Exists(sLog), File.ReadAllText(sLog), "")
@@ -47,6 +93,12 @@ Public Class CEngineFolder
 
     Public Sub Dispose() Implements IDisposable.Dispose
         VCheck.modGlobals.gsAppPath = Nothing
+        If modUtilityMain.goProfileIni IsNot Nothing Then modUtilityMain.goProfileIni.Dispose()
+        modUtilityMain.goProfileIni = Nothing
+        If modUtilityMain.goGlobals IsNot Nothing AndAlso modUtilityMain.goGlobals.gdbProfile IsNot Nothing Then
+            modUtilityMain.goGlobals.gdbProfile.Close()
+            modUtilityMain.goGlobals.gdbProfile = Nothing
+        End If
         Try
             Directory.Delete(AppPath, True)
         Catch ex As IOException
