@@ -24,7 +24,7 @@ Public MustInherit Class CNSDPBase
 #Region "Data Access"
 
     ' Number of valid records in the arrays; 0 means no data.
-    Public MustOverride ReadOnly Property NumRec() As Integer
+    Public MustOverride ReadOnly Property NumRec() As Integer Implements INSDP.NumRec
 
     ' Whole series, as stored.
     Public MustOverride Function ArrOpen() As Single()
@@ -36,7 +36,7 @@ Public MustInherit Class CNSDPBase
     Public MustOverride ReadOnly Property ArrOpenInt() As Single() Implements INSDP.ArrOpenInt
 
     ' One record.
-    Public MustOverride ReadOnly Property Open(ByVal lRec As Integer) As Single
+    Public MustOverride ReadOnly Property Open(ByVal lRec As Integer) As Single Implements INSDP.Open
     Public MustOverride ReadOnly Property High(ByVal lRec As Integer) As Single Implements INSDP.High
     Public MustOverride ReadOnly Property Low(ByVal lRec As Integer) As Single Implements INSDP.Low
     Public MustOverride ReadOnly Property Close(ByVal lRec As Integer) As Single Implements INSDP.Close

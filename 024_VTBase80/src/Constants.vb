@@ -562,6 +562,11 @@ Public Enum enuMode
     RecoveryBackfill = STARTUP_MODE
     ELITEREPLAY = REMOTE_MODE
     HTMLView = WELCOME_MODE
+    ' The option data's modes under the names the data library (GalteRix) uses: live chains, and
+    ' the two historical option studies that price contracts from modeled history.
+    eRealTime = REAL_MODE
+    eHistRiskArb = 12
+    eHistDeltaNeutral = 13
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -929,3 +934,13 @@ Public Enum enuPCDGraphMode
     ' The names the other parts use for these values:
     Preview = enuGraphModeNone
 End Enum
+
+''' <summary>
+''' The switches the program's setup (installer) takes on its command line: the install source
+''' follows vbInstallParam; the futures setup adds one of the two module flags.
+''' </summary>
+Public Module modInstallParams
+    Public Const vbInstallParam As String = "/source="
+    Public Const vbFullOnly As String = "/futuresfull"
+    Public Const vbHistoryOnly As String = "/futureshistory"
+End Module

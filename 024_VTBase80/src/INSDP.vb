@@ -25,7 +25,11 @@ Public Interface INSDP
     ReadOnly Property ArrVolume() As Single()
     ReadOnly Property ArrDate() As Date()
 
+    ' Number of valid records (0 means no data).
+    ReadOnly Property NumRec() As Integer
+
     ' Read-only property values as stored in the DB file.
+    ReadOnly Property Open(ByVal lRec As Integer) As Single
     ReadOnly Property High(ByVal lRec As Integer) As Single
     ReadOnly Property Low(ByVal lRec As Integer) As Single
     ReadOnly Property Close(ByVal lRec As Integer) As Single

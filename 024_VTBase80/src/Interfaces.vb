@@ -400,12 +400,21 @@ Public Interface IOptionable
         [Default]
         InTheMoney
         Customized
+        ' The same members under the names the data library (GalteRix) uses: by expiration (the
+        ' default order) and in the money.
+        Expiration = [Default]
+        ITM = InTheMoney
     End Enum
 
     Enum enuMoneyOffset
         enuStrike
         enuATR
         enuPoints
+        ' The same members under the names the data library (GalteRix) uses: strike steps, or a
+        ' percentage of the underlying or of the option.
+        Dollar = enuStrike
+        PercentUnderlyer = enuPoints
+        PerCentOption = enuATR
     End Enum
 
     Property SortField() As enuSortingField

@@ -43,4 +43,6 @@
     SetupsTemplates = enuCompileSetups
     enuOptionsTargets = enuCompileOptionTargets
     TradeScopesTemplates = enuCompileTradeScopes
+    ' The scan lists' technical formulas, under the name the data library (GalteRix) uses.
+    enuVBA_TechScan = enuCompileLists
 End Enum

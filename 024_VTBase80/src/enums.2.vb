@@ -56,6 +56,27 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' The same members under the names the data library (GalteRix) uses.
+    enuTypeUndefined = 0
+    enuStock = enuSymbolTypeStock
+    enuStocks = enuSymbolTypeStock
+    enuSymbolStock = enuSymbolTypeStock
+    gcnType_Stock = enuSymbolTypeStock
+    knSymbolStock = enuSymbolTypeStock
+    en_US = enuSymbolTypeStock
+    enuIndex = enuSymbolTypeIndex
+    enuSector = enuSymbolTypeGroup
+    knSymbolIndGroup = enuSymbolTypeGroup
+    enuFuture = enuSymbolTypeFuture
+    enuFutures = enuSymbolTypeFuture
+    enuMutualFunds = enuSymbolTypeFund
+    enuSymbolFund = enuSymbolTypeFund
+    enuOption = enuSymbolTypeOption
+    enuOptions = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptions = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptionable = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptionableV2 = enuSymbolTypeOptionableEquityV2
+    enuSymbolOptionableV2 = enuSymbolTypeOptionableEquityV2
 End Enum
 
 

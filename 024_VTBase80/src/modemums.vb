@@ -55,6 +55,11 @@ End Enum
     OneDay = enuPeriodDaily
     OneMinute = enuPeriodMinutes
     Volume = enuPeriodVolume
+    ' The same members under the names the data library (GalteRix) uses.
+    enuTickly = enuPeriodTicks
+    enuMinutely = enuPeriodMinutes
+    enuPeriodicityEOD = enuPeriodDaily
+    gcnDaily = enuPeriodDaily
 End Enum
 
 ''' <summary>
@@ -434,6 +439,12 @@ End Enum
     enuGroup
     enuETF = 1 << 2
     enuOptionable = 1 << 3
+    ' A symbol whose members name it as their parent ([ParentSymbol]), as GroupTrader 3 groups do.
+    enuGroupParent = 1 << 4
+    ' The same members under the names the data library (GalteRix) uses.
+    knNA = enuInvalid
+    knParentGroup = enuGroup
+    knGroupParent = enuGroupParent
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("198420D4-34F7-48C3-862F-C3B2AE5A5AE6")> Public Enum enuSystemClass

@@ -12,4 +12,8 @@ End Enum
     enuRTH
     enuPreMarket
     enuPostMarket
+    ' The same members under the names the data library (GalteRix) uses.
+    enuTSRegularHours = enuRTH
+    enuExtendedHours = enuPreMarket
+    enuAfterHours = enuPostMarket
 End Enum

@@ -4,7 +4,7 @@ Option Explicit On
 Imports VTBase80
 Imports VTUtility80
 
-<Microsoft.VisualBasic.ComClass("E0FE5A00-797F-4430-8788-1105C3809421", "6129058F-F44D-488E-9A7E-DD551D4E29F2", "84EB6374-BB21-4551-979D-135FA33B0FD5")> Partial Public Class CBatchDownload
+Partial Public Class CBatchDownload
 	Implements IOmniDataBatchDownload
 	'************************************************************************
 	' Contains functionality to update the history file
@@ -186,7 +186,7 @@ Imports VTUtility80
 															 ByRef abFieldsListUpdated() As Boolean, _
 															 ByVal bUpdateHistory As Boolean, _
 															 ByVal bSilent As Boolean, _
-															 ByVal bData As Boolean) As Boolean Implements IOmniDataBatchDownload.DownloadBatch
+															 ByVal bData As Boolean) As Boolean
 		'Returns:
 		'Description:
 		' Download end of day history for all supported asset types
@@ -591,7 +591,7 @@ Imports VTUtility80
 
 	End Function
 
-	Public Function GetSubscriptions(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bData As Boolean) As CSubscriptionCollection Implements IOmniDataBatchDownload.GetSubscriptions
+	Public Function GetSubscriptions(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bData As Boolean) As CSubscriptionCollection
 		'Returns:
 		'Description:
 		' Get the subscriptions.

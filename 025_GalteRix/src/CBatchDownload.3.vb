@@ -6,7 +6,6 @@ Imports System.Windows.Forms
 Imports VTUtility80
 Imports VTBase80
 
-<ComClass("E0FE5A00-797F-4430-8788-1105C3809421", "6129058F-F44D-488E-9A7E-DD551D4E29F2", "84EB6374-BB21-4551-979D-135FA33B0FD5")> _
 Partial Public Class CBatchDownload
     Implements VTBase80.IOmniDataBatchDownload
 

@@ -44,6 +44,7 @@ ehExit:
 	'SetOmniDataCurrentFeedFlag
 	Public Sub New()
 		MyBase.New()
+		goOmniDataDownload = Me
 	End Sub
 	Public Sub Initialize(ByVal sDataPath As String, ByVal sUser As String, ByVal sPassWord As String, ByVal bMaintenance As Boolean) Implements VTBase80.IOmniDataBatchDownload.Initialize
 		On Error GoTo ehExit
@@ -63,6 +64,7 @@ ehExit:
 		msUser = sUser
 		msPassword = sPassWord
 
+		gsRootPath = msDataPath
 		InitializeGlobals(True, bMaintenance, False)
 		' This is set only after the globals are initialized. DownloadSymbol throws
 		' enuNotInitialized until then.

@@ -26,7 +26,7 @@ Public Class CCustomGroup
     ''' Keyed by CNSSymbol.Key, so a key is held once and Save and GetSymbols return symbols in key
     ''' order, not file order.
     ''' </summary>
-    Private mcolSymbols As SortedList
+    Private mcolSymbols As New SortedList
     ''**************************************************************************************
     Public Sub Initialize(ByVal sPath As String, ByVal sSymbol As String, ByVal sName As String)
         Const sPROC As String = "Initialize"

@@ -3,8 +3,7 @@ Imports VTBase80
 Imports VTBase80.modOTError
 Imports VTUtility80
 
-<ComClass("77E91D64-96E6-4187-8AE0-C25E7EDF664D", "188AA8DB-8487-4B5D-9318-1EC587742DA4", "39F7787C-030F-4F20-81E6-3EA90BFBDDC9"), _
-  Guid("77E91D64-96E6-4187-8AE0-C25E7EDF664D"), _
+<Guid("77E91D64-96E6-4187-8AE0-C25E7EDF664D"), _
   ClassInterface(ClassInterfaceType.None)> _
 Partial Public Class COmniScans
     Implements IOmniScans
@@ -12,7 +11,7 @@ Partial Public Class COmniScans
     '***************************************************************************
     ' Methods
     '***************************************************************************
-    Public Sub Initialize(ByVal sProfileDatabase As String, ByVal nSymbolType As enuSymbolType, ByVal bMaintenance As Boolean) Implements IOmniScans.Initialize
+    Public Sub Initialize(ByVal sProfileDatabase As String, ByVal nSymbolType As enuSymbolType, ByVal bMaintenance As Boolean)
 
         Const sPROC_NAME As String = "Initialize"
         Dim sAddlInfo As String = String.Empty
@@ -121,7 +120,7 @@ Partial Public Class COmniScans
 
     End Sub
 
-    Public Sub Terminate() Implements IOmniScans.Terminate
+    Public Sub Terminate()
 
         Const sPROC_NAME As String = "Terminate"
         Dim sAddlInfo As String = String.Empty
@@ -138,7 +137,7 @@ Partial Public Class COmniScans
 
     End Sub
 
-    Public Function UpdateLists(ByVal nSymbolType As enuSymbolType, ByVal bTechnical As Boolean, ByVal bFundamental As Boolean, ByVal bSelectedOnly As Boolean) As Boolean Implements IOmniScans.UpdateLists
+    Public Function UpdateLists(ByVal nSymbolType As enuSymbolType, ByVal bTechnical As Boolean, ByVal bFundamental As Boolean, ByVal bSelectedOnly As Boolean) As Boolean
 
         Const sPROC_NAME As String = "UpdateLists"
         Dim sAddlInfo As String = String.Empty
@@ -201,7 +200,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function FieldsLastUpdated() As Date Implements IOmniScans.FieldsLastUpdated
+    Public Function FieldsLastUpdated() As Date
 
         Const sPROC_NAME As String = "FieldsLastUpdated"
         Dim sAddlInfo As String = String.Empty
@@ -218,7 +217,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetFields(ByRef atFields() As TypeOmniField) As Integer Implements IOmniScans.GetFields
+    Public Function GetFields(ByRef atFields() As TypeOmniField) As Integer
 
         Const sPROC_NAME As String = "GetFields"
         Dim sAddlInfo As String = String.Empty
@@ -272,7 +271,7 @@ Partial Public Class COmniScans
     End Function
 
     <CLSCompliant(False)>
-    Public Function GetCustomGroupsAnalyzedSQL(ByVal dbProfile As DAO.Database) As String Implements IOmniScans.GetCustomGroupsAnalyzedSQL
+    Public Function GetCustomGroupsAnalyzedSQL(ByVal dbProfile As DAO.Database) As String
 
         Const sPROC_NAME As String = "GetCustomGroupsAnalyzedSQL"
         Dim sAddlInfo As String = String.Empty
@@ -306,7 +305,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetLists(ByVal bAnalyzedOnly As Boolean) As CSymbolListFolderCollection Implements IOmniScans.GetLists
+    Public Function GetLists(ByVal bAnalyzedOnly As Boolean) As CSymbolListFolderCollection
 
         Const sPROC_NAME As String = "GetLists"
         Dim sAddlInfo As String = String.Empty
@@ -353,7 +352,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetFolder(ByVal sFolderId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolListFolder Implements IOmniScans.GetFolder
+    Public Function GetFolder(ByVal sFolderId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolListFolder
 
         Const sPROC_NAME As String = "GetFolder"
         Dim sAddlInfo As String = String.Empty
@@ -375,7 +374,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetList(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList Implements IOmniScans.GetList
+    Public Function GetList(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList
 
         Const sPROC_NAME As String = "GetList"
         Dim sAddlInfo As String = String.Empty
@@ -397,7 +396,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function FindListByName(ByVal sListId As String) As CSymbolList Implements IOmniScans.FindListByName
+    Public Function FindListByName(ByVal sListId As String) As CSymbolList
 
         Const sPROC_NAME As String = "FindListByName"
         Dim sAddlInfo As String = String.Empty
@@ -413,7 +412,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetListReference(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList Implements IOmniScans.GetListReference
+    Public Function GetListReference(ByVal sListId As String, ByVal bAnalyzedOnly As Boolean) As CSymbolList
 
         Const sPROC_NAME As String = "GetListReference"
         Dim sAddlInfo As String = String.Empty
@@ -432,7 +431,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetListSymbols(ByVal sListId As String, ByRef atSymbols() As TypeSymbol, ByRef nNumSymbols As Integer) As Boolean Implements IOmniScans.GetListSymbols
+    Public Function GetListSymbols(ByVal sListId As String, ByRef atSymbols() As TypeSymbol, ByRef nNumSymbols As Integer) As Boolean
 
         Const sPROC_NAME As String = "GetListSymbols"
         Dim sAddlInfo As String = String.Empty
@@ -450,7 +449,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetSubGroups(ByRef anSubGroupIDs() As Integer, ByRef anSubGroupNames() As String) As Integer Implements IOmniScans.GetSubGroups
+    Public Function GetSubGroups(ByRef anSubGroupIDs() As Integer, ByRef anSubGroupNames() As String) As Integer
 
         Const sPROC_NAME As String = "GetSubGroups"
         Dim sAddlInfo As String = String.Empty
@@ -468,7 +467,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetGroups(ByRef anGroupIDs() As Integer, ByRef anGroupNames() As String) As Integer Implements IOmniScans.GetGroups
+    Public Function GetGroups(ByRef anGroupIDs() As Integer, ByRef anGroupNames() As String) As Integer
 
         Const sPROC_NAME As String = "GetGroups"
         Dim sAddlInfo As String = String.Empty
@@ -484,7 +483,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetSectors(ByRef anSectorIDs() As Integer, ByRef anSectorNames() As String) As Integer Implements IOmniScans.GetSectors
+    Public Function GetSectors(ByRef anSectorIDs() As Integer, ByRef anSectorNames() As String) As Integer
 
         Const sPROC_NAME As String = "GetSectors"
         Dim sAddlInfo As String = String.Empty
@@ -532,7 +531,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function IsFolderAnalyzed(ByVal sFolderId As String) As Boolean Implements IOmniScans.IsFolderAnalyzed
+    Public Function IsFolderAnalyzed(ByVal sFolderId As String) As Boolean
 
         Const sPROC_NAME As String = "IsFolderAnalyzed"
         Dim sAddlInfo As String = String.Empty
@@ -550,7 +549,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function IsListAnalyzed(ByVal sListId As String) As Boolean Implements IOmniScans.IsListAnalyzed
+    Public Function IsListAnalyzed(ByVal sListId As String) As Boolean
 
         Const sPROC_NAME As String = "IsListAnalyzed"
         Dim sAddlInfo As String = String.Empty
@@ -571,7 +570,7 @@ Partial Public Class COmniScans
 
 #Region " Properties "
 
-    Public ReadOnly Property IsInitialized() As Boolean Implements IOmniScans.IsInitialized
+    Public ReadOnly Property IsInitialized() As Boolean
         Get
 
             Const sPROC_NAME As String = "IsInitialized"
@@ -588,7 +587,7 @@ Partial Public Class COmniScans
         End Get
     End Property
 
-    Public ReadOnly Property IsEntitledForOmniScans() As Boolean Implements IOmniScans.IsEntitledForOmniScans
+    Public ReadOnly Property IsEntitledForOmniScans() As Boolean
         Get
 
             Const sPROC_NAME As String = "IsEntitledForOmniScans"
@@ -605,7 +604,7 @@ Partial Public Class COmniScans
         End Get
     End Property
 
-    Public ReadOnly Property LastEntitledDate() As Date Implements IOmniScans.LastEntitledDate
+    Public ReadOnly Property LastEntitledDate() As Date
         Get
 
             Const sPROC_NAME As String = "LastEntitledDate"
@@ -624,7 +623,7 @@ Partial Public Class COmniScans
         End Get
     End Property
 
-    Public Function QuotesLastUpdated(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Date Implements IOmniScans.QuotesLastUpdated
+    Public Function QuotesLastUpdated(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As Date
 
         Const sPROC_NAME As String = "QuotesLastUpdated"
         Dim sAddlInfo As String = String.Empty
@@ -640,7 +639,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public ReadOnly Property IsInstalled() As Boolean Implements IOmniScans.IsInstalled
+    Public ReadOnly Property IsInstalled() As Boolean
         Get
 
             Const sPROC_NAME As String = "IsInstalled"
@@ -749,7 +748,7 @@ Partial Public Class COmniScans
         modGeneral.SaveStringToIni(modNSDataMain.gsDalrizaINI, "OmniScan", sModule, Nothing)
     End Sub
 
-    Public ReadOnly Property IsCorrupted() As Boolean Implements IOmniScans.IsCorrupted
+    Public ReadOnly Property IsCorrupted() As Boolean
         Get
 
             Const sPROC_NAME As String = "IsCorrupted"
@@ -766,7 +765,7 @@ Partial Public Class COmniScans
         End Get
     End Property
 
-    Public Function DatabasePath(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As String Implements IOmniScans.DatabasePath
+    Public Function DatabasePath(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) As String
 
         Const sPROC_NAME As String = "DatabasePath"
         Dim sAddlInfo As String = String.Empty
@@ -785,7 +784,7 @@ Partial Public Class COmniScans
 
 #Region " Group Processing Functions "
 
-    Public Function GetComponentSymbols(ByVal oComponentSymbol As CNSSymbol, ByRef aoSymbols() As CNSSymbol, ByRef sFilter As String) As Integer Implements IOmniScans.GetComponentSymbols
+    Public Function GetComponentSymbols(ByVal oComponentSymbol As CNSSymbol, ByRef aoSymbols() As CNSSymbol, ByRef sFilter As String) As Integer
 
         Const sPROC_NAME As String = "GetComponentSymbols"
         Dim sAddlInfo As String = String.Empty
@@ -822,7 +821,7 @@ Partial Public Class COmniScans
             End If
 
             'Go thru result and create symbols
-            Dim cRs As System.Data.OleDb.OleDbDataReader
+            Dim cRs As System.Data.Common.DbDataReader
             cRs = cDB.GetDataReaderEx(sQuery)
             Dim nNumSymbols As Integer
             ' This starts with a zero-length array, so the first Read grows it. It is reached only
@@ -860,7 +859,7 @@ Partial Public Class COmniScans
     End Function
 
     Public Function GetComponentFilter(ByVal sSymbol As String, ByVal sCountry As String, _
-            ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String Implements IOmniScans.GetComponentFilter
+            ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String
 
         Const sPROC_NAME As String = "GetComponentFilter"
         Dim sAddlInfo As String = String.Empty
@@ -880,7 +879,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function SymbolClass(ByVal sClass As String) As enuSymbolClass Implements IOmniScans.SymbolClass
+    Public Function SymbolClass(ByVal sClass As String) As enuSymbolClass
 
         Const sPROC_NAME As String = "SymbolClass"
         Dim sAddlInfo As String = String.Empty
@@ -895,7 +894,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function IsGroupSymbolClass(ByVal sClass As String) As Boolean Implements IOmniScans.IsGroupSymbolClass
+    Public Function IsGroupSymbolClass(ByVal sClass As String) As Boolean
 
         Const sPROC_NAME As String = "IsGroupSymbolClass"
         Dim sAddlInfo As String = String.Empty
@@ -917,7 +916,7 @@ Partial Public Class COmniScans
     End Function
 
     Public Function IsGroupSymbol(ByVal sSymbol As String, ByVal sCountry As String, _
-            ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef nSymbolClass As enuSymbolClass) As Boolean Implements IOmniScans.IsGroupSymbol
+            ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef nSymbolClass As enuSymbolClass) As Boolean
 
         Const sPROC_NAME As String = "IsGroupSymbol"
         Dim sAddlInfo As String = String.Empty
@@ -985,7 +984,7 @@ Partial Public Class COmniScans
 
 #Region " Cache File Functions "
 
-    Public Function CacheFileEndDate() As Date Implements IOmniScans.CacheFileEndDate
+    Public Function CacheFileEndDate() As Date
 
         Const sPROC_NAME As String = "CacheFileEndDate"
         Dim sAddlInfo As String = String.Empty
@@ -1001,7 +1000,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Sub SetCacheFileNumBars(ByVal nNumBars As Integer) Implements IOmniScans.SetCacheFileNumBars
+    Public Sub SetCacheFileNumBars(ByVal nNumBars As Integer)
 
         Const sPROC_NAME As String = "SetCacheFileNumBars"
         Dim sAddlInfo As String = String.Empty
@@ -1020,7 +1019,7 @@ Partial Public Class COmniScans
 
     End Sub
 
-    Public Sub ReleaseCacheFileMemory(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType) Implements IOmniScans.ReleaseCacheFileMemory
+    Public Sub ReleaseCacheFileMemory(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType)
 
         Const sPROC_NAME As String = "ReleaseCacheFileMemory"
         Dim sAddlInfo As String = String.Empty
@@ -1077,7 +1076,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetInputSymbol(ByVal sStartSymbol As String, ByRef sInputSymbol As String) As Boolean Implements VTBase80.IOmniScans.GetInputSymbol
+    Public Function GetInputSymbol(ByVal sStartSymbol As String, ByRef sInputSymbol As String) As Boolean
 
         Const sPROC_NAME As String = "GetInputSymbol"
         Dim sAddlInfo As String = String.Empty
@@ -1104,7 +1103,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function Correlation(ByVal oChildDP As VTBase80.INSDP, ByVal oParentDP As VTBase80.INSDP) As Single Implements IOmniScans.Correlation
+    Public Function Correlation(ByVal oChildDP As VTBase80.INSDP, ByVal oParentDP As VTBase80.INSDP) As Single
 
         Const sPROC_NAME As String = "Correlation"
         Dim sAddlInfo As String = String.Empty
@@ -1126,7 +1125,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function Beta(ByVal oChildDP As VTBase80.INSDP, ByVal oParentDP As VTBase80.INSDP) As Single Implements IOmniScans.Beta
+    Public Function Beta(ByVal oChildDP As VTBase80.INSDP, ByVal oParentDP As VTBase80.INSDP) As Single
 
         Const sPROC_NAME As String = "Beta"
         Dim sAddlInfo As String = String.Empty
@@ -1146,7 +1145,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function RelativeStrength(ByVal oChildDP As VTBase80.INSDP, ByVal oParentDP As VTBase80.INSDP) As Single Implements IOmniScans.RelativeStrength
+    Public Function RelativeStrength(ByVal oChildDP As VTBase80.INSDP, ByVal oParentDP As VTBase80.INSDP) As Single
 
         Const sPROC_NAME As String = "RelativeStrength"
         Dim sAddlInfo As String = String.Empty
@@ -1166,7 +1165,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Function GetFieldDouble(ByRef tSymbol As tSymbol, ByVal sField As String, ByRef dValue As Double) As Boolean Implements IOmniScans.GetOmniFieldValue
+    Public Function GetFieldDouble(ByRef tSymbol As tSymbol, ByVal sField As String, ByRef dValue As Double) As Boolean
 
         Const sPROC_NAME As String = "GetFieldDouble"
         Dim sAddlInfo As String = String.Empty
@@ -1317,7 +1316,7 @@ Partial Public Class COmniScans
 
     End Sub
 
-    Public Function AnalyzeList(ByVal oSymbolList As CSymbolList, ByVal bForce As Boolean, ByRef sErrors As String) As Boolean Implements IOmniScans.AnalyzeList
+    Public Function AnalyzeList(ByVal oSymbolList As CSymbolList, ByVal bForce As Boolean, ByRef sErrors As String) As Boolean
 
         Const sPROC_NAME As String = "AnalyzeList"
         Dim sAddlInfo As String = String.Empty
@@ -1361,7 +1360,7 @@ Partial Public Class COmniScans
 
 #Region " Group Trader Settings "
 
-    Public Function DoGroupTraderSettings(ByVal bModal As Boolean, ByRef asField() As String, ByRef asCaption() As String, ByVal nNumFields As Integer, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings) As Boolean Implements IOmniScans.DoGroupTraderSettings
+    Public Function DoGroupTraderSettings(ByVal bModal As Boolean, ByRef asField() As String, ByRef asCaption() As String, ByVal nNumFields As Integer, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings) As Boolean
 
         Const sPROC_NAME As String = "DoGroupTraderSettings"
         Dim sAddlInfo As String = String.Empty
@@ -1398,7 +1397,7 @@ Partial Public Class COmniScans
 
     End Function
 
-    Public Sub CloseGroupTraderSettings(ByVal bSaveSettings As Boolean, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings) Implements IOmniScans.CloseGroupTraderSettings
+    Public Sub CloseGroupTraderSettings(ByVal bSaveSettings As Boolean, ByRef tGroupSettings As TypeGroupTraderSettings, ByRef tETFSettings As TypeGroupTraderSettings)
 
         Const sPROC_NAME As String = "CloseGroupTraderSettings"
         Dim sAddlInfo As String = String.Empty

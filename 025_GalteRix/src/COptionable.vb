@@ -8,7 +8,7 @@ Imports VTUtility80
 ''' mcolContracts. Lock on moHistCallChain for both historical chains, and on matHistory for history
 ''' records.
 ''' </summary>
-Public Class COptionable
+Partial Public Class COptionable
     Implements VTBase80.IOptionable
 
     Private msSymbol As String
@@ -625,7 +625,7 @@ Public Class COptionable
 
 	End Sub
 
-	Public Sub SortHistorical()
+	Public Sub SortHistorical() Implements VTBase80.IOptionable.SortHistorical
 		Dim sNativeInfo As String = String.Empty
 		Try
 			Dim bResort As Boolean
@@ -851,7 +851,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public ReadOnly Property Symbol() As String Implements VTBase80.IOptionable.Symbol
+	Public ReadOnly Property Symbol() As String
 		Get
 			Dim sNativeInfo As String = String.Empty
 			Try
@@ -864,7 +864,7 @@ Public Class COptionable
 		End Get
 	End Property
 
-	Public ReadOnly Property Country() As String Implements VTBase80.IOptionable.Country
+	Public ReadOnly Property Country() As String
 		Get
 			Dim sNativeInfo As String = String.Empty
 			Try
@@ -877,7 +877,7 @@ Public Class COptionable
 		End Get
 	End Property
 
-	Public ReadOnly Property Exchange() As String Implements VTBase80.IOptionable.Exchange
+	Public ReadOnly Property Exchange() As String
 		Get
 			Dim sNativeInfo As String = String.Empty
 			Try
@@ -922,7 +922,7 @@ Public Class COptionable
 		End Set
 	End Property
 
-	Public Sub ClearChain() Implements VTBase80.IOptionable.ClearChain
+	Public Sub ClearChain()
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock moCallChain
@@ -951,7 +951,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub AddContract(oContract As VTBase80.IOptionContract) Implements VTBase80.IOptionable.AddContract
+	Public Sub AddContract(oContract As VTBase80.IOptionContract)
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock moCallChain
@@ -972,7 +972,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub UpdateContract(oUpdatedContract As VTBase80.IOptionContract) Implements VTBase80.IOptionable.UpdateContract
+	Public Sub UpdateContract(oUpdatedContract As VTBase80.IOptionContract)
 		Dim sNativeInfo As String = String.Empty
 		Try
 			Dim oContract As VTBase80.IOptionContract
@@ -1010,7 +1010,7 @@ Public Class COptionable
 
 	End Sub
 
-	Public Function IsValidOption(oOption As VTBase80.IOption) As Boolean Implements VTBase80.IOptionable.IsValidOption
+	Public Function IsValidOption(oOption As VTBase80.IOption) As Boolean
 		Dim sUnderlyer As String
 		Dim sNativeInfo As String = String.Empty
 		Try
@@ -1038,7 +1038,7 @@ Public Class COptionable
 		End Try
 	End Function
 
-	Public Sub AddHistContract(oContract As VTBase80.IOptionContract) Implements VTBase80.IOptionable.AddHistContract
+	Public Sub AddHistContract(oContract As VTBase80.IOptionContract)
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock moHistCallChain
@@ -1060,7 +1060,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Function TryGetContract(sSymbol As String, ByRef oContract As VTBase80.IOptionContract) As Boolean Implements VTBase80.IOptionable.TryGetContract
+	Public Function TryGetContract(sSymbol As String, ByRef oContract As VTBase80.IOptionContract) As Boolean
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock moCallChain
@@ -1074,7 +1074,7 @@ Public Class COptionable
 		End Try
 	End Function
 
-	Public Sub BeginAddHistory() Implements VTBase80.IOptionable.BeginAddHistory
+	Public Sub BeginAddHistory()
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock matHistory
@@ -1087,7 +1087,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub AddHistoryRecord(tRecord As VTBase80.TypeOptionableHistoryRecord) Implements VTBase80.IOptionable.AddHistoryRecord
+	Public Sub AddHistoryRecord(tRecord As VTBase80.TypeOptionableHistoryRecord)
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock matHistory
@@ -1104,7 +1104,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub EndAddHistory() Implements VTBase80.IOptionable.EndAddHistory
+	Public Sub EndAddHistory()
 		Dim sNativeInfo As String = String.Empty
 		Try
 			SyncLock matHistory
@@ -1118,7 +1118,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub BeginChainUpdate() Implements VTBase80.IOptionable.BeginChainUpdate
+	Public Sub BeginChainUpdate()
 		Dim sNativeInfo As String = String.Empty
 		Try
 			'Make sure that the contract is up to date
@@ -1130,7 +1130,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub EndChainUpdate() Implements VTBase80.IOptionable.EndChainUpdate
+	Public Sub EndChainUpdate()
 		Dim sNativeInfo As String = String.Empty
 		Try
 			' Now update opts based on the quote time returned by the news service.
@@ -1287,7 +1287,7 @@ Public Class COptionable
 	End Function
 
 
-	Public Sub Load(sFile As String) Implements VTBase80.IOptionable.Load
+	Public Sub Load(sFile As String)
 		Dim sNativeInfo As String = String.Empty
 		Try
 			Dim oDoc As XmlDocument
@@ -1367,7 +1367,7 @@ Public Class COptionable
 		End Try
 	End Sub
 
-	Public Sub Save(sFile As String) Implements VTBase80.IOptionable.Save
+	Public Sub Save(sFile As String)
 		Dim sNativeInfo As String = String.Empty
 		Try
 

@@ -16,7 +16,7 @@ Imports VTBase80.modOTError
 ''' that cache. Every read or write of maoOptionData happens inside SyncLock maoOptionData, because
 ''' updates run on thread-pool threads as well as the caller's thread.
 ''' </summary>
-Public Class COptionsDataManager
+Partial Public Class COptionsDataManager
     Implements VTBase80.IOptionsDataManager
 
     ''' <summary>
@@ -50,7 +50,7 @@ Public Class COptionsDataManager
     ''' </summary>
     Private moQueuedRequests As HashSet(Of String)
 
-    Public Sub Initialize(ByVal sDatabasePath As String) Implements VTBase80.IOptionsDataManager.Initialize
+    Public Sub Initialize(ByVal sDatabasePath As String)
         Const sPROC As String = "COptionDataManager.Initialize"
         Dim sNativeStack As String = String.Empty
 
@@ -89,7 +89,7 @@ Public Class COptionsDataManager
         End Try
     End Sub
 
-    Public Sub Terminate() Implements VTBase80.IOptionsDataManager.Terminate
+    Public Sub Terminate()
         Const sPROC As String = "COptionDataManager.Terminate"
         Dim sNativeStack As String = String.Empty
 

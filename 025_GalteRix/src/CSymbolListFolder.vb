@@ -18,7 +18,7 @@ Imports System.Management
 ''' comes from the lists it holds. It is exposed to COM under the fixed GUIDs below.
 ''' </summary>
 <ComClass(CSymbolListFolder.ClassId, CSymbolListFolder.InterfaceId, CSymbolListFolder.EventsId)> _
-Public Class CSymbolListFolder
+Partial Public Class CSymbolListFolder
     Implements IComparable
 #Region "COM GUIDs"
     ' These  GUIDs provide the COM identity for this class 

@@ -20,7 +20,6 @@ Imports VTVendorUtils80.modVendor_Utils
 
 Partial Public Class CSymbolListManager
 
-    Private Const MAX_ACCESS_FIELDS As Int32 = 255        'there is a hard limit for columns in an Access table
 
 '-----------------------------------------------------------------------
 '   FUNCTION:       FindFolderByID

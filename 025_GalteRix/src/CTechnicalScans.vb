@@ -145,7 +145,7 @@ Public Class CTechnicalScans
             'Make sure we clear out any old bars and reset our number of bars.  It's automatically incremented as we add bars
             'Otherwise, when the formula asks for prior date.  The DP automatically returns from the array as if
             'we're doing a calculation
-            moDP.RemoveCalculations()
+            moDP.RemoveCalculations(True)
             moDP.SetNumRec(0)
             moDP.AddBarsToDP(nNumRec, adOpen, adHigh, adLow, adClose, alVolume, adDate, alOpenInt)
             ' The formula sees the whole loaded range. With 250 bars added that is index 0 to 249.
@@ -217,7 +217,7 @@ Public Class CTechnicalScans
             'Make sure to clear out any old bars and reset our number of bars.  It's automatically incremented as we add bars
             'Otherwise, when the formula asks for prior date.  The DP automatically returns from the array as if
             'we're doing a calculation
-            moDP.RemoveCalculations()
+            moDP.RemoveCalculations(True)
             moDP.SetNumRec(0)
             moDP.AddBarsToDP(nNumRec, adOpen, adHigh, adLow, adClose, alVolume, adDate, alOpenInt)
             If oFormula.GetFloatData(moDP, goIndiLib, adArray) Then

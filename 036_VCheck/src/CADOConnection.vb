@@ -6,7 +6,7 @@ Namespace Global.VTUtility80
     ''' It stands here, beside modDBUtils, and works through the same DAO engine as CIni, so both
     ''' read and write the same file with the same SQL.
     ''' </summary>
-    Public Class CADOConnection
+    Partial Public Class CADOConnection
         Implements IDisposable
 
         Private msPath As String
@@ -29,13 +29,46 @@ Namespace Global.VTUtility80
         End Sub
 
         ''' <summary>The connection string (its Data Source) of this connection.</summary>
-        Public ReadOnly Property Connection() As System.Data.Common.DbConnectionStringBuilder
+        Public ReadOnly Property Connection() As CConnectionInfo
             Get
-                Dim oBuilder As New System.Data.Common.DbConnectionStringBuilder
+                Dim oBuilder As New CConnectionInfo(Me)
                 oBuilder.Add("Data Source", msPath)
                 Return oBuilder
             End Get
         End Property
+
+        ''' <summary>
+        ''' The connection string of a connection, and the schema of its database as an OLE DB
+        ''' connection gives it.
+        ''' </summary>
+        Public Class CConnectionInfo
+            Inherits System.Data.Common.DbConnectionStringBuilder
+
+            Private ReadOnly moConnection As CADOConnection
+
+            Friend Sub New(ByVal oConnection As CADOConnection)
+                moConnection = oConnection
+            End Sub
+
+            ''' <summary>
+            ''' The columns schema (OleDbSchemaGuid.Columns): one row per column, with TABLE_NAME,
+            ''' COLUMN_NAME and ORDINAL_POSITION, of the table the third restriction names.
+            ''' </summary>
+            Public Function GetOleDbSchemaTable(ByVal oSchema As Guid, ByVal aoRestrictions() As Object) As DataTable
+                If oSchema <> System.Data.OleDb.OleDbSchemaGuid.Columns Then Throw New NotSupportedException("Only the columns schema is available.")
+                Dim sTable As String = CStr(aoRestrictions(2))
+                Dim oSchemaTable As New DataTable("Columns")
+                oSchemaTable.Columns.Add("TABLE_NAME", GetType(String))
+                oSchemaTable.Columns.Add("COLUMN_NAME", GetType(String))
+                oSchemaTable.Columns.Add("ORDINAL_POSITION", GetType(Long))
+                Dim oColumns As DataColumnCollection = moConnection.GetDataTable("SELECT * FROM [" & sTable & "] WHERE 1=0", sTable).Columns
+                For nColumn As Integer = 0 To oColumns.Count - 1
+                    oSchemaTable.Rows.Add(sTable, oColumns(nColumn).ColumnName, CLng(nColumn + 1))
+                Next
+                Return oSchemaTable
+            End Function
+
+        End Class
 
         ''' <summary>The rows of a query, read forward only.</summary>
         Public Function GetDataReaderEx(ByVal sSQL As String) As System.Data.Common.DbDataReader
@@ -67,6 +100,18 @@ Namespace Global.VTUtility80
         Public Function ExecuteNonQuery(ByVal sSQL As String) As Integer
             moDB.Execute(sSQL)
             Return moDB.RecordsAffected
+        End Function
+
+        ''' <summary>The first column of the first row of a query; Nothing when it returns no rows.</summary>
+        Public Function ExecuteScalar(ByVal sSQL As String) As Object
+            Dim oTable As DataTable = GetDataTable(sSQL, "")
+            If oTable.Rows.Count = 0 OrElse oTable.Columns.Count = 0 Then Return Nothing
+            Return oTable.Rows(0)(0)
+        End Function
+
+        ''' <summary>The number of fields (columns) of the table.</summary>
+        Public Function GetFieldCount(ByVal sTableName As String) As Integer
+            Return GetDataTable("SELECT * FROM [" & sTableName & "] WHERE 1=0", "").Columns.Count
         End Function
 
         ''' <summary>

@@ -34,6 +34,17 @@ namespace DAO
     }
 
     /// <summary>Locking of OpenRecordset; SQLite locks the file while it writes either way.</summary>
+    /// <summary>How Update finds the row it writes (DAO's UpdateCriteriaEnum); the stand-in writes by row.</summary>
+    public enum UpdateCriteriaEnum
+    {
+        dbCriteriaKey = 1,
+        dbCriteriaModValues = 2,
+        dbCriteriaAllCols = 4,
+        dbCriteriaTimestamp = 8,
+        dbCriteriaDeleteInsert = 16,
+        dbCriteriaUpdate = 32
+    }
+
     public enum LockTypeEnum
     {
         dbPessimistic = 2
@@ -250,6 +261,11 @@ namespace DAO
         {
             moDB = oDB;
             Name = sName;
+        }
+
+        /// <summary>A table to define (name and fields set afterwards) and append to a database's TableDefs.</summary>
+        public TableDef()
+        {
         }
 
         public string Name { get; set; }

@@ -72,7 +72,7 @@ namespace DAO
     {
         private readonly string msDefName;
         private readonly DataTypeEnum mnDefType;
-        private readonly int mnDefSize;
+        private int mnDefSize;
 
         internal Field(string sName, DataTypeEnum nType, int nSize)
         {
@@ -82,6 +82,8 @@ namespace DAO
         }
 
         public bool Required { get; set; }
+        /// <summary>The text size of a field being defined (CreateField's Size).</summary>
+        public int Size { get { return mnDefSize; } set { mnDefSize = value; } }
         public object DefaultValue { get; set; }
 
         internal string ColumnSQL()
