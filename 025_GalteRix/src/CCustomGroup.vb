@@ -199,7 +199,7 @@ Public Class CCustomGroup
             If sText Is Nothing OrElse sText.Trim.Length = 0 Then Exit Sub
 
             'split into lines
-            asSymbol = Split(sText, vbCrLf)
+            asSymbol = Split(sText.Replace(vbCr, ""), vbLf)
 
             'add lines to the collection
             For i = 0 To asSymbol.Length - 1

@@ -57,7 +57,8 @@ Partial Public Class CSymbolListManager
     Public Sub ClearMySymbolsFolder()
         Dim sNativeInfo As String = String.Empty
         Try
-
+            Dim oFolder As CSymbolListFolder = FindFolderByID(Folders, MYSYMBOLS_FOLDER_ID)
+            If oFolder IsNot Nothing Then oFolder.Lists.Clear()
 
         Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)

@@ -14,7 +14,7 @@ Public Class CTechnicalScans
 
     Private mbInitialized As Boolean
     Private mnSymbolType As enuSymbolType
-    Private msVBAPath As String
+    Private msVBAPath As String = AppPath & "\VBA\Lists\"
     Private moDP As COTDPBase
 
     Sub Initialize()

@@ -18,13 +18,14 @@ Friend Class COmniDataFolder
         Directory.CreateDirectory(Path.Combine(AppFolder, "Database"))
         Directory.CreateDirectory(Path.GetDirectoryName(SymbolsDatabase))
         VCheck.modGlobals.gsAppPath = AppFolder
+        InitError(AppFolder, "GalteRix.Tests.log")
         If goGlobals Is Nothing Then goGlobals = New CGlobals
         goGlobals.AutoTesting = True
         File.WriteAllText(Path.Combine(Path.Combine(AppFolder, "Database"), "Dalriza.ini"), "[OmniData]" & vbCrLf & "Path=" & RootPath & vbCrLf)
 
         Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(SymbolsDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
         For Each sSQL As String In New String() {
-            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [MemberOf] TEXT(255), [ParentSymbol] TEXT(20), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG, [StaticLists] TEXT(255), [PE] DOUBLE, [MKTCAP] DOUBLE)",
+            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [OmniDataClass] TEXT(10), [MemberOf] TEXT(255), [ParentSymbol] TEXT(20), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG, [StaticLists] TEXT(255), [PE] DOUBLE, [MKTCAP] DOUBLE)",
             "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
             "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
             "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
@@ -34,6 +35,8 @@ Friend Class COmniDataFolder
             "CREATE TABLE [ScanSortValues] ([ListId] LONG, [Symbol] TEXT(20), [Value] DOUBLE)",
             "INSERT INTO [Version] VALUES ('2.0')",
             "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')",
+            "INSERT INTO [Folders] VALUES (2, 'Summary', 0, False, False, False, 'Summary')",
+            "INSERT INTO [Lists] ([ListID],[FolderID],[FolderLookupID],[ParentListID],[ListName],[Description],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased],[BasedOn],[TotalCount],[Periodicity],[Compression],[SQLText],[Script]) VALUES (1, 2, 0, 1, 'All Analyzed', 'All Analyzed', False, False, False, True, True, True, 'U', 0, 2, 1, '', '')",
             "INSERT INTO [Lists] ([ListID],[FolderID],[FolderLookupID],[ParentListID],[ListName],[Description],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased],[BasedOn],[TotalCount],[Periodicity],[Compression],[SQLText],[Script]) VALUES (5, 1, 0, 5, 'All Stocks', 'All Stocks', False, True, False, True, True, True, 'F', 0, 2, 1, '[Type] = 1', '')",
             "INSERT INTO [FundamentalCriteria] VALUES ('PE', 'P/E Ratio', 'Price to earnings')",
             "INSERT INTO [IndustryGroups] VALUES (1, 'Technology')",

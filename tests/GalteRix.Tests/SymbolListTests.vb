@@ -40,4 +40,78 @@ Public Class SymbolListTests
         Assert.Null(Manager.FindFolderByName(Nothing, "My Scans"))
     End Sub
 
+    <Fact>
+    Public Sub MySymbolsListTakesSymbolsAddedRemovedImportedAndExportedAsTextFiles()
+        Using oControl As New ctlOmniScans
+            oControl.Reload()
+            Assert.True(oControl.SelectItem(CSymbolListManager.MYSYMBOLS_FOLDER_NAME))
+            Dim oList As CSymbolList = oControl.NewList("Watch")
+            Assert.True(oList.IsStatic)
+            Assert.True(oControl.AddSymbols(New String() {"AAA", "NASDAQ:ZZZ"}))
+            Assert.Equal(New String() {"AAA", "ZZZ"}, oControl.ListedSymbols().OrderBy(Function(s) s).ToArray())
+
+            ' The list is a folder of text files under My Symbols: it comes back when loaded again.
+            oControl.ReloadMySymbols()
+            Assert.True(oControl.SelectItem("Watch"))
+            Assert.Equal(2, oControl.SelectedList.Count)
+
+            Dim sImport As String = Path.Combine(moFixture.Folder.AppFolder, "import.txt")
+            File.WriteAllText(sImport, "US:NYSE:CCC" & vbCrLf & "BBB" & vbCrLf & vbCrLf)
+            Assert.True(oControl.ImportSymbols(sImport))
+            Assert.True(oControl.RemoveSymbols(New String() {"ZZZ"}))
+            Dim sExport As String = Path.Combine(moFixture.Folder.AppFolder, "export.txt")
+            Assert.True(oControl.ExportSymbols(sExport))
+            Assert.Equal(New String() {"US:NASDAQ:BBB", "US:NYSE:AAA", "US:NYSE:CCC"}, File.ReadAllLines(sExport).OrderBy(Function(s) s).ToArray())
+
+            Assert.True(oControl.DeleteSelected(True))
+            Assert.False(oControl.SelectItem("Watch"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CustomGroupKeepsItsSymbolsAndIsRenamedAndDeleted()
+        Using oControl As New ctlOmniScans
+            oControl.Reload()
+            Dim oGroup As CSymbolList = oControl.NewGroup("TECH", "Technology")
+            Assert.True(oGroup.IsCustomGroup)
+            Assert.Null(oControl.NewGroup("TECH", "Again"))
+            Assert.True(oControl.AddSymbols(New String() {"AAA", "BBB"}))
+            Assert.True(oControl.RenameSelected("Tech Stocks"))
+
+            ' The group is a file of My Groups, named by its name and symbol.
+            Dim oGroups As New CCustomGroupManager
+            oGroups.Initialize(Path.Combine(moFixture.Folder.AppFolder, "My Groups"))
+            Assert.Equal("Tech Stocks", oGroups.Groups("TECH").Name)
+            Assert.Equal(2, oGroups.Groups("TECH").Count)
+
+            Assert.True(oControl.SelectItem("Tech Stocks (TECH)"))
+            Assert.True(oControl.DeleteSelected(True))
+            Assert.False(File.Exists(Path.Combine(Path.Combine(moFixture.Folder.AppFolder, "My Groups"), "Tech Stocks(TECH).TXT")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ScanRulesSelectTheActiveSymbolsThatPassThem()
+        Using oControl As New ctlOmniScans
+            oControl.Reload()
+            oControl.NewFolder("Rules")
+            Dim oScan As CSymbolList = oControl.NewList("Low PE")
+            Assert.True(oControl.AddStartList("All Stocks"))
+            Dim oRule As CCriteriaRule = oControl.AddRule("[PE] < 30")
+            Assert.True(oControl.RunScan())
+
+            ' DDD's PE is low too, but it isn't active.
+            Assert.Equal(2, oScan.Count)
+            Assert.Equal(2, oRule.SymbolCount)
+            Assert.Equal(New String() {"AAA", "BBB"}, oControl.ListedSymbols().OrderBy(Function(s) s).ToArray())
+
+            ' Each rule counts what passes it and the rules before it.
+            Dim oRule2 As CCriteriaRule = oControl.AddRule("[MKTCAP] > 150")
+            Assert.True(oControl.RunScan())
+            Assert.Equal(2, oRule.SymbolCount)
+            Assert.Equal(1, oRule2.SymbolCount)
+            Assert.Equal(New String() {"BBB"}, oControl.ListedSymbols())
+        End Using
+    End Sub
+
 End Class
