@@ -61,10 +61,6 @@ Partial Public Class CVTMDIMain
         oExchangeMgr.EditHolidays(CType(moUI, IWin32Window))
     End Sub
 
-    Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
-        NotJoined("mnuEditSymbolListClick", "025 GalteRix CSymbolListManager")
-    End Sub
-
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
         NotJoined("mnuEditTransformClick", "039 VTCore80 CTransformMultiplier")
     End Sub
@@ -83,10 +79,6 @@ Partial Public Class CVTMDIMain
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
         NotJoined("mnuEditResetGroupsLocationClick", "025 GalteRix (group locations)")
-    End Sub
-
-    Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
-        NotJoined("mnuEditServerSettingsClick", "025 GalteRix (data servers)")
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
@@ -458,10 +450,6 @@ Partial Public Class CVTMDIMain
 #End Region
 
 #Region "File menu: data import and reports"
-
-    Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
-        NotJoined("mnuFileImportDataClick", "025 GalteRix / 033 VTDataStoreAPI80 (data import)")
-    End Sub
 
     Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
         NotJoined("mnuPrintReportsClick", "019 VTReportingEngine80 / 037 (goBrokerManager.GenerateReport)")

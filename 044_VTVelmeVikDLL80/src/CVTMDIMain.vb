@@ -48,6 +48,7 @@ Partial Public Class CVTMDIMain
         goMainWindow = moUI.GetIWindowInfo()
         goProcess = New CProcessStatus
         goBrokerManager = CreateBrokerManager()
+        StartDataLibrary()
 
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)

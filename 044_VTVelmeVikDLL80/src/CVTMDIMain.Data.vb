@@ -1,0 +1,74 @@
+''' <summary>
+''' The data library (025 GalteRix) joined to the program: at the start the OmniData batch
+''' download, the options data, the OmniData data source and OmniScans are made and handed to the
+''' program through CGlobals (CProcessGlobals' goOmniScans waits for 020); the data settings are
+''' the library's settings file (Database\Dalriza.ini [OmniData]: Path, and UserID and Password
+''' stored TripleDES-encrypted as Base64). The symbol lists window, the data update and the data
+''' servers' settings are the menus' jobs here.
+''' </summary>
+Partial Public Class CVTMDIMain
+
+    Private moOmniScans As GalteRix.COmniScans
+    Private mfrmSymbolLists As Form
+
+    ''' <summary>Makes the data library's objects and gives them to the program.</summary>
+    Private Sub StartDataLibrary()
+        Dim sIni As String = GalteRix.GetDalrizaIniFile()
+        Dim sDataPath As String = CIni.LoadStringFromIni(sIni, "OmniData", "Path", IO.Path.Combine(msAppPath, "OmniData"))
+
+        Dim oBatchDownload As New GalteRix.CBatchDownload
+        oBatchDownload.Initialize(sDataPath, StoredCredential(sIni, "UserID"), StoredCredential(sIni, "Password"), False)
+        goGlobals.goOmniDataBatchDownload = oBatchDownload
+        goGlobals.goLSNSData = New GalteRix.CLSNSData
+
+        Dim oOptionsData As New GalteRix.COptionsDataManager
+        oOptionsData.Initialize(sDataPath)
+        goGlobals.goOptionsDataManager = oOptionsData
+
+        moOmniScans = New GalteRix.COmniScans
+        moOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
+    End Sub
+
+    ''' <summary>A credential of the data settings (TripleDES as Base64); "" when none is set.</summary>
+    Private Shared Function StoredCredential(ByVal sIni As String, ByVal sKey As String) As String
+        Dim sStored As String = CIni.LoadStringFromIni(sIni, "OmniData", sKey, "")
+        If sStored.Length = 0 Then Return ""
+        Return GalteRix.DecryptTripleDES(Convert.FromBase64String(sStored))
+    End Function
+
+    ''' <summary>
+    ''' Edit > Symbol List: the symbol lists window (one at a time), over the installed OmniData.
+    ''' </summary>
+    Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
+        ' OmniData installed since the start is opened now.
+        If Not moOmniScans.IsInstalled Then moOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
+        If Not moOmniScans.IsInstalled Then
+            MsgBox(TL("OmniData is not installed, so there are no symbol lists."), MsgBoxStyle.Information, TL("Symbol Lists"))
+            Exit Sub
+        End If
+        If mfrmSymbolLists Is Nothing OrElse mfrmSymbolLists.IsDisposed Then
+            mfrmSymbolLists = New Form With {.Text = TL("Symbol Lists"), .ClientSize = New Drawing.Size(700, 460), .ShowInTaskbar = False}
+            mfrmSymbolLists.Controls.Add(New GalteRix.ctlOmniScans With {.Dock = DockStyle.Fill})
+            mfrmSymbolLists.Show(CType(moUI, IWin32Window))
+        End If
+        mfrmSymbolLists.Activate()
+    End Sub
+
+    ''' <summary>
+    ''' File > Import Data: updates the installed OmniData (stocks, funds, indexes, futures) from
+    ''' the data service.
+    ''' </summary>
+    Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
+        Dim anTypes() As enuSymbolType = {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeFuture}
+        Dim abSymbolsDBUpdated() As Boolean = Nothing, abFieldsUpdated() As Boolean = Nothing
+        If goGlobals.goOmniDataBatchDownload.DownloadBatch(CType(moUI, Control).Handle.ToInt32, False, anTypes, anTypes.Length, True, abSymbolsDBUpdated, abFieldsUpdated) Then
+            Log("OmniData updated.")
+        End If
+    End Sub
+
+    ''' <summary>Edit > Server Settings: the data servers' proxy settings.</summary>
+    Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
+        goGlobals.goOmniDataBatchDownload.EditSettings(goGlobals.ConfigDatabasePath)
+    End Sub
+
+End Class
