@@ -21,6 +21,7 @@ Friend Class COmniDataFolder
         InitError(AppFolder, "GalteRix.Tests.log")
         If goGlobals Is Nothing Then goGlobals = New CGlobals
         goGlobals.AutoTesting = True
+        goGlobals.goIni = New CIni(Path.Combine(AppFolder, "VelmeVik.otd"), "INI")
         File.WriteAllText(Path.Combine(Path.Combine(AppFolder, "Database"), "Dalriza.ini"), "[OmniData]" & vbCrLf & "Path=" & RootPath & vbCrLf)
 
         Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(SymbolsDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
