@@ -8,7 +8,6 @@ Imports VTBase80.modConst
 Imports VTBase80.IGlobalEvents
 Imports VTBase80.IStrategyManager
 Imports VTBase80.IStrategyBlock
-Imports VTBase80.IOrder
 Imports VTBase80.IOrderTradePlan
 Imports VTBase80.CGlobals
 Imports VTUtility80.modSignals
@@ -427,7 +426,7 @@ Partial Public Class CStrategyManager
         Dim oOrders() As COrderStrategy
         Dim nCount As Integer
 
-        nCount = CType(oSignals, CVoteLineBase).GetOrders(nPeriodicity, nCompression, oOrders)
+        nCount = oSignals.GetOrders(nPeriodicity, nCompression, oOrders)
         If nCount = 0 Then Exit Sub
 
         For nIndex = 0 To nCount - 1
@@ -453,7 +452,7 @@ Partial Public Class CStrategyManager
         Dim oStrategy As CStrategyBlockBase
         Dim oStrategySigs As CVotingSignalsBase
 
-        nOrders = CType(oSignals, CVoteLineBase).GetOrders(oDP.Periodicity, oDP.Compression, oOrders)
+        nOrders = oSignals.GetOrders(oDP.Periodicity, oDP.Compression, oOrders)
         If nOrders = 0 Then Exit Sub
 
         oOrder = oOrders(oOrders.Length - 1)
@@ -488,7 +487,7 @@ Partial Public Class CStrategyManager
 
 #Region "    Interface Property Get Methods "
 
-    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod
+    Public ReadOnly Property Period(ByVal nIndex As Integer) As CPeriod Implements VTUtility80.IStrategyManager.Period
         Get
             Dim sMsg As String = String.Empty
             Try

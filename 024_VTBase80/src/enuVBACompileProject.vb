@@ -45,4 +45,13 @@
     TradeScopesTemplates = enuCompileTradeScopes
     ' The scan lists' technical formulas, under the name the data library (GalteRix) uses.
     enuVBA_TechScan = enuCompileLists
+    ' The names the voting engine (018) uses for these values:
+    vbcTradePlan = enuCompileTradePlans
+    enuVBACPStrategy = enuCompileStrategies
+    TS_pSTRA = enuCompileStrategies
+    kStrategyPrivate = enuCompileStrategies
+    Studies = enuCompileColorCharts
+    AutomationScript = enuCompileOuterloop
+    FitnessFunctions = enuCompileSetups
+    ReportingScript = enuCompileLists
 End Enum

@@ -87,6 +87,23 @@
     enuSymbolTypeOptionable = enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionableV2 = enuSymbolTypeOptionableEquityV2
     enuSymbolOptionableV2 = enuSymbolTypeOptionableEquityV2
+    ' The names the voting engine (018) uses for these values:
+    stCommodity = enuSymbolTypeCommodity
+    stIndex = enuSymbolTypeIndex
+    stFuture = enuSymbolTypeFuture
+    stFutureOption = eSymbolTypeFuturesOption
+    stForex = enuSymbolTypeForex
+    CURRENCY_SPOT = enuSymbolTypeForex
+    Spread = enuSymbolTypeStockSpread
+    ' Values of their own after the last one above: a pair trader's relationship, and series that are not traded.
+    Relationship = 16
+    CORREL2 = Relationship
+    CACHE = 17
+    BARRONS = 18
+    ECONOMIC = 19
+    INDICATOR = 20
+    nsyPRICELEVEL = 21
+    GSPCPeriod = 22
 End Enum
 
 
