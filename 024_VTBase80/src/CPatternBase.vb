@@ -161,6 +161,11 @@ Public MustInherit Class CPatternBase
 
     Public MustOverride Function GetAllPatternCodes() As String()
 
+    ''' <summary>True when the sub-pattern of the code is listed in the pattern settings; a finder hides codes it keeps for itself.</summary>
+    Public Overridable Function SubPatternVisible(ByVal sCode As String) As Boolean
+        Return True
+    End Function
+
     Public Overridable Function GetPatternCodeFromKey(ByVal sKey As String) As String
         Dim sSign As String = "", sCode As String = "", sSlope As String = "", sTime As String = ""
 

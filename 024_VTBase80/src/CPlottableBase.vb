@@ -264,6 +264,33 @@ Public MustInherit Class CPlottableBase
         Return True
     End Function
 
+    ''' <summary>
+    ''' Orders plottables by what a user sets on them: their kind (class name), then their parameter
+    ''' values, then their lines' colours, styles and widths; 0 when all of those are the same. Any
+    ''' plottable sorts after Nothing.
+    ''' </summary>
+    Public Overridable Function CompareTo(ByVal oOther As Object) As Integer
+        Dim oPlottable As CPlottableBase = TryCast(oOther, CPlottableBase)
+        Dim nComp As Integer
+        Dim nIndex As Integer
+
+        If oPlottable Is Nothing Then Return 1
+        nComp = String.CompareOrdinal(Me.GetType().FullName, oPlottable.GetType().FullName)
+        If nComp = 0 Then nComp = mafParamValue.Length.CompareTo(oPlottable.mafParamValue.Length)
+        For nIndex = 0 To mafParamValue.Length - 1
+            If nComp <> 0 Then Exit For
+            nComp = mafParamValue(nIndex).CompareTo(oPlottable.mafParamValue(nIndex))
+        Next
+        If nComp = 0 Then nComp = manLineColor.Length.CompareTo(oPlottable.manLineColor.Length)
+        For nIndex = 0 To manLineColor.Length - 1
+            If nComp <> 0 Then Exit For
+            nComp = manLineColor(nIndex).CompareTo(oPlottable.manLineColor(nIndex))
+            If nComp = 0 Then nComp = manLineStyle(nIndex).CompareTo(oPlottable.manLineStyle(nIndex))
+            If nComp = 0 Then nComp = manLineWidth(nIndex).CompareTo(oPlottable.manLineWidth(nIndex))
+        Next
+        Return Math.Sign(nComp)
+    End Function
+
     Public Overridable ReadOnly Property ParameterEditable(ByVal nIndex As Integer) As Boolean
         Get
             Return nIndex >= 0 And nIndex < mafParamValue.Length

@@ -92,7 +92,9 @@ namespace DAO
         internal Database(string sPath)
         {
             msName = sPath;
-            moConnection = new SqliteConnection("Data Source=" + sPath + ";Version=3;");
+            // Jet takes Windows paths; on other systems their backslashes are the folder separator.
+            string sFile = Path.DirectorySeparatorChar == '/' ? sPath.Replace('\\', '/') : sPath;
+            moConnection = new SqliteConnection("Data Source=" + sFile + ";Version=3;");
             moConnection.Open();
             using (var oCmd = moConnection.CreateCommand())
             {
