@@ -14,7 +14,7 @@ Imports VTBase80
 	''' One entry per strength level, indexed directly by the enuPatternPower value, so every value
 	''' passed as nStrength must fall within the array bounds.
 	''' </summary>
-	Private matPatternInfo() As TypePatternInfo
+	Private matPatternInfo(enuPatternPower.enuPatternPower5) As TypePatternInfo
 	
 	Public Sub Reset()
 		Dim sNativeStack As String = String.Empty
@@ -25,8 +25,8 @@ Imports VTBase80
 			For nCount = 0 To 5
 				matPatternInfo(nCount).sPattern = ""
 				matPatternInfo(nCount).sShortName = ""
-				matPatternInfo(nCount).nDirection = enuPatternDirection.DirectionUNKNOWN
-				matPatternInfo(nCount).nStrength = enuPatternPower.PatternError
+				matPatternInfo(nCount).nDirection = enuPatternDirection.enuNone
+				matPatternInfo(nCount).nStrength = enuPatternPower.enuPatternPowerOff
 				matPatternInfo(nCount).dDate = #1/1/1970#
 			Next nCount
 		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeStack)

@@ -60,7 +60,7 @@ Public Class CPatternManager
       Try
 
         ' With no direction, profit, APR and drawdown are left at their initial values.
-        If nDirection = modSignals.enuSigSign.nosignal Then
+        If nDirection = modSignals.enuSigSign.enuNone Then
           Return
         End If
 
@@ -75,7 +75,7 @@ Public Class CPatternManager
         fAPR = tProfit.fAPRNet
 
         For nTestRec = nEntryRec + 1 To nExitRec
-          If nDirection = modSignals.enuSigSign.BuySignal Then
+          If nDirection = modSignals.enuSigSign.enuLong Then
             ' Drawdown is the worst adverse move against the entry close, in percent, over the
             ' bars after entry through exit. For a buy entered at 50 with a later low of 45, it
             ' is (50-45)/50*100 = 10. Favourable moves clamp to 0.
@@ -166,6 +166,8 @@ Public Class CPatternManager
 
       modMain.goPatternMgr = Me
 
+      ' The program's licence object is the one the brokerage engine made at the program's start.
+      modMain.goSecurity = VTBrokerageEngine80.modBrokerageEngine.goSecurity
       modMain.goSecurity.Initialize()
 
       modMain.gcolPatterns = New SortedList
@@ -441,7 +443,7 @@ Public Class CPatternManager
       oGraph = New CPatternPlotManager
       oGraph.PatternPlotSettings = tPlotSettings
 
-      oPlot.AddGraph(oGraph, enuPCDChartZone.PCDChartZone_1)
+      oPlot.AddGraph(oGraph, enuPCDChartZone.enuChartZonePricePlot)
 
       Exit Sub
 
@@ -482,7 +484,7 @@ Public Class CPatternManager
 
       'No limitations for "All patterns" here.
       'See GetFinalPatterns instead.
-      For nStrength = enuPatternPower.WEAK To enuPatternPower.MAJOR
+      For nStrength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
         VTBase80.goProcess.DoEvents(True)
         atResults = Me.moResults.LoadResults(oDP.Date(0), oDP.Date(nNumRec - 1), nStrength, oDP)
 
@@ -563,12 +565,12 @@ Public Class CPatternManager
       End If
 
       ' Loads from WEAK upward once. The per-level filtering happens in ValidFinalPattern.
-      atResults = Me.moResults.LoadResults(oDP.Date(nStartRec), oDP.Date(nEndRec), enuPatternPower.WEAK, oDP)
+      atResults = Me.moResults.LoadResults(oDP.Date(nStartRec), oDP.Date(nEndRec), enuPatternPower.enuPatternPower1, oDP)
       If (atResults Is Nothing) OrElse (atResults.Length = 0) Then
         Return
       End If
 
-      For nStrength = enuPatternPower.WEAK To enuPatternPower.MAJOR
+      For nStrength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
         ' For each strength level, the newest valid result wins. A MAJOR result passes every
         ' lower level too, so it can fill them all.
         For nResultIdx = atResults.Length - 1 To 0 Step -1
@@ -1037,7 +1039,7 @@ FinishUp:
 
     Try
 
-      Me.moResults.LoadResults("", enuPatternPower.WEAK, CPatternBase.enuPatternType.COMPLETE, nPeriodicity, nCompression, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, rLastAnalysis)
+      Me.moResults.LoadResults("", enuPatternPower.enuPatternPower1, CPatternBase.enuPatternType.COMPLETE, nPeriodicity, nCompression, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, rLastAnalysis)
 
       Return rLastAnalysis
 
@@ -1103,7 +1105,7 @@ FinishUp:
 
       atPatternInfo(nIdx) = New CPatternSettings
       With atPatternInfo(nIdx)
-        .oPlotInfo = New CPlotTemplate(enuPlotType.Pattern)
+        .oPlotInfo = New CPlotTemplate(enuPlotType.enuPlotTypePatterns)
         .oPlotInfo.ProgID = CStr(gcolPatterns.GetKey(nIdx))
         ' CreateObject builds a new instance from the ProgID. Settings and plotting use it, not
         ' the registered detector in gcolPatterns.
@@ -1128,12 +1130,12 @@ FinishUp:
           oSubPattern.UniqueID = oPattern.UniqueID
           oSubPattern.Enabled = oIni.LoadData(sKey, "Enabled", True)
           oSubPattern.DisplayInFL = oIni.LoadData(sKey, "DisplayInFL", True)
-          oSubPattern.PatternTerm = CType(oIni.LoadData(sKey, "Term", enuTerm.NO_TERM), CPatternPlotManager.enuPatternTerm)
+          oSubPattern.PatternTerm = CType(oIni.LoadData(sKey, "Term", enuTerm.enuTermNone), CPatternPlotManager.enuPatternTerm)
           .colSubPatterns.Add(oSubPattern.PatternCode, oSubPattern)
         Next
 
         .bEnabled = oIni.LoadData("Patterns_" & oPattern.Name, "Enabled", False)
-        .nPatternTerm = CType(oIni.LoadData(sSection & oPattern.UniqueID, "Term", enuTerm.NO_TERM), CPatternPlotManager.enuPatternTerm)
+        .nPatternTerm = CType(oIni.LoadData(sSection & oPattern.UniqueID, "Term", enuTerm.enuTermNone), CPatternPlotManager.enuPatternTerm)
         .bDisplayInFL = oIni.LoadData(sSection & oPattern.UniqueID, "DisplayInFL", True)
         .bCPRM3 = oPattern.CPRM3
         .bCustomStrength = oIni.LoadData(sSection & oPattern.UniqueID, "CustomStrength", False)
@@ -1190,11 +1192,11 @@ FinishUp:
     Try
 
       Select Case nTerm
-        Case enuTerm.SHORT_TERM
+        Case enuTerm.enuTermShort
           Return Me.mbFibonacciST
-        Case enuTerm.INTERMEDIATE_TERM
+        Case enuTerm.enuTermMedium
           Return Me.mbFibonacciMT
-        Case enuTerm.LONG_TERM
+        Case enuTerm.enuTermLong
           Return Me.mbFibonacciLT
         Case Else
           Return False
@@ -1332,7 +1334,7 @@ FinishUp:
     End With
 
     For nResultIndex = 0 To atResults.Length - 1
-      atResults(nResultIndex).nStrength = enuPatternPower.WEAK
+      atResults(nResultIndex).nStrength = enuPatternPower.enuPatternPower1
 
       ' SortedList.Item returns Nothing for a missing key. A result whose PatternKey has no hit
       ' statistics therefore stays WEAK.
@@ -1371,9 +1373,9 @@ FinishUp:
     oMidTermSystem = New CStops_NextPivotPoint
     oLongTermSystem = New CStops_NextPivotPoint
 
-    oShortTermSystem.Term = enuTerm.SHORT_TERM
-    oMidTermSystem.Term = enuTerm.INTERMEDIATE_TERM
-    oLongTermSystem.Term = enuTerm.LONG_TERM
+    oShortTermSystem.Term = enuTerm.enuTermShort
+    oMidTermSystem.Term = enuTerm.enuTermMedium
+    oLongTermSystem.Term = enuTerm.enuTermLong
 
     Try
       For nResult = 0 To atPatternResult.Length - 1
@@ -1392,11 +1394,11 @@ FinishUp:
           ' Length counts both end bars: start rec 100 and end rec 115 give 16, which is short
           ' term. 17 to 32 bars use the intermediate stop, and 33 or more use the long one.
           If nPatternLength <= 16 Then
-            oShortTermSystem.CalculateExit(atPatternResult(nResult).nDirection, oDP, oIndicatorLib, .nEntryRec, oDP.Close(.nEntryRec), False, Nothing, Nothing, tExitInfo)
+            oShortTermSystem.CalculateExit(atPatternResult(nResult).nDirection = CPatternBase.enuSignalSign.Bullish, oDP, oIndicatorLib, .nEntryRec, oDP.Close(.nEntryRec), False, Nothing, Nothing, tExitInfo)
           ElseIf nPatternLength >= 33 Then
-            oLongTermSystem.CalculateExit(atPatternResult(nResult).nDirection, oDP, oIndicatorLib, .nEntryRec, oDP.Close(.nEntryRec), False, Nothing, Nothing, tExitInfo)
+            oLongTermSystem.CalculateExit(atPatternResult(nResult).nDirection = CPatternBase.enuSignalSign.Bullish, oDP, oIndicatorLib, .nEntryRec, oDP.Close(.nEntryRec), False, Nothing, Nothing, tExitInfo)
           Else
-            oMidTermSystem.CalculateExit(atPatternResult(nResult).nDirection, oDP, oIndicatorLib, .nEntryRec, oDP.Close(.nEntryRec), False, Nothing, Nothing, tExitInfo)
+            oMidTermSystem.CalculateExit(atPatternResult(nResult).nDirection = CPatternBase.enuSignalSign.Bullish, oDP, oIndicatorLib, .nEntryRec, oDP.Close(.nEntryRec), False, Nothing, Nothing, tExitInfo)
           End If
 
           .nExitRec = tExitInfo.nExitBar
@@ -1448,14 +1450,14 @@ FinishUp:
       oRecordset.Index = INDEX_PK
 
       For nResultIdx = 0 To atResults.Length - 1
-        atResults(nResultIdx).nStrength = enuPatternPower.WEAK
+        atResults(nResultIdx).nStrength = enuPatternPower.enuPatternPower1
 
         ' Seek values must follow the PrimaryKey field order: pattern name, then pattern key.
         oRecordset.Seek("=", modDBUtils.SQLFixup(oPattern.UniqueID), modDBUtils.SQLFixup(atResults(nResultIdx).sPatternKey))
         If Not oRecordset.NoMatch Then
           ' Uses the detector defaults, never custom thresholds. As in SetStrengths, the last
           ' passing level wins, and level n uses threshold index n-1.
-          For nStrength = enuPatternPower.WEAK To enuPatternPower.MAJOR
+          For nStrength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
             If CInt(oRecordset.Fields("Hits").Value) >= oPattern.MinHitsDefault(nStrength - 1) And _
                CSng(oRecordset.Fields("AvgProfit").Value) >= oPattern.MinProfitDefault(nStrength - 1) Then
               atResults(nResultIdx).nStrength = nStrength

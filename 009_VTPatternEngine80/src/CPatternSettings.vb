@@ -27,7 +27,7 @@ Public Class CPatternSettings
     Friend colStrength As SortedList
 
     ' From CSubPatternSettings()
-    Public colSubPatterns As SortedList(Of String, CSubPatternSettings)
+    Public colSubPatterns As New SortedList(Of String, CSubPatternSettings)(StringComparer.CurrentCultureIgnoreCase)
 
     ' ---------------------------------------------------------------------------------
     '
@@ -112,7 +112,7 @@ Public Class CPatternSettings
             ' The flags are already known to be equal here, so both sides either have custom
             ' strength or neither does. The arrays are compared only when it is on.
             If bCustomStrength Then
-                For nTestLength = enuPatternPower.enuPower10 To enuPatternPower.enuPower50
+                For nTestLength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
 
                     ' The arrays are indexed by the power enum value minus one. Both objects'
                     ' arrays must cover every power from enuPower10 to enuPower50.

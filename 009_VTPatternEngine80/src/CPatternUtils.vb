@@ -28,12 +28,12 @@ Public Class CPatternUtils
     '-------------------------------------------------------
     Friend Shared Function DetermineDirection(ByVal nPatternDirection As CPatternBase.enuSignalSign) As enuPatternDirection
         ' Any sign other than long or short maps to both directions.
-        If nPatternDirection = CPatternBase.enuSignalSign.SignalSignLong Then
-            DetermineDirection = enuPatternDirection.enuDirectionLong
-        ElseIf nPatternDirection = CPatternBase.enuSignalSign.SignalSignShort Then
-            DetermineDirection = enuPatternDirection.enuDirectionShort
+        If nPatternDirection = CPatternBase.enuSignalSign.Bullish Then
+            DetermineDirection = enuPatternDirection.enuLongCurrent
+        ElseIf nPatternDirection = CPatternBase.enuSignalSign.Bearish Then
+            DetermineDirection = enuPatternDirection.enuShortCurrent
         Else
-            DetermineDirection = enuPatternDirection.enuDirectionBoth
+            DetermineDirection = enuPatternDirection.enuBoth
         End If
     End Function
 

@@ -356,7 +356,7 @@ Partial Friend Class frmPatternsCPRM3
         Select Case nPivotTerm
             Case enuTerm.enuTermShort
                 chkPivotsST.Checked = True
-            Case enuTerm.enuTermIntermediate
+            Case enuTerm.enuTermMedium
                 chkPivotsMT.Checked = True
             Case enuTerm.enuTermLong
                 chkPivotsLT.Checked = True
@@ -412,7 +412,7 @@ Partial Friend Class frmPatternsCPRM3
             Case chkPivotsST.Checked = True
                 nPivotTerm = enuTerm.enuTermShort
             Case chkPivotsMT.Checked = True
-                nPivotTerm = enuTerm.enuTermIntermediate
+                nPivotTerm = enuTerm.enuTermMedium
             Case chkPivotsLT.Checked = True
                 nPivotTerm = enuTerm.enuTermLong
             Case Else
@@ -521,7 +521,7 @@ Partial Friend Class frmPatternsCPRM3
                         If IsPatternEnabled(tPattern.sPatternName, tPattern.sDescription, tPattern.nTerm) Then
                             ' Only teacher-type results are counted. Every other type is skipped
                             ' entirely.
-                            If tPattern.nType = enuPatternType.enuTypeTeacher Then
+                            If tPattern.nType = enuPatternType.COMPLETE Then
 
                                 nMaxTerm = 3
 

@@ -185,7 +185,7 @@ Partial Friend Class frmPatternsCPRM3
         ' The column names used below must match the names given to the DataTable columns in the
         ' Display...DataInGrid methods. Renaming a column there breaks these lookups.
         CGrid.InitGrid(tdbPatterns)
-        moGridPatterns = New CGrid(tdbPatterns, CGrid.enuMultiSelect.enuCheckbox, False)
+        moGridPatterns = New CGrid(tdbPatterns, CGrid.enuMultiSelect.enuMultiSelectSimple, False)
         ' The identifying columns are locked so that only the check columns can be edited, and
         ' UpdatePatternsTab copies those back.
         tdbPatterns.Splits(0).DisplayColumns("Pattern").Locked = True
@@ -199,7 +199,7 @@ Partial Friend Class frmPatternsCPRM3
         CGrid.LoadGrid(oIni, tdbPatterns, New Integer() {50, 120, 50, 50, 1, 1})
 
         CGrid.InitGrid(tdbSubPatterns)
-        moGridSubPatterns = New CGrid(tdbSubPatterns, CGrid.enuMultiSelect.enuExtendedMulti, False)
+        moGridSubPatterns = New CGrid(tdbSubPatterns, CGrid.enuMultiSelect.enuMultiSelectExtended, False)
         tdbSubPatterns.Splits(0).DisplayColumns("Pattern").Locked = True
         tdbSubPatterns.Splits(0).DisplayColumns("ProgID").Locked = True
         tdbSubPatterns.Splits(0).DisplayColumns("Index").Locked = True

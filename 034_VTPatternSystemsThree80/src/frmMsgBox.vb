@@ -130,7 +130,7 @@ Public Class frmMsgBox
                 mfTimer = DateAndTime.Timer
                 tmrElapsed.Enabled = True
 
-                If Not (goMouse Is Nothing) Then goMouse.Pointer = VTBase80.enuMousePointers.vbArrowHourglass
+                If Not (goMouse Is Nothing) Then goMouse.Pointer = VTBase80.enuMousePointers.enuArrowHourGlass
                 Me.TopMost = True
                 ' Returns when cmdOK or the timer closes the form. The pointer is then restored.
                 Me.ShowDialog()

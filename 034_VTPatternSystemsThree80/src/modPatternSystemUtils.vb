@@ -44,7 +44,7 @@ Friend Module modPatternSystemUtils
             If IsSignal(nStartRecTemp, nEndRecTemp, nMinLength, nMaxLength, nPatternPower, atResults(nIndex)) Then
                 Dim nSignal As enuSignals
 
-                nSignal = CInt(IIf(atResults(nIndex).nDirection = enuSignalSign.SIGN_POS, enuSignals.SIGNAL_BUY, enuSignals.SIGNAL_SELL))
+                nSignal = CInt(IIf(atResults(nIndex).nDirection = enuSignalSign.Bullish, enuSignals.BuySignal, enuSignals.SellSignal))
                 ' Add a signal if the pattern designates a signal and if the
                 ' pattern ends within the tradeable era. (The signal will be directly on the last
                 ' bar of the pattern)
@@ -53,8 +53,8 @@ Friend Module modPatternSystemUtils
                     ' The check compares only with the previous signalled bar, so the order of
                     ' atResults matters.
                     nPrevPatternEndRec = nEndRecTemp
-                    If nSignal = enuSignals.SIGNAL_BUY Then
-                        oSignals.AddSignalToPlot(nSignal, nEndRecTemp, oDP.Close(nEndRecTemp), enuPCDChartZone.ChartZone_PriceChart)
+                    If nSignal = enuSignals.BuySignal Then
+                        oSignals.AddSignalToPlot(nSignal, nEndRecTemp, oDP.Close(nEndRecTemp), enuPCDChartZone.enuChartZonePricePlot)
                         ' Grows by one per signal, so the returned array holds exactly the results
                         ' signalled.
                         ReDim Preserve atReturnedResults(nCount)
@@ -71,7 +71,7 @@ Friend Module modPatternSystemUtils
                                 Exit For
                             Else
                                 nStartRecTemp = oDP.FindRecordByDate(atResults(nSignalCount).dStartDate)
-                                If atResults(nSignalCount).nDirection = enuSignalSign.SIGN_POS And IsSignal(nStartRecTemp, nEndRecTemp, nMinLength, nMaxLength, nPatternPower, atResults(nSignalCount)) Then
+                                If atResults(nSignalCount).nDirection = enuSignalSign.Bullish And IsSignal(nStartRecTemp, nEndRecTemp, nMinLength, nMaxLength, nPatternPower, atResults(nSignalCount)) Then
                                     bFoundPattern = True
                                     Exit For
                                 End If
@@ -84,9 +84,9 @@ Friend Module modPatternSystemUtils
                         ' Overrule the original signal
                         If bFoundPattern Then
                             ' Always gives SIGNAL_BUY, because the match required SIGN_POS.
-                            nSignal = CInt(IIf(atResults(nSignalCount).nDirection = enuSignalSign.SIGN_POS, enuSignals.SIGNAL_BUY, enuSignals.SIGNAL_SELL))
+                            nSignal = CInt(IIf(atResults(nSignalCount).nDirection = enuSignalSign.Bullish, enuSignals.BuySignal, enuSignals.SellSignal))
                         End If
-                        oSignals.AddSignalToPlot(nSignal, nEndRecTemp, oDP.Close(nEndRecTemp), enuPCDChartZone.ChartZone_PriceChart)
+                        oSignals.AddSignalToPlot(nSignal, nEndRecTemp, oDP.Close(nEndRecTemp), enuPCDChartZone.enuChartZonePricePlot)
                         ReDim Preserve atReturnedResults(nCount)
                         ' The stored result stays the sell pattern even when the plotted signal
                         ' became a buy.
@@ -110,7 +110,7 @@ Friend Module modPatternSystemUtils
 
         nLength = nEndRec - nStartRec
         bIsSignal = (nLength >= nMinLength And nLength <= nMaxlength)
-        IsSignal = (bIsSignal And tPattern.nType = CPatternBase.enuPatternType.TYPE_REVERSAL And tPattern.nStrength >= nPatternPower)
+        IsSignal = (bIsSignal And tPattern.nType = CPatternBase.enuPatternType.COMPLETE And tPattern.nStrength >= nPatternPower)
     End Function
 
     ''' <summary>
@@ -132,7 +132,7 @@ Friend Module modPatternSystemUtils
         ReDim Preserve afMeasurements(nEndRec + 1)
         If atResults IsNot Nothing Then
             For nPatternCount = 0 To UBound(atResults)
-                nSignal = CInt(IIf(atResults(nPatternCount).nDirection = enuSignalSign.SIGN_POS, enuSignals.SIGNAL_BUY, enuSignals.SIGNAL_SELL))
+                nSignal = CInt(IIf(atResults(nPatternCount).nDirection = enuSignalSign.Bullish, enuSignals.BuySignal, enuSignals.SellSignal))
                 nRec = oDP.FindRecordByDate(atResults(nPatternCount).dEndDate)
                 If nRec <= nEndRec + 1 Then
                     afMeasurements(nRec) = atResults(nPatternCount).afMeasurements(nIndex)
