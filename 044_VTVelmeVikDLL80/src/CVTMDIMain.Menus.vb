@@ -38,8 +38,17 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditVotePCsClick", "018 VTVotingEngine80")
     End Sub
 
+    ''' <summary>
+    ''' The script IDE (028 VTVBA80), made on first use with the shipped scripts (AppPath\VBA) built; it
+    ''' opens on a script. The Pro licence (037 CSecurity.AuthorizedPRO) is not in the program yet and
+    ''' so not granted: the scripts open read-only.
+    ''' </summary>
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
-        NotJoined("mnuEditVBAClick", "028 VTVBA80 CIDE")
+        If VTVBA80.goIDE Is Nothing Then
+            Dim oIDE As New VTVBA80.CIDE
+            If IO.Directory.Exists(IO.Path.Combine(msAppPath, "VBA")) Then oIDE.InitCompileGlobals()
+        End If
+        VTVBA80.goIDE.ShowIDE(False)
     End Sub
 
     Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
@@ -148,6 +157,15 @@ Partial Public Class CVTMDIMain
 
 #Region "Tools menu"
 
+    Private Const RT_MANAGER_PROGID As String = "VTRTManager50.RTManager"
+    Private Const RT_FEED_PROGID As String = "VTNaneXX80.RTNanexx"
+    Private Const RT_CONNECT_TIMEOUT As Short = 30
+
+    ''' <summary>
+    ''' The real-time manager (VTRTManager80.RTManager) while the data feed is connected.
+    ''' </summary>
+    Private moRTManager As Object
+
     ''' <summary>
     ''' The Tools menu opens: its items follow the data feed's state (043 VTRTManager80) once that
     ''' part is joined.
@@ -167,12 +185,30 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuToolsMoneyZoneClick", "035/029 MoneyZone")
     End Sub
 
+    ''' <summary>
+    ''' Connect to Datafeed: the real-time manager (043, created by its ProgId) loads the feed adapter
+    ''' (VTNaneXX80.RTNanexx, by its ProgId too), which connects to the feed's servers that
+    ''' [DalrizaRT] of DALRIZA.INI names. Its events come to CRTFeedEvents on this thread. Connected
+    ''' already, it connects anew (the manager takes Initialize once after CreateObject).
+    ''' </summary>
     Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
-        NotJoined("mnuToolsInitializeDatafeedClick", "043 VTRTManager80")
+        If moRTManager IsNot Nothing Then mnuToolsDisconnectClick()
+        moRTManager = CreateObject(RT_MANAGER_PROGID)
+        moRTManager.CreateObject("", RT_FEED_PROGID)
+        moRTManager.EventsSubscribe(New CRTFeedEvents)
+        Log("Connecting to the data feed ({0})", moRTManager.VendorName)
+        moRTManager.Initialize("", "", "", RT_CONNECT_TIMEOUT)
     End Sub
 
+    ''' <summary>
+    ''' Disconnect from Datafeed: the feed is closed and the manager let go.
+    ''' </summary>
     Public Sub mnuToolsDisconnectClick() Implements IVTMDIMain.mnuToolsDisconnectClick
-        NotJoined("mnuToolsDisconnectClick", "043 VTRTManager80")
+        If moRTManager Is Nothing Then Exit Sub
+        moRTManager.EventsUnsubscribe()
+        moRTManager.DestroyObject()
+        moRTManager = Nothing
+        Log("Disconnected from the data feed")
     End Sub
 
     Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
@@ -221,10 +257,6 @@ Partial Public Class CVTMDIMain
 
     Public Sub mnuHelpForumClick() Implements IVTMDIMain.mnuHelpForumClick
         NotJoined("mnuHelpForumClick", "help files and web pages")
-    End Sub
-
-    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        NotJoined("mnuHelpRegistrationClick", "037 CSecurity (licence check)")
     End Sub
 
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
