@@ -17,7 +17,6 @@ namespace C1.Win.C1TrueDBGrid
     public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3 }
     public enum SortDirEnum { None = 0, Ascending = 1, Descending = 2 }
     public enum RowTypeEnum { DataRow = 0, CollapsedGroupRow = 1, ExpandedGroupRow = 2 }
-    public enum MultiSelectEnum { None = 0, Simple = 1, Extended = 2 }
 
     public class C1TrueDBGrid : UserControl
     {
@@ -30,8 +29,6 @@ namespace C1.Win.C1TrueDBGrid
         private bool mbExtendRightColumn;
 
         public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
-        /// <summary>After an edited cell's value is written to the bound row (a check box at once).</summary>
-        public event EventHandler AfterUpdate;
 
         public C1TrueDBGrid()
         {
@@ -49,17 +46,18 @@ namespace C1.Win.C1TrueDBGrid
             moVScroll = new VScrollInfo(this);
             // The grid's mouse and key events are this control's, as on the real grid.
             View.MouseDown += (s, e) => OnMouseDown(e);
+            // A check box's value is written to the bound row as it is clicked, and AfterUpdate follows.
+            View.CurrentCellDirtyStateChanged += (s, e) =>
+            {
+                if (View.IsCurrentCellDirty && View.CurrentCell is DataGridViewCheckBoxCell) View.CommitEdit(DataGridViewDataErrorContexts.Commit);
+            };
+            View.CellValueChanged += (s, e) => { if (e.RowIndex >= 0) AfterUpdate?.Invoke(this, EventArgs.Empty); };
             View.MouseMove += (s, e) => OnMouseMove(e);
             View.MouseUp += (s, e) => OnMouseUp(e);
             View.KeyUp += (s, e) => OnKeyUp(e);
             View.DoubleClick += (s, e) => OnDoubleClick(e);
             View.DataBindingComplete += (s, e) => ApplyColumnSettings();
             View.CellValidating += View_CellValidating;
-            View.CurrentCellDirtyStateChanged += (s, e) =>
-            {
-                if (View.IsCurrentCellDirty && View.CurrentCell is DataGridViewCheckBoxCell) View.CommitEdit(DataGridViewDataErrorContexts.Commit);
-            };
-            View.CellValueChanged += (s, e) => { if (e.RowIndex >= 0) AfterUpdate?.Invoke(this, EventArgs.Empty); };
         }
 
         private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
@@ -101,44 +99,6 @@ namespace C1.Win.C1TrueDBGrid
             set { mbExtendRightColumn = value; ApplyColumnSettings(); }
         }
 
-        /// <summary>Binds the grid to a data source (a DataTable or DataView); the member and the kept layout are not needed here.</summary>
-        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
-        {
-            DataSource = dataSource;
-        }
-
-        public bool AllowColMove
-        {
-            get { return View.AllowUserToOrderColumns; }
-            set { View.AllowUserToOrderColumns = value; }
-        }
-
-        /// <summary>Whole columns and rows are not selected by their headers here; the settings are kept for the callers.</summary>
-        public bool AllowColSelect { get; set; }
-        public bool AllowRowSelect { get; set; }
-        public MultiSelectEnum MultiSelect { get; set; } = MultiSelectEnum.Extended;
-        /// <summary>The grouping area is not shown here; its caption is kept.</summary>
-        public string GroupByCaption { get; set; } = "";
-        /// <summary>The grid's saved layout from the designer; this grid lays itself out from its data, so it is kept only.</summary>
-        public string PropBag { get; set; } = "";
-        /// <summary>Pictures the grid's cells may show.</summary>
-        public List<Image> Images { get; } = new List<Image>();
-        public PreviewInfo PreviewInfo { get; } = new PreviewInfo();
-        public PrintInfo PrintInfo { get; } = new PrintInfo();
-
-        /// <summary>The current column's index, or -1.</summary>
-        public int Col
-        {
-            get { return View.CurrentCell == null ? -1 : View.CurrentCell.ColumnIndex; }
-            set
-            {
-                if (value < 0 || value >= View.Columns.Count || RowCount == 0) return;
-                View.CurrentCell = View.Rows[Math.Max(Row, 0)].Cells[value];
-            }
-        }
-
-        public int RowCount => View.Rows.Count;
-
         public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.DottedCellBorder;
         public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
         /// <summary>The filter bar row is not drawn here; the setting is kept for the callers.</summary>
@@ -169,6 +129,22 @@ namespace C1.Win.C1TrueDBGrid
             {
                 View.RowTemplate.Height = value;
                 foreach (DataGridViewRow oRow in View.Rows) oRow.Height = value;
+            }
+        }
+
+        public int RowCount => View.Rows.Count;
+
+        /// <summary>After an edited cell's value is written to the bound row.</summary>
+        public event EventHandler AfterUpdate;
+
+        /// <summary>The current column's index, or -1.</summary>
+        public int Col
+        {
+            get { return View.CurrentCell == null ? -1 : View.CurrentCell.ColumnIndex; }
+            set
+            {
+                if (value < 0 || value >= View.Columns.Count || RowCount == 0) return;
+                View.CurrentCell = View.Rows[Math.Max(Row, 0)].Cells[value];
             }
         }
 
@@ -239,20 +215,6 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>This grid shows no group rows, so there is none to expand or collapse.</summary>
         public void ExpandGroupRow(int row) { }
         public void CollapseGroupRow(int row) { }
-    }
-
-    /// <summary>Settings of the grid's print preview (kept; this grid is not printed).</summary>
-    public class PreviewInfo
-    {
-        public Point Location { get; set; }
-        public Size Size { get; set; }
-        public double ZoomFactor { get; set; } = 100;
-    }
-
-    /// <summary>Settings of the grid's printout (kept; this grid is not printed).</summary>
-    public class PrintInfo
-    {
-        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
     }
 
     public class VScrollInfo
