@@ -572,6 +572,10 @@ Public Interface IOrder
         SellShort = enuSellShort
         Cover = enuCover
         BuyToCover = enuCover
+        oaSell = enuSell
+        oaBuyToCover = enuCover
+        ' The same member under the name the GXTrader (Transcend) client uses.
+        enuBuyToCover = enuCover
     End Enum
 
     <Guid("3F2270B2-2B38-431D-A841-F857BB767AE3")> _
@@ -654,6 +658,18 @@ Public Interface IOrder
         ExecReceivedPartialyFilled = enuOrderExecuting
         ExecReceivedFilled = enuOrderExecuted
         ExecReceivedRejected = enuOrderRejected
+        oeOrderCancelled = enuOrderCanceled
+        oeOrderFilled = enuOrderExecuted
+        ' The same members under the names the GXTrader (Transcend) client uses.
+        enuSubmitted = enuOrderSubmitted
+        enuAccepted = enuOrderAcknowleged
+        enuPartFilled = enuOrderExecuting
+        enuFilled = enuOrderExecuted
+        enuCancelling = enuOrderPendingCancel
+        enuCancelled = enuOrderCanceled
+        enuReplacing = enuOrderReplacePlaced
+        enuDone = enuOrderRejected
+        enuComplianceHold = enuOrderStopped
     End Enum
 
     ''' <summary>
@@ -743,6 +759,19 @@ Public Interface IOrder
         StopLimit = enuStopLimit
         MarketClose = enuCondOrdMarket
         MarketOnClose = enuMarketClose
+        MarketOnOpen = enuMarketOpen
+        TrailingStop = enuTrailingStop
+        vtOrdTypeLimit = enuLimit
+        vtOrdTypeMarketOnClose = enuMarketClose
+        ' The paper client's order that closes a position at once, a market order.
+        otClosePosition = enuMarket
+        ' The same members under the names the GXTrader (Transcend) client uses: its market order
+        ' goes at the opening, and orders on the bid or the offer are limit orders at that price.
+        enuStop = enuStopMarket
+        enuDalrizaMarket = enuMarketOpen
+        enuDalrizaMOC = enuMarketClose
+        enuBid = enuLimit
+        enuOffer = enuLimit
     End Enum
 
     ''' <summary>
@@ -759,6 +788,8 @@ Public Interface IOrder
         enuOPG
         ' Fill or kill, a time in force of the MB Trading client.
         FillOrKill
+        ' At the close, a time in force of the GXTrader (Transcend) client.
+        enuOnClose
         ' The same members under the names the order helpers and broker clients use.
         None = enuNone
         Day = enuDay
@@ -769,6 +800,10 @@ Public Interface IOrder
         IOC = enuIOC
         RightNow = enuIOC
         OPG = enuOPG
+        GoodTillCanceled = enuGTC
+        ImmediateOrCancel = enuIOC
+        itfGoodTillCancel = enuGTC
+        vtOrdTIFDay = enuDay
     End Enum
 
     Property AccountName() As String
