@@ -12,4 +12,9 @@
     ' The lowest and highest priority, the bounds the script IDE (028 CIDE) notifies between.
     First = enuLowest
     Last = enuHighest1
+    ' The names the voting engine (018) uses for these values:
+    NotifyPriorityNone = enuLowest
+    ciVTBase80_NotifyPriorityMedium = enuMedium
+    Strategy = enuMedium
+    SCRIPT_NotifyBeforeCollections = enuHighest1
 End Enum

@@ -56,9 +56,21 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' The same members under the names the paper client uses.
+    Options = enuSymbolTypeOption
+    symtStock = enuSymbolTypeStock
+    ' The same members under the names the MB Trading client uses.
+    EquityOption = enuSymbolTypeOption
+    FuturesOption = eSymbolTypeFuturesOption
+    ForexCrossRate = enuSymbolTypeForex
+    ' The same members under the names the GXTrader (Transcend) client uses.
+    enuStock = enuSymbolTypeStock
+    enuOption = enuSymbolTypeOption
+    enuFuture = enuSymbolTypeFuture
+    enuFXSpot = enuSymbolTypeForex
+    enuMutualFund = enuSymbolTypeFund
     ' The same members under the names the data library (GalteRix) uses.
     enuTypeUndefined = 0
-    enuStock = enuSymbolTypeStock
     enuStocks = enuSymbolTypeStock
     enuSymbolStock = enuSymbolTypeStock
     gcnType_Stock = enuSymbolTypeStock
@@ -67,16 +79,31 @@
     enuIndex = enuSymbolTypeIndex
     enuSector = enuSymbolTypeGroup
     knSymbolIndGroup = enuSymbolTypeGroup
-    enuFuture = enuSymbolTypeFuture
     enuFutures = enuSymbolTypeFuture
     enuMutualFunds = enuSymbolTypeFund
     enuSymbolFund = enuSymbolTypeFund
-    enuOption = enuSymbolTypeOption
     enuOptions = enuSymbolTypeOptionableEquity
     enuSymbolTypeOptions = enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionable = enuSymbolTypeOptionableEquity
     enuSymbolTypeOptionableV2 = enuSymbolTypeOptionableEquityV2
     enuSymbolOptionableV2 = enuSymbolTypeOptionableEquityV2
+    ' The names the voting engine (018) uses for these values:
+    stCommodity = enuSymbolTypeCommodity
+    stIndex = enuSymbolTypeIndex
+    stFuture = enuSymbolTypeFuture
+    stFutureOption = eSymbolTypeFuturesOption
+    stForex = enuSymbolTypeForex
+    CURRENCY_SPOT = enuSymbolTypeForex
+    Spread = enuSymbolTypeStockSpread
+    ' Values of their own after the last one above: a pair trader's relationship, and series that are not traded.
+    Relationship = 16
+    CORREL2 = Relationship
+    CACHE = 17
+    BARRONS = 18
+    ECONOMIC = 19
+    INDICATOR = 20
+    nsyPRICELEVEL = 21
+    GSPCPeriod = 22
 End Enum
 
 
