@@ -19,7 +19,7 @@ Public Class ctlOmniScans
     Private WithEvents tlbCommands As New ToolStrip With {.Dock = DockStyle.Top}
 
     Public Sub New()
-        For Each sCommand As String In New String() {"New Folder", "New List", "New Group", "Rename", "Delete", "|", "Add Symbols", "Remove Symbols", "Import", "Export", "|", "Start From", "Add Rule", "Run Scan"}
+        For Each sCommand As String In New String() {"New Folder", "New List", "New Group", "Rename", "Delete", "|", "Add Symbols", "Remove Symbols", "Import", "Export", "|", "Start From", "Add Rule", "Add Formula", "Run Scan"}
             If sCommand = "|" Then
                 tlbCommands.Items.Add(New ToolStripSeparator)
             Else
@@ -212,6 +212,9 @@ Public Class ctlOmniScans
             Case "Add Rule"
                 sName = InputBox(TL("Condition on the symbols' fields (for example [PE] < 20):"), TL("Add Rule"))
                 If sName.Length <> 0 Then AddRule(sName)
+            Case "Add Formula"
+                sName = InputBox(TL("Technical formula each symbol must pass (for example Close > Open):"), TL("Add Formula"))
+                If sName.Length <> 0 Then AddRule(sName, True)
             Case "Run Scan"
                 RunScan()
         End Select
@@ -381,16 +384,19 @@ Public Class ctlOmniScans
         Reload()
     End Sub
 
-    ''' <summary>Adds a rule on the symbols' fields (an SQL condition) to the selected scan.</summary>
-    Public Function AddRule(ByVal sCondition As String) As CCriteriaRule
+    ''' <summary>
+    ''' Adds a rule to the selected scan: a condition on the symbols' fields (SQL), or with
+    ''' bTechnical a technical formula (script) run on each symbol's bars.
+    ''' </summary>
+    Public Function AddRule(ByVal sCondition As String, Optional ByVal bTechnical As Boolean = False) As CCriteriaRule
         Dim oList As CSymbolList = SelectedList
         If oList Is Nothing OrElse Not oList.IsUserList Then
             modGeneral.NSMsgBox(TL("Select one of your scans to add a rule to."), MsgBoxStyle.Information, TL("Add Rule"))
             Return Nothing
         End If
         Dim oRule As CCriteriaRule = goSymbolListManager.AddBlankRule(oList)
-        goSymbolListManager.UpdateRule_Text(oRule, enuCriteriaRuleType.enuFundamentalFormula, sCondition)
-        oRule.SQLText = sCondition
+        goSymbolListManager.UpdateRule_Text(oRule, If(bTechnical, enuCriteriaRuleType.enuTechnicalFormula, enuCriteriaRuleType.enuFundamentalFormula), sCondition)
+        If Not bTechnical Then oRule.SQLText = sCondition
         goSymbolListManager.UpdateOmniScript(oList)
         Return oRule
     End Function
