@@ -10,6 +10,8 @@ Partial Public Class CVTMDIMain
 
     Private moOmniScans As GalteRix.COmniScans
     Private mfrmSymbolLists As Form
+    ''' <summary>OmniScans' lists are open (OmniData was installed when OmniScans started).</summary>
+    Private mbOmniScansOpen As Boolean
 
     ''' <summary>Makes the data library's objects and gives them to the program.</summary>
     Private Sub StartDataLibrary()
@@ -26,7 +28,14 @@ Partial Public Class CVTMDIMain
         goGlobals.goOptionsDataManager = oOptionsData
 
         moOmniScans = New GalteRix.COmniScans
+        StartOmniScans()
+    End Sub
+
+    ''' <summary>Starts OmniScans over the installed OmniData; notes whether its lists opened.</summary>
+    Private Sub StartOmniScans()
+        mbOmniScansOpen = moOmniScans.IsInstalled
         moOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
+        mbOmniScansOpen = mbOmniScansOpen AndAlso Not moOmniScans.IsCorrupted
     End Sub
 
     ''' <summary>A credential of the data settings (TripleDES as Base64); "" when none is set.</summary>
@@ -41,8 +50,8 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
         ' OmniData installed since the start is opened now.
-        If Not moOmniScans.IsInstalled Then moOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
-        If Not moOmniScans.IsInstalled Then
+        If Not mbOmniScansOpen Then StartOmniScans()
+        If Not mbOmniScansOpen Then
             MsgBox(TL("OmniData is not installed, so there are no symbol lists."), MsgBoxStyle.Information, TL("Symbol Lists"))
             Exit Sub
         End If
