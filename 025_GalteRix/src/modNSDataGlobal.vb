@@ -20,9 +20,9 @@ Public Module modNSDataGlobal
     Private ReadOnly mabKey() As Byte = Encoding.ASCII.GetBytes("VelmeVikBrokerageKey2008")
     Private ReadOnly mabIV() As Byte = Encoding.ASCII.GetBytes("VVBrkIV8")
 
-    ''' <summary>The data library's settings file: Database\Dalriza.ini in the program's folder.</summary>
+    ''' <summary>The product's settings file: DALRIZA.INI in the machine's shared data folder.</summary>
     Public Function GetDalrizaIniFile() As String
-        Return Path.Combine(Path.Combine(AppPath, "Database"), "Dalriza.ini")
+        Return Path.Combine(GetCommonApplicationDirectory(), "DALRIZA.INI")
     End Function
 
     Friend Function LoadStringFromIni(ByVal sPath As String, ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String) As String
@@ -60,7 +60,7 @@ Public Module modNSDataGlobal
 
     ''' <summary>The folder applications share their data in (the OmniScan backups are under it).</summary>
     Friend Function GetCommonApplicationDirectory() As String
-        Return Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
+        Return New CUtility().GetDirectoryCommonApplicationData()
     End Function
 
     ''' <summary>Copies a folder's files (and sub-folders with bRecursive) into another.</summary>

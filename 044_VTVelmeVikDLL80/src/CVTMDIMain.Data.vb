@@ -2,9 +2,9 @@
 ''' The data library (025 GalteRix) joined to the program: at the start the OmniData batch
 ''' download, the options data, the OmniData data source and OmniScans are made and handed to the
 ''' program through CGlobals (CProcessGlobals' goOmniScans waits for 020); the data settings are
-''' the library's settings file (Database\Dalriza.ini [OmniData]: Path, and UserID and Password
-''' stored TripleDES-encrypted as Base64). The symbol lists window, the data update and the data
-''' servers' settings are the menus' jobs here.
+''' the product's settings file (DALRIZA.INI in the shared data folder, [OmniData]: Path, and
+''' UserID and Password stored TripleDES-encrypted as Base64). The symbol lists window, the data
+''' update and the data servers' settings are the menus' jobs here.
 ''' </summary>
 Partial Public Class CVTMDIMain
 

@@ -22,7 +22,9 @@ Friend Class COmniDataFolder
         If goGlobals Is Nothing Then goGlobals = New CGlobals
         goGlobals.AutoTesting = True
         goGlobals.goIni = New CIni(Path.Combine(AppFolder, "VelmeVik.otd"), "INI")
-        File.WriteAllText(Path.Combine(Path.Combine(AppFolder, "Database"), "Dalriza.ini"), "[OmniData]" & vbCrLf & "Path=" & RootPath & vbCrLf)
+        ' DALRIZA.INI lies in the machine's shared data folder: here the test folder.
+        Environment.SetEnvironmentVariable("XDG_DATA_DIRS", AppFolder)
+        File.WriteAllText(Path.Combine(AppFolder, "DALRIZA.INI"), "[OmniData]" & vbCrLf & "Path=" & RootPath & vbCrLf)
 
         Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(SymbolsDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
         For Each sSQL As String In New String() {
