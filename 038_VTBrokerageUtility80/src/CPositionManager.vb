@@ -87,8 +87,12 @@ Public Class CPositionManager
         mcolPositions.Clear()
     End Sub
 
+    ''' <summary>
+    ''' The manager holds one sub-position of a symbol and type, so a position given as a new
+    ''' object (a broker's update of it) removes the one held.
+    ''' </summary>
     Private Sub RemovePosition(ByVal oPosition As IPosition) Implements IPositionManager.RemovePosition
-        mcolPositions.Remove(oPosition)
+        If Not mcolPositions.Remove(oPosition) Then mcolPositions.Remove(FindPosition(oPosition.Symbol, oPosition.SymbolType))
     End Sub
 
     Private Function ContainsPosition(ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType) As Boolean Implements IPositionManager.ContainsPosition

@@ -57,6 +57,9 @@ Public Class frmBrokerManager
     Private mcolHistPositions As IPositionHistCollection
     Private mbAllowTrading As Boolean = True
     Private mbShutdown As Boolean
+    ' Set while the account list is filled again, so the selection it restores is not reported as
+    ' the user's choice (a client that answers the choice with an account event would refill it).
+    Private mbRefreshingAccounts As Boolean
 
     Public Sub New()
         Text = TL("Broker Manager")
@@ -205,11 +208,13 @@ Public Class frmBrokerManager
         For Each oAccount As IAccount In mcolAccounts.Accounts
             cboAccount.Items.Add(oAccount.AccountName)
         Next
+        mbRefreshingAccounts = True
         If sSelected IsNot Nothing AndAlso cboAccount.Items.Contains(sSelected) Then
             cboAccount.SelectedItem = sSelected
         ElseIf mcolAccounts.DefaultAccount IsNot Nothing Then
             cboAccount.SelectedItem = mcolAccounts.DefaultAccount.AccountName
         End If
+        mbRefreshingAccounts = False
         ShowAccount()
     End Sub
 
@@ -273,7 +278,7 @@ Public Class frmBrokerManager
 
     Private Sub cboAccount_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboAccount.SelectedIndexChanged
         ShowAccount()
-        If cboAccount.SelectedItem IsNot Nothing Then RaiseEvent OnAccountChanged(CStr(cboAccount.SelectedItem))
+        If cboAccount.SelectedItem IsNot Nothing AndAlso Not mbRefreshingAccounts Then RaiseEvent OnAccountChanged(CStr(cboAccount.SelectedItem))
     End Sub
 
     Private Sub lvwTransactions_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles lvwTransactions.DoubleClick

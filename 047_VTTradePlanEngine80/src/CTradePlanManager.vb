@@ -160,9 +160,12 @@ Public Class CTradePlanManager
     Private Function CompletedPlans(ByVal sAccountName As String, ByRef aoTradePlans() As ITradePlan) As Integer Implements ITradePlanManager.CompletedPlans
         Return 0
     End Function
+    ''' <summary>
+    ''' No plan is ever applied to a symbol here, so there is none to take off and the clients'
+    ''' position closing, which unapplies first, goes on.
+    ''' </summary>
     Private Function UnapplyTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements ITradePlanManager.UnapplyTradePlan
-        sError = TL("There is no trade plan for %1 to remove.", sSymbol)
-        Return False
+        Return True
     End Function
     Private Function CloseAllTradePlans(ByRef sError As String) As Boolean Implements ITradePlanManager.CloseAllTradePlans
         Return True

@@ -1,0 +1,41 @@
+Imports System.Runtime.Remoting.Messaging
+Imports System.Runtime.Remoting.Proxies
+
+''' Stands in for an interface the client is handed by the program (OT utility, process status,
+''' symbol, window): it records each call and answers through a handler set for that member, which
+''' may also fill ByRef arguments, else with the default of the member's type.
+Public Class CFake(Of T)
+    Inherits RealProxy
+
+    Public ReadOnly Calls As New List(Of String)
+    Public ReadOnly Handlers As New Dictionary(Of String, Func(Of Object(), Object))
+
+    Public Sub New()
+        MyBase.New(GetType(T))
+    End Sub
+
+    Public ReadOnly Property Instance As T
+        Get
+            Return CType(GetTransparentProxy(), T)
+        End Get
+    End Property
+
+    Public Overrides Function Invoke(ByVal oMessage As IMessage) As IMessage
+        Dim oCall As IMethodCallMessage = CType(oMessage, IMethodCallMessage)
+        Dim oMethod As Reflection.MethodInfo = CType(oCall.MethodBase, Reflection.MethodInfo)
+        Dim aoArgs() As Object = oCall.Args
+        Dim oResult As Object = Nothing
+        Dim fnHandler As Func(Of Object(), Object) = Nothing
+
+        SyncLock Calls
+            Calls.Add(oMethod.Name & "(" & String.Join(",", aoArgs.Select(Function(o) If(o Is Nothing, "", o.ToString()))) & ")")
+        End SyncLock
+        If Handlers.TryGetValue(oMethod.Name, fnHandler) Then
+            oResult = fnHandler(aoArgs)
+        ElseIf oMethod.ReturnType.IsValueType AndAlso oMethod.ReturnType IsNot GetType(Void) Then
+            oResult = Activator.CreateInstance(oMethod.ReturnType)
+        End If
+        Return New ReturnMessage(oResult, aoArgs, aoArgs.Length, oCall.LogicalCallContext, oCall)
+    End Function
+
+End Class
