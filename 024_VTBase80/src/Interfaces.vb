@@ -400,12 +400,21 @@ Public Interface IOptionable
         [Default]
         InTheMoney
         Customized
+        ' The same members under the names the data library (GalteRix) uses: by expiration (the
+        ' default order) and in the money.
+        Expiration = [Default]
+        ITM = InTheMoney
     End Enum
 
     Enum enuMoneyOffset
         enuStrike
         enuATR
         enuPoints
+        ' The same members under the names the data library (GalteRix) uses: strike steps, or a
+        ' percentage of the underlying or of the option.
+        Dollar = enuStrike
+        PercentUnderlyer = enuPoints
+        PerCentOption = enuATR
     End Enum
 
     Property SortField() As enuSortingField
@@ -572,8 +581,17 @@ Public Interface IOrder
         SellShort = enuSellShort
         Cover = enuCover
         BuyToCover = enuCover
+        oaSell = enuSell
+        oaBuyToCover = enuCover
         ' The same member under the name the GXTrader (Transcend) client uses.
         enuBuyToCover = enuCover
+        ' The names the voting engine (018) uses for these values:
+        BuyLong = enuBuy
+        enuOrderAction_BUY = enuBuy
+        ExitLong = enuSell
+        Sell_to_Open = enuSellShort
+        enuOrderAction_SHRT = enuSellShort
+        ExitShort = enuCover
     End Enum
 
     <Guid("3F2270B2-2B38-431D-A841-F857BB767AE3")> _
@@ -589,6 +607,10 @@ Public Interface IOrder
         Percent = enuOffsetUnitPercent
         Points = enuOffsetUnitPoints
         Level = enuOffsetVirtualLevel
+        ' The names the voting engine (018) uses for these values:
+        OffsetUnit_Dollars = enuOffsetUnitPoints
+        ' An offset counted in bars:
+        BARS = 5
     End Enum
 
     ''' <summary>
@@ -611,6 +633,21 @@ Public Interface IOrder
         Spread = enuSpread
         SpreadA = enuSpreadA
         SpreadB = enuSpreadB
+        ' The names the voting engine (018) uses for these values:
+        enuOrderClass_NONE = enuStockFuture
+        STRATEGY_ORDER = enuStockFuture
+        OptionCall = enuCall
+        clOptionCall = enuCall
+        DATA_PTR = enuCall
+        enuOrderClass_OPTION_LEG = enuCall
+        OptionPut = enuPut
+        clOptionPut = enuPut
+        CHANNEL_ORDER = enuPut
+        enuOrderClass_OPTION_STRATEGY_LEG = enuPut
+        enuOrderClass_PAIR_LEG1 = enuSpreadA
+        PAIRED_ORDER = enuSpreadA
+        enuOrderClass_PAIR_LEG2 = enuSpreadB
+        OPTION_ORDER = enuSpreadB
     End Enum
 
     ''' <summary>
@@ -656,6 +693,8 @@ Public Interface IOrder
         ExecReceivedPartialyFilled = enuOrderExecuting
         ExecReceivedFilled = enuOrderExecuted
         ExecReceivedRejected = enuOrderRejected
+        oeOrderCancelled = enuOrderCanceled
+        oeOrderFilled = enuOrderExecuted
         ' The same members under the names the GXTrader (Transcend) client uses.
         enuSubmitted = enuOrderSubmitted
         enuAccepted = enuOrderAcknowleged
@@ -666,6 +705,11 @@ Public Interface IOrder
         enuReplacing = enuOrderReplacePlaced
         enuDone = enuOrderRejected
         enuComplianceHold = enuOrderStopped
+        ' The names the voting engine (018) uses for these values:
+        None = enuOrderNotSubmitted
+        OrderEvent_Submitted = enuOrderSubmitted
+        OrderEvent_Filled = enuOrderExecuted
+        OrderEvent_Error = enuOrderRejected
     End Enum
 
     ''' <summary>
@@ -755,6 +799,12 @@ Public Interface IOrder
         StopLimit = enuStopLimit
         MarketClose = enuCondOrdMarket
         MarketOnClose = enuMarketClose
+        MarketOnOpen = enuMarketOpen
+        TrailingStop = enuTrailingStop
+        vtOrdTypeLimit = enuLimit
+        vtOrdTypeMarketOnClose = enuMarketClose
+        ' The paper client's order that closes a position at once, a market order.
+        otClosePosition = enuMarket
         ' The same members under the names the GXTrader (Transcend) client uses: its market order
         ' goes at the opening, and orders on the bid or the offer are limit orders at that price.
         enuStop = enuStopMarket
@@ -762,6 +812,18 @@ Public Interface IOrder
         enuDalrizaMOC = enuMarketClose
         enuBid = enuLimit
         enuOffer = enuLimit
+        ' The names the voting engine (018) uses for these values:
+        MARKET_ON_OPEN = enuMarketOpen
+        MARKET_ON_CLOSE = enuMarketClose
+        enuOrderType_STOPENTRY = enuStopMarket
+        STOP_ON_MARKET = enuStopMarket
+        ' Order types of the trade plans with no broker order of their own:
+        Virtual = 36
+        [WHEN] = 37
+        DELAYED_ENTRY = 38
+        MARKET_IF_TOUCHED = 39
+        RANGE_BREAKOUT_STOP_MARKET_ON_OPEN = 40
+        RANGE_BREAKOUT_STOP_LIMIT_ON_OPEN = 41
     End Enum
 
     ''' <summary>
@@ -790,6 +852,10 @@ Public Interface IOrder
         IOC = enuIOC
         RightNow = enuIOC
         OPG = enuOPG
+        GoodTillCanceled = enuGTC
+        ImmediateOrCancel = enuIOC
+        itfGoodTillCancel = enuGTC
+        vtOrdTIFDay = enuDay
     End Enum
 
     Property AccountName() As String

@@ -26,7 +26,7 @@ Public Class CCustomGroup
     ''' Keyed by CNSSymbol.Key, so a key is held once and Save and GetSymbols return symbols in key
     ''' order, not file order.
     ''' </summary>
-    Private mcolSymbols As SortedList
+    Private mcolSymbols As New SortedList
     ''**************************************************************************************
     Public Sub Initialize(ByVal sPath As String, ByVal sSymbol As String, ByVal sName As String)
         Const sPROC As String = "Initialize"
@@ -199,7 +199,7 @@ Public Class CCustomGroup
             If sText Is Nothing OrElse sText.Trim.Length = 0 Then Exit Sub
 
             'split into lines
-            asSymbol = Split(sText, vbCrLf)
+            asSymbol = Split(sText.Replace(vbCr, ""), vbLf)
 
             'add lines to the collection
             For i = 0 To asSymbol.Length - 1

@@ -161,8 +161,8 @@ Public Class CTradePlanManager
         Return 0
     End Function
     ''' <summary>
-    ''' No plan is ever applied to a symbol here, so there is none to take off and the clients'
-    ''' position closing, which unapplies first, goes on.
+    ''' With no plan applied to the symbol there is nothing to take off: the broker clients go on
+    ''' closing its position.
     ''' </summary>
     Private Function UnapplyTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements ITradePlanManager.UnapplyTradePlan
         Return True
