@@ -107,6 +107,7 @@ Partial Public Class CVTMDIMain
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(sProfile)
         goProfileIni = New CIni(sProfile, INI_TABLE)
         msProfilePath = sProfile
+        goPatternMgr.LoadSettings(sProfile)
 
         ' The caption names the profile; the recent profile list gets it on top.
         moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)
@@ -120,6 +121,7 @@ Partial Public Class CVTMDIMain
         If msProfilePath.Length = 0 Then Exit Sub
 
         CloseAllCharts()
+        goPatternMgr.CloseProfile()
         If goProfileIni IsNot Nothing Then goProfileIni.Dispose()
         goProfileIni = Nothing
         If goGlobals.gdbProfile IsNot Nothing Then goGlobals.gdbProfile.Close()
@@ -233,6 +235,7 @@ Partial Public Class CVTMDIMain
         Log("--- Exit ---")
         CloseProfile()
         goBrokerManager.Shutdown()
+        goPatternMgr.Dispose()
         moUI.KillTheApp()
     End Sub
 

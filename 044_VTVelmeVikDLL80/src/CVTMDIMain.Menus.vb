@@ -22,8 +22,16 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditTradePlansClick", "038 VTBrokerageUtility80 / 037 trade plans")
     End Sub
 
+    ''' <summary>
+    ''' The pattern settings of the open profile, in the dialog the licence allows (009
+    ''' CPatternManager.EditSettings), for daily bars; the manager saves them in the profile.
+    ''' </summary>
     Public Sub mnuEditPatternsClick() Implements IVTMDIMain.mnuEditPatternsClick
-        NotJoined("mnuEditPatternsClick", "009 VTPatternEngine80 frmPatternsCPRM3")
+        Dim bChangedPatterns As Boolean
+        Dim bChangedDisplay As Boolean
+
+        goPatternMgr.EditSettings(enuPeriodicity.enuPeriodDaily, 1, bChangedPatterns, bChangedDisplay)
+        Log("Pattern settings edited: patterns changed {0}, display changed {1}", bChangedPatterns, bChangedDisplay)
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
@@ -146,7 +154,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
-        NotJoined("mnuViewPatternsFeatureClick", "009 VTPatternEngine80")
+        NotJoined("mnuViewPatternsFeatureClick", "039 VTCore80 (the charts' patterns feature)")
     End Sub
 
     Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick

@@ -48,6 +48,11 @@ Partial Public Class CVTMDIMain
         goMainWindow = moUI.GetIWindowInfo()
         goProcess = New CProcessStatus
         goBrokerManager = CreateBrokerManager()
+        ' The libraries' busy cursor (VTBase80's) is the program's.
+        VTBase80.modMain.goMouse = VCheck.modGlobals.goMouse
+        ' The pattern engine (goPatternMgr) with its finders, under the licence the brokerage engine holds.
+        Dim oPatternMgr As New CPatternManager
+        oPatternMgr.Initialize()
 
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)

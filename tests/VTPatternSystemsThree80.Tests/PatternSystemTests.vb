@@ -32,7 +32,7 @@ Public Class PatternSystemTests
         Dim atResults() As TResult
 
         atResults = modPatternSystemUtils.RunSignals(0, 32, oDP, oSignals, New CSeriesIndicators, oPlot, True, oGap, enuPatternPower.enuPatternPower5, 1, 5)
-        Assert.Equal(New String() {"enuSignalsLong 32 111.8"}, CType(oSignals, CTestSignals).Signals.ToArray())
+        Assert.Equal(New String() {CInt(enuSignals.BuySignal) & " 32 111.8"}, CType(oSignals, CTestSignals).Signals.ToArray())
         Assert.Equal("+_B", atResults.Single().sPatternKey.Substring(0, 3))
         Assert.Equal(enuPatternPower.enuPatternPower5, atResults.Single().nStrength)
 
@@ -45,7 +45,7 @@ Public Class PatternSystemTests
         Assert.Equal(0.0F, afMeasurements(31))
 
         modPatternSystemUtils.PlotSignals(atResults, oDP, oSignals, New CSeriesIndicators, oPlot, True, oGap)
-        Assert.Equal(New String() {"Rect 30 32", "Signals enuSignalsLong 32"}, oPlot.Calls.ToArray())
+        Assert.Equal(New String() {"Rect 30 32", "Signals " & CInt(enuSignals.BuySignal) & " 32"}, oPlot.Calls.ToArray())
         oMgr.Dispose()
         Assert.False(modOTError.ErrorOccurred(), oApp.LogText())
     End Sub
@@ -65,7 +65,7 @@ Public Class PatternSystemTests
 
 End Class
 
-''' <summary>A system's signals, kept as "signal record value".</summary>
+''' <summary>A system's signals, kept as "signal (its number) record value".</summary>
 Public Class CTestSignals
     Inherits CSignalsExBase
 
@@ -76,7 +76,7 @@ Public Class CTestSignals
         Signals.Clear()
     End Sub
     Public Overrides Sub AddSignal(ByVal nSignal As enuSignals, ByVal nRec As Integer)
-        Signals.Add(String.Format("{0} {1}", nSignal, nRec))
+        Signals.Add(String.Format("{0} {1}", CInt(nSignal), nRec))
     End Sub
     Public Overrides Sub AddSignal(ByVal nSignal As enuSignals, ByVal nRec As Integer, ByVal aoPositions() As CPositionInfo)
         AddSignal(nSignal, nRec)
@@ -88,7 +88,7 @@ Public Class CTestSignals
         AddSignal(nSignal, nRec)
     End Sub
     Public Overrides Sub AddSignalToPlot(ByVal nSignal As enuSignals, ByVal nRec As Integer, ByVal fPlotAtValue As Single, ByVal nZone As enuPCDChartZone)
-        Signals.Add(String.Format("{0} {1} {2}", nSignal, nRec, fPlotAtValue))
+        Signals.Add(String.Format("{0} {1} {2}", CInt(nSignal), nRec, fPlotAtValue))
     End Sub
     Public Overrides Function GetNextTradeEx(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean
         Return False
@@ -110,7 +110,7 @@ Public Class CTestSignals
     End Property
     Public Overrides ReadOnly Property ArrSignals() As enuSignals()
         Get
-            Return Signals.Select(Function(s) CType([Enum].Parse(GetType(enuSignals), s.Split(" "c)(0)), enuSignals)).ToArray
+            Return Signals.Select(Function(s) CType(CInt(s.Split(" "c)(0)), enuSignals)).ToArray
         End Get
     End Property
     Public Overrides ReadOnly Property ArrZone() As enuPCDChartZone()
@@ -139,7 +139,7 @@ Public Class CTestPlot
     Public Overrides Property Name() As String = "Pattern System"
     Public Overrides Sub PlotPriceSignals(ByVal oSignals As CSignalsBase)
         Dim oEx As CSignalsExBase = CType(oSignals, CSignalsExBase)
-        Calls.Add("Signals " & String.Join(",", Enumerable.Range(0, oEx.NumberOfSignals).Select(Function(n) oEx.ArrSignals(n).ToString & " " & oEx.ArrRecordNumbers(n))))
+        Calls.Add("Signals " & String.Join(",", Enumerable.Range(0, oEx.NumberOfSignals).Select(Function(n) CInt(oEx.ArrSignals(n)) & " " & oEx.ArrRecordNumbers(n))))
     End Sub
     Public Overrides Sub PlotPriceLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal lLineWidth As Short)
         Calls.Add(String.Format("Line {0} {1}", lStartRecord, lEndRecord))
