@@ -608,6 +608,11 @@ Public Enum enuMode
     enuModeSimulation = SIMULATION_MODE
     enuModeRealTime = REAL_MODE
     enuModeEndOfDay = AUTO_MODE
+    ' The option data's modes under the names the data library (GalteRix) uses: live chains, and
+    ' the two historical option studies that price contracts from modeled history.
+    eRealTime = REAL_MODE
+    eHistRiskArb = 12
+    eHistDeltaNeutral = 13
     ' The names the voting engine (018) uses for these values:
     ' The optimizer's master process, with and without its own analysis:
     OptimizeMasterOn = 12
@@ -996,3 +1001,13 @@ Public Enum enuPCDGraphMode
     ' The names the other parts use for these values:
     Preview = enuGraphModeNone
 End Enum
+
+''' <summary>
+''' The switches the program's setup (installer) takes on its command line: the install source
+''' follows vbInstallParam; the futures setup adds one of the two module flags.
+''' </summary>
+Public Module modInstallParams
+    Public Const vbInstallParam As String = "/source="
+    Public Const vbFullOnly As String = "/futuresfull"
+    Public Const vbHistoryOnly As String = "/futureshistory"
+End Module

@@ -22,8 +22,16 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditTradePlansClick", "038 VTBrokerageUtility80 / 037 trade plans")
     End Sub
 
+    ''' <summary>
+    ''' The pattern settings of the open profile, in the dialog the licence allows (009
+    ''' CPatternManager.EditSettings), for daily bars; the manager saves them in the profile.
+    ''' </summary>
     Public Sub mnuEditPatternsClick() Implements IVTMDIMain.mnuEditPatternsClick
-        NotJoined("mnuEditPatternsClick", "009 VTPatternEngine80 frmPatternsCPRM3")
+        Dim bChangedPatterns As Boolean
+        Dim bChangedDisplay As Boolean
+
+        goPatternMgr.EditSettings(enuPeriodicity.enuPeriodDaily, 1, bChangedPatterns, bChangedDisplay)
+        Log("Pattern settings edited: patterns changed {0}, display changed {1}", bChangedPatterns, bChangedDisplay)
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
@@ -61,10 +69,6 @@ Partial Public Class CVTMDIMain
         oExchangeMgr.EditHolidays(CType(moUI, IWin32Window))
     End Sub
 
-    Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
-        NotJoined("mnuEditSymbolListClick", "025 GalteRix CSymbolListManager")
-    End Sub
-
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
         NotJoined("mnuEditTransformClick", "039 VTCore80 CTransformMultiplier")
     End Sub
@@ -83,10 +87,6 @@ Partial Public Class CVTMDIMain
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
         NotJoined("mnuEditResetGroupsLocationClick", "025 GalteRix (group locations)")
-    End Sub
-
-    Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
-        NotJoined("mnuEditServerSettingsClick", "025 GalteRix (data servers)")
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
@@ -146,7 +146,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
-        NotJoined("mnuViewPatternsFeatureClick", "009 VTPatternEngine80")
+        NotJoined("mnuViewPatternsFeatureClick", "039 VTCore80 (the charts' patterns feature)")
     End Sub
 
     Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick
@@ -458,10 +458,6 @@ Partial Public Class CVTMDIMain
 #End Region
 
 #Region "File menu: data import and reports"
-
-    Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
-        NotJoined("mnuFileImportDataClick", "025 GalteRix / 033 VTDataStoreAPI80 (data import)")
-    End Sub
 
     Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
         NotJoined("mnuPrintReportsClick", "019 VTReportingEngine80 / 037 (goBrokerManager.GenerateReport)")

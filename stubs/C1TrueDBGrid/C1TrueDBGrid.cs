@@ -50,6 +50,12 @@ namespace C1.Win.C1TrueDBGrid
             moVScroll = new VScrollInfo(this);
             // The grid's mouse and key events are this control's, as on the real grid.
             View.MouseDown += (s, e) => OnMouseDown(e);
+            // A check box's value is written to the bound row as it is clicked, and AfterUpdate follows.
+            View.CurrentCellDirtyStateChanged += (s, e) =>
+            {
+                if (View.IsCurrentCellDirty && View.CurrentCell is DataGridViewCheckBoxCell) View.CommitEdit(DataGridViewDataErrorContexts.Commit);
+            };
+            View.CellValueChanged += (s, e) => { if (e.RowIndex >= 0) AfterUpdate?.Invoke(this, EventArgs.Empty); };
             View.MouseMove += (s, e) => OnMouseMove(e);
             View.MouseUp += (s, e) => OnMouseUp(e);
             View.KeyUp += (s, e) => OnKeyUp(e);
@@ -189,7 +195,21 @@ namespace C1.Win.C1TrueDBGrid
             }
         }
 
-        internal int RowCount => View.Rows.Count;
+        public int RowCount => View.Rows.Count;
+
+        /// <summary>After an edited cell's value is written to the bound row.</summary>
+        public event EventHandler AfterUpdate;
+
+        /// <summary>The current column's index, or -1.</summary>
+        public int Col
+        {
+            get { return View.CurrentCell == null ? -1 : View.CurrentCell.ColumnIndex; }
+            set
+            {
+                if (value < 0 || value >= View.Columns.Count || RowCount == 0) return;
+                View.CurrentCell = View.Rows[Math.Max(Row, 0)].Cells[value];
+            }
+        }
 
         public int FirstRow
         {
@@ -346,6 +366,7 @@ namespace C1.Win.C1TrueDBGrid
         public string Name => moColumn.HeaderText;
         public int Width { get { return moColumn.Width; } set { moColumn.Width = Math.Max(value, moColumn.MinimumWidth); } }
         public bool Locked { get { return moColumn.ReadOnly; } set { moColumn.ReadOnly = value; } }
+        public bool Visible { get { return moColumn.Visible; } set { moColumn.Visible = value; } }
         public GridStyle Style => new GridStyle(moColumn.DefaultCellStyle);
         public GridStyle HeadingStyle => new GridStyle(moColumn.HeaderCell.Style);
         public C1DataColumn DataColumn => new C1DataColumn(moGrid, moColumn);

@@ -34,6 +34,17 @@ namespace DAO
     }
 
     /// <summary>Locking of OpenRecordset; SQLite locks the file while it writes either way.</summary>
+    /// <summary>How Update finds the row it writes (DAO's UpdateCriteriaEnum); the stand-in writes by row.</summary>
+    public enum UpdateCriteriaEnum
+    {
+        dbCriteriaKey = 1,
+        dbCriteriaModValues = 2,
+        dbCriteriaAllCols = 4,
+        dbCriteriaTimestamp = 8,
+        dbCriteriaDeleteInsert = 16,
+        dbCriteriaUpdate = 32
+    }
+
     public enum LockTypeEnum
     {
         dbPessimistic = 2
@@ -107,7 +118,9 @@ namespace DAO
         internal Database(string sPath)
         {
             msName = sPath;
-            moConnection = new SqliteConnection("Data Source=" + sPath + ";Version=3;");
+            // Jet takes Windows paths; on other systems their backslashes are the folder separator.
+            string sFile = Path.DirectorySeparatorChar == '/' ? sPath.Replace('\\', '/') : sPath;
+            moConnection = new SqliteConnection("Data Source=" + sFile + ";Version=3;");
             moConnection.Open();
             using (var oCmd = moConnection.CreateCommand())
             {
@@ -265,6 +278,11 @@ namespace DAO
         {
             moDB = oDB;
             Name = sName;
+        }
+
+        /// <summary>A table to define (name and fields set afterwards) and append to a database's TableDefs.</summary>
+        public TableDef()
+        {
         }
 
         public string Name { get; set; }
