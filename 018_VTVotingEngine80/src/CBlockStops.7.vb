@@ -599,6 +599,7 @@ Partial Public Class CBlockStops
                     .sCountry = oDP.Country
                     .sExchange = oDP.Exchange
                     .nSymbolType = oDP.SymbolType
+                    .bMainSymbol = True
                     ' Quantity is +1 for a long and -1 for a short. The exit leg reverses it.
                     .fQuantity = IIf(oOrder.bLong, 1, -1)
                     .nTBO = oDP.TBO(oOrder.nEntryRec)
@@ -620,6 +621,7 @@ Partial Public Class CBlockStops
                     .sCountry = oDP.Country
                     .sExchange = oDP.Exchange
                     .nSymbolType = oDP.SymbolType
+                    .bMainSymbol = True
                     .fQuantity = -1 * oOrder.aoOrderTradePlan(0).fQuantity
                     .nTBO = oDP.TBO(oOrder.nExitRec)
                     .dDate = oDP.Date(oOrder.nExitRec)

@@ -789,8 +789,8 @@ Partial Public Class CDP
                                New VTUtility80.CPeriod(nPeriodicity, nCompression), oRefPeriod, moDPMgr, moCOTCmdtyData, moSeasonalityData, True)
 
       'Set profit data and option data
-      oChildDP.ProfitData = MyBase.ProfitData
-      oChildDP.OptionData = MyBase.OptionData
+      oChildDP.ProfitData = Me.ProfitData
+      oChildDP.OptionData = Me.OptionData
 
       'add the data to the DP and resize its arrays
       Call oChildDP.AddBarsToDP(mlNumRec, CType(mafOpen.Clone, Single()), CType(mafHigh.Clone, Single()), CType(mafLow.Clone, Single()), _
@@ -915,8 +915,8 @@ Partial Public Class CDP
                                moDPMgr, moCOTCmdtyData, moSeasonalityData, True)
 
       'Set profit data and option data
-      oChildDP.ProfitData = MyBase.ProfitData
-      oChildDP.OptionData = MyBase.OptionData
+      oChildDP.ProfitData = Me.ProfitData
+      oChildDP.OptionData = Me.OptionData
 
       For nItem = 0 To mlNumRec - 1
 

@@ -321,6 +321,10 @@ Partial Public Class CStrategyManager
                 Call GetStrategiesInfo(arrTeStrategy)
 
                 Call LoadVerifyCompileStrategies(sBestStrategy, colValidStrategies, colStrategies)
+                ' The best strategy stays when it was loaded again.
+                For Each sLoaded As String In colStrategies.Keys
+                    If StrComp(sLoaded, sBestStrategy, CompareMethod.Text) = 0 Then sNewBestStrategy = sLoaded
+                Next
 
                 colValidStrategies.Clear()
 

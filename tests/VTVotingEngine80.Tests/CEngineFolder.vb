@@ -32,6 +32,7 @@ Public Class CEngineFolder
         Security = New VTBrokerageEngine80.CSecurity
         Security.Initialize()
         VTVotingEngine80.modMain.goSecurity = Security
+        VTVotingEngine80.modMain.goIndiLib = New VTIndi80.CIndicatorLib
     End Sub
 
     ''' <summary>The program folder's path with Windows separators, as the engine writes paths.</summary>
@@ -53,6 +54,9 @@ Public Class CEngineFolder
         If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
         modUtilityMain.goGlobals.gdbProfile = VCheck.modGlobals.goDBEngine.OpenDatabase(sProfile)
         modUtilityMain.goProfileIni = New VCheck.CIni(sProfile, "INI")
+        Dim oOptionsData As New GalteRix.COptionsDataManager
+        oOptionsData.Initialize(Path.Combine(AppPath, "OmniData"))
+        modUtilityMain.goGlobals.goOptionsDataManager = oOptionsData
         Return sProfile
     End Function
 
@@ -62,6 +66,10 @@ Public Class CEngineFolder
     ''' lays a strategy out (its voting tree), then loaded once so each block makes its tables.
     ''' </summary>
     Public Function NewStrategy(ByVal sName As String) As String
+        Return NewStrategy(sName, "MA Crossover")
+    End Function
+
+    Public Function NewStrategy(ByVal sName As String, ByVal sSystem As String) As String
         Directory.CreateDirectory(Path.Combine(AppPath, "Strategies"))
         Dim sPath As String = AppPath & "\Strategies\" & sName & ".ots"
         VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
@@ -80,10 +88,36 @@ Public Class CEngineFolder
         oStrategy.UniqueID = sName
         oStrategy.LoadSettings(sPath, "", AppPath & "\Results\Maker.otr", "")
         Dim oBlock As CBlockClassicOTVoting = oStrategy.GetClassicOTVotingBlock
-        oBlock.AddSystem("MA Crossover", "MA Crossover", True)
+        oBlock.AddSystem(sSystem, sSystem, True)
         oStrategy.SaveSettings(sPath, False)
         CType(oStrategy, IDisposable).Dispose()
         Return sPath
+    End Function
+
+    ''' <summary>
+    ''' One symbol's daily data pack as the data manager builds it: nNumRec weekdays from 2 Jan 2023,
+    ''' closes from fClose(record), each bar's high and low one point around its close.
+    ''' </summary>
+    Public Shared Function NewDP(ByVal sSymbol As String, ByVal nNumRec As Integer, ByVal fClose As Func(Of Integer, Single)) As CDP
+        Dim oDP As New CDP
+        Dim oTradePeriod As New CWeekdayTradePeriod
+        Dim adDate(nNumRec - 1) As Date, afOpen(nNumRec - 1) As Single, afHigh(nNumRec - 1) As Single, afLow(nNumRec - 1) As Single
+        Dim afClose(nNumRec - 1) As Single, afVolume(nNumRec - 1) As Single, afOpenInt(nNumRec - 1) As Single
+        Dim dDate As Date = New Date(2023, 1, 2)
+        For nRec As Integer = 0 To nNumRec - 1
+            adDate(nRec) = dDate
+            afClose(nRec) = fClose(nRec)
+            afOpen(nRec) = If(nRec = 0, afClose(nRec), afClose(nRec - 1))
+            afHigh(nRec) = Math.Max(afOpen(nRec), afClose(nRec)) + 1
+            afLow(nRec) = Math.Min(afOpen(nRec), afClose(nRec)) - 1
+            afVolume(nRec) = 1000
+            dDate = oTradePeriod.NextTradeDate(dDate)
+        Next
+        oDP.Initialize(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), oTradePeriod, Nothing, Nothing, Nothing, False)
+        oDP.SetPriceArr(nNumRec, afOpen, afHigh, afLow, afClose, afVolume, adDate, afOpenInt)
+        oDP.ProcessDP(True, False, 0, False)
+        oDP.ProfitData = New CProfitData
+        Return oDP
     End Function
 
     Public Function LogText() As String
