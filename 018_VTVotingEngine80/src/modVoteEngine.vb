@@ -66,13 +66,14 @@ Public Module modVoteEngine
 
     ''' <summary>
     ''' The flags of a voted signal a plot reads (they fit in a Short): the exits of a long and a
-    ''' short position, the entries that expired, and the entries never filled, which add nothing.
+    ''' short position by a stop signal, the exits at the most a position is held (the code of the
+    ''' stop that ended it, either side), and the entries never filled, which add nothing.
     ''' </summary>
     Public Enum enuVoteSignals
         enuBuyExit = enuSignal.StopSignal
         enuSellExit = enuSignal.StopSignalShort
-        enuMaxBuy = enuSignals.enuSignalsPendingLong
-        enuMaxSell = enuSignals.enuSignalsPendingShort
+        enuMaxBuy = enuSignal.PLSig
+        enuMaxSell = enuSignal.PLSig
         enuIgnore = enuSignal.P4Error
     End Enum
 

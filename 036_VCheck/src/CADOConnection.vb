@@ -174,8 +174,9 @@ Namespace Global.VTUtility80
         End Function
 
         ''' <summary>
-        ''' Writes the added rows of oTable into the table that sSQL reads (the rows made by
-        ''' CopyAdd); the columns are matched by name.
+        ''' Writes the added, changed and deleted rows of oTable into the table that sSQL reads (added
+        ''' rows are the ones CopyAdd makes); the columns are matched by name. As a data adapter's
+        ''' Update, it leaves oTable's rows accepted.
         ''' </summary>
         Public Sub Update(ByVal oTable As DataTable, ByVal sSQL As String)
             ' Like a data adapter, it opens a closed connection for the update and closes it again.
@@ -191,13 +192,49 @@ Namespace Global.VTUtility80
                             oRecordset.Fields(oColumn.ColumnName).Value = oRow(oColumn)
                         Next
                         oRecordset.Update()
+                    ElseIf oRow.RowState = DataRowState.Modified Or oRow.RowState = DataRowState.Deleted Then
+                        ' As a data adapter's generated commands do: the stored row is the one that
+                        ' holds every original value; it takes the new values, or goes.
+                        If FindOriginalRow(oRecordset, oRow) Then
+                            If oRow.RowState = DataRowState.Deleted Then
+                                oRecordset.Delete()
+                            Else
+                                oRecordset.Edit()
+                                For Each oColumn As DataColumn In oTable.Columns
+                                    oRecordset.Fields(oColumn.ColumnName).Value = oRow(oColumn)
+                                Next
+                                oRecordset.Update()
+                            End If
+                        End If
                     End If
                 Next
                 oRecordset.Close()
+                oTable.AcceptChanges()
             Finally
                 If bOpened Then Close()
             End Try
         End Sub
+
+        Private Shared Function FindOriginalRow(ByVal oRecordset As dao.Recordset, ByVal oRow As DataRow) As Boolean
+            If oRecordset.EOF And oRecordset.BOF Then Return False
+            oRecordset.MoveFirst()
+            Do While Not oRecordset.EOF
+                Dim bSame As Boolean = True
+                For Each oColumn As DataColumn In oRow.Table.Columns
+                    Dim oStored As Object = oRecordset.Fields(oColumn.ColumnName).Value
+                    Dim oOriginal As Object = oRow(oColumn, DataRowVersion.Original)
+                    If IsDBNull(oStored) Or IsDBNull(oOriginal) Then
+                        bSame = IsDBNull(oStored) And IsDBNull(oOriginal)
+                    Else
+                        bSame = Object.Equals(Convert.ChangeType(oStored, oOriginal.GetType, Globalization.CultureInfo.InvariantCulture), oOriginal)
+                    End If
+                    If Not bSame Then Exit For
+                Next
+                If bSame Then Return True
+                oRecordset.MoveNext()
+            Loop
+            Return False
+        End Function
 
         ''' <summary>A copy of oTable whose rows are all new, for Update to insert into another table.</summary>
         Public Shared Function CopyAdd(ByVal oTable As DataTable) As DataTable

@@ -8,6 +8,15 @@ Public MustInherit Class CStopBaseEx
 
     Protected Const ATR_PERIODS As Integer = 14
 
+    ''' <summary>A stop draws one line, its level: red, solid, one pixel wide unless set.</summary>
+    Protected Sub New()
+        manLineColorDefault = New Integer() {System.Drawing.ColorTranslator.ToWin32(System.Drawing.Color.Red)}
+        manLineStyleDefault = New enuLineStyle() {enuLineStyle.enuLineStyleSolid}
+        manLineColor = CType(manLineColorDefault.Clone, Integer())
+        manLineStyle = CType(manLineStyleDefault.Clone, enuLineStyle())
+        manLineWidth = New Short() {1}
+    End Sub
+
     Protected Function Distance(ByVal oDP As CNSDPBase, ByVal nEntryRec As Integer, ByVal fEntryValue As Single, ByVal fValue As Single) As Single
         Select Case Unit
             Case enuPriceUnit.enuPriceUnitPercent
@@ -39,7 +48,7 @@ Public MustInherit Class CStopBaseEx
                 If fEntryValue = 0 Then fEntryValue = oDP.Close(nEntryRec)
                 Dim fLevel As Single = Level(bLong, oDP, nEntryRec, fEntryValue)
                 Dim nEnd As Integer = CInt(IIf(nExitRec < 0, oDP.NumRec - 1, nExitRec))
-                If fLevel > 0 Then oPlot.PlotPriceLine(nEntryRec, fLevel, nEnd, fLevel, LineColor(0).ToArgb, LineStyle(0), LineWidth(0))
+                If fLevel > 0 Then oPlot.PlotPriceLine(nEntryRec, fLevel, nEnd, fLevel, System.Drawing.ColorTranslator.ToWin32(LineColor(0)), LineStyle(0), LineWidth(0))
                 If nExitRec < 0 OrElse nExitRec <= nStart Then Exit Do
                 nStart = nExitRec
             Loop

@@ -62,14 +62,15 @@ Public Class CEngineFolder
 
     ''' <summary>
     ''' A new strategy AppPath\Strategies\sName.ots: the systems block "Systems" running the
-    ''' shipped MA crossover system, feeding the stops block "Orders", as the strategy maker
+    ''' shipped MA crossover system (or sSystem), feeding the stops block "Orders" (with the stops
+    ''' asStops on, ending trades at the close; else at the next reversal), as the strategy maker
     ''' lays a strategy out (its voting tree), then loaded once so each block makes its tables.
     ''' </summary>
     Public Function NewStrategy(ByVal sName As String) As String
         Return NewStrategy(sName, "MA Crossover")
     End Function
 
-    Public Function NewStrategy(ByVal sName As String, ByVal sSystem As String) As String
+    Public Function NewStrategy(ByVal sName As String, ByVal sSystem As String, ByVal ParamArray asStops() As String) As String
         Directory.CreateDirectory(Path.Combine(AppPath, "Strategies"))
         Dim sPath As String = AppPath & "\Strategies\" & sName & ".ots"
         VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
@@ -89,8 +90,22 @@ Public Class CEngineFolder
         oStrategy.LoadSettings(sPath, "", AppPath & "\Results\Maker.otr", "")
         Dim oBlock As CBlockClassicOTVoting = oStrategy.GetClassicOTVotingBlock
         oBlock.AddSystem(sSystem, sSystem, True)
+        ' The stops named are switched on as the strategy finder switches them (by parameter list).
+        Dim colStops As New SortedList
+        For Each sStop As String In asStops
+            Dim colStop As New SortedList
+            colStop.Add("Enabled", True)
+            colStops.Add(sStop, colStop)
+        Next
+        If colStops.Count > 0 Then oStrategy.GetStopsBlock.SetParameters(colStops)
         oStrategy.SaveSettings(sPath, False)
         CType(oStrategy, IDisposable).Dispose()
+        If colStops.Count > 0 Then
+            ' Stops end the trades (at the close) instead of the next reversal.
+            Dim oIni As New VCheck.CIni(sPath, "Orders")
+            oIni.SaveData("Execution", "ExitExecution", CInt(CBlockStops.enumExitExecution.enuMarketOnClose))
+            oIni.Dispose()
+        End If
         Return sPath
     End Function
 
