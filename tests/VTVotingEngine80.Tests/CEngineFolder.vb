@@ -135,6 +135,27 @@ Public Class CEngineFolder
         Return oDP
     End Function
 
+    ''' <summary>A setting of a block, in the strategy file as the block's settings form saves it.</summary>
+    Public Shared Sub SetBlockSetting(ByVal sStrategy As String, ByVal sBlock As String, ByVal sSection As String, ByVal sKey As String, ByVal nValue As Integer)
+        Dim oIni As New VCheck.CIni(sStrategy, sBlock)
+        oIni.SaveData(sSection, sKey, nValue)
+        oIni.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The default value of a parameter in one of a block's parameter tables (sRuleColumn names the
+    ''' rule), as the block's settings form changes it in its grid.
+    ''' </summary>
+    Public Shared Sub SetBlockParameter(ByVal sStrategy As String, ByVal sTable As String, ByVal sParameterName As String, ByVal fValue As Single)
+        Dim oConn As New CADOConnection("Data Source=" & sStrategy)
+        Dim sSQL As String = "SELECT * FROM [" & sTable & "]"
+        Dim dtParameters As DataTable = oConn.GetDataTable(sSQL, sTable)
+        For Each oRow As DataRow In dtParameters.Rows
+            If CStr(oRow("ParameterName")) = sParameterName Then oRow("DefaultValue") = fValue
+        Next
+        oConn.Update(dtParameters, sSQL)
+    End Sub
+
     Public Function LogText() As String
         Dim sLog As String = Path.Combine(AppPath, "VotingEngine.Log")
         Return If(File.Exists(sLog), File.ReadAllText(sLog), "")
