@@ -20,8 +20,12 @@ namespace C1.Win.C1TrueDBGrid
     public enum DirectionAfterEnterEnum { MoveNone = 0, MoveRight = 1, MoveDown = 2, MoveLeft = 3, MoveUp = 4 }
     public enum MultiSelectEnum { None = 0, Simple = 1, Extended = 2 }
 
-    public class C1TrueDBGrid : UserControl
+    public class C1TrueDBGrid : UserControl, ISupportInitialize
     {
+        /// <summary>The designer's batch of settings: applied as they come, so nothing to do.</summary>
+        public void BeginInit() { }
+        public void EndInit() { }
+
         internal readonly DataGridView View;
         private readonly SplitCollection moSplits;
         private readonly C1DataColumnCollection moColumns;
@@ -338,7 +342,8 @@ namespace C1.Win.C1TrueDBGrid
         internal C1DisplayColumnCollection(C1TrueDBGrid oGrid) { moGrid = oGrid; }
         public int Count => moGrid.View.Columns.Count;
         public C1DisplayColumn this[int index] => new C1DisplayColumn(moGrid, moGrid.View.Columns[index]);
-        public C1DisplayColumn this[string name] => new C1DisplayColumn(moGrid, C1DataColumnCollection.Find(moGrid, name), name);
+        /// <summary>A column by name; before the grid is bound, the column of that name to come.</summary>
+        public C1DisplayColumn this[string name] => new C1DisplayColumn(moGrid, C1DataColumnCollection.Find(moGrid, name, false), name);
         public IEnumerator GetEnumerator()
         {
             foreach (DataGridViewColumn oColumn in moGrid.View.Columns)
@@ -401,9 +406,15 @@ namespace C1.Win.C1TrueDBGrid
         /// <summary>A column by its data field or caption, ignoring case.</summary>
         internal static DataGridViewColumn Find(C1TrueDBGrid oGrid, string sName)
         {
+            return Find(oGrid, sName, true);
+        }
+
+        internal static DataGridViewColumn Find(C1TrueDBGrid oGrid, string sName, bool bMustExist)
+        {
             foreach (DataGridViewColumn oColumn in oGrid.View.Columns)
                 if (string.Equals(oColumn.DataPropertyName, sName, StringComparison.OrdinalIgnoreCase) || string.Equals(oColumn.HeaderText, sName, StringComparison.OrdinalIgnoreCase) || string.Equals(oColumn.Name, sName, StringComparison.OrdinalIgnoreCase))
                     return oColumn;
+            if (!bMustExist && oGrid.View.DataSource == null) return null;
             throw new ArgumentException("No column named " + sName);
         }
     }

@@ -25,6 +25,11 @@ Public Class CEngineFolder
             Next
         End If
 
+        ' The program's icon the dialogs show (art not had here: the system's application icon).
+        Directory.CreateDirectory(Path.Combine(AppPath, "Bitmaps"))
+        Using oIcon As New FileStream(Path.Combine(AppPath, "Bitmaps", "VelmeVik.ico"), FileMode.Create)
+            System.Drawing.SystemIcons.Application.Save(oIcon)
+        End Using
         VCheck.modGlobals.gsAppPath = AppPath
         modOTError.InitError(AppPath, "VotingEngine.Log")
         goProcess = New CProcessStatus
