@@ -603,19 +603,18 @@ Public Module modAIUtils
         End Try
     End Sub
 
-    ''' <summary>The 2011 R3G genes table: the per-side disabled flags and iteration counts.</summary>
+    ''' <summary>
+    ''' The 2011 R3G genes table: each gene's timeframe (0, the data pack's own) and whether it is
+    ''' dynamic (No), after the per-side flags and counts of 2006 R2E.
+    ''' </summary>
     Public Sub ConvertTo2011R3G(ByVal oConn As CADOConnection, ByVal sTable As String)
         If Not oConn.TableExists(sTable) Then Exit Sub
-        For Each sColumn As String In New String() {"DisabledLong", "DisabledShort"}
-            If Not oConn.FieldExists(sTable, sColumn) Then
-                oConn.ExecuteNonQuery("ALTER TABLE [" & sTable & "] ADD [" & sColumn & "] BIT NOT NULL DEFAULT 0")
-            End If
-        Next sColumn
-        For Each sColumn As String In New String() {"IterationsLong", "IterationsShort"}
-            If Not oConn.FieldExists(sTable, sColumn) Then
-                oConn.ExecuteNonQuery("ALTER TABLE [" & sTable & "] ADD [" & sColumn & "] INT NOT NULL DEFAULT 0")
-            End If
-        Next sColumn
+        If Not oConn.FieldExists(sTable, "Timeframe") Then
+            oConn.ExecuteNonQuery("ALTER TABLE [" & sTable & "] ADD [Timeframe] INT NOT NULL DEFAULT 0")
+        End If
+        If Not oConn.FieldExists(sTable, "Dynamic") Then
+            oConn.ExecuteNonQuery("ALTER TABLE [" & sTable & "] ADD [Dynamic] BIT NOT NULL DEFAULT 0")
+        End If
     End Sub
 
     ''' <summary>

@@ -34,9 +34,11 @@ Public Class CEngineFolder
         modOTError.InitError(AppPath, "VotingEngine.Log")
         goProcess = New CProcessStatus
         If modUtilityMain.goMainWindow Is Nothing Then modUtilityMain.goMainWindow = New VTBase80.frmBase
+        modUtilityMain.goWorld = New CTestWorld(New TypeAnalyzeSettings)
         Security = New VTBrokerageEngine80.CSecurity
         Security.Initialize()
         VTVotingEngine80.modMain.goSecurity = Security
+        VTBrokerageEngine80.modBrokerageEngine.goSecurity = Security
         VTVotingEngine80.modMain.goIndiLib = New VTIndi80.CIndicatorLib
     End Sub
 
@@ -138,6 +140,39 @@ Public Class CEngineFolder
         oDP.ProcessDP(True, False, 0, False)
         oDP.ProfitData = New CProfitData
         Return oDP
+    End Function
+
+    ''' <summary>
+    ''' A new strategy AppPath\Strategies\sName.ots of one genetic-algorithm block "GA" whose genes
+    ''' are the measurements asGenes (their default parameters, used by both sides), as its settings
+    ''' form writes them.
+    ''' </summary>
+    Public Function NewGAStrategy(ByVal sName As String, ByVal ParamArray asGenes() As String) As String
+        Directory.CreateDirectory(Path.Combine(AppPath, "Strategies"))
+        Dim sPath As String = AppPath & "\Strategies\" & sName & ".ots"
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New CVotingTree
+        Dim oGABlock As New CBlockGASignals
+        oGABlock.UniqueID = "GA"
+        oTree.AddBlock(oGABlock, Nothing)
+        oTree.Save(sPath, "_VotingTree", "")
+        oGABlock.LoadSettings(sPath, "", "", "")
+
+        Dim oConn As New CADOConnection("Data Source=" & sPath)
+        Dim dtGenes As DataTable = oConn.GetDataTable("SELECT * FROM [GA_GAGenes]", "GA_GAGenes")
+        Dim dtParams As DataTable = oConn.GetDataTable("SELECT * FROM [GA_SystemParams]", "GA_SystemParams")
+        Dim colGenes As New Collection
+        For nGene As Integer = 0 To asGenes.Length - 1
+            Dim oMeasurement As CPlottableBase = modAIUtils.CreateInputObject(asGenes(nGene))
+            Dim tInput As New modAIUtils.TypeInput With {.nNumber = nGene + 1, .sFormula = asGenes(nGene), .sSymbol = "", .nType = modAITypes.enuAIMeasurementType.aiValue}
+            tInput.asParamNames = Enumerable.Range(0, oMeasurement.NumParameters).Select(Function(n) oMeasurement.ParameterName(n)).ToArray
+            tInput.afParams = Enumerable.Range(0, oMeasurement.NumParameters).Select(Function(n) oMeasurement.ParameterValue(n)).ToArray
+            colGenes.Add(tInput)
+        Next
+        modAIUtils.UpdateAIDataTables(colGenes, modAIUtils.enuAIType.aiBPNeuralNetwork, dtGenes, dtParams)
+        oConn.Update(dtGenes, "SELECT * FROM [GA_GAGenes]")
+        oConn.Update(dtParams, "SELECT * FROM [GA_SystemParams]")
+        Return sPath
     End Function
 
     ''' <summary>A setting of a block, in the strategy file as the block's settings form saves it.</summary>
