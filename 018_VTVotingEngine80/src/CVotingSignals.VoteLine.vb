@@ -209,4 +209,43 @@ Partial Friend Class CVotingSignals
 
   End Class
 
+  '**********************************************************************************
+  'Description : Writes the signals as FromBinary reads them: the symbol, the unique
+  '              id and the flags, each timeframe's signals (the parts the flags ask
+  '              for), then nLevels levels of child signals (none below the last).
+  '**********************************************************************************
+  Public Overrides Sub ToBinary(ByVal oBin As BinaryWriter, ByVal bVoteLine As Boolean, _
+        ByVal bSystemTracks As Boolean, ByVal bVotedFilter As Boolean, _
+        ByVal bFilterTracks As Boolean, ByVal bScores As Boolean, ByVal nLevels As Integer)
+    Dim bHasVote As Boolean = bVoteLine And mbHasVote
+    Dim bHasTracks As Boolean = bSystemTracks And mbHasTracks
+    Dim bHasFilters As Boolean = bVotedFilter And mbHasFilters
+
+    VTDataStoreAPI80.CResultsMgr.StringToBinary(msSymbol, oBin)
+    VTDataStoreAPI80.CResultsMgr.StringToBinary(msCountry, oBin)
+    VTDataStoreAPI80.CResultsMgr.StringToBinary(msExchange, oBin)
+    oBin.Write(CShort(mnSymbolType))
+    VTDataStoreAPI80.CResultsMgr.StringToBinary(msUniqueId, oBin)
+    oBin.Write(mbVotePassed)
+    oBin.Write(bHasVote)
+    oBin.Write(bScores)
+    oBin.Write(bHasTracks)
+    oBin.Write(bHasFilters)
+    oBin.Write(bFilterTracks)
+
+    oBin.Write(mcolSignals.Count)
+    For nI As Integer = 0 To mcolSignals.Count - 1
+      DirectCast(mcolSignals.GetByIndex(nI), TypeSignals).ToBinary(oBin, bHasVote, bHasTracks, bHasFilters, bFilterTracks, bScores)
+    Next nI
+
+    If nLevels <= 0 Or maoTree Is Nothing Then
+      oBin.Write(0)
+    Else
+      oBin.Write(maoTree.Length)
+      For nI As Integer = 0 To maoTree.Length - 1
+        maoTree(nI).ToBinary(oBin, bVoteLine, bSystemTracks, bVotedFilter, bFilterTracks, bScores, nLevels - 1)
+      Next nI
+    End If
+  End Sub
+
 End Class

@@ -25,6 +25,8 @@ Public MustInherit Class CVotingSignalsBase
     Default Public MustOverride Property TickCount(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
 
     Public MustOverride Sub FromBinary(ByVal oBin As System.IO.BinaryReader)
+    ' Writes what FromBinary reads: the parts the flags ask for, and nLevels levels of child signals.
+    Public MustOverride Sub ToBinary(ByVal oBin As System.IO.BinaryWriter, ByVal bVoteLine As Boolean, ByVal bSystemTracks As Boolean, ByVal bVotedFilter As Boolean, ByVal bFilterTracks As Boolean, ByVal bScores As Boolean, ByVal nLevels As Integer)
 
 #End Region
 
