@@ -65,12 +65,17 @@ Public Module CVotingEngineLib
     End Function
 
     ''' <summary>
-    ''' Starts the voting engine in the program folder sAppPath: checks the type library reader,
+    ''' Starts the voting engine in the program folder sAppPath: takes the brokerage engine's licence
+    ''' and the program's indicators when none were given, checks the type library reader,
     ''' names the log the plug-in libraries write to, then loads the indicators, stops, filters,
     ''' systems, measurements and strategy blocks from AppPath\Dlls, \Plugins and \SDK (and the
     ''' scripts), in that order. colPaths counts the plug-ins each plug-in file gave.
     ''' </summary>
     Public Sub Initialize(ByVal sAppPath As String, ByVal sLogFileName As String, ByVal colPaths As SortedList)
+        ' The licence the brokerage engine holds (as the pattern engine takes it), and the
+        ' program's indicators, unless the program gave others.
+        If goSecurity Is Nothing Then goSecurity = VTBrokerageEngine80.modBrokerageEngine.goSecurity
+        If goIndiLib Is Nothing Then goIndiLib = New VTIndi80.CIndicatorLib
         ValidateTLIIsInstalled()
         SetLogFileName(sLogFileName)
         InitializeIndicators(sAppPath, colPaths)
