@@ -12,6 +12,11 @@ Public Module modTypeLibUtils
 
     Private Const TLI_PROGID As String = "TLI.TLIApplication"
 
+    ' The folders of the plug-in files read so far: an assembly a plug-in needs (MoneyZone 2 needs
+    ' MoneyZone's) is looked for there, as Windows looks beside the file it was loaded from.
+    Private ReadOnly mcolPluginFolders As New List(Of String)
+    Private mbResolving As Boolean
+
     ''' <summary>
     ''' The object of a class by its ProgID, or Nothing when none can be created. The type library
     ''' reader is always there: it is the reflection this module reads plug-ins with.
@@ -38,6 +43,7 @@ Public Module modTypeLibUtils
         asNames = New String() {}
         nCount = 0
         Try
+            AddPluginFolder(sPath)
             aoTypes = Assembly.LoadFrom(sPath).GetTypes()
         Catch ex As ReflectionTypeLoadException
             VTBase80.modOTError.Log("GetObjectsByBaseTypeNET: " & sPath & ": " & ex.LoaderExceptions(0).Message)
@@ -57,6 +63,30 @@ Public Module modTypeLibUtils
         asNames = colNames.ToArray()
         nCount = CShort(asNames.Length)
         Return True
+    End Function
+
+    ''' <summary>Remembers the folder of the plug-in file sPath, for the assemblies it needs.</summary>
+    Private Sub AddPluginFolder(ByVal sPath As String)
+        Dim sFolder As String = IO.Path.GetDirectoryName(sPath.Replace("\"c, IO.Path.DirectorySeparatorChar))
+        SyncLock mcolPluginFolders
+            If Not mbResolving Then
+                AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolvePluginAssembly
+                mbResolving = True
+            End If
+            If Len(sFolder) > 0 AndAlso Not mcolPluginFolders.Contains(sFolder) Then mcolPluginFolders.Add(sFolder)
+        End SyncLock
+    End Sub
+
+    ''' <summary>An assembly no other place gave, from the plug-in folders (Name.dll), or Nothing.</summary>
+    Private Function ResolvePluginAssembly(ByVal sender As Object, ByVal e As ResolveEventArgs) As Assembly
+        Dim sName As String = New AssemblyName(e.Name).Name
+        SyncLock mcolPluginFolders
+            For Each sFolder As String In mcolPluginFolders
+                Dim sFile As String = IO.Path.Combine(sFolder, sName & ".dll")
+                If IO.File.Exists(sFile) Then Return Assembly.LoadFrom(sFile)
+            Next
+        End SyncLock
+        Return Nothing
     End Function
 
 End Module

@@ -32,6 +32,9 @@ Public Class PluginLoaderTests
             Assert.False(File.Exists(sBroken))
             Assert.True(File.Exists(sBroken & ".IncompatibleVersion"))
             Assert.True(colPaths.ContainsKey("VTWoodiesCCI80.nsl.dll"))
+            ' MoneyZone 2 is read (it needs MoneyZone, beside it in Plugins) and held back by its licence.
+            Assert.True(colPaths.ContainsKey("VTMoneyZoneTwo80.nsl.dll"))
+            Assert.False(File.Exists(Path.Combine(oFolder.AppPath, "Plugins", "VTMoneyZoneTwo80.nsl.dll.IncompatibleVersion")))
             Assert.DoesNotContain(gcolAllIndicators.Values.Cast(Of String), Function(s) s.StartsWith("VTMoneyZoneTwo80."))
         End Using
     End Sub
