@@ -67,6 +67,42 @@ Public Class ProbeTests
         End Using
     End Sub
 
+    ''' The consensus probe shows each input of the probed side with its bin (a binned input its
+    ''' bin's number and edges, another its value), the score the matrix gives it, the target (the
+    ''' Next Pivot Point stop's term) and how far the actual score was off.
+    <Fact>
+    Public Sub ConsensusProbeShowsTheInputsTheirBinsAndTheScore()
+        Using oFolder As New CEngineFolder(False)
+            Dim colInputs As New Collection
+            colInputs.Add(New modAIUtils.TypeInput With {.nNumber = 1, .sFormula = "Trend", .sSymbol = "ABC", .nSignal = modAITypes.enuAISignalType.None, .nType = modAITypes.enuAIMeasurementType.Bin})
+            colInputs.Add(New modAIUtils.TypeInput With {.nNumber = 2, .sFormula = "Velocity", .sSymbol = "", .nSignal = modAITypes.enuAISignalType.Short})
+            colInputs.Add(New modAIUtils.TypeInput With {.nNumber = 3, .sFormula = "Direction", .sSymbol = "", .nTimeframe = -1, .nSignal = modAITypes.enuAISignalType.Long, .nType = modAITypes.enuAIMeasurementType.Value})
+            Dim oProbe As New CAIProbe With {.LongSig = True, .Rec = 10}
+            oProbe.AIResults.Add(False, 1, True)
+            oProbe.AIResults.Add(False, 3.5, False)
+            ' Two bins an input: coefficients from -1 to 3, so 3 scores 100 and 2 scores 75.
+            Dim oMatrix As New VTConsensusMatrixSolver80.CMatrix({New Single() {0, 1}, New Single() {2, 5}}, {New Single() {-1, 3}, New Single() {1, 2}})
+            Dim oNPP As New VTStops80.CStops_NextPivotPoint With {.Enabled = True, .Term = enuTerm.Medium}
+
+            Using oForm As New frmBlockConsensusProbe(enuSignals.Long, 70, colInputs, "Consensus of 2 inputs", VTConsensusMatrixSolver80.CMatrix.enuTargetType.Direction, New VTStops80.CStops_NBar, oNPP, oProbe, 0.42, 0.3, 63, oMatrix, "ABC_1")
+                oForm.Show()
+                Dim dvRows As DataView = CType(oForm.tdbInputs.DataSource, DataView)
+                Assert.Equal({"Trend", "Direction"}, dvRows.Cast(Of DataRowView).Select(Function(r) CStr(r("Variable"))).ToArray)
+                Assert.Equal({"1", "0", "1"}, {CStr(dvRows(0)("Bin Value")), CStr(dvRows(0)("Low Value")), CStr(dvRows(0)("High Value"))})
+                Assert.Equal({"3.5", "3.5"}, {CStr(dvRows(1)("Bin Value")), CStr(dvRows(1)("High Value"))})
+                Assert.Equal({100.0F, 75.0F}, dvRows.Cast(Of DataRowView).Select(Function(r) CSng(r("Score"))).ToArray)
+                Assert.Equal({"True", "False"}, dvRows.Cast(Of DataRowView).Select(Function(r) CStr(r("Condition Result"))).ToArray)
+                Assert.Equal("Current - 1", dvRows(1)("Timeframe"))
+                Assert.Equal("Score: 70", oForm.lblCutOff.Text)
+                Assert.Equal("Calculation: Direction", oForm.lblCalculation.Text)
+                Assert.Equal("Target: Next Pivot Point", oForm.lblTarget.Text)
+                Assert.Equal("Term: Medium", oForm.lblTargetInfo.Text)
+                Assert.Equal("Score Error: 10 %", oForm.lblError.Text)
+                Assert.Equal("Consensus Matrix Information", oForm.fraInformation.Text)
+            End Using
+        End Using
+    End Sub
+
     ''' The GA block's form opens on its genes and tells how many rules could be made of them before
     ''' training; its accuracy control shows the chosen level's limits and gives back the ones typed.
     <Fact>
