@@ -65,7 +65,7 @@ Public Class CUtility
     ''' The change of bar nRec's close from the bar before (nRec -1 means the last bar), in price
     ''' and in percent of the earlier close. Both are 0 without two bars.
     ''' </summary>
-    Public Shared Sub CalculateNetChange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByRef fNet As Single, ByRef fNetPct As Single)
+    Public Shared Sub CalculateNetChange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByRef fNet As Double, ByRef fNetPct As Double)
         fNet = 0
         fNetPct = 0
         If oDP Is Nothing Then Exit Sub

@@ -7,7 +7,7 @@ Imports VTUtility80
 Imports VTPatternEngine80
 Imports VTVotingEngine80
 
-<Microsoft.VisualBasic.ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> Partial Public Class CAnalyze
+Partial Public Class CAnalyze
     Implements IOTDataNotify
     Implements VTBase80.IAnalyze
     Implements IDisposable
@@ -18,7 +18,7 @@ Imports VTVotingEngine80
     ''' Duplicates are not checked, so a listener added twice is notified twice and must be freed
     ''' twice.
     ''' </summary>
-    Public Sub AddReference(ByVal oNotify As IOTAnalyzeNotify) Implements IAnalyze.AddReference
+    Public Sub AddReference(ByVal oNotify As IOTAnalyzeNotify)
         ' The When filter decides which exceptions are caught and logged. If FilterNativeException
         ' returns False, the exception propagates to the caller. The filter fills sNativeStack for
         ' the log text.
@@ -34,7 +34,7 @@ Imports VTVotingEngine80
         End Try
     End Sub
 
-    Public Sub FreeReference(ByVal oNotify As IOTAnalyzeNotify) Implements IAnalyze.FreeReference
+    Public Sub FreeReference(ByVal oNotify As IOTAnalyzeNotify)
         Dim nIndex As Integer
         Dim sNativeStack As String = String.Empty
         'Validate
@@ -56,7 +56,7 @@ Imports VTVotingEngine80
         End Try
     End Sub
 
-    Public ReadOnly Property ReferenceCount() As Integer Implements IAnalyze.ReferenceCount
+    Public ReadOnly Property ReferenceCount() As Integer
         Get
             Dim sNativeStack As String = String.Empty
             'Validate
@@ -73,7 +73,7 @@ Imports VTVotingEngine80
 #End Region
 
 #Region "    Object Management"
-    Public Function DataObjectExists() As Boolean Implements IAnalyze.DataObjectExists
+    Public Function DataObjectExists() As Boolean
         Dim sNativeStack As String = String.Empty
         Try
             DataObjectExists = Not (moData Is Nothing)
@@ -106,7 +106,7 @@ Imports VTVotingEngine80
 #End Region
 
 #Region "    - Properties"
-    Public ReadOnly Property BacktestOutOfDate() As Boolean Implements IAnalyze.BacktestOutOfDate
+    Public ReadOnly Property BacktestOutOfDate() As Boolean
         Get
             Dim sNativeStack As String = String.Empty
             'Validate
@@ -121,7 +121,7 @@ Imports VTVotingEngine80
         End Get
     End Property
 
-    Public Function NeedToTest() As Boolean Implements IAnalyze.NeedToTest
+    Public Function NeedToTest() As Boolean
         Dim tSettings As TypeAnalyzeSettings
         Dim bOutOfDate As Boolean, dStartDate As Date
         Dim sNativeStack As String = String.Empty
@@ -239,7 +239,7 @@ Imports VTVotingEngine80
         End If
     End Sub
 
-    Public Sub RunAnalysis(ByVal bForce As Boolean, ByVal bForceOptimize As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bCalcGroupStats As Boolean) Implements IAnalyze.RunAnalysis
+    Public Sub RunAnalysis(ByVal bForce As Boolean, ByVal bForceOptimize As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bCalcGroupStats As Boolean)
         Dim sNativeStack As String = String.Empty
         Try
             'Dont do anything if there is no data object
@@ -285,7 +285,7 @@ Imports VTVotingEngine80
     ''' Unlike the other entry points, this one does not exempt the indicator designer from the
     ''' focus-list check.
     ''' </summary>
-    Public Sub RunAnalysisAsNeeded(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IAnalyze.RunAnalysisAsNeeded
+    Public Sub RunAnalysisAsNeeded(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
         Dim sNativeStack As String = String.Empty
         Dim oPeriod As CPeriod, tSettings As TypeAnalyzeSettings
         Try
@@ -361,7 +361,7 @@ Imports VTVotingEngine80
         End Try
     End Sub
 
-    Public Sub RunIndicatorColumns(ByVal bForce As Boolean) Implements IAnalyze.RunIndicatorColumns
+    Public Sub RunIndicatorColumns(ByVal bForce As Boolean)
         Dim sNativeStack As String = String.Empty
         Try
             Dim nIndex As Integer   'Used for indexing for the lifespan of this entire pocedure
@@ -451,7 +451,7 @@ Imports VTVotingEngine80
         End If
     End Sub
 
-    Public Sub RunEasySetupColumns(ByVal bForce As Boolean) Implements IAnalyze.RunEasySetupColumns
+    Public Sub RunEasySetupColumns(ByVal bForce As Boolean)
         Dim sNativeStack As String = String.Empty
         Dim nIndex As Integer   'Used for indexing for the lifespan of this entire pocedure
         Try

@@ -14,7 +14,6 @@ Imports GalteRix.modNSDataMain
 Imports VTVotingEngine80
 Imports VTPatternEngine80
 
-<ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> _
 Partial Public Class CAnalyze
 	Implements VTBase80.IOTDataNotify, VTBase80.IAnalyze, IDisposable
 

@@ -18,7 +18,6 @@ Imports vtVotingEngine80.ATSTATS
 Imports VTBase80.modTrailingStops
 Imports System.Threading
 
-<ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> _
 Partial Public Class CAnalyze
     Implements IOTDataNotify
     Implements IAnalyze

@@ -12,7 +12,7 @@ Imports VTVBA80.modVBAUserFunctions
 Imports System.Collections.Generic
 
 
-<ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> Partial Public Class CAnalyze
+Partial Public Class CAnalyze
     Implements VTBase80.IOTDataNotify
     Implements VTBase80.IAnalyze
     Implements IDisposable
@@ -304,7 +304,7 @@ Imports System.Collections.Generic
 
 #Region " TypeCharts Interface (IAnalyze) Implementation "
 #Region " PreviousSignal "
-    Public Function PreviousSignal(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Integer Implements VTBase80.IAnalyze.PreviousSignal
+    Public Function PreviousSignal(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Integer
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -321,7 +321,7 @@ Imports System.Collections.Generic
 #End Region
 
 #Region " CurrentSignal "
-    Public Function CurrentSignal(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer Implements IAnalyze.CurrentSignal
+    Public Function CurrentSignal(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -339,7 +339,7 @@ Imports System.Collections.Generic
 #End Region '===========================================================
 
 #Region " IOTDataNotify Interface Implementation "
-    Private Sub OnNotifyChange(ByVal oData As CRTData, ByVal nMessage As VTBase80.enuDataChangedType, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) Implements VTBase80.IOTDataNotify.OnNotifyChange
+    Private Sub OnNotifyChange(ByVal oData As CRTData, ByVal nMessage As VTBase80.enuDataChangedType, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short)
 
         Select Case nMessage
             Case enuDataChangedType.enuDCAddPeriod
@@ -403,7 +403,7 @@ Imports System.Collections.Generic
 #End Region ' ==========================================
 
 #Region " Routines "
-    Public Sub Destroy() Implements VTBase80.IAnalyze.Destroy
+    Public Sub Destroy()
         Dim sNativeStack As String = String.Empty
 
         Try
@@ -423,7 +423,7 @@ Imports System.Collections.Generic
     End Sub
 
 
-    Friend Sub InitForSymbol() Implements VTBase80.IAnalyze.InitForSymbol
+    Friend Sub InitForSymbol()
         If Initialize() Then Exit Sub
 
 

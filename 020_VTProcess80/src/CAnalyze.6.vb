@@ -2,8 +2,6 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports VTBase80
 Imports VTUtility80
-<ComClass(CAnalyze.ClassId, CAnalyze.InterfaceId), _
- Guid(CAnalyze.ClassId)> _
 Partial Public Class CAnalyze
     Implements VTBase80.IOTDataNotify
     Implements VTBase80.IAnalyze
@@ -13,7 +11,7 @@ Partial Public Class CAnalyze
     Public Const ClassId As String = "3F587535-CBBF-4453-93D6-D121679182A9"
     Public Const InterfaceId As String = "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931"
 #End Region
-    Public Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase80.enuSymbolType) Implements VTBase80.IAnalyze.Initialize
+    Public Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase80.enuSymbolType)
         Dim sFNCS As String = String.Empty
         Try
             moSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
@@ -26,7 +24,7 @@ Partial Public Class CAnalyze
         End Try
     End Sub
 
-    Public Sub SaveOrders(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings) Implements VTBase80.IAnalyze.SaveOrders
+    Public Sub SaveOrders(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings)
 
         Dim sFNCS As String = String.Empty
         Try
@@ -174,7 +172,7 @@ TrapExitResumeRet:
     ''' Returns the default Date when no record exists for the periodicity and compression. The same
     ''' default is returned when an exception is logged. FindPCIndex never creates a record.
     ''' </summary>
-    Public Function BTStartDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date Implements VTBase80.IAnalyze.BTStartDate
+    Public Function BTStartDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date
         Dim sFNCS As String = String.Empty
         Try
             Dim nPCIndex As Integer
@@ -196,7 +194,7 @@ TrapExitResumeRet:
     ''' Same lookup rules as BTStartDate: the default Date for an unknown periodicity and
     ''' compression or after a logged exception.
     ''' </summary>
-    Public Function BTEndDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date Implements VTBase80.IAnalyze.BTEndDate
+    Public Function BTEndDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date
         Dim sFNCS As String = String.Empty
         Try
             Dim nPCIndex As Integer
@@ -214,7 +212,7 @@ TrapExitResumeRet:
         End Try
     End Function
 
-    Public Property ShowReinforcedSignals() As Boolean Implements VTBase80.IAnalyze.ShowReinforcedSignals
+    Public Property ShowReinforcedSignals() As Boolean
         Get
             Dim sFNCS As String = String.Empty
             Try
@@ -234,7 +232,7 @@ TrapExitResumeRet:
     ''' Returns the default Date when no record exists, so callers cannot tell "never voted" from
     ''' "unknown timeframe".
     ''' </summary>
-    Public Function LastVote(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date Implements VTBase80.IAnalyze.LastVote
+    Public Function LastVote(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date
         Dim sFNCS As String = String.Empty
         Try
             Dim nPCIndex As Integer
@@ -571,7 +569,7 @@ TrapExitResumeRet:
     ''' Does nothing when no data is attached. Cleared pattern info must be rebuilt before it is
     ''' used again.
     ''' </summary>
-    Public Sub ResetPatternStats(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) Implements VTBase80.IAnalyze.ResetPatternStats
+    Public Sub ResetPatternStats(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short)
         Dim sFNCS As String = String.Empty
         Try
             Dim i As Integer

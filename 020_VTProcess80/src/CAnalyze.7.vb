@@ -9,9 +9,8 @@ Imports VTVotingEngine80
 Imports System.Runtime.InteropServices
 
 
-<ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> _
 Partial Public Class CAnalyze
-    Inherits IOTDataNotify : Implements IAnalyze, IDisposable
+    Implements IOTDataNotify, IAnalyze, IDisposable
 
     '11-05-10
 #Region " Public Vote - Parameters Changed "
@@ -634,7 +633,7 @@ DisposeCopy:
     End Function
 #End Region
 
-    Public Sub Revote() Implements IAnalyze.Revote
+    Public Sub Revote()
         Dim nativeExceptionInfo As String = String.Empty
         Try
 

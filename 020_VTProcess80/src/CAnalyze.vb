@@ -204,7 +204,7 @@ Partial Public Class CAnalyze
 	''' last bar. A previous value is set only when the second-newest signal is dated on the bar
 	''' before it.
 	''' </summary>
-	Public Sub GetSignalInfo(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByRef lSignalCurrent As Integer, ByRef nCurrentAdv As Short, ByRef lBarsInTrade As Integer, ByRef lSignalPreviousBar As Integer, ByRef nPreviousAdv As Short, ByRef nSignalCurrentOP As Integer, ByRef nSignalPreviousOP As Integer, ByRef sStrategy As String, ByRef nSignalEnumCurrent As VTBase80.enuSignals, ByRef nSignalEnumPrevBar As VTBase80.enuSignals)
+	Public Sub GetSignalInfo(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByRef lSignalCurrent As Integer, ByRef nCurrentAdv As Short, ByRef lBarsInTrade As Integer, ByRef lSignalPreviousBar As Integer, ByRef nPreviousAdv As Short, ByRef nSignalCurrentOP As Integer, ByRef nSignalPreviousOP As Integer, ByRef sStrategy As String, ByRef nSignalEnumCurrent As VTBase80.enuSignals, ByRef nSignalEnumPrevBar As VTBase80.enuSignals) Implements VTBase80.IAnalyze.GetSignalInfo
 
 		Dim sLastFunction As String = String.Empty
 
@@ -504,7 +504,7 @@ Partial Public Class CAnalyze
 		End Get
 	End Property
 
-	Public Property DirtySetup(ByVal sStrategy As String, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Boolean
+	Public Property DirtySetup(ByVal sStrategy As String, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Boolean Implements VTBase80.IAnalyze.DirtySetup
 		Get
 			Dim sLastFunction As String = String.Empty
 
@@ -559,7 +559,7 @@ Partial Public Class CAnalyze
 		End Set
 	End Property
 
-	Public ReadOnly Property SetupData(ByVal sStrategy As String, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As String
+	Public ReadOnly Property SetupData(ByVal sStrategy As String, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As String Implements VTBase80.IAnalyze.SetupData
 		Get
 			Dim sLastFunction As String = String.Empty
 

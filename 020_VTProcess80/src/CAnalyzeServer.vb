@@ -8,7 +8,6 @@ Imports GalteRix
 Imports VTUtility80
 Imports VTVotingEngine80
 
-<ClassInterface(ClassInterfaceType.None)> _
 <ComClass("AC93572B-A4A7-4ABD-AC65-3C4295FBFB56", "661D44FE-F4FC-4028-ABD7-5352C4BDBB8F")> _
 Partial Public Class CAnalyzeServer
     Implements VTBase80.IOTAnalyzeNotify

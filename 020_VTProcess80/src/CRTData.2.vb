@@ -10,7 +10,6 @@ Imports VTIndicators80
 Imports VTRTManager80
 Imports VTVotingEngine80
 
-<ComClass("FB20A772-B908-4CB3-814F-D15CC704FA45", "DF19DF85-7AFD-4E55-9D43-FDBAEABE7BFF")>
 Partial Public Class CRTData
 	Implements VTBase80.IOTRTData, VTBase80.IOTDataNotify
 
@@ -65,7 +64,7 @@ Partial Public Class CRTData
 		Next
 	End Sub
 
-	Public Sub ReduceBars() Implements IOTRTData.ReduceBars
+	Public Sub ReduceBars()
 		Dim sNativeStack As String = String.Empty
 
 		Try

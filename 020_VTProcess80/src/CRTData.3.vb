@@ -6,15 +6,13 @@ Imports VTBase80
 Imports VTUtility80
 Imports VTVotingEngine80
 
-<ComClass("FB20A772-B908-4CB3-814F-D15CC704FA45", "DF19DF85-7AFD-4E55-9D43-FDBAEABE7BFF")> _
 Partial Public Class CRTData
 	Implements IOTRTData, IOTDataNotify
        ''' <summary>
        ''' Requests history from dStartDate up to now for one period. The period record is created
        ''' if absent and marked pending and outdated until the data arrives.
        ''' </summary>
-       Public Sub RequestMissingDataEx(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dStartDate As Date) _
-               Implements VTBase80.IOTRTData.RequestMissingDataEx
+       Public Sub RequestMissingDataEx(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dStartDate As Date)
 
            Const sPROC As String = "CRTData:RequestMissingDataEx"
 
@@ -101,8 +99,7 @@ Partial Public Class CRTData
            End Try
        End Sub
 
-       Public Sub RequestIntradayDataPCSpecific(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) _
-               Implements VTBase80.IOTRTData.RequestIntradayDataPCSpecific
+       Public Sub RequestIntradayDataPCSpecific(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
            Const sPROC As String = "CRTData:RequestIntradayDataPCSpecific"
 
            Dim nBasePeriodicity As enuPeriodicity

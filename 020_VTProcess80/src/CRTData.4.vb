@@ -7,7 +7,6 @@ Imports VTUtility80
 ''' <summary>
 '''  The CRTData class holds the real-time data for a symbol.
 ''' </summary>
-<ComClass("FB20A772-B908-4CB3-814F-D15CC704FA45", "DF19DF85-7AFD-4E55-9D43-FDBAEABE7BFF")> _
 Partial Public Class CRTData
     Implements IOTRTData
     Implements IOTDataNotify
@@ -19,7 +18,7 @@ Partial Public Class CRTData
     ''' </summary>
     ''' <param name="nErrCode">If the error was that the symbol was invalid, </param>
     ''' <remarks></remarks>
-    Public Sub OnSymbolError(ByVal nErrCode As enuErrorCode) Implements IOTRTData.OnSymbolError
+    Public Sub OnSymbolError(ByVal nErrCode As enuErrorCode)
         Const ksPROC_NAME As String = gksFILE_NAME & "CRTData.OnSymbolError"
         Dim sStackInfo As String = String.Empty
 
@@ -86,7 +85,7 @@ Partial Public Class CRTData
     ''' all the changes for each field. Each element of the array contains an array of
     ''' the field code and an array of the field data (all of which should be the same size).</param>
     <System.CLSCompliant(False)> _
-    Public Sub OnMultiFieldChange(ByVal lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange) Implements IOTRTData.OnMultiFieldChange
+    Public Sub OnMultiFieldChange(ByVal lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange)
         Const ksPROC_NAME As String = gksFILE_NAME & "CRTData.OnMulitiFieldChange"
         Dim sStackInfo As String = String.Empty
 
@@ -144,7 +143,7 @@ Partial Public Class CRTData
     ''' <param name="varrValues">The variant array whose first element corresponds to field
     ''' one in the narrFields parameter, and so on.</param>
     ''' <remarks></remarks>
-    Public Sub OnFieldChange(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean) Implements IOTRTData.OnFieldChange
+    Public Sub OnFieldChange(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean)
         Const ksPROC_NAME As String = gksFILE_NAME & "CRTData.OnFieldChange"
         Dim sStackInfo As String = String.Empty
 
@@ -194,7 +193,7 @@ Partial Public Class CRTData
     ''' <param name="bCorrection">If True, the bars delivered are corrections for the bar
     ''' just before the first bar in the array</param>
     ''' <remarks></remarks>
-    Public Sub OnDataChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumRecs As Integer, ByRef adDateTime As Date(), ByRef afOpen As Single(), ByRef afHigh As Single(), ByRef afLow As Single(), ByRef afClose As Single(), ByRef afVolume As Single(), ByRef afOpenInt As Single(), ByVal bEndOfData As Boolean, ByVal bCorrection As Boolean) Implements IOTRTData.OnDataChange
+    Public Sub OnDataChange(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumRecs As Integer, ByRef adDateTime As Date(), ByRef afOpen As Single(), ByRef afHigh As Single(), ByRef afLow As Single(), ByRef afClose As Single(), ByRef afVolume As Single(), ByRef afOpenInt As Single(), ByVal bEndOfData As Boolean, ByVal bCorrection As Boolean)
         Const ksPROC_NAME As String = gksFILE_NAME & "CRTData.OnDataChange"
         Dim sStackInfo As String = String.Empty
 

@@ -9,7 +9,6 @@ Imports VTVBA80
 Imports VTWeb80
 Imports System.Runtime.InteropServices
 
-<ComClass("FB20A772-B908-4CB3-814F-D15CC704FA45", "DF19DF85-7AFD-4E55-9D43-FDBAEABE7BFF")> _
 Partial Public Class CRTData
    Implements IOTRTData, IOTDataNotify
 

@@ -24,7 +24,6 @@ Imports VTIndi80.CCalc_DPTrendLines
 Imports VTVotingEngine80
 Imports VTVotingEngine80.modTypes
 
-<ComClass("FB20A772-B908-4CB3-814F-D15CC704FA45", "DF19DF85-7AFD-4E55-9D43-FDBAEABE7BFF")> _
 Partial Public Class CRTData
 	Implements IOTRTData, IOTDataNotify
 
@@ -491,7 +490,7 @@ Partial Public Class CRTData
 		End With
 	End Function
 
-	Private Sub LoadData(ByVal sPath As String, ByVal nSourceIndex As Int16) Implements IOTRTData.LoadData
+	Private Sub IOTRTData_LoadData(ByVal sPath As String, ByVal nSourceIndex As Int16)
 		Static bLoading As Boolean
 		Dim i As Integer
 		Dim bPendingLoad As Boolean
@@ -598,7 +597,7 @@ Partial Public Class CRTData
 		End Try
 	End Sub
 
-	Private Sub SaveData() Implements IOTRTData.SaveData
+	Private Sub IOTRTData_SaveData()
 		Dim i As Integer
 		Dim lReturn As Integer
 		Dim bSaved As Boolean = False
@@ -628,7 +627,7 @@ Partial Public Class CRTData
 		Next i
 	End Sub
 
-	Private Sub Dispose() Implements IOTRTData.Dispose
+	Private Sub IOTRTData_Dispose() Implements IOTRTData.Dispose
 		Dim i As Integer
 		Dim oData As IOTDataNotify
 

@@ -11,7 +11,6 @@ Imports VTIndicators80
 Imports VB = Microsoft.VisualBasic
 Imports VTVBA80
 
-<ComClass("FB20A772-B908-4CB3-814F-D15CC704FA45", "DF19DF85-7AFD-4E55-9D43-FDBAEABE7BFF")>
 Partial Public Class CRTData
 	Implements VTBase80.IOTRTData, VTBase80.IOTDataNotify
 
@@ -132,7 +131,7 @@ Partial Public Class CRTData
 
 #Region "Overloaded methods to Reduce Data"
 
-	Public Sub ResetCachedData(nPeriodicity As VTBase80.enuPeriodicity, nCompression As Short) Implements VTBase80.IOTRTData.ResetCachedData
+	Public Sub ResetCachedData(nPeriodicity As VTBase80.enuPeriodicity, nCompression As Short)
 
 		Dim sErr As String = String.Empty
 

@@ -146,7 +146,7 @@ Partial Public Class CRTData
         End Set
     End Property
 
-    Public ReadOnly Property ReferenceCount() As Integer
+    Public ReadOnly Property ReferenceCount() As Integer Implements IOTRTData.ReferenceCount
         Get
             Dim sCallStack As String = String.Empty
             Dim nNotifyCount As Integer
@@ -199,7 +199,7 @@ Partial Public Class CRTData
         Return False
     End Function
 
-    Public ReadOnly Property DataLoadDone() As Boolean
+    Public ReadOnly Property DataLoadDone() As Boolean Implements IOTRTData.DataLoadDone
         Get
             Dim sCallStack As String = String.Empty
 
@@ -240,7 +240,7 @@ Partial Public Class CRTData
         End Get
     End Property
 
-    Public ReadOnly Property DataLoadDonePC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Public ReadOnly Property DataLoadDonePC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.DataLoadDonePC
         Get
             Dim sCallStack As String = String.Empty
             Dim nPCRecord As Integer
@@ -288,7 +288,7 @@ Partial Public Class CRTData
 
         End Get
     End Property
-    Public ReadOnly Property InitialDataLoaded() As Boolean
+    Public ReadOnly Property InitialDataLoaded() As Boolean Implements IOTRTData.InitialDataLoaded
         Get
             Dim sCallStack As String = String.Empty
             Dim ii As Integer
@@ -322,7 +322,7 @@ Partial Public Class CRTData
         End Get
     End Property
 
-    Public ReadOnly Property InitialDataLoadedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Public ReadOnly Property InitialDataLoadedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.InitialDataLoadedPC
         Get
             Dim sCallStack As String = String.Empty
             Dim nPCRecord As Integer
@@ -355,7 +355,7 @@ Partial Public Class CRTData
         End Get
     End Property
 
-    Public ReadOnly Property DataOutdated() As Boolean
+    Public ReadOnly Property DataOutdated() As Boolean Implements IOTRTData.DataOutdated
         Get
             Dim sCallStack As String = String.Empty
             Dim ii As Integer
@@ -393,7 +393,7 @@ Partial Public Class CRTData
         End Get
     End Property
 
-    Public ReadOnly Property DataOutdatedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean
+    Public ReadOnly Property DataOutdatedPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Boolean Implements IOTRTData.DataOutdatedPC
         Get
             Dim sCallStack As String = String.Empty
             Dim nPCRecord As Integer
@@ -464,7 +464,7 @@ Partial Public Class CRTData
 
 #Region " Data "
 
-    Public Sub SaveData()
+    Public Sub SaveData() Implements IOTRTData.SaveData
 
         Dim sCallStack As String = String.Empty
 

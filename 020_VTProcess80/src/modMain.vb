@@ -17,6 +17,12 @@ Public Module modMain
     Friend Const PROJECT_NAMESPACE As String = "VTProcess80"
 
     Public goAnalyzeServer As CAnalyzeServer
+    ''' <summary>
+    ''' The data server that hands out each symbol's data (CRTData) and passes the real-time
+    ''' manager's quotes and bars to it.
+    ''' </summary>
+    Public goDataServer As New CDataServer
+    Public goTransform As CTransform
     Friend goCOTData As CCOTData
     Public goOmniScans As GalteRix.COmniScans
     ''' <summary>
@@ -40,6 +46,14 @@ Public Module modMain
     ''' stays Off when that switch is not set.
     ''' </summary>
     Friend gtsDebugRealTime As New System.Diagnostics.TraceSwitch("DebugRealTime", "RealTime Tracing")
+    ''' <summary>
+    ''' The data requests are traced at the level of the "TraceData" switch (Off when not set).
+    ''' </summary>
+    Friend goTraceSwitch As New System.Diagnostics.TraceSwitch("TraceData", "Data Request Tracing")
+    ''' <summary>
+    ''' The prefix of the procedure names that the real-time handlers log.
+    ''' </summary>
+    Friend Const gksFILE_NAME As String = PROJECT_NAMESPACE & "."
     Friend goSeasonality As CSeasonality
     Friend goSecurity As CSecurity
 

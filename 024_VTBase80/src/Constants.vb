@@ -56,6 +56,9 @@ Public Enum enuCommandId
     enuRequestData = 44
     enuInitializeRealTime = 45
     enuRolloverContracts = 46
+    ' The names the process library (020) uses for these values:
+    AddRTData = enuOpenHandle
+    kRequestIntradayData = enuRequestData
 End Enum
 
 ''' <summary>
@@ -105,6 +108,23 @@ Public Enum enuDataChangedType
     enuRTData_ReduceBarsPC = 3
     enuRTData_StatusChanged = 4
     enuRTData_StatusChangedPC = 5
+    ' The names the process library (020) uses for these values:
+    dtDestroy = enuRTData_SeizeDPUsage
+    ctDPChanged = enuRTData_DPChanged
+    ReducedData = enuRTData_ReduceBarsPC
+    Pending = enuRTData_StatusChanged
+    otdctPCLoadDone = enuRTData_StatusChangedPC
+    ' Changes of their own: the whole symbol loaded, bars received, a period's pack built anew, all
+    ' data replaced, a period added or removed, new base-period data, another symbol.
+    otdctDataLoadDone = 6
+    otdctDataRecd = 7
+    enuNewData = otdctDataRecd
+    ctData = 8
+    dtTotalChange = 9
+    enuDCAddPeriod = 10
+    enuDCDeletePeriod = 11
+    enuDCNewBasePeriodData = 12
+    enuNewSymbol = 13
 End Enum
 
 <Guid("7CE6701A-1A7B-4691-91EB-DD03D664610F")> _
@@ -232,6 +252,9 @@ Public Enum enuErrorCode
     enuErrorStreamingServerUnknown = -73
     enuErrorHistoryServerUnknown = -74
     enuErrorSetServerInsterestTimeout = -75
+    ' The names the process library (020) uses for these values:
+    otdserrInvalidSymbol = enuErrorInvalidSymbol
+    otdserrUnknownSymbol = enuErrorInvalidSymbol
 End Enum
 
 <Guid("DA38B627-E411-439d-9500-AA7596A62612")> _
@@ -290,6 +313,72 @@ Public Enum enuField
     enuFieldBidTime = 8388608
     enuFieldAskTime = 16777216
     enuFieldAll = 2147483647
+    ' The names the process library (020) uses for these values:
+    Open = enuFieldOpen
+    fldOpen = enuFieldOpen
+    otdfldOpen = enuFieldOpen
+    High = enuFieldHigh
+    fldHigh = enuFieldHigh
+    otdfldHigh = enuFieldHigh
+    Low = enuFieldLow
+    fldLow = enuFieldLow
+    otdfldLow = enuFieldLow
+    Last = enuFieldLast
+    otdfldLast = enuFieldLast
+    PrevClose = enuFieldPrevClose
+    fldPrevClose = enuFieldPrevClose
+    otdfldPrevClose = enuFieldPrevClose
+    Bid = enuFieldBid
+    BidPrice = enuFieldBid
+    otdfldBid = enuFieldBid
+    AskPrice = enuFieldAsk
+    otdfldAsk = enuFieldAsk
+    Ask = enuFieldAsk
+    Volume = enuFieldVolume
+    fldVolume = enuFieldVolume
+    otdfldVolume = enuFieldVolume
+    OpenInt = enuFieldOpenInt
+    fldOpenInt = enuFieldOpenInt
+    otdfldOpenInt = enuFieldOpenInt
+    TradeSize = enuFieldTradeSize
+    otdfldTradeSize = enuFieldTradeSize
+    BidSize = enuFieldBidSize
+    otdfldBidSize = enuFieldBidSize
+    AskSize = enuFieldAskSize
+    otdfldAskSize = enuFieldAskSize
+    BidExchange = enuFieldBidExchange
+    otdfldBidExchange = enuFieldBidExchange
+    AskExchange = enuFieldAskExchange
+    otdfldAskExchange = enuFieldAskExchange
+    TradeDate = enuFieldTradeTime
+    otdfldTradeTime = enuFieldTradeTime
+    TradeTime = enuFieldTradeTime
+    High52Week = enuField52WeekHigh
+    otdfld52WeekHigh = enuField52WeekHigh
+    Low52Week = enuField52WeekLow
+    otdfld52WeekLow = enuField52WeekLow
+    Net = enuFieldNet
+    otdfldNet = enuFieldNet
+    fldPriceChange = enuFieldNet
+    NetPct = enuFieldNetPct
+    otdfldNetPct = enuFieldNetPct
+    fldPercChange = enuFieldNetPct
+    BidIndicator = enuFieldBidIndicator
+    otdfldBidIndicator = enuFieldBidIndicator
+    ClosePrice = enuFieldClose
+    fldClose = enuFieldClose
+    fldRTClose = enuFieldClose
+    otdfldClose = enuFieldClose
+    otdfldAll = enuFieldAll
+    ' Statistics of their own: the averages of open, high, low, close and volume, the volume-weighted
+    ' average price and the average daily volume in percent.
+    fldAvgOpen = &H2000000
+    fldAvgHigh = &H4000000
+    fldAvgLow = &H8000000
+    fldAvgClose = &H10000000
+    fldAvgVolume = &H20000000
+    fldVWAP = &H40000000
+    fldADVP = &H6000000
 End Enum
 
 ''' <summary>
@@ -305,6 +394,15 @@ Public Enum enuFieldType
     enuFieldTypeSingle
     enuFieldTypeDouble
     enuFieldTypeBinary
+    ' The names the process library (020) uses for these values:
+    text = enuFieldTypeString
+    MemoText = enuFieldTypeString
+    [Date] = enuFieldTypeDate
+    [Boolean] = enuFieldTypeBoolean
+    [Integer] = enuFieldTypeLong
+    [Single] = enuFieldTypeSingle
+    Number = enuFieldTypeDouble
+    kDouble = enuFieldTypeDouble
 End Enum
 
 <Guid("68F03E18-4D17-4103-A11B-CBC9184673F9")> _
@@ -373,6 +471,9 @@ Public Enum enuGlobalCurrencyIndicator
     GLOBAL_CURRENCY_INDICATOR_USD = enuGlobalCurrencyBase
     GLOBAL_CURRENCY_INDICATOR_NOT_USD = enuGlobalCurrencyCounter
     GLOBAL_CURRENCY_INDICATOR_OTHER = enuGlobalCurrencyNotPresent
+    ' The names the process library (020) uses for these values:
+    currency = enuGlobalCurrencyBase
+    neither = enuGlobalCurrencyNotPresent
 End Enum
 
 ''' <summary>
@@ -562,6 +663,15 @@ Public Enum enuMode
     RecoveryBackfill = STARTUP_MODE
     ELITEREPLAY = REMOTE_MODE
     HTMLView = WELCOME_MODE
+    ' The names the process library (020) uses for these values:
+    ' Modes of their own: analysis of a chart only, the indicator designer, playback, a debug run sent
+    ' to support, scanning and walk-forward testing.
+    ChartAnalysis = 300
+    IndicatorDesigner = 301
+    Playback = 302
+    ProSendForDebug = 303
+    Scanning = 304
+    WalkForward = 305
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -570,6 +680,9 @@ Public Enum enuModelingDataUpdate
     enuOnFirstUse = 1
     enuOpenProfile = 2
     enuManual = 3
+    ' The names the process library (020) uses for these values:
+    ' Daily, only as much as the strategies need.
+    Daily_Minimum_Requirements = 4
 End Enum
 
 ''' <summary>
@@ -717,6 +830,12 @@ Public Enum enuNSTimeZone
     ' The same members under the names the brokerage engine uses.
     ntzUseDefault = enuTZSystem
     NSTimeZoneProfile = enuTZSystem
+    ' The names the process library (020) uses for these values:
+    CurrentTimeZone = enuTZSystem
+    GMT = enuTZGMT
+    None = enuTZInvalid
+    ' The exchange's own time zone.
+    Exchange = -2
 End Enum
 
 <Guid("469B4167-72F1-40dd-952C-39160D7546F9")> _
@@ -735,6 +854,15 @@ Public Enum enuNeuralNetworkPass
     enuCollectDataFinalize = 3
     enuTrain = 4
     enuTrainPerSymbol = 5
+    ' The names the process library (020) uses for these values:
+    eNoNN = enuAnalyze
+    enuNNNone = enuAnalyze
+    enuPass0 = enuAnalyze
+    enuPass_NotTesting = enuAnalyze
+    enuPass_FFSCreateData = enuCollectDataInitialize
+    enuPass_CreateData = enuCollectData
+    enuPass_RecLearned = enuTrainPerSymbol
+    enuPass_INVALID = -1
 End Enum
 
 <Guid("2C840640-85E3-4ff5-B92A-72A85060B9E7")> _

@@ -132,6 +132,9 @@ Public Enum enuChartSpeed
 	enuVoteLineOnly = 2
 	enuCacheSignals = 3
 	enuFocusListSignalOnly = 4
+	' The names the process library (020) uses for these values:
+	' Every tick re-analyzes the chart.
+	Live = 5
 End Enum
 
 <System.Runtime.InteropServices.Guid("20F29C33-F058-4929-B7E2-AE7EA620FB72")> _
@@ -142,6 +145,10 @@ Public Enum enuAnalyzedStrategies
 	enuNone
 	enuAll
 	enuSpecified
+	' The names the process library (020) uses for these values:
+	AnalyzedStrategies_None = enuNone
+	AnalyzedStrategies_AllEnabled = enuAll
+	AnalyzedStrategies_SomeEnabled = enuSpecified
 End Enum
 
 <System.Runtime.InteropServices.Guid("3C284DC9-6D05-4513-96DF-F40247072E68")> _

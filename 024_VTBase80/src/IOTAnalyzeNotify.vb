@@ -10,6 +10,10 @@ Public Interface IOTAnalyzeNotify
         enuAnalysis_SeizePtrUsage
         enuAnalysis_PtrChanged
         enuAnalysis_StatusChanged
+        ' The names the process library (020) uses for these values:
+        enuColObjChange = enuAnalysis_PtrChanged
+        ' The votes are to be read again.
+        allReloadVote = 3
     End Enum
 
     ''' <summary>

@@ -18,4 +18,10 @@
         enuSymbolCalculateEasyColumns = &H1000
         enuSymbolUpdateOptionChain = &H2000
         enuSymbolUpdateOptionModeledData = &H4000
+    ' The names the process library (020) uses for these values:
+    eCmdAnalyze = enuSymbolAnalyze
+    eCmdRecalculateIndicatorData = enuSymbolCalculateIndicatorColumns
+    eCmdUpdateSetups = enuSymbolCalculateEasyColumns
+    ' A command of its own: recalculate the chart geometry.
+    eCmdUpdateGeometry = &H8000
     End Enum

@@ -19,4 +19,7 @@ End Enum
     enuShortDistant = -6
     enuNone = -7
     enuBoth = -8
+    ' The names the process library (020) uses for these values:
+    Null = enuNone
+    Unknown = enuNone
 End Enum

@@ -10,6 +10,8 @@ Public Enum enuSpreadOperation
     Multiplication
     DivisionAB
     DivisionBA
+    ' The names the process library (020) uses for these values:
+    Spread = SubtractionAB
 End Enum
 '-------------------------------------------------------------------------------
 
@@ -19,6 +21,13 @@ Public Enum enuSymPairRatioMethod
     Division
     ATRRatio
     SDRRatio
+    ' The names the process library (020) uses for these values:
+    ' Methods of their own: the historical ratio, correlation, a ratio set by hand, and one from the
+    ' current stock price asked of the user.
+    HistoricalRatio = 5
+    Correlation = 6
+    Manual = 7
+    PromptCurrentStockPrice = 8
 End Enum
 '-------------------------------------------------------------------------------
 Public Enum enuPairRatioDateType
@@ -26,5 +35,7 @@ Public Enum enuPairRatioDateType
     FloatDate
     Current
     Dynamic
+    ' The names the process library (020) uses for these values:
+    SetDateManually = FloatDate
 End Enum
 '-------------------------------------------------------------------------------

@@ -56,6 +56,36 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' The names the process library (020) uses for these values:
+    Equity = enuSymbolTypeStock
+    otdsymStock = enuSymbolTypeStock
+    NMFStock = enuSymbolTypeStock
+    CashIndex = enuSymbolTypeIndex
+    IndustryGroup = enuSymbolTypeGroup
+    Cmdty = enuSymbolTypeCommodity
+    FuturesRT = enuSymbolTypeFuture
+    enuSymbol_Futures = enuSymbolTypeFuture
+    CmdtSpread = enuSymbolTypeFutureSpread
+    Spread = enuSymbolTypeStockSpread
+    stSpread = enuSymbolTypeStockSpread
+    CustomGroup = enuSymbolTypeComposite
+    MultiSymbol = enuSymbolTypeComposite
+    TransIndex = enuSymbolTypeComposite
+    stComposite = enuSymbolTypeComposite
+    sym_MetaSymbol = enuSymbolTypeComposite
+    enuSymbol_NOptions = enuSymbolTypeOption
+    otdsymForex = enuSymbolTypeForex
+    enuSymbol_FXSpot = enuSymbolTypeForex
+    Unknown = 0
+    ' Types of their own: the continuous futures contract, interest rate swaps, an internal symbol of
+    ' the genetic optimizer, a strategy, binary options and the pair trader.
+    FutCont = 20
+    enuSymbol_FuturesContinuous = FutCont
+    IRSwap = 21
+    GaAInternal = 22
+    Strategy = 23
+    binary_option = 24
+    stPairTrader = 25
 End Enum
 
 

@@ -13,6 +13,8 @@
     ' The same members under the names the brokerage engine uses.
     NoSupport = enuPatternPowerOff
     Disabled = enuPatternPowerOff
+    ' The names the process library (020) uses for these values:
+    Null = enuPatternPowerOff
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("B83D1E4C-78D2-4818-AC88-6D68B6B7B5EB")> Public Enum enuReleaseType

@@ -42,4 +42,6 @@ End Enum
     ''' (1, 2 and 4).
     ''' </summary>
     enuServiceAll = &HFFFF
+    ' The names the process library (020) uses for these values:
+    rt_All = enuServiceAll
 End Enum

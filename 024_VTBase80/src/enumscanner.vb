@@ -11,6 +11,9 @@ End Enum
     enuTermShort = 0
     enuTermMedium = 1
     enuTermLong = 2
+    ' The names the process library (020) uses for these values:
+    ShortTerm = enuTermShort
+    LongTerm = enuTermLong
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("91BF1B04-2BC3-46FC-9F09-FBCD9586F746")> Public Enum enuTrackType

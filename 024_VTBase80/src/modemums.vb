@@ -55,6 +55,25 @@ End Enum
     OneDay = enuPeriodDaily
     OneMinute = enuPeriodMinutes
     Volume = enuPeriodVolume
+    ' The names the process library (020) uses for these values:
+    D1 = enuPeriodDaily
+    Day = enuPeriodDaily
+    PeriodDaily = enuPeriodDaily
+    otdperDays = enuPeriodDaily
+    Week = enuPeriodWeekly
+    PeriodWeekly = enuPeriodWeekly
+    PeriodMonthly = enuPeriodMonthly
+    Intraday = enuPeriodMinutes
+    otdperMinutes = enuPeriodMinutes
+    PeriodNone = enuPeriodInvalid
+    otdperNone = enuPeriodInvalid
+    Unknown = enuPeriodInvalid
+    all = enuPeriodAll
+    AllPeriodicities = enuPeriodAll
+    eAllPeriodicities = enuPeriodAll
+    ' Periods of their own: end of session, and a transform's period.
+    EOS = -9
+    Transform = -10
 End Enum
 
 ''' <summary>
@@ -180,6 +199,13 @@ End Enum
     ' *** Attributes of a process should not be set by the initiator. ***
     NoUserInteraction = &H80              'Flagged on any processes that prevents user interaction (PCD's for now)
     AlwaysRunThroughTheQueue = &H100            'Even if all owned requirements are satisfied and the queue is empty, the process won't run right away.  It has to go through the Queue first
+    ' The names the process library (020) uses for these values:
+    eRequest = None
+    kRequired = None
+    ' Requirements of their own: run ahead of the queue, and the test commands.
+    ProcessFast = &H200
+    enuTestCommandAnalyze = &H400
+    enuTestCommandRefreshSignals = &H800
 End Enum
 
 ''' <summary>
@@ -196,6 +222,19 @@ End Enum
     EOD = enuEOD
     ETF = enuRT
     SPT = enuTest
+    ' The names the process library (020) uses for these values:
+    EOD_Profile = enuEOD
+    RT_Profile = enuRT
+    kRealTime = enuRT
+    ' Modes of their own: the trade day's data, one day kept (n-Live), no mode, low memory, recording
+    ' (performance), the chart and the focus list.
+    TradeDay = 20
+    Daily = 21
+    NullType = 22
+    MinimizeMemoryUsage = 23
+    rtdm_Performance = 24
+    enuChart = 25
+    enuFocusList = 26
 End Enum
 
 ''' <summary>
@@ -208,6 +247,8 @@ End Enum
     enuFunds
     ' The same members under the names the brokerage engine uses.
     Futures = enuFutures
+    ' The names the process library (020) uses for these values:
+    Stock = enuStocks
 End Enum
 
 
@@ -375,6 +416,14 @@ End Enum
     enuPriorityBulkChartNoPendingSignal
     enuPriorityBulkNewSignal
     enuPriorityBulk
+    ' The names the process library (020) uses for these values:
+    HighValue = enuPriorityChart
+    enuStPrUserData = enuPriorityManualTest
+    eSTPNormal = enuPriorityBulkChartNoPendingSignal
+    NoResponse = enuPriorityBulk
+    enuStPrRTDataB = enuPriorityBulk
+    eSTPLow = enuPriorityBulk
+    enuSymbolTestPriorityLow = enuPriorityBulk
 End Enum
 
 
@@ -434,6 +483,9 @@ End Enum
     enuGroup
     enuETF = 1 << 2
     enuOptionable = 1 << 3
+    ' The names the process library (020) uses for these values:
+    ' A symbol of trade flow (GroupTrader 3).
+    TradeFlow = 1 << 5
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("198420D4-34F7-48C3-862F-C3B2AE5A5AE6")> Public Enum enuSystemClass
