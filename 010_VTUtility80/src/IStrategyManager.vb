@@ -26,4 +26,11 @@ Public Interface IStrategyManager
     Sub EnableStrategy(ByVal sStrategy As String)
     Function IsStrategyEnabled(ByVal sStrategy As String) As Boolean
     Sub Reset()
+    ' What the process library (020) asks of the strategy manager: when its settings last changed,
+    ' its timeframe of a periodicity and compression, the names of its strategies, and the
+    ' analysis of a data pack by all of them.
+    ReadOnly Property SettingsDate() As Date
+    ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
+    Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer
+    Sub Analyze(ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByVal bOptimize As Boolean, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByRef oSignals As CVotingSignalsBase)
 End Interface

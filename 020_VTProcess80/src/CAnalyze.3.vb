@@ -486,7 +486,7 @@ Partial Public Class CAnalyze
 		Dim nRecord As Integer = PCRecord(nPeriodicity, nCompression, False)
 		If nRecord < 0 Then Return ""
 
-		Dim oSignals As VTBase80.INSVotingSignals
+		Dim oSignals As VTBase80.CVotingSignalsBase
 		' When there is no signal, the default setup is used only if UseDefaultSetupWhenNoSignal
 		' is set. Otherwise the result is "".
 		Dim sReturnValue As String = TIIf(goEasySetupManager.UseDefaultSetupWhenNoSignal, goEasySetupManager.DefaultSetup, "")
@@ -561,7 +561,7 @@ Partial Public Class CAnalyze
 	''' Gathers group statistics for every strategy enabled on this timeframe and then for "All
 	''' Strategies". Each result is written into oSignals at the current bar count.
 	''' </summary>
-	Private Sub RunGroupSignalsPC(ByVal oPeriod As VTUtility80.CPeriod, ByVal oSignals As VTBase80.INSVotingSignals)
+	Private Sub RunGroupSignalsPC(ByVal oPeriod As VTUtility80.CPeriod, ByVal oSignals As VTBase80.CVotingSignalsBase)
 		If moData Is Nothing Then Exit Sub
 
 		Dim oDP As VTBase80.COTDPBase

@@ -23,14 +23,14 @@ Partial Public Class CAnalyze
     Implements IAnalyze
     Implements IDisposable
 
-    Private Sub SetGroupSignalStats(ByVal oSignals As INSVotingSignals, ByVal oPeriod As VTUtility80.CPeriod, ByVal sStrategy As String, ByVal nNumRecs As Integer, ByVal bSetVoteLineSignals As Boolean, ByRef groupStats As TSTATS)
+    Private Sub SetGroupSignalStats(ByVal oSignals As CVotingSignalsBase, ByVal oPeriod As VTUtility80.CPeriod, ByVal sStrategy As String, ByVal nNumRecs As Integer, ByVal bSetVoteLineSignals As Boolean, ByRef groupStats As TSTATS)
         Dim nSignals() As Short
         Dim lDates() As Integer
         Dim nLegalGSigs() As Short
         Dim nLegalSigs() As Short
         Dim lDatesGSig() As Integer
         Dim stats As TSTATS
-        Dim oStrategySignals As VTBase80.INSVotingSignals
+        Dim oStrategySignals As VTBase80.CVotingSignalsBase
         Dim lVoteSignals As Integer
         Dim lIndex As Integer
         Dim bIsAllStrategies As Boolean
@@ -91,7 +91,7 @@ Partial Public Class CAnalyze
     '''  Update FL for the signals and statistics.
     '''  Updated and removed signals are tracked in the strategy and statistics dictionaries passed in.
     '''</summary>
-    Private Sub UpdateFL(ByVal oSignals As INSVotingSignals, _
+    Private Sub UpdateFL(ByVal oSignals As CVotingSignalsBase, _
                          ByVal oPeriod As VTUtility80.CPeriod, _
                          ByVal oDP As COTDPBase, _
                          ByVal oTP As VTBase80.INSTradePeriodPC, _
@@ -101,7 +101,7 @@ Partial Public Class CAnalyze
                          ByVal colStats As SortedList(Of String, TSTATS), _
                          ByVal bGroupStats As Boolean _
                          )
-        Dim oStrategySignals As VTBase80.INSVotingSignals
+        Dim oStrategySignals As VTBase80.CVotingSignalsBase
         Dim lTmpStats As TSTATS
         Dim lCt As Integer
         Dim lTmpStrategyStats As TSTATS
@@ -254,7 +254,7 @@ Partial Public Class CAnalyze
         End If
     End Sub
 
-    Private Sub UpdateSymbolPatternStats(ByVal oDP As INSDP, ByVal nStrength As VTBase80.enuPatternPower)
+    Private Sub UpdateSymbolPatternStats(ByVal oDP As CNSDPBase, ByVal nStrength As VTBase80.enuPatternPower)
         Dim dDate As Date
         Dim sTable As String
 
@@ -283,7 +283,7 @@ Partial Public Class CAnalyze
         goProcess.ProcessMajor = TL("Done Updating FocusList Table with Patterns")
     End Sub
 
-    Private Sub UpdateSymbolPatternStatsFL(ByVal oDP As INSDP, ByVal sFLTable As String, ByVal sStatsTable As String, ByVal dDate As Date, ByVal nStr As VTBase80.enuPatternPower)
+    Private Sub UpdateSymbolPatternStatsFL(ByVal oDP As CNSDPBase, ByVal sFLTable As String, ByVal sStatsTable As String, ByVal dDate As Date, ByVal nStr As VTBase80.enuPatternPower)
         Dim sSQL As String
 
         ' Table names are bracketed because the strategy name inside them may contain spaces, as
@@ -343,7 +343,7 @@ Partial Public Class CAnalyze
         End If
     End Function
 
-    Private Sub CheckPatternStatsSymbol(ByVal oDP As INSDP)
+    Private Sub CheckPatternStatsSymbol(ByVal oDP As CNSDPBase)
         Dim lCurPower As VTBase80.enuPatternPower
         Dim rs As dao.Recordset
         Dim sSQL As String

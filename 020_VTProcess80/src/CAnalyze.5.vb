@@ -60,6 +60,21 @@ Partial Public Class CAnalyze
         ''' </summary>
         Public colStats As SortedList(Of String, TSTATS)
         Public colSetupData As SortedList(Of String, CSetupData)
+        ' The signals of the last analysis, the bar count they were computed on (lOffset) and the
+        ' last bar voted (lLastRec), the back- and forward-test span, the patterns found and the
+        ' bar count last queued for analysis.
+        Public oSignals As CVotingSignalsBase
+        Public lOffset As Integer
+        Public lLastRec As Integer
+        Public dDataBTStart As Date
+        Public dDateBTEnd As Date
+        Public dForwardTestStart As Date
+        Public dForwardTestEnd As Date
+        Public oPatternInfo As VTPatternEngine80.CPatternInfo
+        Public aoPatternsInfo() As VTPatternEngine80.CPatternInfo
+        Public bPatternsInfoValid As Boolean
+        Public nLastDPCount As Integer
+        Public bForceAnalyze As Boolean
     End Structure
 
     Private mbInitialized As Boolean
@@ -410,7 +425,7 @@ Partial Public Class CAnalyze
             FreeStorage()
             ReleaseDataObject()
 
-            moIndicatorColObjects.Clear()
+            Erase moIndicatorColObjects
 
             ' FreeStorage has already notified the old listeners. Replacing the collection
             ' afterwards drops them all.

@@ -15,6 +15,8 @@ Partial Public Class CAnalyze
         Dim sFNCS As String = String.Empty
         Try
             moSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
+            ' The symbol's data, released again by ReleaseDataObject.
+            If moData Is Nothing Then moData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             ' Only exceptions accepted by FilterNativeException reach this handler; any other
             ' exception propagates to the caller. The filter runs before the stack unwinds and
@@ -29,7 +31,7 @@ Partial Public Class CAnalyze
         Dim sFNCS As String = String.Empty
         Try
             Dim oDP As VTBase80.COTDPBase
-            Dim oSignal As VTBase80.INSVotingSignals
+            Dim oSignal As VTBase80.CVotingSignalsBase
             Dim i As Integer
             Dim j As Integer
 
@@ -328,7 +330,7 @@ TrapExitResumeRet:
                 Call goWorld.PCByIndex(i, nPeriodicity, nCompression, bForceCN, bForceSetup)
                 If bSetupOnly = True Then bForceSetup = False : bForceCN = False
                 nPCIndex = PCRecord(nPeriodicity, nCompression)
-                Dim dp As VTBase80.INSDP = oRTData.DPObject(nPeriodicity, nCompression)
+                Dim dp As VTBase80.CNSDPBase = oRTData.DPObject(nPeriodicity, nCompression)
                 ' A changed bar count always queues and clears bForceAnalyze. With an unchanged
                 ' count, a forced analysis is queued once and bForceAnalyze blocks re-queueing
                 ' until the count changes.

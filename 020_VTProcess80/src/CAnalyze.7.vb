@@ -94,7 +94,7 @@ DisposeCopy:
 #Region " UpdateGeometrySignal - Thread Safe "
     ' Created update Geometry signals so we can control when "Select Symbol By Signal" changes.
     ' Thread Safe - Not modifying classvariables
-    Private Sub UpdateGeometrySignal(ByVal oVote As CStrategyManager, ByVal oDP As INSDP, ByVal oGeometry As CGeometry, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nPatternPower As enuPatternPower, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRefreshPatterns As Boolean, ByVal bRunStrategy As Boolean, ByVal bRunPattern As Boolean)
+    Private Sub UpdateGeometrySignal(ByVal oVote As CStrategyManager, ByVal oDP As CNSDPBase, ByVal oGeometry As CGeometry, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nPatternPower As enuPatternPower, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRefreshPatterns As Boolean, ByVal bRunStrategy As Boolean, ByVal bRunPattern As Boolean)
         Dim nPCIndex As Integer
         'hold off setting until the end.. it causes all the display to reset and we don't want that constantly throughout the process.
         Dim nMainSig As Integer
@@ -122,7 +122,7 @@ DisposeCopy:
 
             If Not matPCS(nPCIndex).oSignals Is Nothing Then
                 Dim ptStrategy As VTBase80.TSTATS
-                Dim oSignals As INSVotingSignals
+                Dim oSignals As CVotingSignalsBase
                 oSignals = matPCS(nPCIndex).oSignals.GetSignals(oVote.BestStrategy)
                 If oSignals Is Nothing Then
                     oGeometry.SetSignalData(enuSignal.sigNoSignal, 0)
@@ -275,7 +275,7 @@ DisposeCopy:
 
 #Region " Set Multi-Timeframe Signal - Thread Safe "
     '!!!!!!!!!!!!!!!THREAD SAFE.. no modifying class variables.
-    Private Sub SetMTSignals(ByVal oVote As CStrategyManager, ByVal oDP As INSDP, ByVal oGeometry As CGeometry, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRunStrategy As Boolean)
+    Private Sub SetMTSignals(ByVal oVote As CStrategyManager, ByVal oDP As CNSDPBase, ByVal oGeometry As CGeometry, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRunStrategy As Boolean)
         Dim nPCIndex As Integer
         Dim nTrueIndex As Integer
         Dim nRecLast As Integer
@@ -308,7 +308,7 @@ DisposeCopy:
                     Dim nFinalSignals As Integer
                     Dim bLastBar As Boolean
                     Dim nMTSig As Integer
-                    Dim oSignals As INSVotingSignals
+                    Dim oSignals As CVotingSignalsBase
                     Dim taSigData() As Integer
                     Dim taRecData() As Integer
                     Dim taPastData() As Short
@@ -449,7 +449,7 @@ DisposeCopy:
         Dim nLastRec As Integer
         Dim nPCIndex As Integer
         Dim oPatternsInfo As New CPatternInfo
-        Dim oSignals As VTBase80.INSVotingSignals
+        Dim oSignals As VTBase80.CVotingSignalsBase
         Dim oTPBase As VTBase80.INSTradePeriodPC
         Dim nSetupIndex As Integer
 
@@ -495,7 +495,7 @@ DisposeCopy:
 
                     ' Covers every record from nFirstRec. For example, 500 records gives start 0
                     ' and count 500.
-                    CType(oVote, INSStrategyBlock).Analyze(CType(oDP, INSDP), nPeriodicity, nCompression, nFirstRec, nLastRec - nFirstRec + 1, False, tSettings, moSymbol, oSignals)
+                    CType(oVote, CStrategyBlockBase).Analyze(CType(oDP, CNSDPBase), nPeriodicity, nCompression, nFirstRec, nLastRec - nFirstRec + 1, False, tSettings, moSymbol, oSignals)
 
                     ' why should we save the orders just because we are running this half of patterns.. (this could be nested more appropriately)
                     If goAnalyzeServer.AnalyzeUpdateOrders = True Then
@@ -570,7 +570,7 @@ DisposeCopy:
 
 #Region " GetDPRecord - Thread Safe "
 
-    Private Function GetDPRecord(ByVal oDP As INSDP, ByVal bUseOffset As Boolean, ByVal dOffset As Date) As Integer
+    Private Function GetDPRecord(ByVal oDP As CNSDPBase, ByVal bUseOffset As Boolean, ByVal dOffset As Date) As Integer
         If bUseOffset Then
             ' Get the record that is visible and vote on it.
             If oDP.Period.TimeBased Then
@@ -653,9 +653,9 @@ DisposeCopy:
 
     '11-05-10 v8.3
 #Region " Update Orders from VoteEngline "
-    Private Sub UpdateOrders(ByVal sProfileName As String, ByVal oStrategyMgr As CStrategyManager, ByVal oSignals As VTBase80.INSVotingSignals, ByVal oDP As INSDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings)
+    Private Sub UpdateOrders(ByVal sProfileName As String, ByVal oStrategyMgr As CStrategyManager, ByVal oSignals As VTBase80.CVotingSignalsBase, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings)
         Dim nIndex As Integer
-        Dim oSignal As INSVotingSignals
+        Dim oSignal As CVotingSignalsBase
         Dim ptStrategy As VTBase80.TSTATS
 
         For nIndex = 0 To oSignals.NumChildSignals - 1

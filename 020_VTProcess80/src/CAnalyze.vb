@@ -50,7 +50,7 @@ Partial Public Class CAnalyze
 	' Local array of periodicities to analyze
 	' Items in this array are in fact 'references' to the items in the moPCS array in CProduct class, so any changes on the properties of these variables
 	' will change directly the properties of the items in the moPCS array (in CProduct class)
-	Private matPCS() As STPC
+	Private matPCS() As TypePCRecord
 
 	' Pointer to notifier object.
 
@@ -214,11 +214,11 @@ Partial Public Class CAnalyze
 			Dim lSignals() As Integer = Nothing
 			Dim nNumSig As Integer = 0
 
-			Dim tDP As VTBase80.INSDP
+			Dim tDP As VTBase80.CNSDPBase
 			Dim nIdx As Integer
 
-			Dim oSignals As VTBase80.INSVotingSignals
-			Dim oSS As VTBase80.INSVotingSignals
+			Dim oSignals As VTBase80.CVotingSignalsBase
+			Dim oSS As VTBase80.CVotingSignalsBase
 
 			' Output variables
 			lSignalCurrent = 0 ' if 0, there is no signal in the list of signals with a date = last bar date,
@@ -469,7 +469,7 @@ Partial Public Class CAnalyze
 		End Set
 	End Property
 
-	Public ReadOnly Property SignalsPC(ByVal sStrategy As String, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As VTBase80.INSVotingSignals
+	Public ReadOnly Property SignalsPC(ByVal sStrategy As String, ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As VTBase80.CVotingSignalsBase
 		Get
 			Dim sLastFunction As String = String.Empty
 

@@ -124,7 +124,7 @@ Imports VTExchangeMgr80
 	End Property
 	
     <System.Obsolete("Please use goVote directly")> _
-	Public Property goVote() As INSStrategyBlock
+	Public Property goVote() As CStrategyBlockBase
 		
 		Get
 			Dim sNativeInfo As String = String.Empty
@@ -135,7 +135,7 @@ Imports VTExchangeMgr80
 			End Try
 			
 		End Get
-		Set(ByVal Value As INSStrategyBlock)
+		Set(ByVal Value As CStrategyBlockBase)
             VTUtility80.modUtilityMain.goVote = Value
 			
 		End Set

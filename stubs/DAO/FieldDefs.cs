@@ -10,14 +10,19 @@ namespace DAO
     public enum DataTypeEnum
     {
         dbBoolean = 1,
+        dbByte = 2,
         dbInteger = 3,
         dbLong = 4,
+        dbCurrency = 5,
         dbSingle = 6,
         dbDouble = 7,
         dbDate = 8,
+        dbBinary = 9,
         dbText = 10,
         dbLongBinary = 11,
-        dbMemo = 12
+        dbMemo = 12,
+        dbBigInt = 16,
+        dbChar = 18
     }
 
     public partial class TableDef

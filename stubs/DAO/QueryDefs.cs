@@ -201,5 +201,17 @@ namespace DAO
 
         public string Name { get; }
         public object Value { get; set; }
+        /// <summary>The data type of the value given (DAO's Parameter.Type).</summary>
+        public DataTypeEnum Type => Field.TypeOf(Value == null || Value is DBNull ? typeof(string) : Value.GetType(), null);
+        /// <summary>Every parameter of a stored query is an input (DAO's Parameter.Direction).</summary>
+        public ParameterDirectionEnum Direction => ParameterDirectionEnum.dbParamInput;
+    }
+
+    public enum ParameterDirectionEnum
+    {
+        dbParamInput = 1,
+        dbParamOutput = 2,
+        dbParamInputOutput = 3,
+        dbParamReturnValue = 4
     }
 }

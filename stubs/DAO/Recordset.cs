@@ -66,7 +66,7 @@ namespace DAO
                             string sName = oReader.GetName(i);
                             Type oType = JetType(oReader.GetDataTypeName(i)) ?? oReader.GetFieldType(i);
                             if (oTable.Columns.Contains(sName)) sName = sName + "_" + i;
-                            oTable.Columns.Add(sName, oType);
+                            oTable.Columns.Add(sName, oType).ExtendedProperties["JetType"] = oReader.GetDataTypeName(i);
                         }
                         while (oReader.Read())
                         {
