@@ -9,6 +9,8 @@ Public Interface ITradePeriodMgr
     ReadOnly Property DefaultExchange() As String
     ReadOnly Property TimeZoneMgr() As INSTimeZoneMgr
     Function InstancePC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
+    ' The trade period of the default market (as InstancePC), as the chart core and 020 call it.
+    Function DefaultTP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
     Function GetReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, Optional ByVal nTimeZone As enuNSTimeZone = 0, Optional ByVal oDP As Object = Nothing) As INSTradePeriodPC
     Function GetReferenceEx(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nBasePeriodicity As enuPeriodicity, ByVal nBaseCompression As Short, Optional ByVal nTimeZone As enuNSTimeZone = 0, Optional ByVal nOffset As Integer = 0, Optional ByVal nSessionOffset As Integer = 0, Optional ByVal bAllSessions As Boolean = False, Optional ByVal oDP As Object = Nothing) As INSTradePeriodPC
     Function MakeTradeDate(ByVal sCountry As String, ByVal sExchange As String, ByVal dDate As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date

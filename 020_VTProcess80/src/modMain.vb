@@ -22,7 +22,7 @@ Public Module modMain
     ''' manager's quotes and bars to it.
     ''' </summary>
     Public goDataServer As New CDataServer
-    Public goTransform As CTransform
+    Public goTransform As New CTransform
     Friend goCOTData As CCOTData
     Public goOmniScans As GalteRix.COmniScans
     ''' <summary>

@@ -17,6 +17,8 @@ namespace DAO
     {
         /// <summary>Whether a row is being edited (Edit) or added (AddNew) and not yet written.</summary>
         public EditModeEnum EditMode => (EditModeEnum)mnEditMode;
+        /// <summary>The table the recordset reads, or its query (DAO's Recordset.Name).</summary>
+        public string Name => msTable ?? msSQL;
     }
 
     public partial class Field
