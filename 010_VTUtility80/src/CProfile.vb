@@ -3,7 +3,7 @@ Imports VTBase80
 ''' <summary>
 ''' The open profile (goProfile): its kind, and the market date it runs at when that date is fixed.
 ''' </summary>
-Public Class CProfile
+Partial Public Class CProfile
 
     Public Property Name As String = ""
     Public Property ProfileMode As enuProfileMode = enuProfileMode.enuEOD

@@ -98,6 +98,19 @@ Public Class CUtility
     End Sub
 
     ''' <summary>
+    ''' The timeframes the strategy manager (goVote) holds, in its order. False, and the array
+    ''' untouched, when it holds none.
+    ''' </summary>
+    Public Function LoadPCs(ByRef aoPeriods() As CPeriod) As Boolean
+        If goVote Is Nothing OrElse goVote.NumPeriods = 0 Then Return False
+        ReDim aoPeriods(goVote.NumPeriods - 1)
+        For i As Integer = 0 To goVote.NumPeriods - 1
+            aoPeriods(i) = goVote.Period(i)
+        Next
+        Return True
+    End Function
+
+    ''' <summary>
     ''' The periodicities and compressions of the timeframes the strategy manager (goVote) holds,
     ''' in its order. False, and the arrays untouched, when it holds none.
     ''' </summary>

@@ -239,7 +239,7 @@ Partial Public Class CAnalyze
         End If
     End Sub
 
-    Public Sub RunAnalysis(ByVal bForce As Boolean, ByVal bForceOptimize As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bCalcGroupStats As Boolean)
+    Public Sub RunAnalysis(Optional ByVal bForce As Boolean = False, Optional ByVal bForceOptimize As Boolean = False, Optional ByVal nTrainingPass As enuNeuralNetworkPass = enuNeuralNetworkPass.enuAnalyze, Optional ByVal bCalcGroupStats As Boolean = False)
         Dim sNativeStack As String = String.Empty
         Try
             'Dont do anything if there is no data object

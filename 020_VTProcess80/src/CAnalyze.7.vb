@@ -484,7 +484,7 @@ DisposeCopy:
                 lMinorStart1 = Timer
                 If oVote.NumStrategies > 0 Then
 
-                    goProcess.ProcessMajor = VTBase80.TL("%1: Analyzing Strategies...", oDP.Symbol)
+                    goProcess.ProcessMajor = TL("%1: Analyzing Strategies...", oDP.Symbol)
                     'Add the margin to the symbol.
                     If mnSymbolType = enuSymbolType.binary_option And oDP.Periodicity = nMinPeriodicity And oDP.Compression = nMinCompression Then
                         ' When the margin is not valid, profit data is calculated at the last bar
@@ -495,11 +495,11 @@ DisposeCopy:
 
                     ' Covers every record from nFirstRec. For example, 500 records gives start 0
                     ' and count 500.
-                    CType(oVote, CStrategyBlockBase).Analyze(CType(oDP, CNSDPBase), nPeriodicity, nCompression, nFirstRec, nLastRec - nFirstRec + 1, False, tSettings, moSymbol, oSignals)
+                    CType(oVote, CStrategyBlockBase).Analyze(CType(oDP, CNSDPBase), nPeriodicity, nCompression, nFirstRec, nLastRec - nFirstRec + 1, False, tSettings, moSymbol, Nothing, oSignals)
 
                     ' why should we save the orders just because we are running this half of patterns.. (this could be nested more appropriately)
                     If goAnalyzeServer.AnalyzeUpdateOrders = True Then
-                        goProcess.ProcessMajor = VTBase80.TL("%1: Saving Results", oDP.Symbol)
+                        goProcess.ProcessMajor = TL("%1: Saving Results", oDP.Symbol)
                         ' Each child's orders are saved first, then the parent's.
                         UpdateOrders(sProfileName, oVote, oSignals, oDP, nPeriodicity, nCompression, tSettings)
                     End If

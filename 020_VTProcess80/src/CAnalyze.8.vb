@@ -24,4 +24,15 @@ Partial Public Class CAnalyze
         ReDim matPCS(-1)
     End Sub
 
+    ''' <summary>
+    ''' Like UpdatePSLab for the pattern information: in lab dump mode, with lab patterns shown, the
+    ''' focus list gets the symbol's patterns of each strength.
+    ''' </summary>
+    Private Sub UpdatePatternsInfoInLabMode(ByVal oDP As COTDPBase, ByVal oTP As INSTradePeriodPC, ByVal dStartDate As Date)
+        If Not goGlobals.LabmodeDump OrElse Not goGlobals.LabShowPatterns Then Exit Sub
+        For nStrength As Integer = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
+            UpdateSymbolPatternStats(oDP, CType(nStrength, enuPatternPower))
+        Next
+    End Sub
+
 End Class

@@ -21,14 +21,16 @@ Public Class CCOTData
     End Sub
 
     ''' <summary>
-    ''' The reports of a commodity, oldest first; Nothing when there are none.
+    ''' The reports of a commodity, oldest first; Nothing when there are none. bLoad False: only
+    ''' when they are loaded already.
     ''' </summary>
-    Default Public ReadOnly Property Item(ByVal sCommodity As String) As CCOTCommodityData
+    Default Public ReadOnly Property Item(ByVal sCommodity As String, Optional ByVal bLoad As Boolean = True) As CCOTCommodityData
         Get
             Dim oData As CCOTCommodityData = Nothing
             If moDB Is Nothing OrElse Len(sCommodity) = 0 Then Return Nothing
             SyncLock mcolCommodities
                 If mcolCommodities.TryGetValue(sCommodity, oData) Then Return oData
+                If Not bLoad Then Return Nothing
                 Dim rs As dao.Recordset = moDB.OpenRecordset("SELECT * FROM COT WHERE Commodity='" & SQLFixup(sCommodity) & "' ORDER BY [Date]")
                 Try
                     If Not rs.EOF Then oData = New CCOTCommodityData(rs)

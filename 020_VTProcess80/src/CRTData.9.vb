@@ -42,7 +42,7 @@ Partial Public Class CRTData
         Dim dLastTickNotified As Date
         Dim dNextBar As Date
         Dim dNextBarNotified As Date
-        Dim fLastUpdated As Single
+        Dim fLastUpdated As Double
     End Structure
 
     ''' <summary>
@@ -252,6 +252,30 @@ Partial Public Class CRTData
         Set(ByVal Value As Integer)
             mnHandle = Value
         End Set
+    End Property
+
+    ''' <summary>
+    ''' A member of a group: it names the group it belongs to (RelativeSymbol).
+    ''' </summary>
+    Public ReadOnly Property IsGroupSymbol() As Boolean
+        Get
+            Return Len(msRelativeSymbol) > 0
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' A symbol of the group class: the group itself.
+    ''' </summary>
+    Public ReadOnly Property IsGroupSymbolClass() As Boolean
+        Get
+            Return (mnSymbolClass And enuSymbolClass.enuGroup) <> 0
+        End Get
+    End Property
+
+    Public ReadOnly Property IsETFSymbol() As Boolean
+        Get
+            Return (mnSymbolClass And enuSymbolClass.enuETF) <> 0
+        End Get
     End Property
 
     Public ReadOnly Property DataSource() As String

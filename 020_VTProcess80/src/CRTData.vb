@@ -431,7 +431,7 @@ Partial Public Class CRTData
 
 #Region " Symbol "
 
-    Private Property SymbolClass() As enuSymbolClass Implements IOTRTData.SymbolClass
+    Public Property SymbolClass() As enuSymbolClass Implements IOTRTData.SymbolClass
         Get
 
             Return mnSymbolClass
@@ -449,7 +449,7 @@ Partial Public Class CRTData
         End Set
 
     End Property
-    Private Property RelativeSymbol() As String Implements IOTRTData.RelativeSymbol
+    Public Property RelativeSymbol() As String Implements IOTRTData.RelativeSymbol
         Get
 
             Return msRelativeSymbol

@@ -22,14 +22,15 @@ Public Class CSeasonality
     End Sub
 
     ''' <summary>
-    ''' A commodity's pattern; Nothing when it has none.
+    ''' A commodity's pattern; Nothing when it has none. bLoad False: only when it is loaded already.
     ''' </summary>
-    Default Public ReadOnly Property Item(ByVal sCommodity As String) As CSeasonalityData
+    Default Public ReadOnly Property Item(ByVal sCommodity As String, Optional ByVal bLoad As Boolean = True) As CSeasonalityData
         Get
             Dim oData As CSeasonalityData = Nothing
             If moDB Is Nothing OrElse Len(sCommodity) = 0 Then Return Nothing
             SyncLock mcolCommodities
                 If mcolCommodities.TryGetValue(sCommodity, oData) Then Return oData
+                If Not bLoad Then Return Nothing
                 Dim rs As dao.Recordset = moDB.OpenRecordset("SELECT * FROM Seasonality WHERE Commodity='" & SQLFixup(sCommodity) & "' ORDER BY [Day]")
                 Try
                     If Not rs.EOF Then

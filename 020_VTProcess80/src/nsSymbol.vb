@@ -225,7 +225,7 @@ Imports VTBase80
                     rs.Index = "PrimaryKey"
                     ' The PrimaryKey seek uses the symbol and the type and leaves the two middle
                     ' key parts empty.
-                    rs.Seek("=", sSymbol, , , manSymbolTypes(i))
+                    rs.Seek("=", sSymbol, Nothing, Nothing, manSymbolTypes(i))
                     If Not rs.NoMatch Then
                         sCountry = rs.Fields("Country").Value
                         sExchange = rs.Fields("Exchange").Value

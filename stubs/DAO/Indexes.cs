@@ -50,6 +50,8 @@ namespace DAO
             {
                 for (int i = 0; i < Keys.Length && i < oColumns.Count; i++)
                 {
+                    // An omitted key (Nothing) matches any value of its column.
+                    if (Keys[i] == null) continue;
                     asWhere.Add("[" + oColumns[i] + "] = @k" + i);
                     oCmd.Parameters.AddWithValue("@k" + i, ToParameter(Keys[i]));
                 }

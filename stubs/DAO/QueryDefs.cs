@@ -18,6 +18,9 @@ namespace DAO
 
         public QueryDef CreateQueryDef(string Name = null, string SQLText = null)
         {
+            // A query without a name is temporary (DAO's CreateQueryDef("")): it is not stored.
+            if (string.IsNullOrEmpty(Name))
+                return new QueryDef(this, "", SQLText ?? "");
             using (var oCmd = Connection.CreateCommand())
             {
                 oCmd.CommandText = "CREATE TABLE IF NOT EXISTS [" + QUERYDEFS_TABLE + "] ([Name] TEXT COLLATE NOCASE PRIMARY KEY, [SQL] TEXT)";

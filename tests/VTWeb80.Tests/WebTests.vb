@@ -179,5 +179,18 @@ Public Class WebTests
             TimeFrames.Remove(String.Join("|", sSymbol, sCountry, sExchange, CInt(nSymbolType), CInt(nPeriodicity), nCompression))
             Paths.Add(sDataPath)
         End Sub
+
+        Public ReadOnly Property VendorName() As String Implements INSLoadSave.VendorName
+            Get
+                Return "Dalriza"
+            End Get
+        End Property
+
+        Public Function LoadData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sDataPath As String, ByVal nProfileMode As enuProfileMode, ByVal nNumRecsToLoad As Integer, ByVal dStartTime As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef dLastUpdated As Date) As Integer Implements INSLoadSave.LoadData
+            Return 0
+        End Function
+
+        Public Sub SaveData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sName As String, ByVal sDataPath As String, ByVal nProfileMode As enuProfileMode, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bAppend As Boolean, ByVal nNumRec As Integer, ByVal adDate() As Date, ByVal afOpen() As Single, ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal afVolume() As Single, ByVal afOpenInt() As Single, ByVal nMaxRecs As Integer) Implements INSLoadSave.SaveData
+        End Sub
     End Class
 End Class
