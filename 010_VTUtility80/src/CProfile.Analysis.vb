@@ -24,8 +24,8 @@ Partial Public Class CProfile
     ''' <summary>
     ''' The profile's smallest time frame.
     ''' </summary>
-    Public Property MinPeriodicity As enuPeriodicity = enuPeriodicity.Daily
-    Public Property MinCompression As Short = 1
+    Public Property MinPeriodicity As enuPeriodicity = enuPeriodicity.Daily Implements IWorld.MinPeriodicity
+    Public Property MinCompression As Short = 1 Implements IWorld.MinCompression
     ''' <summary>
     ''' Whether each strategy's orders are saved for the reports.
     ''' </summary>
@@ -38,13 +38,13 @@ Partial Public Class CProfile
     Public Property AnalyzePriorBarCompletion As Boolean
     Public Property SecondsPriorBarCompletion As Integer = 10
 
-    Public ReadOnly Property IsTestProfile() As Boolean
+    Public ReadOnly Property IsTestProfile() As Boolean Implements IWorld.IsTestProfile
         Get
             Return ProfileMode = enuProfileMode.enuTest
         End Get
     End Property
 
-    Public ReadOnly Property IsRTProfile() As Boolean
+    Public ReadOnly Property IsRTProfile() As Boolean Implements IWorld.IsRTProfile
         Get
             Return ProfileMode = enuProfileMode.enuRT
         End Get
@@ -55,7 +55,7 @@ Partial Public Class CProfile
     ''' at the market date (floating) or at the fixed end date of [Time Periods], and the forward
     ''' test from the bar after the back test to the market date.
     ''' </summary>
-    Public Sub GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings)
+    Public Function GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
         tSettings.bFixedMarketDate = FixedMarketDate
         tSettings.dMarketDate = IIf(FixedMarketDate, MarketDate, goGlobals.OT_Now)
         tSettings.nUpdatePeriodicity = nPeriodicity
@@ -74,7 +74,8 @@ Partial Public Class CProfile
         tSettings.dFTEndDate = oTP.MakeTradeDate(tSettings.dMarketDate)
         tSettings.dStatsDate = tSettings.dFTEndDate
         tSettings.bStatsAtLastBar = True
-    End Sub
+        Return True
+    End Function
 
     ''' <summary>
     ''' The back test's end date for a date: the trade date of its bar.
@@ -86,7 +87,7 @@ Partial Public Class CProfile
     ''' <summary>
     ''' The group-trading settings, of the groups' members (bMembers) or of the groups.
     ''' </summary>
-    Public Sub LoadGroupTraderSettings(ByVal bMembers As Boolean, ByRef tSettings As TypeGroupTraderSettings)
+    Public Sub LoadGroupTraderSettings(ByVal bMembers As Boolean, ByRef tSettings As TypeGroupTraderSettings) Implements IWorld.LoadGroupTraderSettings
         Dim sSection As String = IIf(bMembers, "GroupTrader Members", "GroupTrader")
         If goProfileIni Is Nothing Then Exit Sub
         With tSettings

@@ -2,15 +2,17 @@ Imports VTBase80
 
 ''' <summary>
 ''' The open profile (goProfile): its kind, and the market date it runs at when that date is fixed.
+''' It is the program's world too (goWorld).
 ''' </summary>
 Partial Public Class CProfile
+    Implements IWorld
 
-    Public Property Name As String = ""
-    Public Property ProfileMode As enuProfileMode = enuProfileMode.enuEOD
+    Public Property Name As String = "" Implements IWorld.Name
+    Public Property ProfileMode As enuProfileMode = enuProfileMode.enuEOD Implements IWorld.ProfileMode
     Public Property FixedMarketDate As Boolean
     Public Property MarketDate As Date
 
-    Public ReadOnly Property IsEODProfile() As Boolean
+    Public ReadOnly Property IsEODProfile() As Boolean Implements IWorld.IsEODProfile
         Get
             Return ProfileMode = enuProfileMode.enuEOD
         End Get

@@ -263,7 +263,7 @@ Public Class CDPMgr
             If goOmniScans.IsInstalled = False Then GoTo EXIT_FUNCTION 'If Omni not installed, we're outta here!
 
             'Find the list name that was passed in
-            Dim oLists As GalteRix.CSymbolListCollection = goOmniScans.GetListsReferences()  'We don't have to make a deep copy here.
+            Dim oLists As GalteRix.CSymbolListCollection = goOmniScans.GetListsReferences(False)  'We don't have to make a deep copy here.
             ' The first list whose name matches case-insensitively is used. Later lists with the
             ' same name are never searched.
             For nSymbolCtr = 0 To oLists.Count - 1
