@@ -672,6 +672,10 @@ Public Enum enuMode
     ProSendForDebug = 303
     Scanning = 304
     WalkForward = 305
+    ' The same members under the names the MB Trading client uses.
+    Live = REAL_MODE
+    Simulator = SIMULATION_MODE
+    DailySimulator = EndOfDay
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _

@@ -86,6 +86,13 @@
     Strategy = 23
     binary_option = 24
     stPairTrader = 25
+    ' The same members under the names the paper client uses.
+    Options = enuSymbolTypeOption
+    symtStock = enuSymbolTypeStock
+    ' The same members under the names the MB Trading client uses.
+    EquityOption = enuSymbolTypeOption
+    FuturesOption = eSymbolTypeFuturesOption
+    ForexCrossRate = enuSymbolTypeForex
 End Enum
 
 
