@@ -10,7 +10,7 @@ Imports VTBase80
 ''' from the web to disk. This new version will work against the remote database directly and therefore the methods that do caching should not
 ''' be used. This requires that the base interfaces remain the same while the code changes.
 ''' </remarks>
-<ComClass("DF11FA38-0D2D-4D44-9FC1-942AB9D7C9F4", "0E90CDE8-5286-4B2A-8705-14E050730761")> Public Class CSymbol
+<ComClass("DF11FA38-0D2D-4D44-9FC1-942AB9D7C9F4", "0E90CDE8-5286-4B2A-8705-14E050730761")> Partial Public Class CSymbol
     Implements INSSymbol, IDisposable
 
     ''' <summary>
