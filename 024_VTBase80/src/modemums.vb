@@ -74,6 +74,8 @@ End Enum
     ' Periods of their own: end of session, and a transform's period.
     EOS = -9
     Transform = -10
+    ' The same member under the name the GXTrader (Transcend) client uses.
+    enuDay = enuPeriodDaily
 End Enum
 
 ''' <summary>
