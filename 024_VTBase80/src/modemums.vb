@@ -76,6 +76,11 @@ End Enum
     Transform = -10
     ' The same member under the name the GXTrader (Transcend) client uses.
     enuDay = enuPeriodDaily
+    ' The same members under the names the data library (GalteRix) uses.
+    enuTickly = enuPeriodTicks
+    enuMinutely = enuPeriodMinutes
+    enuPeriodicityEOD = enuPeriodDaily
+    gcnDaily = enuPeriodDaily
 End Enum
 
 ''' <summary>
@@ -488,6 +493,12 @@ End Enum
     ' The names the process library (020) uses for these values:
     ' A symbol of trade flow (GroupTrader 3).
     TradeFlow = 1 << 5
+    ' A symbol whose members name it as their parent ([ParentSymbol]), as GroupTrader 3 groups do.
+    enuGroupParent = 1 << 4
+    ' The same members under the names the data library (GalteRix) uses.
+    knNA = enuInvalid
+    knParentGroup = enuGroup
+    knGroupParent = enuGroupParent
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("198420D4-34F7-48C3-862F-C3B2AE5A5AE6")> Public Enum enuSystemClass

@@ -77,7 +77,7 @@ namespace DAO
     {
         private readonly string msDefName;
         private readonly DataTypeEnum mnDefType;
-        private readonly int mnDefSize;
+        private int mnDefSize;
 
         internal Field(string sName, DataTypeEnum nType, int nSize)
         {
@@ -87,6 +87,8 @@ namespace DAO
         }
 
         public bool Required { get; set; }
+        /// <summary>The text size of a field being defined (CreateField's Size).</summary>
+        public int Size { get { return mnDefSize; } set { mnDefSize = value; } }
         public object DefaultValue { get; set; }
 
         internal string ColumnSQL()
