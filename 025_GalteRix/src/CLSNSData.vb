@@ -15,7 +15,7 @@ Public Class CLSNSData
         End Get
     End Property
 
-    Public ReadOnly Property VendorName() As String
+    Public ReadOnly Property VendorName() As String Implements INSLoadSave.VendorName
         Get
             Return "OmniData"
         End Get
@@ -35,7 +35,7 @@ Public Class CLSNSData
     ''' The symbol's newest daily bars (at most nNumRecsToLoad; all when it is 0 or less). Other
     ''' time frames are built by the caller from these, so they load none.
     ''' </summary>
-    Public Function LoadData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sDataPath As String, ByVal nProfileMode As enuProfileMode, ByVal nNumRecsToLoad As Integer, ByVal dStartTime As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef dLastUpdated As Date) As Integer
+    Public Function LoadData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sDataPath As String, ByVal nProfileMode As enuProfileMode, ByVal nNumRecsToLoad As Integer, ByVal dStartTime As Date, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef adDate() As Date, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, ByRef dLastUpdated As Date) As Integer Implements INSLoadSave.LoadData
         Dim atBars() As TypeBar = Nothing
         Dim nBars As Integer
         If nPeriodicity <> enuPeriodicity.enuPeriodDaily OrElse nCompression <> 1 Then Return 0
@@ -56,5 +56,11 @@ Public Class CLSNSData
         dLastUpdated = goDBCD.LastUpdatedDate(If(String.IsNullOrEmpty(sCountry), "US", sCountry), nSymbolType)
         Return nBars
     End Function
+
+    ''' <summary>
+    ''' The store is read-only: nothing is saved into it.
+    ''' </summary>
+    Public Sub SaveData(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal sName As String, ByVal sDataPath As String, ByVal nProfileMode As enuProfileMode, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal bAppend As Boolean, ByVal nNumRec As Integer, ByVal adDate() As Date, ByVal afOpen() As Single, ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal afVolume() As Single, ByVal afOpenInt() As Single, ByVal nMaxRecs As Integer) Implements INSLoadSave.SaveData
+    End Sub
 
 End Class
