@@ -10,7 +10,6 @@ Imports VTUtility80.modGlobals
 Imports VTBase80.modTraderTypes
 Imports VTBase80.modMain
 Imports VCheck.modLocalize
-Imports GalteRix.modNSDataMain
 Imports VTVotingEngine80
 Imports VTPatternEngine80
 
