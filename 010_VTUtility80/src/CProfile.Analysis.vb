@@ -1,13 +1,81 @@
 Imports VTBase80
 
 ''' <summary>
-''' What the analysis (020) reads of the open profile: when its data and its back-test settings last
-''' changed, its analysis and group-trading settings (from its INI table, goProfileIni), and the
-''' queries that store the signals found into the profile database: the signal statistics of each
-''' strategy and time frame (table SignalStats, one row a run) and each strategy's signal in the focus
-''' list (table FocusList, a column "strategy_periodicity_compression" each).
+''' The analysis settings of the profile: the smallest timeframe it analyzes, how the bars of the
+''' price-built periodicities are calculated, and the backtest the strategies are analyzed over
+''' (its length, and how often it moves on). What the analysis (020) reads besides: when the
+''' profile's data and back-test settings last changed, its group-trading settings (from its INI
+''' table, goProfileIni), and the queries that store the signals found into the profile database:
+''' the signal statistics of each strategy and time frame (table SignalStats, one row a run) and
+''' each strategy's signal in the focus list (table FocusList, a column
+''' "strategy_periodicity_compression" each).
 ''' </summary>
 Partial Public Class CProfile
+
+    Public Property MinPeriodicity As enuPeriodicity = enuPeriodicity.Daily Implements IWorld.MinPeriodicity
+    Public Property MinCompression As Short = 1 Implements IWorld.MinCompression
+    Public Property RenkoCalculationPrice As enuNTBCalcPrice = enuNTBCalcPrice.enuClose
+    Public Property RangeBarCalculationPrice As enuNTBCalcPrice = enuNTBCalcPrice.enuHighLow
+    Public Property PFCalculationPrice As enuNTBCalcPrice = enuNTBCalcPrice.enuHighLow
+
+    ''' <summary>
+    ''' The end of the backtest for a date: the start of the update period (day, week, month) the
+    ''' date falls in, nOffset periods earlier.
+    ''' </summary>
+    Public Function CalculateBTEndDate(ByVal oTradePeriod As INSTradePeriodPC, ByVal dDate As Date, ByVal nUpdatePeriodicity As enuPeriodicity, ByVal nUpdateCompression As Short, ByVal nOffset As Integer) As Date
+        Dim dEnd As Date = dDate.Date
+        Dim nStep As Integer = Math.Max(1, CInt(nUpdateCompression))
+        Select Case nUpdatePeriodicity
+            Case enuPeriodicity.Weekly
+                dEnd = dEnd.AddDays(-CInt(dEnd.DayOfWeek)).AddDays(-7 * nStep * nOffset)
+            Case enuPeriodicity.Monthly
+                dEnd = New Date(dEnd.Year, dEnd.Month, 1).AddMonths(-nStep * nOffset)
+            Case enuPeriodicity.Quarterly
+                dEnd = New Date(dEnd.Year, ((dEnd.Month - 1) \ 3) * 3 + 1, 1).AddMonths(-3 * nStep * nOffset)
+            Case enuPeriodicity.Yearly
+                dEnd = New Date(dEnd.Year, 1, 1).AddYears(-nStep * nOffset)
+            Case Else
+                dEnd = dEnd.AddDays(-nStep * nOffset)
+        End Select
+        Return dEnd
+    End Function
+
+    ''' <summary>
+    ''' The analysis settings from the profile's Analysis section: every strategy, statistics at
+    ''' the last bar, a floating backtest of BTLength days ending at the update period of the
+    ''' market date (weekly by default). True when they were read.
+    ''' </summary>
+    Public Function GetAnalyzeSettings(ByVal oTradePeriod As INSTradePeriodPC, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
+        Dim oIni As VCheck.CIni = modUtilityMain.goProfileIni
+        Dim dMarket As Date = If(FixedMarketDate, MarketDate, Now)
+
+        With tSettings
+            .bFixedMarketDate = FixedMarketDate
+            .dMarketDate = dMarket
+            .nAnalyzedStrategies = enuAnalyzedStrategies.enuAll
+            .bStatsAtLastBar = True
+            .dStatsDate = dMarket
+            .nUpdatePeriodicity = enuPeriodicity.Weekly
+            .nUpdateCompression = 1
+            .nLenBT = 365
+            .nLenFT = 0
+            .bFloatingBacktest = True
+            .bOptimizeAsNeeded = True
+            If oIni IsNot Nothing Then
+                .nLenBT = oIni.LoadData("Analysis", "BTLength", .nLenBT)
+                .nLenFT = oIni.LoadData("Analysis", "FTLength", .nLenFT)
+                .bFloatingBacktest = oIni.LoadData("Analysis", "FloatingBacktest", .bFloatingBacktest)
+                .bDynamicBacktest = oIni.LoadData("Analysis", "DynamicBacktest", False)
+                .nUpdatePeriodicity = CType(oIni.LoadData("Analysis", "UpdatePeriodicity", CInt(.nUpdatePeriodicity)), enuPeriodicity)
+                .dLastOptimized = oIni.LoadData("Analysis", "LastOptimized", #1/1/1970#)
+            End If
+            .dBTEndDate = CalculateBTEndDate(oTradePeriod, dMarket, .nUpdatePeriodicity, .nUpdateCompression, 0)
+        End With
+        Return True
+    End Function
+
+
+
 
     Private Const SIGNAL_STATS_TABLE As String = "SignalStats"
     Private Const FOCUS_LIST_TABLE As String = "FocusList"
@@ -21,11 +89,6 @@ Partial Public Class CProfile
     ''' </summary>
     Public Property ChangedBackTest As Date
     Public Property ProfileType As enuProfileType = enuProfileType.enuStocks
-    ''' <summary>
-    ''' The profile's smallest time frame.
-    ''' </summary>
-    Public Property MinPeriodicity As enuPeriodicity = enuPeriodicity.Daily Implements IWorld.MinPeriodicity
-    Public Property MinCompression As Short = 1 Implements IWorld.MinCompression
     ''' <summary>
     ''' Whether each strategy's orders are saved for the reports.
     ''' </summary>
@@ -51,37 +114,13 @@ Partial Public Class CProfile
     End Property
 
     ''' <summary>
-    ''' The analysis settings of a time frame: the market date (fixed or now), the back test ending
-    ''' at the market date (floating) or at the fixed end date of [Time Periods], and the forward
-    ''' test from the bar after the back test to the market date.
-    ''' </summary>
-    Public Function GetAnalyzeSettings(ByVal oTP As INSTradePeriodPC, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
-        tSettings.bFixedMarketDate = FixedMarketDate
-        tSettings.dMarketDate = IIf(FixedMarketDate, MarketDate, goGlobals.OT_Now)
-        tSettings.nUpdatePeriodicity = nPeriodicity
-        tSettings.nUpdateCompression = nCompression
-        tSettings.nLenBT = IniData("BacktestDays", 730)
-        tSettings.nLenFT = IniData("ForwardtestDays", 0)
-        tSettings.bFloatingBacktest = IniData("FloatingBacktest", True)
-        tSettings.dBTFixedStartDate = IniData("BacktestStart", tSettings.dMarketDate.AddDays(-tSettings.nLenBT))
-        tSettings.dBTFixedEndDate = IniData("BacktestEnd", tSettings.dMarketDate)
-        If tSettings.bFloatingBacktest Then
-            tSettings.dBTEndDate = MakeBTDate(oTP, tSettings.dMarketDate.AddDays(-tSettings.nLenFT))
-        Else
-            tSettings.dBTEndDate = MakeBTDate(oTP, tSettings.dBTFixedEndDate)
-        End If
-        tSettings.dFTStartDate = oTP.NextTradeDate(tSettings.dBTEndDate)
-        tSettings.dFTEndDate = oTP.MakeTradeDate(tSettings.dMarketDate)
-        tSettings.dStatsDate = tSettings.dFTEndDate
-        tSettings.bStatsAtLastBar = True
-        Return True
-    End Function
-
-    ''' <summary>
-    ''' The back test's end date for a date: the trade date of its bar.
+    ''' The back test's end date for a date, as GetAnalyzeSettings makes it (the start of the update
+    ''' period the date falls in).
     ''' </summary>
     Public Function MakeBTDate(ByVal oTP As INSTradePeriodPC, ByVal dDate As Date) As Date
-        Return oTP.MakeTradeDate(dDate)
+        Dim tSettings As TypeAnalyzeSettings
+        GetAnalyzeSettings(oTP, enuPeriodicity.Daily, 1, tSettings)
+        Return CalculateBTEndDate(oTP, dDate, tSettings.nUpdatePeriodicity, tSettings.nUpdateCompression, 0)
     End Function
 
     ''' <summary>
@@ -214,11 +253,6 @@ Partial Public Class CProfile
             rs.Close()
         End Try
         Return False
-    End Function
-
-    Private Function IniData(Of T)(ByVal sItem As String, ByVal tDefault As T) As T
-        If goProfileIni Is Nothing Then Return tDefault
-        Return goProfileIni.LoadData("Time Periods", sItem, tDefault)
     End Function
 
 End Class

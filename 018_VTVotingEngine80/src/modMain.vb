@@ -15,7 +15,7 @@ Module modMain
     Public goIndiLib As VTBase80.CIndicatorLibBase
     Public goGeneticAlgorithmLib As VTGeneticAlgorithmSolver80.CGeneticAlgorithmLib
     Public goNeuralNetworkLib As VTNeuralNetworkSolver80.CNeuralNetworkLib
-    Public goSecurity As CSecurity
+    Public goSecurity As VTBrokerageEngine80.CSecurity
     Public goTradePlanManager As VTBase80.ITradePlanManager
     Public goFulcrumManager As VTBase80.IFulcrumManager
     ''' <summary>

@@ -12,6 +12,13 @@ Public Enum enuSpreadOperation
     DivisionBA
     ' The names the process library (020) uses for these values:
     Spread = SubtractionAB
+    ' The names the voting engine (018) uses for these values:
+    nsoAdd = Addition
+    nsoSubtract = SubtractionAB
+    nsoInverseSubtract = SubtractionBA
+    nsoMultiply = Multiplication
+    nsoDivide = DivisionAB
+    nsoInverseDivide = DivisionBA
 End Enum
 '-------------------------------------------------------------------------------
 

@@ -14,6 +14,14 @@ End Enum
     ' The names the process library (020) uses for these values:
     ShortTerm = enuTermShort
     LongTerm = enuTermLong
+    ' The names the voting engine (018) uses for these values:
+    [Short] = enuTermShort
+    enuShortTerm = enuTermShort
+    TERM_REGULAR = enuTermShort
+    Medium = enuTermMedium
+    MediumTerm = enuTermMedium
+    [Long] = enuTermLong
+    None = enuTermNone
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("91BF1B04-2BC3-46FC-9F09-FBCD9586F746")> Public Enum enuTrackType
