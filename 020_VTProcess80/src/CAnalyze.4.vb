@@ -355,6 +355,7 @@ Partial Public Class CAnalyze
         ' timeframe, so the joined UPDATEs later have a row to match. New rows start with strength
         ' 0 and an unknown direction.
         Do
+            modPatterns.CheckPatternStatsTable(lCurPower)
             sSQL = "SELECT * From [" & SQLFixup("PatternStats" & lCurPower) _
             & "] Where [Symbol] = '" & SQLFixup(oDP.Symbol) & "' AND " _
             & "      [Country] = '" & SQLFixup(oDP.Country) & "' AND " _

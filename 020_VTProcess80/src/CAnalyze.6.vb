@@ -540,7 +540,7 @@ TrapExitResumeRet:
                 tBarInfo.tQuote.fOpenInt = oDP.OpenInt(oDP.NumRec - 1)
             End If
             tBarInfo.ToBinary(oWriter)
-            CType(matPCS(nPCIndex).oSignals, VTVotingEngine80.CVotingSignals).ToBinary(oWriter, True, False, False, False, False, 1)
+            CObj(matPCS(nPCIndex).oSignals).ToBinary(oWriter, True, False, False, False, False, 1)
             oResult = goVote.GetResult(msSymbol, msCountry, msExchange, mnSymbolType)
             ' GetBuffer returns the stream's whole backing array, which may include unused bytes
             ' past the written data.

@@ -224,7 +224,7 @@ DisposeCopy:
                         End If
 
                         'Check even while playing back and sliding along.. don't want the left most pattern to disappear... we have to check if the current pattern has 'disappeared' off the left of the graph. or been outside the right edge of the graph several bars ago (by the visibility).
-                        If goPatternMgr.PatternVisibility = CPatternPlotManager.enuPatternVisibility.pvInRangeOnly And goPatternMgr.RightEdge <= oDP.NumRec Then
+                        If goPatternMgr.PatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityRightEdge And goPatternMgr.RightEdge <= oDP.NumRec Then
                             Dim nPatternIndex As Integer
                             ' This is the first bar of the visible window. For example, nRecLast
                             ' 300 with RightEdge 100 gives 201, and a pattern whose final date is

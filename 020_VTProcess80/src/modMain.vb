@@ -23,6 +23,10 @@ Public Module modMain
     ''' </summary>
     Public goDataServer As New CDataServer
     Public goTransform As New CTransform
+    ''' <summary>
+    ''' The indicator library the pattern engine's analysis of this library's data packs uses.
+    ''' </summary>
+    Friend goIndiLib As VTBase80.CIndicatorLibBase = New VTIndi80.CIndicatorLib
     Friend goCOTData As CCOTData
     Public goOmniScans As GalteRix.COmniScans
     ''' <summary>
