@@ -1,8 +1,7 @@
 ''' <summary>
 ''' Takes the data feed's events from the real-time manager (on the main window's thread): the
 ''' connection's state goes into the log, and a logon that fails is told to the user. The quotes and
-''' bars go to the data server once it takes them (020 VTProcess80's CDataServer, an
-''' IRTManagerEvents); until then they are not used.
+''' bars go to the data server (020 VTProcess80's CDataServer, an IRTManagerEvents).
 ''' </summary>
 Friend Class CRTFeedEvents
     Implements IRTManagerEvents

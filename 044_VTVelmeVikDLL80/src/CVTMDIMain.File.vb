@@ -107,6 +107,7 @@ Partial Public Class CVTMDIMain
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(sProfile)
         goProfileIni = New CIni(sProfile, INI_TABLE)
         msProfilePath = sProfile
+        SetProcessProfile(sProfile)
 
         ' The caption names the profile; the recent profile list gets it on top.
         moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)
@@ -124,6 +125,7 @@ Partial Public Class CVTMDIMain
         goProfileIni = Nothing
         If goGlobals.gdbProfile IsNot Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
+        SetProcessProfile("")
         Log("Profile closed: {0}", msProfilePath)
         msProfilePath = String.Empty
 
@@ -232,6 +234,7 @@ Partial Public Class CVTMDIMain
         goGlobals.gbExit = True
         Log("--- Exit ---")
         CloseProfile()
+        StopProcessLibrary()
         goBrokerManager.Shutdown()
         moUI.KillTheApp()
     End Sub

@@ -196,6 +196,7 @@ Partial Public Class CVTMDIMain
         moRTManager = CreateObject(RT_MANAGER_PROGID)
         moRTManager.CreateObject("", RT_FEED_PROGID)
         moRTManager.EventsSubscribe(New CRTFeedEvents)
+        VTProcess80.modMain.goDataServer.RTManager = moRTManager
         Log("Connecting to the data feed ({0})", moRTManager.VendorName)
         moRTManager.Initialize("", "", "", RT_CONNECT_TIMEOUT)
     End Sub
@@ -205,6 +206,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Public Sub mnuToolsDisconnectClick() Implements IVTMDIMain.mnuToolsDisconnectClick
         If moRTManager Is Nothing Then Exit Sub
+        VTProcess80.modMain.goDataServer.RTManager = Nothing
         moRTManager.EventsUnsubscribe()
         moRTManager.DestroyObject()
         moRTManager = Nothing

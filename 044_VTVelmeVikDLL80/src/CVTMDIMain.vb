@@ -48,6 +48,7 @@ Partial Public Class CVTMDIMain
         goMainWindow = moUI.GetIWindowInfo()
         goProcess = New CProcessStatus
         goBrokerManager = CreateBrokerManager()
+        StartProcessLibrary()
 
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)

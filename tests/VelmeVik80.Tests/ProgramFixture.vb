@@ -19,6 +19,8 @@ Public Class ProgramFixture
     Public Sub New()
         AppDir = IO.Path.Combine(IO.Path.GetTempPath(), "VelmeVik80.Tests." & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(AppDir)
+        ' The web service (data corrections when a profile opens) is on this machine, where none answers.
+        IO.File.WriteAllText(IO.Path.Combine(AppDir, "web.ini"), "[WebService]" & vbCrLf & "URL=http://127.0.0.1:9/Service.asmx" & vbCrLf)
         ' The launcher's part is loaded first, so that CreateObject finds CVTLaunch among the loaded parts.
         Dim tLauncher As Type = GetType(VTVelmeVikDLL80.CVTLaunch)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VelmeVik80.exe"), IO.Path.Combine(AppDir, "VelmeVik80.exe"))

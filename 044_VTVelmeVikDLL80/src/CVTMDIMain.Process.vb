@@ -1,0 +1,79 @@
+''' <summary>
+''' The process library (020 VTProcess80) joined to the program: at the start the trade periods,
+''' the program's own data store, the callback the library calls back into the program by, the
+''' data library's objects (025: the scans, the options data, the OmniData store), the pattern
+''' engine, the voting engine's strategy manager (goVote), the analysis server and the library's
+''' globals (COT and seasonality, the licence checks); the open profile is the library's profile
+''' and world, and its strategies and pattern settings are loaded; the data feed's real-time
+''' manager is the data server's.
+''' </summary>
+Partial Public Class CVTMDIMain
+
+    Private Const DATA_FOLDER As String = "Data"
+
+    Private moProcessGlobals As VTProcess80.CProcessGlobals
+    Private moProcessLib As VTProcess80.CProcessLib
+    Private moPatternMgr As VTPatternEngine80.CPatternManager
+
+    Private Sub StartProcessLibrary()
+        goTradePeriodMgr = New VTProcess80.CTradePeriodMgr
+        goGlobals.goLoadSave = New VTProcess80.CLSDalriza(IO.Path.Combine(msAppPath, DATA_FOLDER))
+        goGlobals.goLSNSData = New GalteRix.CLSNSData
+        goGlobals.goOptionsDataManager = New GalteRix.COptionsDataManager
+        goOTProcessCallback = New CProcessCallback(Me)
+
+        moProcessGlobals = New VTProcess80.CProcessGlobals
+        Dim oOmniScans As New GalteRix.COmniScans
+        oOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
+        moProcessGlobals.goOmniScans = oOmniScans
+        moPatternMgr = New VTPatternEngine80.CPatternManager
+        moPatternMgr.Initialize()
+        moProcessGlobals.goVote = New VTVotingEngine80.CStrategyManager
+        moProcessGlobals.goAnalyzeServer = New VTProcess80.CAnalyzeServer
+        moProcessLib = New VTProcess80.CProcessLib
+        moProcessLib.Init()
+    End Sub
+
+    ''' <summary>
+    ''' The open profile becomes the library's profile (and world), with its pattern settings and
+    ''' strategies; Nothing when it closes.
+    ''' </summary>
+    Private Sub SetProcessProfile(ByVal sProfile As String)
+        If moProcessGlobals Is Nothing Then Exit Sub
+        If String.IsNullOrEmpty(sProfile) Then
+            moProcessGlobals.goProfile = Nothing
+        Else
+            moProcessGlobals.goProfile = New CProfile With {.Name = IO.Path.GetFileNameWithoutExtension(sProfile), .ProfileMode = enuProfileMode.enuRT}
+            moPatternMgr.LoadSettings(sProfile)
+            goVote.LoadStrategies(sProfile, enuProfileMode.enuRT, New VTProcess80.CSymbol, False)
+        End If
+    End Sub
+
+    Private Sub StopProcessLibrary()
+        If moProcessLib IsNot Nothing Then moProcessLib.Dispose()
+        moProcessLib = Nothing
+        If moPatternMgr IsNot Nothing Then moPatternMgr.Dispose()
+        moPatternMgr = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The feed adapter the real-time manager loads.
+    ''' </summary>
+    Friend Shared ReadOnly Property RTFeedProgId() As String
+        Get
+            Return RT_FEED_PROGID
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' New signals of the focus list: the main window shows them.
+    ''' </summary>
+    Friend Sub FocusListChanged()
+        If moUI IsNot Nothing Then moUI.Refresh()
+    End Sub
+
+    Friend Sub CloseCharts()
+        CloseAllCharts()
+    End Sub
+
+End Class
