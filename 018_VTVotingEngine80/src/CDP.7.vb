@@ -500,7 +500,7 @@ Partial Public Class CDP
 
     Public Overrides Sub RemoveCalculations(ByVal bIncludeNative As Boolean)
         Dim colCalcs As Specialized.StringCollection
-        Dim oCalc As VTBase80.INSCalculations
+        Dim oCalc As VTBase80.CCalculationsBase
         Dim sCalc As String
         Dim sAddInfo As String = String.Empty
 

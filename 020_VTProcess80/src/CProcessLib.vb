@@ -19,7 +19,8 @@ Imports VTBase80
             ' opened, seasonality, security and the thread name are all left undone.
             VTProcess80.modMain.goCOTData = New CCOTData(VTUtility80.modAppUtils.AppPath & "\Database\cot32.otd", True)
             VTProcess80.modMain.goSeasonality = New CSeasonality(VTUtility80.modAppUtils.AppPath & "\Database\season32.otd", True)
-            If VTProcess80.modMain.goSecurity Is Nothing Then VTProcess80.modMain.goSecurity = New CSecurity
+            ' The program's licence object is the one the brokerage engine made at its start.
+            If VTProcess80.modMain.goSecurity Is Nothing Then VTProcess80.modMain.goSecurity = If(VTBrokerageEngine80.modBrokerageEngine.goSecurity, New CSecurity)
             VTProcess80.modMain.goSecurity.Initialize()
 
             ' Thread.Name can be assigned only once, and a second assignment throws

@@ -292,14 +292,18 @@ Partial Public Class CRTData
     ''' The data pack of a period; the period is added (empty, to be loaded) when it is new.
     ''' </summary>
     Public Function DPObject(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CDP
-        Return maryPCS(PCRecord(nPeriodicity, nCompression)).oDP
+        ' The record first: adding it may make the array anew.
+        Dim nIndex As Integer = PCRecord(nPeriodicity, nCompression)
+        Return maryPCS(nIndex).oDP
     End Function
 
     ''' <summary>
     ''' The trade period of a period; the period is added when it is new.
     ''' </summary>
     Public Function TP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
-        Return maryPCS(PCRecord(nPeriodicity, nCompression)).oTradePeriodPC
+        ' The record first: adding it may make the array anew.
+        Dim nIndex As Integer = PCRecord(nPeriodicity, nCompression)
+        Return maryPCS(nIndex).oTradePeriodPC
     End Function
 
     Public ReadOnly Property DP(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IOTDP Implements IOTRTData.DP

@@ -2,7 +2,7 @@
 ''' The program's process status (goProcess): the step a long job announces goes to the log, and
 ''' DoEvents keeps the windows answering while it works.
 ''' </summary>
-Friend Class CProcessStatus
+Public Class CProcessStatus
     Implements IOTProcessStatus
 
     Private msProcessMajor As String = ""

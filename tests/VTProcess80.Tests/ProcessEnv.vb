@@ -22,6 +22,9 @@ Friend NotInheritable Class ProcessEnv
             gsAppPath = Dir
             InitError(Dir, "VTProcess80.Tests.Log")
             goGlobals = New CGlobals
+            goMainWindow = New frmBase
+            goProcess = New VTVelmeVikDLL80.CProcessStatus
+            VTBrokerageEngine80.modBrokerageEngine.goSecurity = New VTBrokerageEngine80.CSecurity
             Dim oExchanges As New VTExchangeMgr80.CExchangeMgr("")
             Dim oExchange As VTExchangeMgr80.CExchange = oExchanges.Add(EXCHANGE)
             oExchange.SessionOpen = TimeSpan.Zero
@@ -29,15 +32,34 @@ Friend NotInheritable Class ProcessEnv
             oExchange.TradingDays = &H7F
             goTradePeriodMgr = New CTradePeriodMgr(oExchanges)
             goGlobals.goLoadSave = New CLSDalriza(DataDir)
+            goGlobals.goLSNSData = New GalteRix.CLSNSData
+            goGlobals.goOptionsDataManager = New GalteRix.COptionsDataManager
             goOTProcessCallback = New VTVelmeVikDLL80.CProcessCallback()
 
             Dim oGlobals As New CProcessGlobals
 #Disable Warning BC40000
-            oGlobals.goProfile = New CProfile With {.Name = "Test", .ProfileMode = enuProfileMode.enuRT}
+            Dim oOmniScans As New GalteRix.COmniScans
+            oOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
+            oGlobals.goOmniScans = oOmniScans
+            Dim oPatternMgr As New VTPatternEngine80.CPatternManager
+            oPatternMgr.Initialize()
+            oGlobals.goVote = New VTVotingEngine80.CStrategyManager
             oGlobals.goAnalyzeServer = New CAnalyzeServer
-#Enable Warning BC40000
             Dim oLib As New CProcessLib
             oLib.Init()
+
+            ' The profile as File > New makes and opens it.
+            Directory.CreateDirectory(Path.Combine(Dir, "PROFILES"))
+            Dim sProfile As String = Path.Combine(Dir, "PROFILES", "Test.vtp")
+            Dim oDB As DAO.Database = goDBEngine.CreateDatabase(sProfile, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+            oDB.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT)")
+            oDB.Close()
+            goGlobals.gdbProfile = goDBEngine.OpenDatabase(sProfile)
+            goProfileIni = New CIni(sProfile, "INI")
+            oGlobals.goProfile = New CProfile With {.Name = "Test", .ProfileMode = enuProfileMode.enuRT}
+            oPatternMgr.LoadSettings(sProfile)
+            goVote.LoadStrategies(sProfile, enuProfileMode.enuRT, New CSymbol, False)
+#Enable Warning BC40000
         End SyncLock
     End Sub
 
