@@ -62,7 +62,8 @@ Public Module modPatterns
     Private Function WritePatternStats(ByVal oDP As COTDPBase, ByVal oPatternInfo As CPatternInfo, ByVal nPower As enuPatternPower) As Integer
         Dim oQuery As dao.QueryDef
 
-        oQuery = VTUtility80.modUtilityMain.goGlobals.gdbProfile.CreateQueryDef("", "UPDATE [" & PATTERN_STATS_TABLE & CInt(nPower) & "] SET [Date] = [parDATE], [PName] = [parPNAME], [PAT] = [parPAT], [STR] = [parSTR], [PD] = [parPD]" & _
+        oQuery = VTUtility80.modUtilityMain.goGlobals.gdbProfile.CreateQueryDef("", "PARAMETERS [parDATE] DateTime, [parPNAME] Text, [parPAT] Text, [parSTR] Short, [parPD] Short, " & _
+            "[parSYMBOL] Text, [parCOUNTRY] Text, [parEXCHANGE] Text, [parSYMBOLTYPE] Short, [parPERIODICITY] Short, [parCOMPRESSION] Short; UPDATE [" & PATTERN_STATS_TABLE & CInt(nPower) & "] SET [Date] = [parDATE], [PName] = [parPNAME], [PAT] = [parPAT], [STR] = [parSTR], [PD] = [parPD]" & _
             " WHERE [Symbol] = [parSYMBOL] AND [Country] = [parCOUNTRY] AND [Exchange] = [parEXCHANGE] AND [SymbolType] = [parSYMBOLTYPE] AND [Periodicity] = [parPERIODICITY] AND [Compression] = [parCOMPRESSION]")
         oQuery.Parameters("parDATE").Value = oPatternInfo.FinalDate(nPower)
         oQuery.Parameters("parPNAME").Value = oPatternInfo.FinalPattern(nPower)

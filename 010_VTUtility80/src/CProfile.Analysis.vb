@@ -194,6 +194,7 @@ Partial Public Class CProfile
             "SYMBOL", "COUNTRY", "EXCHANGE", "SYMBOLTYPE"}
         Dim sColumns As String = "[Name], [Periodicity], [Compression]"
         Dim sValues As String = "[parNAME], [parPERIODICITY], [parCOMPRESSION]"
+        Dim sParameters As String = "PARAMETERS [parNAME] Text, [parPERIODICITY] Short, [parCOMPRESSION] Short"
         Dim oQuery As dao.QueryDef
 
         If oDB Is Nothing Then Return Nothing
@@ -211,8 +212,13 @@ Partial Public Class CProfile
         For Each sField As String In asFields
             sColumns &= ", [" & sField & "]"
             sValues &= ", [par" & sField & "]"
+            Select Case sField
+                Case "STRATEGY", "PAT", "PNAME", "SYMBOL", "COUNTRY", "EXCHANGE" : sParameters &= ", [par" & sField & "] Text"
+                Case "SIGRUNDATE" : sParameters &= ", [par" & sField & "] DateTime"
+                Case Else : sParameters &= ", [par" & sField & "] Double"
+            End Select
         Next
-        oQuery = oDB.CreateQueryDef("", "INSERT INTO [" & SIGNAL_STATS_TABLE & "] (" & sColumns & ") VALUES (" & sValues & ")")
+        oQuery = oDB.CreateQueryDef("", sParameters & "; INSERT INTO [" & SIGNAL_STATS_TABLE & "] (" & sColumns & ") VALUES (" & sValues & ")")
         oQuery.Parameters("parNAME").Value = sStrategy
         oQuery.Parameters("parPERIODICITY").Value = CInt(nPeriodicity)
         oQuery.Parameters("parCOMPRESSION").Value = nCompression
@@ -228,6 +234,7 @@ Partial Public Class CProfile
     Public Function Get_MasterStrategyQuery(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oSignals As CVotingSignalsBase) As dao.QueryDef
         Dim oDB As dao.Database = goGlobals.gdbProfile
         Dim sSet As String = ""
+        Dim sParameters As String = "PARAMETERS [parSYMBOL] Text, [parCOUNTRY] Text, [parEXCHANGE] Text, [parSYMBOLTYPE] Short"
         Dim sColumn As String
 
         If oDB Is Nothing OrElse goVote Is Nothing OrElse goVote.NumStrategies = 0 Then Return Nothing
@@ -238,8 +245,9 @@ Partial Public Class CProfile
                 oDB.Execute("ALTER TABLE [" & FOCUS_LIST_TABLE & "] ADD COLUMN [" & sColumn & "] LONG")
             End If
             sSet &= IIf(sSet.Length = 0, "", ", ") & "[" & sColumn & "] = [par" & goVote.Strategy(i) & "]"
+            sParameters &= ", [par" & goVote.Strategy(i) & "] Long"
         Next
-        Return oDB.CreateQueryDef("", "UPDATE [" & FOCUS_LIST_TABLE & "] SET " & sSet & _
+        Return oDB.CreateQueryDef("", sParameters & "; UPDATE [" & FOCUS_LIST_TABLE & "] SET " & sSet & _
             " WHERE [Symbol] = [parSYMBOL] AND [Country] = [parCOUNTRY] AND [ExchangeName] = [parEXCHANGE] AND [Type] = [parSYMBOLTYPE]")
     End Function
 

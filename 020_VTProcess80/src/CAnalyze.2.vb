@@ -212,7 +212,8 @@ Partial Public Class CAnalyze
         '=======================================================
         'Set the symbol strategies
         Call moSymbol.Initialize(msSymbol, msCountry, msExchange, mnSymbolType)
-        sSymStrategies = Trim(moSymbol.GetString("Strategies"))
+        ' A symbol without a record in the symbols database has no strategies of its own.
+        If moSymbol.FieldExists("Strategies", enuFieldType.text) Then sSymStrategies = Trim(moSymbol.GetString("Strategies"))
         ' The comparisons ignore case. "(none)" disables the symbol, while "(all)" or an empty
         ' string enables every enabled strategy. In those two cases asStrategies keeps whatever
         ' value the caller's settings held.
@@ -577,7 +578,7 @@ Partial Public Class CAnalyze
                         End If
                     End If
                     ' 5.50Cr.01 - Fix Cr.01b.2 often causes a crash on large SPX and Lg Cap Stock reanalyzes 3/17/04
-                    If tSettings.bOptimizeAsNeeded Then tSettings.dSymBTStartDate = moSymbol.GetDate("BTStart", False)
+                    If tSettings.bOptimizeAsNeeded AndAlso moSymbol.FieldExists("BTStart", enuFieldType.Date) Then tSettings.dSymBTStartDate = moSymbol.GetDate("BTStart", False)
                     Call RunSignalsPC(oPeriod, tSettings, bForce, bForceOptimize, bCalcGroupStats)
                     'Set the bChanges variable appropriately
                     bChanges = bChanges Or bForce Or tSettings.bOptimized

@@ -15,8 +15,15 @@ Partial Public Class CAnalyze
         Dim sFNCS As String = String.Empty
         Try
             moSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
-            ' The symbol's data, released again by ReleaseDataObject.
-            If moData Is Nothing Then moData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+            ' The symbol's data, released again by ReleaseDataObject, with the profile's analysed
+            ' time frames; it is loaded when it is new.
+            If moData Is Nothing Then
+                moData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+                For i As Integer = 0 To goVote.NumPeriods - 1
+                    If goVote.Period(i).Analyze Then moData.AddPCToLoad(goVote.Period(i))
+                Next
+                If Not moData.InitialDataLoaded Then moData.LoadData()
+            End If
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             ' Only exceptions accepted by FilterNativeException reach this handler; any other
             ' exception propagates to the caller. The filter runs before the stack unwinds and

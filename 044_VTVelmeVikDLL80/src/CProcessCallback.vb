@@ -260,7 +260,30 @@ Public Class CProcessCallback
     Public Sub RunTestsAndSignals(ByVal bDoTests As Boolean, ByVal bDoSignals As Boolean, ByVal dDateMarket As Date, ByVal dDateSignals As Date, ByVal nSubSet As Short, ByVal bLabMode As Boolean, ByVal nTrainingPass As enuNeuralNetworkPass, ByVal bGroupComponents As Boolean, ByVal bRunPortfolioSimulation As Boolean, ByVal bCacheData As Boolean) Implements IOTProcessCallback.RunTestsAndSignals
     End Sub
 
+    ''' <summary>
+    ''' The focus list of each strategy, and of all strategies, at each time frame analysed: a
+    ''' table FocusList_strategy_periodicity_compression of the profile, made when missing, where
+    ''' the analysis lists the symbols it found signals for.
+    ''' </summary>
     Public Sub UpdateAllStrategyTables() Implements IOTProcessCallback.UpdateAllStrategyTables
+        Dim oPeriod As CPeriod
+        Dim sTable As String
+
+        If goGlobals.gdbProfile Is Nothing OrElse goVote Is Nothing Then Exit Sub
+        Dim colStrategies As New List(Of String) From {VTProcess80.modMain.ALLSTRATEGIES}
+        For i As Integer = 0 To goVote.NumStrategies - 1
+            colStrategies.Add(goVote.Strategy(i))
+        Next
+        For nPeriod As Integer = 0 To goVote.NumPeriods - 1
+            oPeriod = goVote.Period(nPeriod)
+            If Not oPeriod.Analyze Then Continue For
+            For Each sStrategy As String In colStrategies
+                sTable = "FocusList_" & sStrategy & "_" & CInt(oPeriod.Periodicity) & "_" & oPeriod.Compression
+                If Not DAOTableExists(goGlobals.gdbProfile, sTable) Then
+                    goGlobals.gdbProfile.Execute("CREATE TABLE [" & sTable & "] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT, [Tag] LONG)")
+                End If
+            Next
+        Next
     End Sub
 
     Public Sub PreventShadows(ByVal bReRender As Boolean) Implements IOTProcessCallback.PreventShadows

@@ -45,8 +45,33 @@ Partial Public Class CVTMDIMain
         Else
             moProcessGlobals.goProfile = New CProfile With {.Name = IO.Path.GetFileNameWithoutExtension(sProfile), .ProfileMode = enuProfileMode.enuRT}
             moPatternMgr.LoadSettings(sProfile)
+            LoadProfileTimeframes()
             goVote.LoadStrategies(sProfile, enuProfileMode.enuRT, New VTProcess80.CSymbol, False)
+            goOTProcessCallback.UpdateAllStrategyTables()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' The open profile's timeframes (its INI section Timeframes, as Options > Timeframes keeps
+    ''' them: periodicity, compression, strategies and patterns analysed, bars loaded up to 2000)
+    ''' become the strategy manager's; those analysed run in the analysis.
+    ''' </summary>
+    Public Shared Sub LoadProfileTimeframes()
+        Dim oPeriod As CPeriod
+        Dim nPeriodicity As enuPeriodicity
+        Dim nCompression As Short
+
+        goVote.ClearPeriods()
+        For i As Integer = 0 To CInt(goProfileIni.LoadData("Timeframes", "NumTimeframes", 0)) - 1
+            nPeriodicity = CType(goProfileIni.LoadData("Timeframes", "Periodicity_" & i, -100), enuPeriodicity)
+            nCompression = CShort(goProfileIni.LoadData("Timeframes", "Compression_" & i, 1))
+            If nPeriodicity = -100 OrElse nCompression < 1 Then Continue For
+            oPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
+            oPeriod.AnalyzeStrategies = goProfileIni.LoadData("Timeframes", "Voting_" & i, False)
+            oPeriod.AnalyzePatterns = goProfileIni.LoadData("Timeframes", "Patterns_" & i, False)
+            oPeriod.MinRecs = Math.Min(2000, CInt(goProfileIni.LoadData("Timeframes", "BarsLoaded_" & i, 500)))
+            goVote.AddPeriod(oPeriod)
+        Next
     End Sub
 
     Private Sub StopProcessLibrary()

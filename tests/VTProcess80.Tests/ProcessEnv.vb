@@ -56,9 +56,17 @@ Friend NotInheritable Class ProcessEnv
             oDB.Close()
             goGlobals.gdbProfile = goDBEngine.OpenDatabase(sProfile)
             goProfileIni = New CIni(sProfile, "INI")
+            ' Options > Timeframes: daily bars, strategies and patterns analysed.
+            goProfileIni.SaveData("Timeframes", "NumTimeframes", 1)
+            goProfileIni.SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
+            goProfileIni.SaveData("Timeframes", "Compression_0", 1)
+            goProfileIni.SaveData("Timeframes", "Voting_0", True)
+            goProfileIni.SaveData("Timeframes", "Patterns_0", True)
             oGlobals.goProfile = New CProfile With {.Name = "Test", .ProfileMode = enuProfileMode.enuRT}
             oPatternMgr.LoadSettings(sProfile)
+            VTVelmeVikDLL80.CVTMDIMain.LoadProfileTimeframes()
             goVote.LoadStrategies(sProfile, enuProfileMode.enuRT, New CSymbol, False)
+            goOTProcessCallback.UpdateAllStrategyTables()
 #Enable Warning BC40000
         End SyncLock
     End Sub
