@@ -107,6 +107,7 @@ Partial Public Class CVTMDIMain
         goGlobals.gdbProfile = goDBEngine.OpenDatabase(sProfile)
         goProfileIni = New CIni(sProfile, INI_TABLE)
         msProfilePath = sProfile
+        goPatternMgr.LoadSettings(sProfile)
         SetProcessProfile(sProfile)
 
         ' The caption names the profile; the recent profile list gets it on top.
@@ -121,6 +122,7 @@ Partial Public Class CVTMDIMain
         If msProfilePath.Length = 0 Then Exit Sub
 
         CloseAllCharts()
+        goPatternMgr.CloseProfile()
         If goProfileIni IsNot Nothing Then goProfileIni.Dispose()
         goProfileIni = Nothing
         If goGlobals.gdbProfile IsNot Nothing Then goGlobals.gdbProfile.Close()
@@ -236,6 +238,7 @@ Partial Public Class CVTMDIMain
         CloseProfile()
         StopProcessLibrary()
         goBrokerManager.Shutdown()
+        goPatternMgr.Dispose()
         moUI.KillTheApp()
     End Sub
 

@@ -1,11 +1,10 @@
 ''' <summary>
 ''' The process library (020 VTProcess80) joined to the program: at the start the trade periods,
 ''' the program's own data store, the callback the library calls back into the program by, the
-''' data library's objects (025: the scans, the options data, the OmniData store), the pattern
-''' engine, the voting engine's strategy manager (goVote), the analysis server and the library's
-''' globals (COT and seasonality, the licence checks); the open profile is the library's profile
-''' and world, and its strategies and pattern settings are loaded; the data feed's real-time
-''' manager is the data server's.
+''' data library's scans (OmniScans, made with the data library), the voting engine's strategy
+''' manager (goVote), the analysis server and the library's globals (COT and seasonality, the
+''' licence checks); the open profile is the library's profile and world, with its time frames,
+''' strategies and strategy focus lists; the data feed's real-time manager is the data server's.
 ''' </summary>
 Partial Public Class CVTMDIMain
 
@@ -13,21 +12,14 @@ Partial Public Class CVTMDIMain
 
     Private moProcessGlobals As VTProcess80.CProcessGlobals
     Private moProcessLib As VTProcess80.CProcessLib
-    Private moPatternMgr As VTPatternEngine80.CPatternManager
 
     Private Sub StartProcessLibrary()
         goTradePeriodMgr = New VTProcess80.CTradePeriodMgr
         goGlobals.goLoadSave = New VTProcess80.CLSDalriza(IO.Path.Combine(msAppPath, DATA_FOLDER))
-        goGlobals.goLSNSData = New GalteRix.CLSNSData
-        goGlobals.goOptionsDataManager = New GalteRix.COptionsDataManager
         goOTProcessCallback = New CProcessCallback(Me)
 
         moProcessGlobals = New VTProcess80.CProcessGlobals
-        Dim oOmniScans As New GalteRix.COmniScans
-        oOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
-        moProcessGlobals.goOmniScans = oOmniScans
-        moPatternMgr = New VTPatternEngine80.CPatternManager
-        moPatternMgr.Initialize()
+        moProcessGlobals.goOmniScans = moOmniScans
         moProcessGlobals.goVote = New VTVotingEngine80.CStrategyManager
         moProcessGlobals.goAnalyzeServer = New VTProcess80.CAnalyzeServer
         moProcessLib = New VTProcess80.CProcessLib
@@ -35,8 +27,8 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The open profile becomes the library's profile (and world), with its pattern settings and
-    ''' strategies; Nothing when it closes.
+    ''' The open profile becomes the library's profile (and world), with its time frames, strategies
+    ''' and strategy focus lists; Nothing when it closes.
     ''' </summary>
     Private Sub SetProcessProfile(ByVal sProfile As String)
         If moProcessGlobals Is Nothing Then Exit Sub
@@ -44,7 +36,6 @@ Partial Public Class CVTMDIMain
             moProcessGlobals.goProfile = Nothing
         Else
             moProcessGlobals.goProfile = New CProfile With {.Name = IO.Path.GetFileNameWithoutExtension(sProfile), .ProfileMode = enuProfileMode.enuRT}
-            moPatternMgr.LoadSettings(sProfile)
             LoadProfileTimeframes()
             goVote.LoadStrategies(sProfile, enuProfileMode.enuRT, New VTProcess80.CSymbol, False)
             goOTProcessCallback.UpdateAllStrategyTables()
@@ -77,8 +68,6 @@ Partial Public Class CVTMDIMain
     Private Sub StopProcessLibrary()
         If moProcessLib IsNot Nothing Then moProcessLib.Dispose()
         moProcessLib = Nothing
-        If moPatternMgr IsNot Nothing Then moPatternMgr.Dispose()
-        moPatternMgr = Nothing
     End Sub
 
     ''' <summary>
