@@ -54,32 +54,63 @@ Public Class DataTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Trades from the feed (its stand-in servers, which DALRIZA.INI in the shared data folder
+    ''' names) reach the symbol's data through the real-time manager and the data server, as Tools >
+    ''' Connect joins them: the last daily bar moves, and the data saved holds it.
+    ''' </summary>
     <Fact>
-    Public Sub RealTimeTradeMovesTheLastBarAndIsSavedBack()
+    Public Sub FeedTradesMoveTheLastBarAndAreSavedBack()
         ProcessEnv.WriteBars("AAPL", enuPeriodicity.Daily, 1, 5)
-        Dim oData As CRTData = Data("AAPL")
-        Try
-            oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
-            oData.LoadData("", 0)
+        Dim sDir As String = Path.Combine(ProcessEnv.Dir, "Feed")
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Directory.CreateDirectory(sDir)
+        Dim dStart As Date = Now
+        ' Yesterday's close (the feed's history), then two trades after the start.
+        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,AAPL,T,103,100{3}{1:yyyy-MM-dd HH:mm:ss},AAPL,T,104.5,10{3}{2:yyyy-MM-dd HH:mm:ss},AAPL,T,106,20{3}", dStart.AddDays(-1), dStart.AddSeconds(1), dStart.AddSeconds(2), vbLf))
+        Dim tFeed As Type = GetType(VTNaneXX80.RTNanexx)
+        Dim oData As CRTData = Nothing
+        Dim oManager As VTRTManager80.RTManager = Nothing
+        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, 25), oUI As New UIThread
+            oServer.Start(0)
+            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
+            File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
+            Try
+                oUI.Run(Sub()
+                            oManager = New VTRTManager80.RTManager
+                            oManager.CreateObject("", tFeed.FullName)
+                            oManager.EventsSubscribe(goDataServer)
+                            goDataServer.RTManager = oManager
+                            oManager.Initialize("", "trader", "secret", 5)
+                            oData = Data("AAPL")
+                            oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
+                            oData.LoadData("", 0)
+                            goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.AddRTData, oData, enuPeriodicity.Daily, 1, Date.MinValue, Date.MinValue, 0, enuSymbolTestPriority.enuPriorityBulk, 0, False, False)
+                        End Sub)
+                Dim oDaily As VTVotingEngine80.CDP = oData.DPObject(enuPeriodicity.Daily, 1)
+                Dim dEnd As Date = Now.AddSeconds(15)
+                Do Until oDaily.Close(4) = 106.0!
+                    If Now > dEnd Then Throw New TimeoutException("The feed's trades did not come; the last bar closes at " & oDaily.Close(4) & ", handle " & oData.Handle & ", connected " & goDataServer.RTConnected(enuService.enuServiceAll) & ", last " & oData.GetRTFieldDouble(enuField.enuFieldLast))
+                    Threading.Thread.Sleep(20)
+                Loop
+                Assert.Equal(5, oDaily.NumRec)
+                Assert.Equal(106.0!, oDaily.High(4))
+                Assert.Equal(103.5!, oDaily.Open(4))
+                Assert.Equal(106.0, oData.GetRTFieldDouble(enuField.enuFieldLast))
 
-            ' A trade as the real-time manager passes it on through the data server.
-            Dim anFields() As enuField = {enuField.enuFieldLast, enuField.enuFieldTradeSize, enuField.enuFieldTradeTime}
-            Dim aoValues() As Object = {150.0, 10.0, Now}
-            oData.OnFieldChange(3, anFields, aoValues, False)
-
-            Dim oDaily As VTVotingEngine80.CDP = oData.DPObject(enuPeriodicity.Daily, 1)
-            Assert.Equal(5, oDaily.NumRec)
-            Assert.Equal(150.0!, oDaily.Close(4))
-            Assert.Equal(150.0!, oDaily.High(4))
-            Assert.Equal(150.0, oData.GetRTFieldDouble(enuField.enuFieldLast))
-
-            oData.SaveData()
-            Dim adDate() As Date = Nothing, afO(), afH(), afL(), afC(), afV(), afOI() As Single, dSaved As Date
-            Assert.Equal(5, goGlobals.goLoadSave.LoadData("AAPL", "US", ProcessEnv.EXCHANGE, enuSymbolType.Stock, "", enuProfileMode.enuRT, 0, Now.AddDays(1), enuPeriodicity.Daily, 1, adDate, afO, afH, afL, afC, afV, afOI, dSaved))
-            Assert.Equal(150.0!, afC(4))
-        Finally
-            goDataServer.FreeReference(oData, Nothing)
-        End Try
+                oData.SaveData()
+                Dim adDate() As Date = Nothing, afO(), afH(), afL(), afC(), afV(), afOI() As Single, dSaved As Date
+                Assert.Equal(5, goGlobals.goLoadSave.LoadData("AAPL", "US", ProcessEnv.EXCHANGE, enuSymbolType.Stock, "", enuProfileMode.enuRT, 0, Now.AddDays(1), enuPeriodicity.Daily, 1, adDate, afO, afH, afL, afC, afV, afOI, dSaved))
+                Assert.Equal(106.0!, afC(4))
+            Finally
+                oUI.Run(Sub()
+                            goDataServer.RTManager = Nothing
+                            If oManager IsNot Nothing Then oManager.DestroyObject()
+                        End Sub)
+                If oData IsNot Nothing Then goDataServer.FreeReference(oData, Nothing)
+                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            End Try
+        End Using
     End Sub
 
     <Fact>
@@ -105,4 +136,40 @@ Public Class DataTests
         Assert.Same(oChart1, oData.DP(enuPeriodicity.Daily, 1))
     End Sub
 
+End Class
+
+''' <summary>
+''' A window thread of its own, as the program's: the real-time manager is made and called there and
+''' its events come there.
+''' </summary>
+Friend NotInheritable Class UIThread
+    Implements IDisposable
+
+    Private ReadOnly moThread As Threading.Thread
+    Private moControl As Control
+
+    Public Sub New()
+        Dim oReady As New Threading.ManualResetEvent(False)
+        moThread = New Threading.Thread(Sub()
+                                            moControl = New Control
+                                            moControl.CreateControl()
+                                            oReady.Set()
+                                            Application.Run()
+                                        End Sub)
+        moThread.SetApartmentState(Threading.ApartmentState.STA)
+        moThread.IsBackground = True
+        moThread.Start()
+        oReady.WaitOne()
+    End Sub
+
+    Public Sub Run(ByVal delWork As Action)
+        moControl.Invoke(delWork)
+    End Sub
+
+    ''' <summary>
+    ''' Mono's message loop does not end on ExitThread without a form: the thread is a background one.
+    ''' </summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        moControl.Invoke(New MethodInvoker(AddressOf Application.ExitThread))
+    End Sub
 End Class
