@@ -89,7 +89,7 @@ Public Class CUtility
     ''' The change of bar nRec's close from the bar before (nRec -1 means the last bar), in price
     ''' and in percent of the earlier close. Both are 0 without two bars.
     ''' </summary>
-    Public Shared Sub CalculateNetChange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByRef fNet As Single, ByRef fNetPct As Single)
+    Public Shared Sub CalculateNetChange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByRef fNet As Double, ByRef fNetPct As Double)
         fNet = 0
         fNetPct = 0
         If oDP Is Nothing Then Exit Sub
@@ -100,6 +100,19 @@ Public Class CUtility
             fNetPct = fNet / oDP.Close(nRec - 1) * 100
         End If
     End Sub
+
+    ''' <summary>
+    ''' The timeframes the strategy manager (goVote) holds, in its order. False, and the array
+    ''' untouched, when it holds none.
+    ''' </summary>
+    Public Function LoadPCs(ByRef aoPeriods() As CPeriod) As Boolean
+        If goVote Is Nothing OrElse goVote.NumPeriods = 0 Then Return False
+        ReDim aoPeriods(goVote.NumPeriods - 1)
+        For i As Integer = 0 To goVote.NumPeriods - 1
+            aoPeriods(i) = goVote.Period(i)
+        Next
+        Return True
+    End Function
 
     ''' <summary>
     ''' The periodicities and compressions of the timeframes the strategy manager (goVote) holds,

@@ -378,7 +378,7 @@ Partial Public Class CStrategyManager
         End Try
     End Sub
 
-    Public Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer
+    Public Function GetStrategyNames(ByRef asStrategyNames() As String) As Integer Implements IStrategyManager.GetStrategyNames
         Dim nNumStrategies As Integer
         Dim i As Integer
         Dim oStrategy As CStrategyMain

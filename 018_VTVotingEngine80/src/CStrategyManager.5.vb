@@ -53,7 +53,7 @@ Partial Public Class CStrategyManager
         End Get
     End Property
 
-    Public Overrides ReadOnly Property SettingsDate() As Date
+    Public Overrides ReadOnly Property SettingsDate() As Date Implements IStrategyManager.SettingsDate
         Get
             Dim sNativeStack As String = String.Empty
             Try

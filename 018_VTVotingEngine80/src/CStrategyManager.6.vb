@@ -225,7 +225,7 @@ ExitProcedure:
             ByRef tSettings As VTBase80.TypeAnalyzeSettings, _
             ByVal oSymbol As VTBase80.INSSymbol, _
             ByVal oResult As VTBase80.CVotingResultBase, _
-            ByRef oSignals As VTBase80.CVotingSignalsBase)
+            ByRef oSignals As VTBase80.CVotingSignalsBase) Implements VTUtility80.IStrategyManager.Analyze
 
         Dim i As Integer
         Dim nPeriod As VTUtility80.CPeriod

@@ -502,7 +502,7 @@ Partial Public Class CStrategyManager
 
     End Property
 
-    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
+    Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod Implements VTUtility80.IStrategyManager.Period
         Get
             Dim sMsg As String = String.Empty
             Try

@@ -10,11 +10,9 @@ Imports VTUtility80.modGlobals
 Imports VTBase80.modTraderTypes
 Imports VTBase80.modMain
 Imports VCheck.modLocalize
-Imports GalteRix.modNSDataMain
 Imports VTVotingEngine80
 Imports VTPatternEngine80
 
-<ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> _
 Partial Public Class CAnalyze
 	Implements VTBase80.IOTDataNotify, VTBase80.IAnalyze, IDisposable
 
@@ -487,7 +485,7 @@ Partial Public Class CAnalyze
 		Dim nRecord As Integer = PCRecord(nPeriodicity, nCompression, False)
 		If nRecord < 0 Then Return ""
 
-		Dim oSignals As VTBase80.INSVotingSignals
+		Dim oSignals As VTBase80.CVotingSignalsBase
 		' When there is no signal, the default setup is used only if UseDefaultSetupWhenNoSignal
 		' is set. Otherwise the result is "".
 		Dim sReturnValue As String = TIIf(goEasySetupManager.UseDefaultSetupWhenNoSignal, goEasySetupManager.DefaultSetup, "")
@@ -562,7 +560,7 @@ Partial Public Class CAnalyze
 	''' Gathers group statistics for every strategy enabled on this timeframe and then for "All
 	''' Strategies". Each result is written into oSignals at the current bar count.
 	''' </summary>
-	Private Sub RunGroupSignalsPC(ByVal oPeriod As VTUtility80.CPeriod, ByVal oSignals As VTBase80.INSVotingSignals)
+	Private Sub RunGroupSignalsPC(ByVal oPeriod As VTUtility80.CPeriod, ByVal oSignals As VTBase80.CVotingSignalsBase)
 		If moData Is Nothing Then Exit Sub
 
 		Dim oDP As VTBase80.COTDPBase

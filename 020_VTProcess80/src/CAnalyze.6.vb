@@ -2,8 +2,6 @@ Option Explicit On
 Imports System.Runtime.InteropServices
 Imports VTBase80
 Imports VTUtility80
-<ComClass(CAnalyze.ClassId, CAnalyze.InterfaceId), _
- Guid(CAnalyze.ClassId)> _
 Partial Public Class CAnalyze
     Implements VTBase80.IOTDataNotify
     Implements VTBase80.IAnalyze
@@ -13,10 +11,19 @@ Partial Public Class CAnalyze
     Public Const ClassId As String = "3F587535-CBBF-4453-93D6-D121679182A9"
     Public Const InterfaceId As String = "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931"
 #End Region
-    Public Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase80.enuSymbolType) Implements VTBase80.IAnalyze.Initialize
+    Public Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase80.enuSymbolType)
         Dim sFNCS As String = String.Empty
         Try
             moSymbol.Initialize(sSymbol, sCountry, sExchange, nSymbolType)
+            ' The symbol's data, released again by ReleaseDataObject, with the profile's analysed
+            ' time frames; it is loaded when it is new.
+            If moData Is Nothing Then
+                moData = goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+                For i As Integer = 0 To goVote.NumPeriods - 1
+                    If goVote.Period(i).Analyze Then moData.AddPCToLoad(goVote.Period(i))
+                Next
+                If Not moData.InitialDataLoaded Then moData.LoadData()
+            End If
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sFNCS)
             ' Only exceptions accepted by FilterNativeException reach this handler; any other
             ' exception propagates to the caller. The filter runs before the stack unwinds and
@@ -26,12 +33,12 @@ Partial Public Class CAnalyze
         End Try
     End Sub
 
-    Public Sub SaveOrders(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings) Implements VTBase80.IAnalyze.SaveOrders
+    Public Sub SaveOrders(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings)
 
         Dim sFNCS As String = String.Empty
         Try
             Dim oDP As VTBase80.COTDPBase
-            Dim oSignal As VTBase80.INSVotingSignals
+            Dim oSignal As VTBase80.CVotingSignalsBase
             Dim i As Integer
             Dim j As Integer
 
@@ -174,7 +181,7 @@ TrapExitResumeRet:
     ''' Returns the default Date when no record exists for the periodicity and compression. The same
     ''' default is returned when an exception is logged. FindPCIndex never creates a record.
     ''' </summary>
-    Public Function BTStartDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date Implements VTBase80.IAnalyze.BTStartDate
+    Public Function BTStartDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date
         Dim sFNCS As String = String.Empty
         Try
             Dim nPCIndex As Integer
@@ -196,7 +203,7 @@ TrapExitResumeRet:
     ''' Same lookup rules as BTStartDate: the default Date for an unknown periodicity and
     ''' compression or after a logged exception.
     ''' </summary>
-    Public Function BTEndDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date Implements VTBase80.IAnalyze.BTEndDate
+    Public Function BTEndDate(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date
         Dim sFNCS As String = String.Empty
         Try
             Dim nPCIndex As Integer
@@ -214,7 +221,7 @@ TrapExitResumeRet:
         End Try
     End Function
 
-    Public Property ShowReinforcedSignals() As Boolean Implements VTBase80.IAnalyze.ShowReinforcedSignals
+    Public Property ShowReinforcedSignals() As Boolean
         Get
             Dim sFNCS As String = String.Empty
             Try
@@ -234,7 +241,7 @@ TrapExitResumeRet:
     ''' Returns the default Date when no record exists, so callers cannot tell "never voted" from
     ''' "unknown timeframe".
     ''' </summary>
-    Public Function LastVote(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date Implements VTBase80.IAnalyze.LastVote
+    Public Function LastVote(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) As Date
         Dim sFNCS As String = String.Empty
         Try
             Dim nPCIndex As Integer
@@ -330,7 +337,7 @@ TrapExitResumeRet:
                 Call goWorld.PCByIndex(i, nPeriodicity, nCompression, bForceCN, bForceSetup)
                 If bSetupOnly = True Then bForceSetup = False : bForceCN = False
                 nPCIndex = PCRecord(nPeriodicity, nCompression)
-                Dim dp As VTBase80.INSDP = oRTData.DPObject(nPeriodicity, nCompression)
+                Dim dp As VTBase80.CNSDPBase = oRTData.DPObject(nPeriodicity, nCompression)
                 ' A changed bar count always queues and clears bForceAnalyze. With an unchanged
                 ' count, a forced analysis is queued once and bForceAnalyze blocks re-queueing
                 ' until the count changes.
@@ -540,7 +547,7 @@ TrapExitResumeRet:
                 tBarInfo.tQuote.fOpenInt = oDP.OpenInt(oDP.NumRec - 1)
             End If
             tBarInfo.ToBinary(oWriter)
-            matPCS(nPCIndex).oSignals.ToBinary(oWriter, True, False, False, False, False, 1)
+            CObj(matPCS(nPCIndex).oSignals).ToBinary(oWriter, True, False, False, False, False, 1)
             oResult = goVote.GetResult(msSymbol, msCountry, msExchange, mnSymbolType)
             ' GetBuffer returns the stream's whole backing array, which may include unused bytes
             ' past the written data.
@@ -571,7 +578,7 @@ TrapExitResumeRet:
     ''' Does nothing when no data is attached. Cleared pattern info must be rebuilt before it is
     ''' used again.
     ''' </summary>
-    Public Sub ResetPatternStats(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short) Implements VTBase80.IAnalyze.ResetPatternStats
+    Public Sub ResetPatternStats(ByVal nPeriodicity As VTBase80.enuPeriodicity, ByVal nCompression As Short)
         Dim sFNCS As String = String.Empty
         Try
             Dim i As Integer

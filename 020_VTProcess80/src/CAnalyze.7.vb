@@ -9,9 +9,8 @@ Imports VTVotingEngine80
 Imports System.Runtime.InteropServices
 
 
-<ComClass("3F587535-CBBF-4453-93D6-D121679182A9", "C827E7F9-DDC5-495E-BFEB-8C4BA5B09931")> _
 Partial Public Class CAnalyze
-    Inherits IOTDataNotify : Implements IAnalyze, IDisposable
+    Implements IOTDataNotify, IAnalyze, IDisposable
 
     '11-05-10
 #Region " Public Vote - Parameters Changed "
@@ -95,7 +94,7 @@ DisposeCopy:
 #Region " UpdateGeometrySignal - Thread Safe "
     ' Created update Geometry signals so we can control when "Select Symbol By Signal" changes.
     ' Thread Safe - Not modifying classvariables
-    Private Sub UpdateGeometrySignal(ByVal oVote As CStrategyManager, ByVal oDP As INSDP, ByVal oGeometry As CGeometry, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nPatternPower As enuPatternPower, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRefreshPatterns As Boolean, ByVal bRunStrategy As Boolean, ByVal bRunPattern As Boolean)
+    Private Sub UpdateGeometrySignal(ByVal oVote As CStrategyManager, ByVal oDP As CNSDPBase, ByVal oGeometry As CGeometry, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nPatternPower As enuPatternPower, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRefreshPatterns As Boolean, ByVal bRunStrategy As Boolean, ByVal bRunPattern As Boolean)
         Dim nPCIndex As Integer
         'hold off setting until the end.. it causes all the display to reset and we don't want that constantly throughout the process.
         Dim nMainSig As Integer
@@ -123,7 +122,7 @@ DisposeCopy:
 
             If Not matPCS(nPCIndex).oSignals Is Nothing Then
                 Dim ptStrategy As VTBase80.TSTATS
-                Dim oSignals As INSVotingSignals
+                Dim oSignals As CVotingSignalsBase
                 oSignals = matPCS(nPCIndex).oSignals.GetSignals(oVote.BestStrategy)
                 If oSignals Is Nothing Then
                     oGeometry.SetSignalData(enuSignal.sigNoSignal, 0)
@@ -225,7 +224,7 @@ DisposeCopy:
                         End If
 
                         'Check even while playing back and sliding along.. don't want the left most pattern to disappear... we have to check if the current pattern has 'disappeared' off the left of the graph. or been outside the right edge of the graph several bars ago (by the visibility).
-                        If goPatternMgr.PatternVisibility = CPatternPlotManager.enuPatternVisibility.pvInRangeOnly And goPatternMgr.RightEdge <= oDP.NumRec Then
+                        If goPatternMgr.PatternVisibility = CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityRightEdge And goPatternMgr.RightEdge <= oDP.NumRec Then
                             Dim nPatternIndex As Integer
                             ' This is the first bar of the visible window. For example, nRecLast
                             ' 300 with RightEdge 100 gives 201, and a pattern whose final date is
@@ -276,7 +275,7 @@ DisposeCopy:
 
 #Region " Set Multi-Timeframe Signal - Thread Safe "
     '!!!!!!!!!!!!!!!THREAD SAFE.. no modifying class variables.
-    Private Sub SetMTSignals(ByVal oVote As CStrategyManager, ByVal oDP As INSDP, ByVal oGeometry As CGeometry, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRunStrategy As Boolean)
+    Private Sub SetMTSignals(ByVal oVote As CStrategyManager, ByVal oDP As CNSDPBase, ByVal oGeometry As CGeometry, ByVal bUseOffset As Boolean, ByVal dOffset As Date, ByVal bRunStrategy As Boolean)
         Dim nPCIndex As Integer
         Dim nTrueIndex As Integer
         Dim nRecLast As Integer
@@ -309,7 +308,7 @@ DisposeCopy:
                     Dim nFinalSignals As Integer
                     Dim bLastBar As Boolean
                     Dim nMTSig As Integer
-                    Dim oSignals As INSVotingSignals
+                    Dim oSignals As CVotingSignalsBase
                     Dim taSigData() As Integer
                     Dim taRecData() As Integer
                     Dim taPastData() As Short
@@ -450,7 +449,7 @@ DisposeCopy:
         Dim nLastRec As Integer
         Dim nPCIndex As Integer
         Dim oPatternsInfo As New CPatternInfo
-        Dim oSignals As VTBase80.INSVotingSignals
+        Dim oSignals As VTBase80.CVotingSignalsBase
         Dim oTPBase As VTBase80.INSTradePeriodPC
         Dim nSetupIndex As Integer
 
@@ -485,7 +484,7 @@ DisposeCopy:
                 lMinorStart1 = Timer
                 If oVote.NumStrategies > 0 Then
 
-                    goProcess.ProcessMajor = VTBase80.TL("%1: Analyzing Strategies...", oDP.Symbol)
+                    goProcess.ProcessMajor = TL("%1: Analyzing Strategies...", oDP.Symbol)
                     'Add the margin to the symbol.
                     If mnSymbolType = enuSymbolType.binary_option And oDP.Periodicity = nMinPeriodicity And oDP.Compression = nMinCompression Then
                         ' When the margin is not valid, profit data is calculated at the last bar
@@ -496,11 +495,11 @@ DisposeCopy:
 
                     ' Covers every record from nFirstRec. For example, 500 records gives start 0
                     ' and count 500.
-                    CType(oVote, INSStrategyBlock).Analyze(CType(oDP, INSDP), nPeriodicity, nCompression, nFirstRec, nLastRec - nFirstRec + 1, False, tSettings, moSymbol, oSignals)
+                    CType(oVote, CStrategyBlockBase).Analyze(CType(oDP, CNSDPBase), nPeriodicity, nCompression, nFirstRec, nLastRec - nFirstRec + 1, False, tSettings, moSymbol, Nothing, oSignals)
 
                     ' why should we save the orders just because we are running this half of patterns.. (this could be nested more appropriately)
                     If goAnalyzeServer.AnalyzeUpdateOrders = True Then
-                        goProcess.ProcessMajor = VTBase80.TL("%1: Saving Results", oDP.Symbol)
+                        goProcess.ProcessMajor = TL("%1: Saving Results", oDP.Symbol)
                         ' Each child's orders are saved first, then the parent's.
                         UpdateOrders(sProfileName, oVote, oSignals, oDP, nPeriodicity, nCompression, tSettings)
                     End If
@@ -571,7 +570,7 @@ DisposeCopy:
 
 #Region " GetDPRecord - Thread Safe "
 
-    Private Function GetDPRecord(ByVal oDP As INSDP, ByVal bUseOffset As Boolean, ByVal dOffset As Date) As Integer
+    Private Function GetDPRecord(ByVal oDP As CNSDPBase, ByVal bUseOffset As Boolean, ByVal dOffset As Date) As Integer
         If bUseOffset Then
             ' Get the record that is visible and vote on it.
             If oDP.Period.TimeBased Then
@@ -634,7 +633,7 @@ DisposeCopy:
     End Function
 #End Region
 
-    Public Sub Revote() Implements IAnalyze.Revote
+    Public Sub Revote()
         Dim nativeExceptionInfo As String = String.Empty
         Try
 
@@ -654,9 +653,9 @@ DisposeCopy:
 
     '11-05-10 v8.3
 #Region " Update Orders from VoteEngline "
-    Private Sub UpdateOrders(ByVal sProfileName As String, ByVal oStrategyMgr As CStrategyManager, ByVal oSignals As VTBase80.INSVotingSignals, ByVal oDP As INSDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings)
+    Private Sub UpdateOrders(ByVal sProfileName As String, ByVal oStrategyMgr As CStrategyManager, ByVal oSignals As VTBase80.CVotingSignalsBase, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As VTBase80.TypeAnalyzeSettings)
         Dim nIndex As Integer
-        Dim oSignal As INSVotingSignals
+        Dim oSignal As CVotingSignalsBase
         Dim ptStrategy As VTBase80.TSTATS
 
         For nIndex = 0 To oSignals.NumChildSignals - 1

@@ -11,15 +11,16 @@ End Enum
     enuTermShort = 0
     enuTermMedium = 1
     enuTermLong = 2
+    ' The names the process library (020) uses for these values:
+    ShortTerm = enuTermShort
+    LongTerm = enuTermLong
     ' The names the voting engine (018) uses for these values:
     [Short] = enuTermShort
-    ShortTerm = enuTermShort
     enuShortTerm = enuTermShort
     TERM_REGULAR = enuTermShort
     Medium = enuTermMedium
     MediumTerm = enuTermMedium
     [Long] = enuTermLong
-    LongTerm = enuTermLong
     None = enuTermNone
 End Enum
 

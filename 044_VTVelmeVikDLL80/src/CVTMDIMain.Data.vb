@@ -1,8 +1,8 @@
 ''' <summary>
 ''' The data library (025 GalteRix) joined to the program: at the start the OmniData batch
 ''' download, the options data, the OmniData data source and OmniScans are made and handed to the
-''' program through CGlobals (CProcessGlobals' goOmniScans waits for 020); the data settings are
-''' the product's settings file (DALRIZA.INI in the shared data folder, [OmniData]: Path, and
+''' program through CGlobals (OmniScans through the process library's CProcessGlobals); the data
+''' settings are the product's settings file (DALRIZA.INI in the shared data folder, [OmniData]: Path, and
 ''' UserID and Password stored TripleDES-encrypted as Base64). The symbol lists window, the data
 ''' update and the data servers' settings are the menus' jobs here.
 ''' </summary>

@@ -108,6 +108,7 @@ Partial Public Class CVTMDIMain
         goProfileIni = New CIni(sProfile, INI_TABLE)
         msProfilePath = sProfile
         goPatternMgr.LoadSettings(sProfile)
+        SetProcessProfile(sProfile)
 
         ' The caption names the profile; the recent profile list gets it on top.
         moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)
@@ -126,6 +127,7 @@ Partial Public Class CVTMDIMain
         goProfileIni = Nothing
         If goGlobals.gdbProfile IsNot Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
+        SetProcessProfile("")
         Log("Profile closed: {0}", msProfilePath)
         msProfilePath = String.Empty
 
@@ -234,6 +236,7 @@ Partial Public Class CVTMDIMain
         goGlobals.gbExit = True
         Log("--- Exit ---")
         CloseProfile()
+        StopProcessLibrary()
         goBrokerManager.Shutdown()
         goPatternMgr.Dispose()
         moUI.KillTheApp()

@@ -57,6 +57,7 @@ Partial Public Class CVTMDIMain
         ' The voting engine with the plug-ins of the program's Dlls, Plugins and SDK folders, under
         ' the same licence.
         VTVotingEngine80.CVotingEngineLib.Initialize(msAppPath, "VelmeVik.Log", New SortedList)
+        StartProcessLibrary()
 
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)

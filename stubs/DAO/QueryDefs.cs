@@ -18,6 +18,9 @@ namespace DAO
 
         public QueryDef CreateQueryDef(string Name = null, string SQLText = null)
         {
+            // A query without a name is temporary (DAO's CreateQueryDef("")): it is not stored.
+            if (string.IsNullOrEmpty(Name))
+                return new QueryDef(this, "", SQLText ?? "");
             using (var oCmd = Connection.CreateCommand())
             {
                 oCmd.CommandText = "CREATE TABLE IF NOT EXISTS [" + QUERYDEFS_TABLE + "] ([Name] TEXT COLLATE NOCASE PRIMARY KEY, [SQL] TEXT)";
@@ -201,5 +204,17 @@ namespace DAO
 
         public string Name { get; }
         public object Value { get; set; }
+        /// <summary>The data type of the value given (DAO's Parameter.Type).</summary>
+        public DataTypeEnum Type => Field.TypeOf(Value == null || Value is DBNull ? typeof(string) : Value.GetType(), null);
+        /// <summary>Every parameter of a stored query is an input (DAO's Parameter.Direction).</summary>
+        public ParameterDirectionEnum Direction => ParameterDirectionEnum.dbParamInput;
+    }
+
+    public enum ParameterDirectionEnum
+    {
+        dbParamInput = 1,
+        dbParamOutput = 2,
+        dbParamInputOutput = 3,
+        dbParamReturnValue = 4
     }
 }
