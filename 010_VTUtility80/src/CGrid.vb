@@ -49,6 +49,8 @@ Public Class CGrid
         enuMultiSelectNoModify
         enuMultiSelectSimple
         enuMultiSelectExtended
+        ' The names the chart core (039) uses for these values:
+        Simple = enuMultiSelectSimple
     End Enum
 
 #End Region

@@ -18,7 +18,31 @@ Partial Public Class CPeriod
         enuShortTL = 5
         enuXShort = 6
         enuXShortTL = 7
+        ' The names the chart core (039) uses for these values:
+        Full = enuNiceCaseTL
     End Enum
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' A period of the given periodicity and compression (its base the same).
+    ''' </summary>
+    Public Sub New(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+        Periodicity = nPeriodicity
+        Compression = nCompression
+    End Sub
+
+    ''' <summary>
+    ''' A copy of another period: periodicity, compression, base and parameters.
+    ''' </summary>
+    Public Sub New(ByVal oPeriod As IPeriod)
+        Periodicity = oPeriod.Periodicity
+        Compression = oPeriod.Compression
+        BasePeriodicity = oPeriod.BasePeriodicity
+        BaseCompression = oPeriod.BaseCompression
+        Parameters = oPeriod.Parameters
+    End Sub
 
     Private ReadOnly Property IPeriod_Intraday() As Boolean Implements IPeriod.Intraday
         Get

@@ -437,6 +437,46 @@ Public Enum enuGraphType
     enuGraphTypeOutsideRange
     ' The names the other parts use for these values:
     IGraphEx = enuGraphTypeChart
+    ' The names the chart core (039) uses for these values:
+    GRAPHTYPE_LINE = enuGraphTypeLine
+    GRAPHTYPE_SEGMENT = enuGraphTypeSegment
+    GRAPHTYPE_RAY = enuGraphTypeRay
+    GRAPHTYPE_EIGHTS = enuGraphTypeEights
+    GRAPHTYPE_FIBONACCI_RETRACEMENT = enuGraphTypeFibonacciRetracement
+    GRAPHTYPE_FULCRUM = enuGraphTypeFulcrum
+    GRAPHTYPE_ALERT_TRENDLINE = enuGraphTypeAlert
+    GRAPHTYPE_ALERT_LINE = 100
+    GRAPHTYPE_ALERT_SEGMENT
+    GRAPHTYPE_ALERT_RAY
+    GRAPHTYPE_ALERT_EIGHTS
+    GRAPHTYPE_ALERT_FULCRUM
+    GRAPHTYPE_ALERT_FULCRUMBLOCK
+    GRAPHTYPE_FULCRUMBLOCK
+    GRAPHTYPE_RANGEBAR
+    GRAPHTYPE_CHANNEL
+    GRAPHTYPE_DOUBLETOP
+    GRAPHTYPE_DOUBLEBOTTOM
+    GRAPHTYPE_ENCLOSUREBAR
+    GRAPHTYPE_FFREABIDF
+    GRAPHTYPE_FIBAREAWIDTHPX
+    GRAPHTYPE_GAPSTAR
+    GRAPHTYPE_LASTPTSPECTRUM
+    GRAPHTYPE_LONGMOMOCONTACT
+    GRAPHTYPE_MAXSPECTRUM
+    GRAPHTYPE_MAXSPECTRUMCONTACT
+    GRAPHTYPE_MINVOLUMEPIXELS
+    GRAPHTYPE_OPTIONGENERAL
+    GRAPHTYPE_OPTIONSIMPLETARGET
+    GRAPHTYPE_OPTIONSTWODOTS
+    GRAPHTYPE_OPENTARGETCONTACT
+    GRAPHTYPE_OPTIONMULTISPECTRUM
+    GRAPHTYPE_OPTIONSPECTRUM
+    GRAPHTYPE_SHORTMOMOCONTACT
+    GRAPHTYPE_VOLUMEBAR
+    GRAPHTYPE_VOLUMEPIXELS
+    GRAPHTYPE_TARGETPOINTS
+    GRAPHTYPE_TARGETPOINTSVIX
+    GRAPHTYPE_VOTEDSIGNALBAR
 End Enum
 
 <Guid("D87FBFDA-D6F9-4716-AC44-7520CF1AB987")> _
@@ -444,6 +484,12 @@ Public Enum enuGroupVotingMethod
     enuMajority = 1
     enuAll = 2
     enuPercentage = 3
+    ' The names the chart core (039) uses for these values:
+    GROUP_VOTE_MAJORITY = enuMajority
+    GROUP_VOTE_ALL = enuAll
+    GROUP_VOTE_AT_LEAST = enuPercentage
+    RequireConsensus = enuAll
+    RequireAtLeast = enuPercentage
 End Enum
 
 <Guid("5FBFBEE3-43EA-4E50-99B6-B7DD3B45AC9C")> _
@@ -513,6 +559,8 @@ Public Enum enuLineStyle
     enuLineStyleDashDot
     enuLineStyleDashDotDot
     enuLineStyleLast = 4
+    ' The names the chart core (039) uses for these values:
+    eSolid = enuLineStyleSolid
 End Enum
 
 <Guid("902CD288-376A-45CB-95E5-B27ECA9D4F97")> _
@@ -562,6 +610,18 @@ Public Enum enuMode
     RecoveryBackfill = STARTUP_MODE
     ELITEREPLAY = REMOTE_MODE
     HTMLView = WELCOME_MODE
+    ' The names the chart core (039) uses for these values:
+    eEquityCurves = 100
+    eANSCurves
+    eScanMode
+    eQuoteMonitor
+    enuModeLiveData
+    enuModeDemo
+    enuModeEnd
+    AWS_DPMON
+    TradeMode = GAME_MODE
+    HistoricalMode = LAB_MODE
+    RealTimeMode = REAL_MODE
 End Enum
 
 <Guid("38588533-9934-4daf-B838-4364DA490AA2")> _
@@ -570,6 +630,10 @@ Public Enum enuModelingDataUpdate
     enuOnFirstUse = 1
     enuOpenProfile = 2
     enuManual = 3
+    ' The names the chart core (039) uses for these values:
+    ModelingDataUpdateFirstUse = enuOnFirstUse
+    ModelingDataUpdateWhenOpenProfile = enuOpenProfile
+    ModelingDataUpdateManual = enuManual
 End Enum
 
 ''' <summary>
@@ -860,6 +924,49 @@ Public Enum enuPCDChartZone
     enuChartZoneFibMT
     enuChartZoneFibLT
     enuChartZoneChevron
+    ' The names the chart core (039) uses for these values:
+    enuChartZonePlots = 60
+    enuChartZonePlotsScale
+    enuChartZoneBarCounter
+    enuChartZoneBarCounterScale
+    enuChartZoneTimeScale
+    enuChartZoneTimeScaleScale
+    enuChartZoneAll
+    enuChartZonePrices = enuChartZonePricePlot
+    enuChartZoneVolume = enuChartZoneVolumePlot
+    enuChartZonePlot1Scale = enuChartZonePlotScale1
+    enuChartZonePlot2Scale = enuChartZonePlotScale2
+    enuChartZonePlot3Scale = enuChartZonePlotScale3
+    enuChartZonePlot4Scale = enuChartZonePlotScale4
+    enuChartZonePlot5Scale = enuChartZonePlotScale5
+    enuChartZonePlot6Scale = enuChartZonePlotScale6
+    enuChartZonePlot7Scale = enuChartZonePlotScale7
+    enuChartZonePlot8Scale = enuChartZonePlotScale8
+    enuChartZoneAdditionalPlots1 = enuChartZonePlot9
+    enuChartZoneAdditionalPlots2 = enuChartZonePlot10
+    enuChartZoneAdditionalPlots3 = enuChartZonePlot11
+    enuChartZoneAdditionalPlots4 = enuChartZonePlot12
+    enuChartZoneAdditionalPlots5 = enuChartZonePlot13
+    enuChartZoneAdditionalPlots6 = enuChartZonePlot14
+    enuChartZoneAdditionalPlots7 = enuChartZonePlot15
+    enuChartZoneAdditionalPlots8 = enuChartZonePlot16
+    enuChartZoneAdditionalPlots1Scale = enuChartZonePlotScale9
+    enuChartZoneAdditionalPlots2Scale = enuChartZonePlotScale10
+    enuChartZoneAdditionalPlots3Scale = enuChartZonePlotScale11
+    enuChartZoneAdditionalPlots4Scale = enuChartZonePlotScale12
+    enuChartZoneAdditionalPlots5Scale = enuChartZonePlotScale13
+    enuChartZoneAdditionalPlots6Scale = enuChartZonePlotScale14
+    enuChartZoneAdditionalPlots7Scale = enuChartZonePlotScale15
+    enuChartZoneAdditionalPlots8Scale = enuChartZonePlotScale16
+    enuPCDZoneNone = enuChartZoneNone
+    enuPCDZoneMainPlot = enuChartZonePricePlot
+    enuPCDZonePrimaryScaleArea = enuChartZonePriceScale
+    enuPCDZoneSecondaryPlot = enuChartZoneVolumePlot
+    enuPCDZoneSecondaryScaleArea = enuChartZoneVolumeScale
+    enuPCDZoneThirdPlot = enuChartZonePlot1
+    enuPCDZoneThreeFourths = enuChartZonePlot16
+    enuPCDZoneThirdScaleArea = enuChartZonePlotScale1
+    enuPCDZoneThreeFourthsScale = enuChartZonePlotScale16
 End Enum
 
 ''' <summary>

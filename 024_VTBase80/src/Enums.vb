@@ -101,6 +101,9 @@ Public Enum enuChartType
 	'Auto
 	enuChartTypeAuto = 3
 	
+	' The names the chart core (039) uses for these values:
+	eCandleStick = enuChartTypeCandle
+	ePoint_End = enuChartTypeLine
 End Enum
 
 <System.Runtime.InteropServices.Guid("0FA4F4DF-2B97-4AAF-A0B8-92C88B7E6E8B")> _
@@ -111,6 +114,9 @@ Public Enum enuAITrain
 	enuAITrainResumeTraining = 1
 	'2 = Full Retraining from Scratch.
 	enuAITrainFull = 2
+	' The names the chart core (039) uses for these values:
+	FixedWeights = enuAITrainResumeTraining
+	Trainable = enuAITrainFull
 End Enum
 
 'others...
@@ -125,6 +131,11 @@ Public Enum enuBadTicksFilter
 	enuDefault = 2
 	enuVT7 = 3
 	enuOT2008 = 4
+	' The names the chart core (039) uses for these values:
+	ControlsNBBOAggressive = enuDefault
+	OT2008 = enuOT2008
+	VT7 = enuVT7
+	BadTicksFilterThresholdTime = enuNone
 End Enum
 <System.Runtime.InteropServices.Guid("34AC1DAD-A335-444B-A8CD-D29B0E96F623")> _
 Public Enum enuChartSpeed
@@ -132,6 +143,11 @@ Public Enum enuChartSpeed
 	enuVoteLineOnly = 2
 	enuCacheSignals = 3
 	enuFocusListSignalOnly = 4
+	' The names the chart core (039) uses for these values:
+	ChartSpeedAnalyzeEntireChart = enuAnalyzeEntireChart
+	ChartSpeedPoll = enuVoteLineOnly
+	ChartSpeedCacheAllSignals = enuCacheSignals
+	ChartSpeedFocusListSignalsOnly = enuFocusListSignalOnly
 End Enum
 
 <System.Runtime.InteropServices.Guid("20F29C33-F058-4929-B7E2-AE7EA620FB72")> _

@@ -38,4 +38,14 @@
     ''' Last member, value 30; new palettes go below it to keep the existing numbers.
     ''' </summary>
     enuPalSysBlue            ' For blue barcount plots
+    ' The names the chart core (039) uses for these values:
+    enuPCDPColorLineUp = 100
+    enuPCDPColorLineDown
+    enuPCDPColorLineHighlight
+    enuPCDPColorLineQuote
+    enuPCDPColorBack
+    enuPCDPColorAxisScale
+    enuPCDPColorGridLine
+    enuPCDPColorLineBoxWhisker
+    enuPCDPColorChartText
 End Enum

@@ -67,4 +67,6 @@ End Enum
     enuLong
     enuShort
     enuAuto
+    ' The names the chart core (039) uses for these values:
+    eNone = enuNone
 End Enum

@@ -26,6 +26,12 @@ End Enum
     OFFICIALRELEASE
     ' The names the other parts use for these values:
     RELEASE_PRODUCTION = OFFICIALRELEASE
+    ' The names the chart core (039) uses for these values:
+    RTEnumAlpha = ALPHARELEASE
+    RTEnumBeta = BETARELEASE
+    RTEnumAutoBuild = AUTOBUILD
+    RTEnumReleaseCandidate = PRERELEASE
+    RTEnumRelease = OFFICIALRELEASE
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("60D9D8E9-C607-4878-9408-7061295B6D17")> Public Enum enuSignalAlertDirections

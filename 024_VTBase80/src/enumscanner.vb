@@ -11,6 +11,11 @@ End Enum
     enuTermShort = 0
     enuTermMedium = 1
     enuTermLong = 2
+    ' The names the chart core (039) uses for these values:
+    enuShortTerm = enuTermShort
+    enuMediumTerm = enuTermMedium
+    enuLongTerm = enuTermLong
+    enuTermIntermediate = enuTermMedium
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("91BF1B04-2BC3-46FC-9F09-FBCD9586F746")> Public Enum enuTrackType

@@ -53,4 +53,7 @@ End Enum
     TRIM_PATH = enuTextFormatPathEllipsis
     TRIM_CHARACTER = enuTextFormatEndEllipsis
     TRIM_WORD = enuTextFormatWordEllipsis
+    ' The names the chart core (039) uses for these values:
+    enuBottom = enuTextFormatBottom
+    eCenter = enuTextFormatCenter
 End Enum

@@ -11,6 +11,9 @@ Imports VB = Microsoft.VisualBasic
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    ' The names the chart core (039) uses for these values:
+    eParamDouble = enuParamTypeFloat
+    eParamString = enuParamTypeString
 End Enum
 
 ''' <summary>
@@ -55,6 +58,10 @@ End Enum
     OneDay = enuPeriodDaily
     OneMinute = enuPeriodMinutes
     Volume = enuPeriodVolume
+    ' The names the chart core (039) uses for these values:
+    Day = enuPeriodDaily
+    Intraday = enuPeriodMinutes
+    EOD_1 = -9
 End Enum
 
 ''' <summary>
@@ -88,6 +95,10 @@ End Enum
     enuPlotTypeTradePlans
     enuPlotTypeMeasurement
     enuNumPlotTypes
+    ' The names the chart core (039) uses for these values:
+    PLOTTYPE_BACKLOG = 100
+    PLOTTYPE_DETAIL
+    PLOTTYPE_TIMESEGMENT
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("791B88BB-5DA0-4FD9-8C14-0B6BF4CA3CCF")> Public Enum enuPlotScale 'scale units or natural units - select ie custom or price or volume from scale thing at left corne of the dc (sketch of little custom icon), dc is arrowed with lots of options for sizin and scaling, -Xin which you can select price etc - MiscTab in drawing tools
@@ -290,6 +301,11 @@ End Enum
     enuRecalcChartSystemPlot = 1
     enuRecalcChartRefresh = 2
     enuRecalcChartAll = enuRecalcChartRefresh Or enuRecalcChartSystemPlot
+    ' The names the chart core (039) uses for these values:
+    enuRecalcChartTemplate = 4
+    enuRecalcChartPlotSizes = 8
+    eRecalcAxisAndIndependentPlots = enuRecalcChartAll
+    eRecalcDependentPlotsOnly = enuRecalcChartSystemPlot
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("1B463070-9D80-4042-9388-EC78CBCDB78D")> Public Enum enuScanList
@@ -361,6 +377,10 @@ End Enum
     BoundaryMask = PartialBuy Or PartialSell
     BreakOutMask = BreakOut
     Target = Divergence
+    ' The names the chart core (039) uses for these values:
+    eLong = enuSignalsLong
+    eShortCover = enuSignalsShort
+    eClosePosition = enuSignalsExit
 End Enum
 
 
@@ -382,6 +402,8 @@ End Enum
     enuAlways
     enuRTProfile
     enuManual
+    ' The names the chart core (039) uses for these values:
+    RTStartup_GoLive = enuAlways
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("933FBCB9-D640-4FDB-8536-556E746ECCC6")> Public Enum enuRTStatusCode

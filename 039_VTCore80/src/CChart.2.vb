@@ -9,7 +9,6 @@ Imports VTUtility80.modUtility
 Imports VTUtility80.modUtilityMain
 Imports System.Windows.Forms
 
-<ComClass("70F3A3BD-8C95-43BB-972A-DE0919C8618B", "CF27C4D8-A5F6-4DD8-B5EC-5B56A70B9F6E", "1D5C7D8A-4FB8-4639-A6A2-DBCFC57082B2")>
 Partial Public Class CChart
     Implements VTBase80.INSChart, VTBase80.IOTGraph, VTBase80.IOTDataNotify, VTBase80.IOTAnalyzeNotify, VTBase80.IOTPicture, VTBase80.IOTGraphManager, VTBase80.IOTGraphNotify, System.IDisposable
 

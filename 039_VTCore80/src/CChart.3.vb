@@ -19,7 +19,6 @@ Imports VTExchangeMgr80
 
 #End Region
 
-<ComClass("70F3A3BD-8C95-43BB-972A-DE0919C8618B", "CF27C4D8-A5F6-4DD8-B5EC-5B56A70B9F6E", "1D5C7D8A-4FB8-4639-A6A2-DBCFC57082B2")>
 Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 
 
@@ -380,9 +379,9 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                     lNumVertices = 0
                 End If
             Else
-                ' This variant passes the long color once, while the plain long signal passes
-                ' it twice.
-                moPicture.Triangle(fLeft, fTop, fLeft + (fWidth / 2), fTop + fHeight, fLeft + fWidth, fTop, mlLONGCOLOR)
+                ' This variant is drawn hollow: outlined in the long color and filled with the
+                ' background, while the plain long signal is filled with the long color.
+                moPicture.Triangle(fLeft, fTop, fLeft + (fWidth / 2), fTop + fHeight, fLeft + fWidth, fTop, mlLONGCOLOR, mlColorBackground)
                 If moPicture.API = False Then
                     lNumLines = 3
                     lNumVertices = 2
@@ -402,7 +401,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                     lNumVertices = 0
                 End If
             Else
-                moPicture.Triangle(fLeft, fTop + fHeight, fLeft + (fWidth / 2), fTop, fLeft + fWidth, fTop + fHeight, mlSHORTCOLOR)
+                moPicture.Triangle(fLeft, fTop + fHeight, fLeft + (fWidth / 2), fTop, fLeft + fWidth, fTop + fHeight, mlSHORTCOLOR, mlColorBackground)
                 If moPicture.API = False Then
                     lNumLines = 3
                     lNumVertices = 2

@@ -481,7 +481,7 @@ ERROR_HANDLER:
 	End Property
 	
 	
-	Private Property IOTPicture_PaletteIndex(ByVal nPaletteIndex As VTBase80.enuPCDPalette) As Integer Implements VTBase80.IOTPicture.PaletteIndex
+	Private Property IOTPicture_PaletteIndex(ByVal nPaletteIndex As VTBase80.enuPCDPalette) As Integer Implements VTBase80.IOTPicture.Palette
 		Get
 			
 			'** Assign the default color in the standard palette.

@@ -8,7 +8,6 @@ Imports VTBase80
 
 Imports VTUtility80
 
-<ComClass("70F3A3BD-8C95-43BB-972A-DE0919C8618B", "CF27C4D8-A5F6-4DD8-B5EC-5B56A70B9F6E", "1D5C7D8A-4FB8-4639-A6A2-DBCFC57082B2")> _
 Partial Public Class CChart
     Implements INSChart, IOTGraph, IOTDataNotify, IOTAnalyzeNotify, IOTPicture, IOTGraphManager, IOTGraphNotify, IDisposable
 

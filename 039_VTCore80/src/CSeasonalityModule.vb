@@ -350,7 +350,7 @@ Public Class CSeasonalityModule
 #End Region
 
 #Region " properties "
-    Public Property MarketRelative() As Boolean
+    Public Property MarketRelative() As Boolean Implements ISeasonalityModuleBase.MarketRelative
         Get
             Dim sTag As String = String.Empty
 
@@ -369,7 +369,7 @@ Public Class CSeasonalityModule
         End Set
     End Property
 
-    Public Property ReferenceSymbol() As String
+    Public Property ReferenceSymbol() As String Implements ISeasonalityModuleBase.ReferenceSymbol
         Get
             Dim sTag As String = String.Empty
 

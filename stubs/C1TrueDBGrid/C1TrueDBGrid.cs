@@ -29,6 +29,10 @@ namespace C1.Win.C1TrueDBGrid
         private bool mbExtendRightColumn;
 
         public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
+        /// <summary>Raised after the user sorted the rows by a column header.</summary>
+        public event EventHandler<FilterEventArgs> AfterSort;
+        /// <summary>Raised for each cell being painted; a handler that sets Handled paints it all.</summary>
+        public event EventHandler<OwnerDrawCellEventArgs> OwnerDrawCell;
 
         public C1TrueDBGrid()
         {
@@ -52,6 +56,16 @@ namespace C1.Win.C1TrueDBGrid
             View.DoubleClick += (s, e) => OnDoubleClick(e);
             View.DataBindingComplete += (s, e) => ApplyColumnSettings();
             View.CellValidating += View_CellValidating;
+            View.Sorted += (s, e) => AfterSort?.Invoke(this, new FilterEventArgs(View.SortedColumn == null ? "" : View.SortedColumn.DataPropertyName));
+            View.CellPainting += View_CellPainting;
+        }
+
+        private void View_CellPainting(object sender, DataGridViewCellPaintingEventArgs e)
+        {
+            if (OwnerDrawCell == null || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            var oArgs = new OwnerDrawCellEventArgs(e.Graphics, e.CellBounds, e.RowIndex, new C1DisplayColumn(this, View.Columns[e.ColumnIndex]), Convert.ToString(e.FormattedValue));
+            OwnerDrawCell(this, oArgs);
+            e.Handled = oArgs.Handled;
         }
 
         private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
@@ -361,6 +375,30 @@ namespace C1.Win.C1TrueDBGrid
         {
             if (row >= 0 && row < moGrid.RowCount) moGrid.View.Rows[row].Selected = bSelected;
         }
+    }
+
+    /// <summary>The column the rows were sorted or filtered by.</summary>
+    public class FilterEventArgs : EventArgs
+    {
+        public FilterEventArgs(string sCondition) { Condition = sCondition; }
+        public string Condition { get; }
+    }
+
+    /// <summary>A cell to paint: its rectangle on the grid's graphics, its row, column and text.</summary>
+    public class OwnerDrawCellEventArgs : EventArgs
+    {
+        public OwnerDrawCellEventArgs(Graphics oGraphics, Rectangle oCellRect, int nRow, C1DisplayColumn oColumn, string sText)
+        {
+            Graphics = oGraphics; CellRect = oCellRect; Row = nRow; Column = oColumn; Text = sText;
+        }
+        public Graphics Graphics { get; }
+        public Rectangle CellRect { get; }
+        public int Row { get; }
+        /// <summary>The grid has one split.</summary>
+        public int Split => 0;
+        public C1DisplayColumn Column { get; }
+        public string Text { get; }
+        public bool Handled { get; set; }
     }
 
     public class BeforeColUpdateEventArgs : EventArgs
