@@ -26,6 +26,16 @@ Public Class CProfile
     ''' <summary>
     ''' A period at a periodicity and compression, its base the same.
     ''' </summary>
+    ''' <summary>
+    ''' How many bars of a time frame the profile loads (section "Data Load Limits" of the
+    ''' profile's settings, item periodicity_compression).
+    ''' </summary>
+    Public Sub SetDataLoadLimit(ByVal nBars As Integer, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+        If modUtilityMain.goProfileIni Is Nothing Then Exit Sub
+        modUtilityMain.goProfileIni.SaveData("Data Load Limits", CInt(nPeriodicity) & "_" & nCompression, nBars)
+        If nPeriodicity = enuPeriodicity.Daily AndAlso nCompression = 1 AndAlso modUtilityMain.goGlobals IsNot Nothing Then modUtilityMain.goGlobals.LimitBarsDaily = nBars
+    End Sub
+
     Public Shared Function GetPeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As CPeriod
         Dim oPeriod As New CPeriod
         oPeriod.Initialize(nPeriodicity, nCompression)

@@ -673,6 +673,14 @@ Public Class CChartTemplate
         Touch()
     End Sub
 
+    ''' <summary>
+    ''' A plot takes the parameters and line styles of a plottable.
+    ''' </summary>
+    Public Sub UpdatePlot(ByVal nIndex As Integer, ByVal oPlottable As CPlottableBase)
+        mcolPlots(nIndex).TakeFrom(oPlottable)
+        Touch()
+    End Sub
+
     Public Sub DeletePlot(ByVal nIndex As Integer)
         mcolPlots.RemoveAt(nIndex)
         Touch()

@@ -63,7 +63,7 @@ Public Class CSeasonalityModule
             If Not moFrm Is Nothing Then
                 ' The parent is applied to an existing form; otherwise the stored handle is used
                 ' when ShowUI creates one.
-                SetWindowLong(moFrm.Handle.ToInt32, GWL_HWNDPARENT, nParentHandle)
+                SetWindowLong(moFrm.Handle.ToInt32, GWW_HWNDPARENT, nParentHandle)
             End If
 
             If bLoadSettings Then LoadSettings()

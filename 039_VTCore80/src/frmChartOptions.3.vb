@@ -26,7 +26,7 @@ Partial Friend Class frmChartOptions
     ''' Runs when the template reorders two colour rules in one pane area. The matching grid rows
     ''' are found by the ColorRule values at the old and new indexes.
     ''' </summary>
-    Private Sub moTemplate_ColorChartPriorityChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer)
+    Private Sub moTemplate_ColorChartPriorityChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer) Handles moTemplate.ColorChartPriorityChanged
         Const sPROC_NAME As String = "moTemplate_ColorChartPriorityChanged"
         'Priority has changed, so refresh the row that corresponds to the new/old priorities
         Dim oChartPane As CColorPane
@@ -92,7 +92,7 @@ Partial Friend Class frmChartOptions
     ''' Runs after the template deletes a rule. It removes the matching grid row and renumbers the
     ''' priorities after it.
     ''' </summary>
-    Private Sub moTemplate_ColorChartRuleDeleted(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal nOldColor As Integer)
+    Private Sub moTemplate_ColorChartRuleDeleted(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal nOldColor As Integer) Handles moTemplate.ColorChartRuleDeleted
         Const sPROC_NAME As String = "moTemplate_ColorChartRuleDeleted"
         'a rule was deleted from the template
         Dim i As Integer

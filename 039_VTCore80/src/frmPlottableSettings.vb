@@ -13,7 +13,7 @@ Partial Public Class frmPlottableSettings
 
 #Region "Private Declarations"
 
-    Private WithEvents ctlPlottableSettings As ctlPlottableSettings
+    Private WithEvents ctlPlottableSettings As New ctlPlottableSettings
     Private moPlot As IOTSystemPlotEx
     Private moPicture As IOTPicture
     Private moPlottable As CPlottableBase
@@ -141,9 +141,9 @@ Partial Public Class frmPlottableSettings
 
             moPlot = oPlot
             moPicture = oPicture
-            moPlottable = CPlottableBase(oPlot.GetChild())
+            moPlottable = CType(oPlot.GetChild(), CPlottableBase)
             moCopy = CChartTemplate.ClonePlottable(moPlottable, oPlot.ProgID)
-            Me.Text = TL("Settings for ") & CPlottableBase(oPlot.GetChild()).Name
+            Me.Text = TL("Settings for ") & CType(oPlot.GetChild(), CPlottableBase).Name
 
             ' For "Dynamic Target", False is passed as the second argument and Restore Defaults is
             ' hidden.
@@ -223,7 +223,7 @@ Partial Public Class frmPlottableSettings
             moPicture.RecalcChart(enuRecalcChart.eRecalcAxisAndIndependentPlots, moPlot)
             ' A full recalc re-reads the plot's child, and the settings control is pointed at it,
             ' so later edits and any revert act on the object the plot holds now.
-            moPlottable = CPlottableBase(moPlot.GetChild)
+            moPlottable = CType(moPlot.GetChild, CPlottableBase)
             ctlPlottableSettings.Plottable = moPlottable
         Else
             moPicture.RecalcChart(enuRecalcChart.eRecalcDependentPlotsOnly, moPlot)
@@ -290,7 +290,7 @@ Partial Public Class frmPlottableSettings
 
     End Sub
 
-    Private Sub frmPlottableSettings_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmPlottableSettings_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Const sPROC As String = "frmPlottableSettings_Closing"   'don't translate
 
         Dim sPointer As String = String.Empty

@@ -6,10 +6,10 @@ Imports VTVotingEngine80
 
 <ComClass("CC8217CA-1EEE-4A06-B099-FFB1B81850FA", "AA8FC974-1CE1-41B4-8FD9-4C7608C95CAF")> Public Class frmToDoList
     Inherits VTBase80.frmBase
-    Private ctlEODActions As ctlEODActions
-    Private ctlRTActions As ctlRTActions
-    Private ctlStrategySelector As ctlStrategySelector
-    Private ctlTestSettings As ctlTestSettings
+    Private WithEvents ctlEODActions As New ctlEODActions
+    Private WithEvents ctlRTActions As New ctlRTActions
+    Private ctlStrategySelector As New ctlStrategySelector
+    Private ctlTestSettings As New ctlTestSettings
     Private moVote As CStrategyManager
     Private msProfilePath As String
     Private msProfileName As String
@@ -197,7 +197,7 @@ Imports VTVotingEngine80
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, True)
         End Try
     End Sub
-    Private Sub frmToDoList_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Private Sub frmToDoList_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         Dim sMsg As String = String.Empty
 
         Try
@@ -212,7 +212,7 @@ Imports VTVotingEngine80
     ''' <summary>
     ''' Only mbTrain is set here. mbRunSignals keeps whatever SaveSettings recorded.
     ''' </summary>
-    Private Sub ctlRTActions_Train()
+    Private Sub ctlRTActions_Train() Handles ctlRTActions.Train
         mbTrain = True
         Me.Close()
     End Sub
@@ -220,7 +220,7 @@ Imports VTVotingEngine80
     ''' Every EOD action handler assigns all task flags, so exactly one task set reaches the caller.
     ''' Analyze turns on both tests and signals, and bAnalyzeAll widens it to everything.
     ''' </summary>
-    Private Sub ctlEODActions_Analyze(ByVal bAnalyzeAll As Boolean)
+    Private Sub ctlEODActions_Analyze(ByVal bAnalyzeAll As Boolean) Handles ctlEODActions.Analyze
         mbDownloadData = False
         mbUpdateCOT = False
         mbUpdatePortfolio = False
@@ -236,7 +236,7 @@ Imports VTVotingEngine80
     ''' Confirm orders and portfolio update return with bDisplayToDoListWhenDone False. Analyze,
     ''' download, train and COT set it True.
     ''' </summary>
-    Private Sub ctlEODActions_ConfirmOrders()
+    Private Sub ctlEODActions_ConfirmOrders() Handles ctlEODActions.ConfirmOrders
         mbDownloadData = False
         mbUpdateCOT = False
         mbUpdatePortfolio = False
@@ -248,7 +248,7 @@ Imports VTVotingEngine80
         mbDisplayToDoListWhenDone = False
         Me.Close()
     End Sub
-    Private Sub ctlEODActions_DownloadData(ByVal bDownloadAll As Boolean)
+    Private Sub ctlEODActions_DownloadData(ByVal bDownloadAll As Boolean) Handles ctlEODActions.DownloadData
         mbDownloadData = True
         mbUpdateCOT = False
         mbUpdatePortfolio = False
@@ -260,7 +260,7 @@ Imports VTVotingEngine80
         mbDisplayToDoListWhenDone = True
         Me.Close()
     End Sub
-    Private Sub ctlEODActions_Train()
+    Private Sub ctlEODActions_Train() Handles ctlEODActions.Train
         mbDownloadData = False
         mbUpdateCOT = False
         mbUpdatePortfolio = False
@@ -272,7 +272,7 @@ Imports VTVotingEngine80
         mbDisplayToDoListWhenDone = True
         Me.Close()
     End Sub
-    Private Sub ctlEODActions_UpdateCOT()
+    Private Sub ctlEODActions_UpdateCOT() Handles ctlEODActions.UpdateCOT
         mbDownloadData = False
         mbUpdateCOT = True
         mbUpdatePortfolio = False
@@ -284,7 +284,7 @@ Imports VTVotingEngine80
         mbDisplayToDoListWhenDone = True
         Me.Close()
     End Sub
-    Private Sub ctlEODActions_UpdatePortfolio()
+    Private Sub ctlEODActions_UpdatePortfolio() Handles ctlEODActions.UpdatePortfolio
         mbDownloadData = False
         mbUpdateCOT = False
         mbUpdatePortfolio = True
@@ -300,7 +300,7 @@ Imports VTVotingEngine80
     ''' Analyze maps to both tests and signals. COT and confirm orders are never requested through
     ''' this path, and the list is not redisplayed afterwards.
     ''' </summary>
-    Private Sub ctlEODActions_RunTasks(ByVal bDownloadData As Boolean, ByVal bTrain As Boolean, ByVal bAnalyze As Boolean, ByVal bDoAll As Boolean, ByVal bUpdatePortfolio As Boolean)
+    Private Sub ctlEODActions_RunTasks(ByVal bDownloadData As Boolean, ByVal bTrain As Boolean, ByVal bAnalyze As Boolean, ByVal bDoAll As Boolean, ByVal bUpdatePortfolio As Boolean) Handles ctlEODActions.RunTasks
         mbDownloadData = bDownloadData
         mbUpdateCOT = False
         mbUpdatePortfolio = bUpdatePortfolio

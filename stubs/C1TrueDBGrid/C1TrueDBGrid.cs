@@ -14,11 +14,14 @@ namespace C1.Win.C1TrueDBGrid
 {
     public enum MarqueeEnum { DottedCellBorder = 0, SolidCellBorder = 1, HighlightCell = 2, HighlightRow = 3, HighlightRowRaiseCell = 4, NoMarquee = 5, FloatingEditor = 6, DottedRowBorder = 7 }
     public enum RowSizingEnum { None = 0, AllRows = 1, IndividualRows = 2 }
-    public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3 }
+    public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3, Off = 4 }
+    public enum MultiSelectEnum { None = 0, Simple = 1, Extended = 2 }
+    public enum LineStyleEnum { None = 0, Single = 1, Double = 2, Raised = 3, Inset = 4 }
+    public enum PresentationEnum { Normal = 0, RadioButton = 1, ComboBox = 2, SortedComboBox = 3, CheckBox = 4 }
     public enum SortDirEnum { None = 0, Ascending = 1, Descending = 2 }
     public enum RowTypeEnum { DataRow = 0, CollapsedGroupRow = 1, ExpandedGroupRow = 2 }
 
-    public class C1TrueDBGrid : UserControl
+    public class C1TrueDBGrid : UserControl, ISupportInitialize
     {
         internal readonly DataGridView View;
         private readonly SplitCollection moSplits;
@@ -71,7 +74,7 @@ namespace C1.Win.C1TrueDBGrid
         private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
         {
             if (BeforeColUpdate == null || !View.IsCurrentCellDirty) return;
-            var oArgs = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, View.Columns[e.ColumnIndex]));
+            var oArgs = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, View.Columns[e.ColumnIndex]), e.ColumnIndex, View.Rows[e.RowIndex].Cells[e.ColumnIndex].Value);
             BeforeColUpdate(this, oArgs);
             if (oArgs.Cancel) e.Cancel = true;
         }
@@ -108,6 +111,50 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.DottedCellBorder;
+
+        /// <summary>The saved layout of the real grid; this grid lays itself out from its data.</summary>
+        public string PropBag { get; set; }
+        public string GroupByCaption { get; set; }
+        public bool GroupByAreaVisible { get; set; }
+        public bool AllowColSelect { get; set; } = true;
+        public bool AllowFilter { get; set; } = true;
+        public bool AllowRowSelect { get; set; } = true;
+        /// <summary>Print preview and page settings of the real grid (this one does not print).</summary>
+        public PreviewInfo PreviewInfo { get; } = new PreviewInfo();
+        public PrintInfo PrintInfo { get; } = new PrintInfo();
+        /// <summary>The images the grid's cells may show.</summary>
+        public List<Image> Images { get; } = new List<Image>();
+        public GridLines RowDivider => new GridLines(View);
+
+        public bool AllowColMove
+        {
+            get { return View.AllowUserToOrderColumns; }
+            set { View.AllowUserToOrderColumns = value; }
+        }
+
+        public bool AllowUpdate
+        {
+            get { return !View.ReadOnly; }
+            set { View.ReadOnly = !value; }
+        }
+
+        public MultiSelectEnum MultiSelect
+        {
+            get { return View.MultiSelect ? MultiSelectEnum.Simple : MultiSelectEnum.None; }
+            set { View.MultiSelect = value != MultiSelectEnum.None; }
+        }
+
+        /// <summary>The value of a cell (row, column index).</summary>
+        public object this[int row, int col] => View.Rows[row].Cells[col].Value;
+
+        /// <summary>The bookmark of a row is its index.</summary>
+        public int RowBookmark(int row) => row;
+
+        public void SetDataBinding(object dataSource, string dataMember, bool holdFields)
+        {
+            View.DataMember = dataMember ?? "";
+            DataSource = dataSource;
+        }
         public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
         /// <summary>The filter bar row is not drawn here; the setting is kept for the callers.</summary>
         public bool FilterBar { get; set; }
@@ -206,6 +253,10 @@ namespace C1.Win.C1TrueDBGrid
                 View.FirstDisplayedScrollingColumnIndex = Math.Max(0, Math.Min(View.FirstDisplayedScrollingColumnIndex + cols, View.Columns.Count - 1));
         }
 
+        /// <summary>The designer's initialization brackets; the grid needs none.</summary>
+        public void BeginInit() { }
+        public void EndInit() { }
+
         /// <summary>This grid shows no group rows, so there is none to expand or collapse.</summary>
         public void ExpandGroupRow(int row) { }
         public void CollapseGroupRow(int row) { }
@@ -248,6 +299,34 @@ namespace C1.Win.C1TrueDBGrid
         public int SplitSize { get; set; }
         public C1DisplayColumnCollection DisplayColumns { get; }
         public ViewRowCollection Rows { get; }
+        public GridStyle Style => new GridStyle(moGrid.View.DefaultCellStyle);
+        /// <summary>The look of selected rows.</summary>
+        public GridStyle SelectedStyle => new GridStyle(new DataGridViewCellStyle { BackColor = moGrid.View.DefaultCellStyle.SelectionBackColor, ForeColor = moGrid.View.DefaultCellStyle.SelectionForeColor, Font = moGrid.View.DefaultCellStyle.Font ?? moGrid.Font });
+    }
+
+    public class PreviewInfo
+    {
+        public Point Location { get; set; }
+        public Size Size { get; set; }
+        public double ZoomFactor { get; set; } = 100;
+    }
+
+    public class PrintInfo
+    {
+        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
+    }
+
+    /// <summary>The lines between the rows.</summary>
+    public class GridLines
+    {
+        private readonly DataGridView moView;
+        internal GridLines(DataGridView oView) { moView = oView; }
+        public Color Color { get { return moView.GridColor; } set { moView.GridColor = value; } }
+        public LineStyleEnum Style
+        {
+            get { return moView.CellBorderStyle == DataGridViewCellBorderStyle.None ? LineStyleEnum.None : LineStyleEnum.Single; }
+            set { moView.CellBorderStyle = value == LineStyleEnum.None ? DataGridViewCellBorderStyle.None : DataGridViewCellBorderStyle.Single; }
+        }
     }
 
     public class ViewRowCollection
@@ -283,6 +362,7 @@ namespace C1.Win.C1TrueDBGrid
         internal GridStyle(DataGridViewCellStyle oStyle) { moStyle = oStyle; }
         public Color BackColor { get { return moStyle.BackColor; } set { moStyle.BackColor = value; } }
         public Color ForeColor { get { return moStyle.ForeColor; } set { moStyle.ForeColor = value; } }
+        public Font Font { get { return moStyle.Font ?? Control.DefaultFont; } set { moStyle.Font = value; } }
     }
 
     public class C1DisplayColumn
@@ -293,6 +373,7 @@ namespace C1.Win.C1TrueDBGrid
         public string Name => moColumn.HeaderText;
         public int Width { get { return moColumn.Width; } set { moColumn.Width = Math.Max(value, moColumn.MinimumWidth); } }
         public bool Locked { get { return moColumn.ReadOnly; } set { moColumn.ReadOnly = value; } }
+        public bool Visible { get { return moColumn.Visible; } set { moColumn.Visible = value; } }
         public GridStyle Style => new GridStyle(moColumn.DefaultCellStyle);
         public GridStyle HeadingStyle => new GridStyle(moColumn.HeaderCell.Style);
         public C1DataColumn DataColumn => new C1DataColumn(moGrid, moColumn);
@@ -305,6 +386,7 @@ namespace C1.Win.C1TrueDBGrid
         public int Count => moGrid.View.Columns.Count;
         public C1DataColumn this[int index] => new C1DataColumn(moGrid, moGrid.View.Columns[index]);
         public C1DataColumn this[string name] => new C1DataColumn(moGrid, Find(moGrid, name));
+        public void RemoveAt(int index) => moGrid.View.Columns.RemoveAt(index);
 
         /// <summary>A column by its data field or caption, ignoring case.</summary>
         internal static DataGridViewColumn Find(C1TrueDBGrid oGrid, string sName)
@@ -324,6 +406,30 @@ namespace C1.Win.C1TrueDBGrid
         public string Caption => moColumn.HeaderText;
         public string DataField => moColumn.DataPropertyName;
         public object CellValue(int row) => moGrid.View.Rows[row].Cells[moColumn.Index].Value;
+        /// <summary>The text a row's cell shows.</summary>
+        public string CellText(int row) => Convert.ToString(moGrid.View.Rows[row].Cells[moColumn.Index].FormattedValue);
+
+        /// <summary>The cell of the current row (the one being edited).</summary>
+        public object Value
+        {
+            get
+            {
+                int nRow = moGrid.Row;
+                if (nRow < 0) return null;
+                DataGridViewCell oCell = moGrid.View.Rows[nRow].Cells[moColumn.Index];
+                return oCell.IsInEditMode ? oCell.EditedFormattedValue : oCell.Value;
+            }
+            set
+            {
+                int nRow = moGrid.Row;
+                if (nRow < 0) return;
+                DataGridViewCell oCell = moGrid.View.Rows[nRow].Cells[moColumn.Index];
+                if (oCell.IsInEditMode) moGrid.View.CancelEdit();
+                oCell.Value = value;
+            }
+        }
+
+        public ValueItems ValueItems => new ValueItems(moColumn);
 
         public SortDirEnum SortDirection
         {
@@ -337,6 +443,18 @@ namespace C1.Win.C1TrueDBGrid
                 // The sort glyph only: the data itself is sorted by the caller's DataView.
                 moColumn.HeaderCell.SortGlyphDirection = value == SortDirEnum.Descending ? SortOrder.Descending : value == SortDirEnum.Ascending ? SortOrder.Ascending : SortOrder.None;
             }
+        }
+    }
+
+    /// <summary>How a column's values show; a Boolean column shows check boxes by itself.</summary>
+    public class ValueItems
+    {
+        private readonly DataGridViewColumn moColumn;
+        internal ValueItems(DataGridViewColumn oColumn) { moColumn = oColumn; }
+        public PresentationEnum Presentation
+        {
+            get { return moColumn is DataGridViewCheckBoxColumn ? PresentationEnum.CheckBox : PresentationEnum.Normal; }
+            set { }
         }
     }
 
@@ -404,7 +522,11 @@ namespace C1.Win.C1TrueDBGrid
     public class BeforeColUpdateEventArgs : EventArgs
     {
         public BeforeColUpdateEventArgs(C1DisplayColumn oColumn) { Column = oColumn; }
+        public BeforeColUpdateEventArgs(C1DisplayColumn oColumn, int nColIndex, object oOldValue) { Column = oColumn; ColIndex = nColIndex; OldValue = oOldValue; }
         public C1DisplayColumn Column { get; }
+        public int ColIndex { get; }
+        /// <summary>The cell's value before the edit.</summary>
+        public object OldValue { get; }
         public bool Cancel { get; set; }
     }
 }
