@@ -2569,8 +2569,10 @@ Partial Friend Class frmChartOptions
         '
         Me.imglstTemplatesTree.ImageStream = CType(resources.GetObject("imglstTemplatesTree.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.imglstTemplatesTree.TransparentColor = System.Drawing.Color.Transparent
-        Me.imglstTemplatesTree.Images.SetKeyName(0, "")
-        Me.imglstTemplatesTree.Images.SetKeyName(1, "")
+        ' The list's two images are blank placeholders (its art, an image stream Mono cannot
+        ' read from a resource, can't be had here).
+        Me.imglstTemplatesTree.Images.Add(New System.Drawing.Bitmap(16, 16))
+        Me.imglstTemplatesTree.Images.Add(New System.Drawing.Bitmap(16, 16))
         '
         'cmbTemplates
         '
