@@ -234,7 +234,7 @@ Partial Public Class CChart
     Private mnCompression As Short = 1
     Private mnMultiTimeframe As Integer
     Private msChartID As String = Guid.NewGuid().ToString()
-    Private msRecentDate As String = String.Empty
+    Private msRecentDate As Date
     Private mdRightDate As Date
     Private mlNumRec As Integer = 150
     Private mlTBOLeftDate As Integer

@@ -183,7 +183,7 @@ Partial Public Class CChart
     ''' <summary>
     ''' Symbol, time frame and name of the chart's data ("No Data" without).
     ''' </summary>
-    Friend Function TitleText() As String
+    Public Function TitleText() As String
         If moDP Is Nothing Then Return TL("No Data")
         Dim sTitle As String = moDP.Symbol & " - " & CPeriod.GetDescription(moDP.Periodicity, moDP.Compression, CPeriod.enuCPeriodDescription.enuNiceCaseTL)
         If moRTData IsNot Nothing AndAlso Not String.IsNullOrEmpty(moRTData.Name) Then sTitle &= " - " & moRTData.Name

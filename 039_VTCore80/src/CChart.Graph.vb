@@ -20,8 +20,15 @@ Partial Public Class CChart
 
             ' Everything the chart draws goes into its buffers; the picture paints them by Z order.
             moPicture.BufferDrawing = True
-            mfOnePixelSizeX = moPicture.OnePixelSizeX
-            mfOnePixelSizeY = moPicture.OnePixelSizeY
+            ' CGDIPlus has no pixel size to give (its scale 0 maps user units one to one onto
+            ' pixels): one unit then.
+            Try
+                mfOnePixelSizeX = moPicture.OnePixelSizeX
+                mfOnePixelSizeY = moPicture.OnePixelSizeY
+            Catch ex As NotImplementedException
+                mfOnePixelSizeX = 1
+                mfOnePixelSizeY = 1
+            End Try
 
             mlBackBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderBack, "Chart background")
             mlPriceGridBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderBack, "Chart price grid")

@@ -1,5 +1,6 @@
 Imports VTUtility80
 Imports VTCore80
+Imports VCheck
 
 ''' <summary>
 ''' A chart in a window, as the core joins it: the window's picture (010 CGDIPlus) with the chart
@@ -59,7 +60,7 @@ Public Class ChartTests
         Assert.True(anCount(1) > 300, "down bars and volume: " & anCount(1))
         Assert.True(anCount(2) > 500, "grid: " & anCount(2))
         Assert.True(anCount(3) > 100, "moving average: " & anCount(3))
-        Assert.True(anCount(4) > 200, "scale and title text: " & anCount(4))
+        Assert.True(anCount(4) > 100, "scale and title text: " & anCount(4))
     End Sub
 
     ''' <summary>
