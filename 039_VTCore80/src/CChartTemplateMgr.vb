@@ -25,6 +25,7 @@ Public Class CChartTemplateMgr
     Private Const INI_SECT_OPTIONS As String = "Options"
 
     Private moIni As VCheck.CIni
+    Private msIniPath As String = ""
     Private ReadOnly mcolTemplates As New Dictionary(Of String, CChartTemplate)(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>
@@ -33,12 +34,20 @@ Public Class CChartTemplateMgr
     ''' </summary>
     Private ReadOnly Property Ini() As VCheck.CIni
         Get
+            ' Other program settings (another settings database) read their own templates.
+            Dim sPath As String = If(goGlobals Is Nothing, "", If(goGlobals.ConfigDatabasePath, ""))
+            If moIni IsNot Nothing AndAlso Not String.Equals(sPath, msIniPath, StringComparison.OrdinalIgnoreCase) Then
+                moIni.Dispose()
+                moIni = Nothing
+                mcolTemplates.Clear()
+            End If
             If moIni Is Nothing Then
-                If goGlobals IsNot Nothing AndAlso Not String.IsNullOrEmpty(goGlobals.ConfigDatabasePath) Then
-                    moIni = New VCheck.CIni(goGlobals.ConfigDatabasePath, TEMPLATES_TABLE)
+                If sPath.Length > 0 Then
+                    moIni = New VCheck.CIni(sPath, TEMPLATES_TABLE)
                 Else
                     moIni = New VCheck.CIni()
                 End If
+                msIniPath = sPath
             End If
             Return moIni
         End Get
@@ -86,11 +95,12 @@ Public Class CChartTemplateMgr
     ''' </summary>
     Public Function GetTemplateEx(ByVal sName As String, ByVal bCreateIfMissing As Boolean) As CChartTemplate
         Dim oTemplate As CChartTemplate = Nothing
+        Dim oIni As VCheck.CIni = Ini
         If mcolTemplates.TryGetValue(sName, oTemplate) Then Return oTemplate
 
         oTemplate = New CChartTemplate(sName)
-        If Ini.IsExistSection(SectionOf(sName)) Then
-            oTemplate.LoadFrom(Ini, SectionOf(sName))
+        If oIni.IsExistSection(SectionOf(sName)) Then
+            oTemplate.LoadFrom(oIni, SectionOf(sName))
         ElseIf bCreateIfMissing Then
             SaveTemplate(oTemplate)
         Else
@@ -133,4 +143,18 @@ Public Class CChartTemplateMgr
         Return oTemplate
     End Function
 
+    ''' <summary>
+    ''' Edit > Chart Options: the chart options dialog on a template (the default one when no name
+    ''' is given; made when missing). True when the user closed it with the changes applied and
+    ''' saved. The program's charts share the templates of goChartTemplateMgr, so every manager
+    ''' edits those.
+    ''' </summary>
+    Public Function EditChartOptions(Optional ByVal sTemplate As String = "", Optional ByVal oOwner As IWin32Window = Nothing) As Boolean
+        Dim oMgr As CChartTemplateMgr = goChartTemplateMgr
+        If String.IsNullOrEmpty(sTemplate) Then sTemplate = oMgr.GetDefaultTemplate()
+        Dim oTemplate As CChartTemplate = oMgr.GetTemplateEx(sTemplate, True)
+        Using frm As New frmChartOptions
+            Return frm.EditTemplate(oTemplate, oOwner)
+        End Using
+    End Function
 End Class

@@ -494,10 +494,6 @@ Partial Friend Class frmChartOptions
         'we will use grid for color selection
         VTUtility80.CGrid.InitGrid(tdbStops)
 
-        'NOTE: Columns are already set up as locked in the form
-        'Set is as not-locked to debug if code change breaks resulting in row double clicks
-        tdbStops.Splits(0).DisplayColumns("Stop").Locked = True
-        tdbStops.Splits(0).DisplayColumns("ProgID").Locked = True
 
         'Set up the list of all available stops
         If Not mdtStops Is Nothing Then
@@ -523,6 +519,12 @@ Partial Friend Class frmChartOptions
             mdtStops.Rows.Add(New String() {sStop, sProgID})
         Next
         mdtStops.EndLoadData()
+
+        ' The grid's columns come from the table (the form's layout has none of its own), so they
+        ' are locked once it is bound.
+        tdbStops.DataSource = mdtStops
+        tdbStops.Splits(0).DisplayColumns("Stop").Locked = True
+        tdbStops.Splits(0).DisplayColumns("ProgID").Locked = True
 
         'Enable controls based on enabled flag
         StopsGridEnabled(moTemplate.ShowStops)

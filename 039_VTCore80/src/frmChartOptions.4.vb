@@ -36,6 +36,9 @@ Partial Friend Class frmChartOptions
     Friend Function EditTemplate(ByVal oTemplate As CChartTemplate, ByVal oOwner As IWin32Window) As Boolean
         moTemplate = oTemplate
         mbApplied = False
+        ' Close (also the cancel button, Esc) checks the fields before it closes the dialog
+        ' itself; a DialogResult of its own would close it even after a bad value.
+        cmdClose.DialogResult = DialogResult.None
         LoadTemplate()
         If oOwner Is Nothing Then
             ShowDialog()

@@ -83,7 +83,8 @@ End Class
 
 ''' <summary>
 ''' The program's settings as the core makes them (goGlobals with its ini in a database of a temp
-''' folder), no broker (goBrokerManager answers nothing) and the pattern manager.
+''' folder), no broker (goBrokerManager answers nothing), the licence object as the brokerage
+''' engine makes it (037 CSecurity, no licence keys) and the pattern manager.
 ''' </summary>
 Public Class CProgramSettings
     Implements IDisposable
@@ -97,6 +98,8 @@ Public Class CProgramSettings
         modUtilityMain.goGlobals.goIni = New VCheck.CIni(modUtilityMain.goGlobals.ConfigDatabasePath, "INI")
         modUtilityMain.goBrokerManager = New Mock(Of IBrokerManager)().Object
         VTPatternEngine80.modMain.goPatternMgr = New VTPatternEngine80.CPatternManager
+        VTBrokerageEngine80.modBrokerageEngine.goSecurity = New VTBrokerageEngine80.CSecurity
+        VTBase80.modMain.goMouse = New VCheck.CBusy
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
