@@ -59,6 +59,7 @@ namespace C1.Win.C1TrueDBGrid
             View.DoubleClick += (s, e) => OnDoubleClick(e);
             View.DataBindingComplete += (s, e) => ApplyColumnSettings();
             View.CellValidating += View_CellValidating;
+
             View.Sorted += (s, e) => AfterSort?.Invoke(this, new FilterEventArgs(View.SortedColumn == null ? "" : View.SortedColumn.DataPropertyName));
             View.CellPainting += View_CellPainting;
         }
@@ -71,12 +72,32 @@ namespace C1.Win.C1TrueDBGrid
             e.Handled = oArgs.Handled;
         }
 
+        internal bool InColUpdate;
+        internal bool HasPendingValue;
+        internal object PendingValue;
+
         private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
         {
-            if (BeforeColUpdate == null || !View.IsCurrentCellDirty) return;
+            if (BeforeColUpdate == null || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            // An edit that changed the cell (Mono does not always mark the cell dirty, so the
+            // text typed is compared with the cell's).
+            DataGridViewCell oCell = View.Rows[e.RowIndex].Cells[e.ColumnIndex];
+            if (!View.IsCurrentCellDirty && string.Equals(Convert.ToString(e.FormattedValue), Convert.ToString(oCell.FormattedValue))) return;
             var oArgs = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, View.Columns[e.ColumnIndex]), e.ColumnIndex, View.Rows[e.RowIndex].Cells[e.ColumnIndex].Value);
-            BeforeColUpdate(this, oArgs);
+            InColUpdate = true;
+            HasPendingValue = false;
+            try { BeforeColUpdate(this, oArgs); }
+            finally { InColUpdate = false; }
             if (oArgs.Cancel) e.Cancel = true;
+            // A value the handler put in the cell (the old one, to undo the edit) replaces the
+            // typed one once the grid has taken that (after this message).
+            if (HasPendingValue)
+            {
+                HasPendingValue = false;
+                object oValue = PendingValue;
+                if (View.EditingControl != null) View.EditingControl.Text = Convert.ToString(oValue);
+                BeginInvoke(new MethodInvoker(() => oCell.Value = oValue));
+            }
         }
 
         private void ApplyColumnSettings()
@@ -424,8 +445,18 @@ namespace C1.Win.C1TrueDBGrid
                 int nRow = moGrid.Row;
                 if (nRow < 0) return;
                 DataGridViewCell oCell = moGrid.View.Rows[nRow].Cells[moColumn.Index];
-                if (oCell.IsInEditMode) moGrid.View.CancelEdit();
-                oCell.Value = value;
+                // During an edit (BeforeColUpdate) the value replaces the one being typed, which
+                // the grid then commits.
+                if (moGrid.InColUpdate)
+                {
+                    moGrid.PendingValue = value;
+                    moGrid.HasPendingValue = true;
+                }
+                else
+                {
+                    if (oCell.IsInEditMode) moGrid.View.CancelEdit();
+                    oCell.Value = value;
+                }
             }
         }
 

@@ -80,4 +80,24 @@ Public Class CDialogDriver
         End Try
         If moError IsNot Nothing Then Throw New Exception("A step failed: " & moError.Message, moError)
     End Sub
+    ''' <summary>
+    ''' Types a value into a grid cell as the user does: the cell becomes current, goes into edit,
+    ''' takes the text and is left (the grid checks the edit then, BeforeColUpdate).
+    ''' </summary>
+    Public Shared Sub EditCell(ByVal oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid, ByVal nRow As Integer, ByVal sColumn As String, ByVal sText As String)
+        Dim oView As DataGridView = oGrid.Controls.OfType(Of DataGridView)().First()
+        Dim oCell As DataGridViewCell = oView.Rows(nRow).Cells.Cast(Of DataGridViewCell)().First(Function(c) String.Equals(oView.Columns(c.ColumnIndex).DataPropertyName, sColumn, StringComparison.OrdinalIgnoreCase))
+        oView.CurrentCell = oCell
+        oView.BeginEdit(True)
+        oView.EditingControl.Text = sText
+        oView.NotifyCurrentCellDirty(True)
+        oView.CurrentCell = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The text a grid shows in a cell.
+    ''' </summary>
+    Public Shared Function CellText(ByVal oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid, ByVal nRow As Integer, ByVal sColumn As String) As String
+        Return oGrid.Columns(sColumn).CellText(nRow)
+    End Function
 End Class
