@@ -42,15 +42,15 @@ Namespace Global.VTUtility80
         End Function
 
         ''' <summary>
-        ''' A name usable as a table name: each character other than a letter, digit or "_" becomes
-        ''' "_".
+        ''' A name usable as a table name: each character a table name cannot hold ('"[]|`.!;, as
+        ''' the strategy name checks tell the user) becomes "_".
         ''' </summary>
         Public Function SafeTableName(ByVal sName As String) As String
             Dim oName As New System.Text.StringBuilder
             Dim sText As String = If(sName, "")
             Dim nIt As Integer
             For nIt = 0 To sText.Length - 1
-                If System.Char.IsLetterOrDigit(sText(nIt)) OrElse sText(nIt) = "_"c Then
+                If "'""[]|`.!;".IndexOf(sText(nIt)) < 0 Then
                     oName.Append(sText(nIt))
                 Else
                     oName.Append("_"c)
