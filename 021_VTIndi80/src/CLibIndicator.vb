@@ -15,12 +15,9 @@ Public MustInherit Class CLibIndicator
     ''' <summary>A parameter given as text (a reference symbol) is named with a trailing "$".</summary>
     Protected Sub New(ByVal sName As String, ByVal asParamName() As String, ByVal afParamValue() As Single)
         msName = sName
-        masParamName = asParamName
-        mafParamValue = afParamValue
-        ReDim manParamType(asParamName.Length - 1)
-        ReDim masParamValueString(asParamName.Length - 1)
+        ' Declared one by one, so every parameter also has its range, step and fixed value.
         For i As Integer = 0 To asParamName.Length - 1
-            manParamType(i) = If(asParamName(i).EndsWith("$"), enuParamType.enuParamTypeString, enuParamType.enuParamTypeInteger)
+            AddParameter(asParamName(i), If(asParamName(i).EndsWith("$"), enuParamType.enuParamTypeString, enuParamType.enuParamTypeInteger), afParamValue(i))
             masParamValueString(i) = ""
         Next
     End Sub
