@@ -28,9 +28,13 @@ Public Class CUtility
             If String.Equals(oProcess.ProcessName, sProgram, StringComparison.OrdinalIgnoreCase) Then Return True
             Dim sCommandLine As String = "/proc/" & oProcess.Id & "/cmdline"
             If Not IO.File.Exists(sCommandLine) Then Return False
-            For Each sArgument As String In IO.File.ReadAllText(sCommandLine).Split(ChrW(0))
-                If sArgument.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(IO.Path.GetFileNameWithoutExtension(sArgument), sProgram, StringComparison.OrdinalIgnoreCase) Then Return True
-            Next
+            ' The program is the process's own name, or the first argument after the runtime's options.
+            Dim asArguments() As String = IO.File.ReadAllText(sCommandLine).Split(ChrW(0))
+            Dim sRun As String = asArguments(0)
+            If IO.Path.GetFileName(sRun).StartsWith("mono", StringComparison.OrdinalIgnoreCase) Then
+                sRun = asArguments.Skip(1).FirstOrDefault(Function(s) Not s.StartsWith("-"))
+            End If
+            If sRun IsNot Nothing AndAlso sRun.EndsWith(".exe", StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(IO.Path.GetFileNameWithoutExtension(sRun), sProgram, StringComparison.OrdinalIgnoreCase) Then Return True
         Catch ex As Exception When TypeOf ex Is IO.IOException OrElse TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is InvalidOperationException
             ' the process ended while it was read
         End Try

@@ -56,6 +56,19 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' The same members under the names the paper client uses.
+    Options = enuSymbolTypeOption
+    symtStock = enuSymbolTypeStock
+    ' The same members under the names the MB Trading client uses.
+    EquityOption = enuSymbolTypeOption
+    FuturesOption = eSymbolTypeFuturesOption
+    ForexCrossRate = enuSymbolTypeForex
+    ' The same members under the names the GXTrader (Transcend) client uses.
+    enuStock = enuSymbolTypeStock
+    enuOption = enuSymbolTypeOption
+    enuFuture = enuSymbolTypeFuture
+    enuFXSpot = enuSymbolTypeForex
+    enuMutualFund = enuSymbolTypeFund
 End Enum
 
 

@@ -62,6 +62,8 @@ End Enum
     Day = enuPeriodDaily
     Intraday = enuPeriodMinutes
     EOD_1 = -9
+    ' The same member under the name the GXTrader (Transcend) client uses.
+    enuDay = enuPeriodDaily
 End Enum
 
 ''' <summary>
