@@ -727,6 +727,16 @@ Public Class CSecurity
         Return (mbAuthorizedRT)
     End Function
 
+    ''' <summary>
+    ''' The data source the licence allows: real time with the real-time module, end of day
+    ''' without it.
+    ''' </summary>
+    Public ReadOnly Property RealTime() As VTUtility80.SenSourceIDs
+        Get
+            Return If(mbAuthorizedRT, VTUtility80.SenSourceIDs.enSourceRealTime, VTUtility80.SenSourceIDs.enSourceEndOfDay)
+        End Get
+    End Property
+
     Public Function AuthorizedPRO() As Boolean
         Return (mbAuthorizedPRO)
     End Function
