@@ -86,8 +86,10 @@ Friend Class CNoBrokerage
         Throw NotInstalled()
     End Sub
 
+    ''' <summary>
+    ''' Without a broker a chart has no orders or positions to draw.
+    ''' </summary>
     Public Sub DrawBuffers(ByVal sChartID As String) Implements IBrokerManager.DrawBuffers
-        Throw NotInstalled()
     End Sub
 
     Public Sub DestroyPlot(ByVal sChartID As String) Implements IBrokerManager.DestroyPlot
@@ -106,8 +108,11 @@ Friend Class CNoBrokerage
         Throw NotInstalled()
     End Function
 
+    ''' <summary>
+    ''' Without a broker a chart keeps no room for the order chevrons.
+    ''' </summary>
     Public Function ChevronAreaWidth(ByVal sChartID As String, ByVal oPicture As IOTPicture, ByVal oDP As CNSDPBase) As Integer Implements IBrokerManager.ChevronAreaWidth
-        Throw NotInstalled()
+        Return 0
     End Function
 
     Public Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite

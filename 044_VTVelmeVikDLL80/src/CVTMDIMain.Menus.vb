@@ -12,6 +12,18 @@ Partial Public Class CVTMDIMain
         MsgBox(TL("This command needs %1, which is not installed yet.", sPart), MsgBoxStyle.Information)
     End Sub
 
+    ''' <summary>
+    ''' A new object of a class of the chart core (039 VTCore80) when that part is in the program's
+    ''' folder; otherwise Nothing, and the user is told (NotJoined).
+    ''' </summary>
+    Private Function CoreObject(ByVal sClass As String, ByVal sMember As String) As Object
+        If FindProgIdType("VTCore80." & sClass) Is Nothing Then
+            NotJoined(sMember, "039 VTCore80 " & sClass)
+            Return Nothing
+        End If
+        Return CreateObject("VTCore80." & sClass)
+    End Function
+
 #Region "Edit menu"
 
     Public Sub mnuEditBrokerSettingsClick() Implements IVTMDIMain.mnuEditBrokerSettingsClick
@@ -34,8 +46,18 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditEliteTraderClick", "037 VTBrokerageEngine80 (EditEliteTraderSettings)")
     End Sub
 
+    ''' <summary>
+    ''' The vote time frames of the open profile (039 frmTimeframes on the profile's settings). The
+    ''' voting engine (018) reads them when it is joined.
+    ''' </summary>
     Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
-        NotJoined("mnuEditVotePCsClick", "018 VTVotingEngine80")
+        If ProfilePath.Length = 0 Then Exit Sub
+        Dim frm As Object = CoreObject("frmTimeframes", "mnuEditVotePCsClick")
+        If frm Is Nothing Then Exit Sub
+        Dim bDirty As Boolean
+        frm.ShowMe(ProfilePath, bDirty)
+        frm.Dispose()
+        If bDirty Then Log("[Info] The vote time frames of {0} changed", ProfilePath)
     End Sub
 
     ''' <summary>
@@ -93,8 +115,15 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditMapOptionsClick", "039 VTCore80")
     End Sub
 
+    ''' <summary>
+    ''' The chart options of the default template (039 frmChartOptions); the charts on it show the
+    ''' changes.
+    ''' </summary>
     Public Sub mnuEditChartOptionsClick() Implements IVTMDIMain.mnuEditChartOptionsClick
-        NotJoined("mnuEditChartOptionsClick", "039 VTCore80 frmChartOptions")
+        Dim oTemplates As Object = CoreObject("CChartTemplateMgr", "mnuEditChartOptionsClick")
+        If oTemplates Is Nothing Then Exit Sub
+        oTemplates.EditChartOptions("", CType(moUI, IWin32Window))
+        RenderCharts()
     End Sub
 
     Public Sub mnuEditNewLeadingIndicatorClick() Implements IVTMDIMain.mnuEditNewLeadingIndicatorClick
@@ -174,7 +203,10 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick
-        NotJoined("mnuToolsOptionsClick", "039 VTCore80 frmOptions")
+        Dim frm As Object = CoreObject("frmOptions", "mnuToolsOptionsClick")
+        If frm Is Nothing Then Exit Sub
+        frm.ShowVB6()
+        frm.Dispose()
     End Sub
 
     Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
@@ -259,8 +291,18 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuHelpForumClick", "help files and web pages")
     End Sub
 
+    ''' <summary>
+    ''' The About box (039 frmAbout) with the edition the licence gives (037 CSecurity: XPress or
+    ''' Advanced; none before the brokerage engine has checked the licence).
+    ''' </summary>
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
-        NotJoined("mnuHelpAboutClick", "039 VTCore80 frmAbout")
+        Dim frm As Object = CoreObject("frmAbout", "mnuHelpAboutClick")
+        If frm Is Nothing Then Exit Sub
+        Dim sEdition As String = String.Empty
+        Dim oEngine As Type = FindProgIdType("VTBrokerageEngine80.modBrokerageEngine")
+        Dim oSecurity As Object = If(oEngine Is Nothing, Nothing, oEngine.GetField("goSecurity").GetValue(Nothing))
+        If oSecurity IsNot Nothing Then sEdition = CStr(IIf(oSecurity.OTXpress(), "XPress", "Advanced"))
+        frm.Display(sEdition)
     End Sub
 
     Public Sub mnuHelpGXTraderQuickStartClick() Implements IVTMDIMain.mnuHelpGXTraderQuickStartClick

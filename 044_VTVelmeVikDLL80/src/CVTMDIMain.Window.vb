@@ -2,7 +2,7 @@
 ''' Window menu and the chart windows: View > Charts opens the chart window (a frmDirectX that the
 ''' main window creates, at the place the ini kept for it) and closes it again; the Window menu
 ''' tiles, hides/shows and closes the chart windows. Closing a chart window keeps its place in the
-''' ini. The chart window's own events come here with its window id.
+''' ini. The chart window's own events come here with its window id and go to its chart.
 ''' </summary>
 Partial Public Class CVTMDIMain
 
@@ -24,6 +24,7 @@ Partial Public Class CVTMDIMain
         If moWindows.ContainsKey(CHARTS_WINDOW_ID) Then
             moUI.CloseForm(moWindows(CHARTS_WINDOW_ID))
             moWindows.Remove(CHARTS_WINDOW_ID)
+            DropChartView(CHARTS_WINDOW_ID)
         Else
             moWindows(CHARTS_WINDOW_ID) = moUI.CreateDirectXForm(CHARTS_WINDOW_ID, TL("Charts"))
             mbChartsHidden = False
@@ -84,6 +85,9 @@ Partial Public Class CVTMDIMain
         For Each oWindow As IWindowInfo In New List(Of IWindowInfo)(moWindows.Values)
             moUI.CloseForm(oWindow)
         Next
+        For Each nWindowID As Short In New List(Of Short)(moWindows.Keys)
+            DropChartView(nWindowID)
+        Next
         moWindows.Clear()
         mbChartsHidden = False
         moUI.CloseAllFloatingCharts()
@@ -92,16 +96,79 @@ Partial Public Class CVTMDIMain
 
 #Region "Chart window events"
 
-    ' The chart window's events reach the chart (039 VTCore80 CChart) and its drawing surface
-    ' (010 CGDIPlus) once those parts are joined; until then a chart window draws nothing.
+    ''' <summary>
+    ''' A chart window's chart: its drawing surface (010 CGDIPlus on the window) with the chart
+    ''' (039 VTCore80 CChart, on the default template) as its graph.
+    ''' </summary>
+    Private Class CChartView
+        Public Window As Control
+        Public Picture As CGDIPlus
+        Public Chart As Object
+    End Class
 
+    Private ReadOnly moChartViews As New Dictionary(Of Short, CChartView)
+
+    ''' <summary>
+    ''' A new chart window gets its chart when the chart core (039 VTCore80) is in the program;
+    ''' without it the window stays empty. The chart shows a symbol's data once the data server
+    ''' (020 VTProcess80) hands it one; until then it says it has no data.
+    ''' </summary>
     Public Sub HandleCreated(ByVal nWindowID As Short, ByVal hWnd As Integer) Implements IVTMDIMain.HandleCreated
+        Dim oWindow As Control = Control.FromHandle(New IntPtr(hWnd))
+        If oWindow Is Nothing OrElse FindProgIdType("VTCore80.CChart") Is Nothing Then Exit Sub
+        DropChartView(nWindowID)
+
+        Dim oView As New CChartView With {.Window = oWindow, .Picture = New CGDIPlus, .Chart = CreateObject("VTCore80.CChart")}
+        oView.Picture.Initialize(oWindow)
+        CType(oView.Picture, IOTGraphManager).AddGraph(CType(oView.Chart, IOTGraph), enuPCDChartZone.enuChartZoneNone)
+        Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+        oView.Chart.Template = oTemplates.GetTemplateEx(oTemplates.GetDefaultTemplate(), True)
+        moChartViews(nWindowID) = oView
+    End Sub
+
+    ''' <summary>
+    ''' The chart of a window that closes goes with it.
+    ''' </summary>
+    Private Sub DropChartView(ByVal nWindowID As Short)
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        moChartViews.Remove(nWindowID)
+        CType(oView.Picture, IOTGraphManager).DeleteGraph(Nothing)
+        oView.Picture.Terminate()
+    End Sub
+
+    ''' <summary>
+    ''' Draws a chart window: the chart renders into an image of the window's size, which is then
+    ''' put on the window in one go.
+    ''' </summary>
+    Private Sub RenderChartView(ByVal oView As CChartView)
+        If oView.Window.IsDisposed OrElse oView.Window.ClientSize.Width <= 0 OrElse oView.Window.ClientSize.Height <= 0 Then Exit Sub
+        Using oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height), oGraphics As Graphics = Graphics.FromImage(oImage)
+            oView.Picture.GraphicsObject = oGraphics
+            oView.Picture.Render()
+            oView.Picture.GraphicsObject = Nothing
+            Using oWindowGraphics As Graphics = oView.Window.CreateGraphics()
+                oWindowGraphics.DrawImage(oImage, 0, 0)
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Draws every chart window again (after their template changed).
+    ''' </summary>
+    Friend Sub RenderCharts()
+        For Each oView As CChartView In moChartViews.Values
+            oView.Window.Invalidate()
+        Next
     End Sub
 
     Public Sub PreventShadows(ByVal bRender As Boolean) Implements IVTMDIMain.PreventShadows
     End Sub
 
     Public Sub PresentDirectX() Implements IVTMDIMain.PresentDirectX
+        For Each oView As CChartView In moChartViews.Values
+            RenderChartView(oView)
+        Next
     End Sub
 
     Public Sub DisplayChanged() Implements IVTMDIMain.DisplayChanged
@@ -111,18 +178,31 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub FormResize(ByVal nWindowID As Short) Implements IVTMDIMain.FormResize
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        oView.Picture.Resize()
+        oView.Window.Invalidate()
     End Sub
 
     Public Sub FormDblClick(ByVal nWindowID As Short) Implements IVTMDIMain.FormDblClick
     End Sub
 
+    ''' <summary>
+    ''' The mouse and keys of a chart window go to its chart, which is drawn again when it took them.
+    ''' </summary>
     Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
+        Dim oView As CChartView = Nothing
+        If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseDown(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
     End Sub
 
     Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove
+        Dim oView As CChartView = Nothing
+        If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseMove(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
     End Sub
 
     Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
+        Dim oView As CChartView = Nothing
+        If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseUp(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
     End Sub
 
     Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel
@@ -132,6 +212,8 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub FormKeyDown(ByVal nWindowID As Short, ByRef nKeyAscii As Short, ByRef nShift As Short) Implements IVTMDIMain.FormKeyDown
+        Dim oView As CChartView = Nothing
+        If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.KeyDown(nKeyAscii, CType(nShift, enuKeyMasks)) Then oView.Window.Invalidate()
     End Sub
 
     Public Sub FormKeyPress(ByVal nWindowID As Short, ByRef nKeyAscii As Short) Implements IVTMDIMain.FormKeyPress
