@@ -69,6 +69,24 @@
     enuFuture = enuSymbolTypeFuture
     enuFXSpot = enuSymbolTypeForex
     enuMutualFund = enuSymbolTypeFund
+    ' The same members under the names the data library (GalteRix) uses.
+    enuTypeUndefined = 0
+    enuStocks = enuSymbolTypeStock
+    enuSymbolStock = enuSymbolTypeStock
+    gcnType_Stock = enuSymbolTypeStock
+    knSymbolStock = enuSymbolTypeStock
+    en_US = enuSymbolTypeStock
+    enuIndex = enuSymbolTypeIndex
+    enuSector = enuSymbolTypeGroup
+    knSymbolIndGroup = enuSymbolTypeGroup
+    enuFutures = enuSymbolTypeFuture
+    enuMutualFunds = enuSymbolTypeFund
+    enuSymbolFund = enuSymbolTypeFund
+    enuOptions = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptions = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptionable = enuSymbolTypeOptionableEquity
+    enuSymbolTypeOptionableV2 = enuSymbolTypeOptionableEquityV2
+    enuSymbolOptionableV2 = enuSymbolTypeOptionableEquityV2
 End Enum
 
 
