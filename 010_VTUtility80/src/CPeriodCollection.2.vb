@@ -22,17 +22,6 @@ Partial Public Class CPeriod
         Full = enuNiceCaseTL
     End Enum
 
-    Public Sub New()
-    End Sub
-
-    ''' <summary>
-    ''' A period of the given periodicity and compression (its base the same).
-    ''' </summary>
-    Public Sub New(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
-        Periodicity = nPeriodicity
-        Compression = nCompression
-    End Sub
-
     ''' <summary>
     ''' A copy of another period: periodicity, compression, base and parameters.
     ''' </summary>
