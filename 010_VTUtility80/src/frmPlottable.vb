@@ -1,113 +1,172 @@
+Imports VTBase80
+
 ''' <summary>
-''' The dialog of a plottable's parameters and line styles (ctlPlottableSettings), or of the
-''' fulcrum plot's lines. OK keeps the changes; Cancel gives back the values it started with.
+''' Edits a plottable: its parameter values (one box each) and its lines (colour, style, width),
+''' as Initialize asks. OK takes the values into the plottable, unless a value is not a number or
+''' the plottable finds its parameters invalid (ValidParameters): then its message is shown and the
+''' dialog stays open with the plottable unchanged. Cancel changes nothing. InitializeFulcrum edits
+''' the fulcrum plot's lines the same way.
 ''' </summary>
 Public Class frmPlottable
     Inherits VTBase80.frmBase
 
-    Private WithEvents moSettings As ctlPlottableSettings
-    Private WithEvents cmdOK As Button
-    Private WithEvents cmdCancel As Button
-    Private moPlottable As VTBase80.CPlottableBase
-    Private mafStartValues() As Single
-    Private masStartStrings() As String
-    Private maoStartColors() As Color
-    Private manStartStyles() As VTBase80.enuLineStyle
-    Private manStartWidths() As Short
-    Private matFulcrum() As VTBase80.CPlottableBase.TypeFulcrumPlotInfo
-    Private matFulcrumStart() As VTBase80.CPlottableBase.TypeFulcrumPlotInfo
+    Private moPlottable As CPlottableBase
+    Private ReadOnly moRows As New TableLayoutPanel
+    Private ReadOnly moButtons As New FlowLayoutPanel
+    Private ReadOnly cmdOK As New Button
+    Private ReadOnly cmdCancel As New Button
+    Private ReadOnly dlgColor As New ColorDialog
+    Private matxtParam() As TextBox = {}
+    Private macmdColor() As Button = {}
+    Private macboStyle() As ComboBox = {}
+    Private manudWidth() As NumericUpDown = {}
+    Private matFulcrum() As CPlottableBase.TypeFulcrumPlotInfo
 
     Public Sub New()
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
-        MinimizeBox = False
-        StartPosition = FormStartPosition.CenterParent
-        ClientSize = New Size(360, 300)
-        cmdOK = New Button With {.Text = VCheck.modLocalize.TL("&OK"), .DialogResult = DialogResult.OK, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right, .Location = New Point(196, 268)}
-        cmdCancel = New Button With {.Text = VCheck.modLocalize.TL("&Cancel"), .DialogResult = DialogResult.Cancel, .Anchor = AnchorStyles.Bottom Or AnchorStyles.Right, .Location = New Point(278, 268)}
-        moSettings = New ctlPlottableSettings With {.Location = New Point(4, 4), .Size = New Size(352, 258), .Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right Or AnchorStyles.Bottom}
-        Controls.AddRange(New Control() {moSettings, cmdOK, cmdCancel})
-        AcceptButton = cmdOK
-        CancelButton = cmdCancel
+        MyBase.New()
+        Me.Name = "frmPlottable"
+        Me.FormBorderStyle = FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.ShowInTaskbar = False
+        Me.StartPosition = FormStartPosition.CenterParent
+        Me.AutoSize = True
+        Me.AutoSizeMode = AutoSizeMode.GrowAndShrink
+
+        moRows.Name = "tblSettings"
+        moRows.AutoSize = True
+        moRows.ColumnCount = 4
+        moRows.Dock = DockStyle.Top
+        moRows.Padding = New Padding(6)
+
+        cmdOK.Name = "cmdOK"
+        cmdOK.Text = "OK"
+        cmdCancel.Name = "cmdCancel"
+        cmdCancel.Text = "Cancel"
+        cmdCancel.DialogResult = DialogResult.Cancel
+        moButtons.Name = "fraButtons"
+        moButtons.AutoSize = True
+        moButtons.FlowDirection = FlowDirection.RightToLeft
+        moButtons.Dock = DockStyle.Top
+        moButtons.Controls.Add(cmdCancel)
+        moButtons.Controls.Add(cmdOK)
+        Me.Controls.Add(moButtons)
+        Me.Controls.Add(moRows)
+        Me.AcceptButton = cmdOK
+        Me.CancelButton = cmdCancel
+        AddHandler cmdOK.Click, AddressOf cmdOK_Click
     End Sub
 
     ''' <summary>
-    ''' Edits a plottable: its parameters (bShowParameters) and its lines (bShowLines).
+    ''' Shows the plottable's parameters (bParameters) and lines (bLines) for editing.
     ''' </summary>
-    Public Sub Initialize(ByVal oPlottable As VTBase80.CPlottableBase, ByVal bShowParameters As Boolean, ByVal bShowLines As Boolean)
+    Public Sub Initialize(ByVal oPlottable As CPlottableBase, ByVal bParameters As Boolean, ByVal bLines As Boolean)
+        Dim nIndex As Integer
+
         moPlottable = oPlottable
-        Text = VCheck.modLocalize.TL("Settings for %1", oPlottable.Name)
-        ReDim mafStartValues(oPlottable.NumParameters - 1), masStartStrings(oPlottable.NumParameters - 1)
-        For i As Integer = 0 To oPlottable.NumParameters - 1
-            mafStartValues(i) = oPlottable.ParameterValue(i)
-            masStartStrings(i) = oPlottable.ParameterValueString(i)
-        Next
-        ReDim maoStartColors(oPlottable.NumLines - 1), manStartStyles(oPlottable.NumLines - 1), manStartWidths(oPlottable.NumLines - 1)
-        For i As Integer = 0 To oPlottable.NumLines - 1
-            maoStartColors(i) = oPlottable.LineColor(i)
-            manStartStyles(i) = oPlottable.LineStyle(i)
-            manStartWidths(i) = oPlottable.LineWidth(i)
-        Next
-        moSettings.Initialize(oPlottable, bShowParameters, bShowLines)
+        Me.Text = TL("Settings for %1", oPlottable.Name)
+
+        If bParameters Then
+            ReDim matxtParam(oPlottable.NumParameters - 1)
+            For nIndex = 0 To oPlottable.NumParameters - 1
+                matxtParam(nIndex) = New TextBox With {.Name = "txtParam" & nIndex, .Text = oPlottable.ParameterValue(nIndex).ToString(), .Enabled = oPlottable.ParameterEditable(nIndex)}
+                moRows.Controls.Add(New Label With {.Text = oPlottable.ParameterName(nIndex), .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, moRows.RowCount)
+                moRows.Controls.Add(matxtParam(nIndex), 1, moRows.RowCount)
+                moRows.RowCount += 1
+            Next
+        End If
+
+        If bLines Then
+            ReDim macmdColor(oPlottable.NumLines - 1), macboStyle(oPlottable.NumLines - 1), manudWidth(oPlottable.NumLines - 1)
+            For nIndex = 0 To oPlottable.NumLines - 1
+                macmdColor(nIndex) = New Button With {.Name = "cmdColor" & nIndex, .BackColor = oPlottable.LineColor(nIndex), .Width = 40}
+                AddHandler macmdColor(nIndex).Click, AddressOf cmdColor_Click
+                macboStyle(nIndex) = New ComboBox With {.Name = "cboStyle" & nIndex, .DropDownStyle = ComboBoxStyle.DropDownList}
+                macboStyle(nIndex).Items.AddRange(New Object() {TL("Solid"), TL("Dash"), TL("Dot"), TL("Dash Dot"), TL("Dash Dot Dot")})
+                macboStyle(nIndex).SelectedIndex = CInt(oPlottable.LineStyle(nIndex))
+                manudWidth(nIndex) = New NumericUpDown With {.Name = "nudWidth" & nIndex, .Minimum = 1, .Maximum = 10, .Width = 40, .Value = Math.Max(1, Math.Min(10, CInt(oPlottable.LineWidth(nIndex))))}
+                moRows.Controls.Add(New Label With {.Text = TL("Line %1", CStr(nIndex + 1)), .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, moRows.RowCount)
+                moRows.Controls.Add(macmdColor(nIndex), 1, moRows.RowCount)
+                moRows.Controls.Add(macboStyle(nIndex), 2, moRows.RowCount)
+                moRows.Controls.Add(manudWidth(nIndex), 3, moRows.RowCount)
+                moRows.RowCount += 1
+            Next
+        End If
     End Sub
 
     ''' <summary>
-    ''' Edits the lines of the fulcrum plot (their colours, widths and styles, in atInfo itself).
+    ''' Shows the lines of the fulcrum plot (colour, style, width) for editing; OK takes them into
+    ''' atInfo itself, Cancel leaves it as it was.
     ''' </summary>
-    Public Sub InitializeFulcrum(ByVal atInfo() As VTBase80.CPlottableBase.TypeFulcrumPlotInfo)
+    Public Sub InitializeFulcrum(ByVal atInfo() As CPlottableBase.TypeFulcrumPlotInfo)
+        Dim nIndex As Integer
+
         matFulcrum = atInfo
-        matFulcrumStart = CType(atInfo.Clone(), VTBase80.CPlottableBase.TypeFulcrumPlotInfo())
-        Text = VCheck.modLocalize.TL("Fulcrum Plot")
-        moSettings.Visible = False
-        Dim oTable As New TableLayoutPanel With {.Location = moSettings.Location, .Size = moSettings.Size, .Anchor = moSettings.Anchor, .ColumnCount = 4, .AutoScroll = True}
-        For i As Integer = 0 To atInfo.Length - 1
-            Dim nLine As Integer = i
-            Dim oColor As New Button With {.Width = 40, .BackColor = ColorTranslator.FromOle(atInfo(i).nColor)}
-            Dim oStyle As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 90}
-            oStyle.Items.AddRange(New Object() {"Solid", "Dash", "Dot", "Dash Dot", "Dash Dot Dot"})
-            oStyle.SelectedIndex = CInt(atInfo(i).nStyle)
-            Dim oWidth As New NumericUpDown With {.Minimum = 1, .Maximum = 10, .Width = 50, .Value = Math.Max(1, CInt(atInfo(i).nWidth))}
-            AddHandler oColor.Click, Sub()
-                                         Using oDialog As New ColorDialog With {.Color = oColor.BackColor}
-                                             If oDialog.ShowDialog(Me) = DialogResult.OK Then
-                                                 oColor.BackColor = oDialog.Color
-                                                 matFulcrum(nLine).nColor = ColorTranslator.ToOle(oDialog.Color)
-                                             End If
-                                         End Using
-                                     End Sub
-            AddHandler oStyle.SelectedIndexChanged, Sub() matFulcrum(nLine).nStyle = CType(oStyle.SelectedIndex, VTBase80.enuLineStyle)
-            AddHandler oWidth.ValueChanged, Sub() matFulcrum(nLine).nWidth = CShort(oWidth.Value)
-            oTable.Controls.Add(New Label With {.Text = atInfo(i).sName, .AutoSize = True})
-            oTable.Controls.Add(oColor)
-            oTable.Controls.Add(oStyle)
-            oTable.Controls.Add(oWidth)
+        Me.Text = TL("Fulcrum Plot")
+        ReDim macmdColor(atInfo.Length - 1), macboStyle(atInfo.Length - 1), manudWidth(atInfo.Length - 1)
+        For nIndex = 0 To atInfo.Length - 1
+            macmdColor(nIndex) = New Button With {.Name = "cmdColor" & nIndex, .BackColor = ColorTranslator.FromOle(atInfo(nIndex).nColor), .Width = 40}
+            AddHandler macmdColor(nIndex).Click, AddressOf cmdColor_Click
+            macboStyle(nIndex) = New ComboBox With {.Name = "cboStyle" & nIndex, .DropDownStyle = ComboBoxStyle.DropDownList}
+            macboStyle(nIndex).Items.AddRange(New Object() {TL("Solid"), TL("Dash"), TL("Dot"), TL("Dash Dot"), TL("Dash Dot Dot")})
+            macboStyle(nIndex).SelectedIndex = CInt(atInfo(nIndex).nStyle)
+            manudWidth(nIndex) = New NumericUpDown With {.Name = "nudWidth" & nIndex, .Minimum = 1, .Maximum = 10, .Width = 40, .Value = Math.Max(1, Math.Min(10, CInt(atInfo(nIndex).nWidth)))}
+            moRows.Controls.Add(New Label With {.Text = atInfo(nIndex).sName, .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, moRows.RowCount)
+            moRows.Controls.Add(macmdColor(nIndex), 1, moRows.RowCount)
+            moRows.Controls.Add(macboStyle(nIndex), 2, moRows.RowCount)
+            moRows.Controls.Add(manudWidth(nIndex), 3, moRows.RowCount)
+            moRows.RowCount += 1
         Next
-        Controls.Add(oTable)
     End Sub
 
-    ''' <summary>
-    ''' OK with a value that is not valid keeps the dialog open.
-    ''' </summary>
-    Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
-        If moPlottable IsNot Nothing AndAlso moSettings.HasErrors Then
-            MsgBox(VCheck.modLocalize.TL("Current settings cannot be saved. Please fix the errors first."), MsgBoxStyle.Exclamation, Text)
-            DialogResult = DialogResult.None
-        End If
+    Private Sub cmdColor_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim cmdColor As Button = CType(sender, Button)
+
+        dlgColor.Color = cmdColor.BackColor
+        If dlgColor.ShowDialog(Me) = DialogResult.OK Then cmdColor.BackColor = dlgColor.Color
     End Sub
 
-    Private Sub cmdCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdCancel.Click
-        If moPlottable IsNot Nothing Then
-            For i As Integer = 0 To mafStartValues.Length - 1
-                moPlottable.ParameterValue(i) = mafStartValues(i)
-                If masStartStrings(i) IsNot Nothing Then moPlottable.ParameterValueString(i) = masStartStrings(i)
+    Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Dim afOld(matxtParam.Length - 1) As Single
+        Dim sError As String = String.Empty
+        Dim nIndex As Integer
+
+        If matFulcrum IsNot Nothing Then
+            For nIndex = 0 To matFulcrum.Length - 1
+                matFulcrum(nIndex).nColor = ColorTranslator.ToOle(macmdColor(nIndex).BackColor)
+                matFulcrum(nIndex).nStyle = CType(macboStyle(nIndex).SelectedIndex, enuLineStyle)
+                matFulcrum(nIndex).nWidth = CShort(manudWidth(nIndex).Value)
             Next
-            For i As Integer = 0 To maoStartColors.Length - 1
-                moPlottable.LineColor(i) = maoStartColors(i)
-                moPlottable.LineStyle(i) = manStartStyles(i)
-                moPlottable.LineWidth(i) = manStartWidths(i)
-            Next
+            Me.DialogResult = DialogResult.OK
+            Me.Close()
+            Exit Sub
         End If
-        If matFulcrum IsNot Nothing Then Array.Copy(matFulcrumStart, matFulcrum, matFulcrum.Length)
+
+        For nIndex = 0 To matxtParam.Length - 1
+            If Not IsNumeric(matxtParam(nIndex).Text) Then
+                MsgBox(TL("%1 needs a numeric value.", moPlottable.ParameterName(nIndex)), MsgBoxStyle.Exclamation, Me.Text)
+                Exit Sub
+            End If
+        Next
+        For nIndex = 0 To matxtParam.Length - 1
+            afOld(nIndex) = moPlottable.ParameterValue(nIndex)
+            moPlottable.ParameterValue(nIndex) = CSng(matxtParam(nIndex).Text)
+        Next
+        If matxtParam.Length > 0 AndAlso Not moPlottable.ValidParameters(sError) Then
+            For nIndex = 0 To matxtParam.Length - 1
+                moPlottable.ParameterValue(nIndex) = afOld(nIndex)
+            Next
+            MsgBox(sError, MsgBoxStyle.Exclamation, Me.Text)
+            Exit Sub
+        End If
+
+        For nIndex = 0 To macmdColor.Length - 1
+            moPlottable.LineColor(nIndex) = macmdColor(nIndex).BackColor
+            moPlottable.LineStyle(nIndex) = CType(macboStyle(nIndex).SelectedIndex, enuLineStyle)
+            moPlottable.LineWidth(nIndex) = CShort(manudWidth(nIndex).Value)
+        Next
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
     End Sub
 
 End Class

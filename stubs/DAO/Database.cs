@@ -74,8 +74,23 @@ namespace DAO
         }
     }
 
+    public enum IdleEnum
+    {
+        dbFreeLocks = 1,
+        dbRefreshCache = 8
+    }
+
     public class DBEngine
     {
+        /// <summary>
+        /// Jet writes pending changes and drops its read cache here. Every change of this engine is
+        /// written to its file when it is made and every read goes to the file, so there is
+        /// nothing left to write or refresh.
+        /// </summary>
+        public void Idle(IdleEnum Action = IdleEnum.dbFreeLocks)
+        {
+        }
+
         public Database OpenDatabase(string Name, object Options = null, object ReadOnly = null, object Connect = null)
         {
             if (!File.Exists(Name))
@@ -103,7 +118,9 @@ namespace DAO
         internal Database(string sPath)
         {
             msName = sPath;
-            moConnection = new SqliteConnection("Data Source=" + sPath + ";Version=3;");
+            // Jet takes Windows paths; on other systems their backslashes are the folder separator.
+            string sFile = Path.DirectorySeparatorChar == '/' ? sPath.Replace('\\', '/') : sPath;
+            moConnection = new SqliteConnection("Data Source=" + sFile + ";Version=3;");
             moConnection.Open();
             using (var oCmd = moConnection.CreateCommand())
             {
