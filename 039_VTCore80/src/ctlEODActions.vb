@@ -25,7 +25,7 @@ Friend Class ctlEODActions
         For Each sTask As String In New String() {"Download", "Train", "Analyze", "COT", "Portfolio", "Orders"}
             Dim sKey As String = sTask
             mcolTasks(sKey) = New CheckBox With {.AutoSize = True}
-            mcolButtons(sKey) = New Button With {.AutoSize = True}
+            mcolButtons(sKey) = New Button With {.Name = "cmd" & sKey, .AutoSize = True}
             mcolDates(sKey) = New Label With {.AutoSize = True}
             AddHandler mcolButtons(sKey).Click, Sub() StartTask(sKey)
             moTable.Controls.Add(mcolTasks(sKey))

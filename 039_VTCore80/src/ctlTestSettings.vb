@@ -15,14 +15,14 @@ Friend Class ctlTestSettings
     Private ReadOnly moTable As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
     Private ReadOnly optFloating As New RadioButton With {.AutoSize = True}
     Private ReadOnly optFixed As New RadioButton With {.AutoSize = True}
-    Private ReadOnly txtBackTest As New TextBox With {.Width = 80}
-    Private ReadOnly txtForwardTest As New TextBox With {.Width = 80}
+    Private ReadOnly txtBackTest As New TextBox With {.Name = "txtBackTest", .Width = 80}
+    Private ReadOnly txtForwardTest As New TextBox With {.Name = "txtForwardTest", .Width = 80}
     Private ReadOnly dtpStart As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 110}
     Private ReadOnly dtpEnd As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 110}
     Private ReadOnly cmbProfit As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 120}
-    Private ReadOnly txtSlippage As New TextBox With {.Width = 80}
-    Private ReadOnly txtEntryCommission As New TextBox With {.Width = 80}
-    Private ReadOnly txtExitCommission As New TextBox With {.Width = 80}
+    Private ReadOnly txtSlippage As New TextBox With {.Name = "txtSlippage", .Width = 80}
+    Private ReadOnly txtEntryCommission As New TextBox With {.Name = "txtEntryCommission", .Width = 80}
+    Private ReadOnly txtExitCommission As New TextBox With {.Name = "txtExitCommission", .Width = 80}
     Private ReadOnly chkDontOptimize As New CheckBox With {.AutoSize = True}
     Private ReadOnly chkOptimizedBackTest As New CheckBox With {.AutoSize = True}
     Private ReadOnly colLabels As New List(Of Label)

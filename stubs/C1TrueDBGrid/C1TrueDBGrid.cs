@@ -455,7 +455,8 @@ namespace C1.Win.C1TrueDBGrid
         public int Count => moGrid.View.Columns.Count;
         public C1DataColumn this[int index] => new C1DataColumn(moGrid, moGrid.View.Columns[index]);
         public C1DataColumn this[string name] => new C1DataColumn(moGrid, Find(moGrid, name));
-        public void RemoveAt(int index) => moGrid.View.Columns.RemoveAt(index);
+        /// <summary>The columns of the designer's layout (PropBag) are not made here, so removing one of those does nothing.</summary>
+        public void RemoveAt(int index) { if (index < moGrid.View.Columns.Count) moGrid.View.Columns.RemoveAt(index); }
 
         /// <summary>A column by its data field or caption, ignoring case.</summary>
         internal static DataGridViewColumn Find(C1TrueDBGrid oGrid, string sName)
