@@ -250,7 +250,7 @@ Partial Public Class CChart
                 For j = 0 To mnNumRTFields - 1
                     ' Measured with the long forms (False) to decide whether short labels are
                     ' needed.
-                    sText = sText & moRTData.GetRTStatisticEx(manRTFields(j), mnPeriodicity, mnCompression, False)
+                    sText = sText & CType(moRTData, IOTRTData).GetRTStatisticEx(manRTFields(j), mnPeriodicity, mnCompression, False)
                 Next j
 
                 ' Hysteresis for the short-label mode. It switches to short labels when the
@@ -268,7 +268,7 @@ Partial Public Class CChart
                 End If
 
                 For j = 0 To mnNumRTFields - 1
-                    sText = moRTData.GetRTStatisticEx(manRTFields(j), mnPeriodicity, mnCompression, mbShortButtons)
+                    sText = CType(moRTData, IOTRTData).GetRTStatisticEx(manRTFields(j), mnPeriodicity, mnCompression, mbShortButtons)
 
                     cx = .TextWidth(sText)
                     ' Fields are drawn left to right with a 10-pixel gap. The first one that
@@ -303,7 +303,7 @@ Partial Public Class CChart
             With moPicture
 
                 For j = 0 To mnNumRTFields - 1
-                    sText = sText & moRTData.GetRTStatisticEx(manRTFields(j), mnPeriodicity, mnCompression, True)
+                    sText = sText & CType(moRTData, IOTRTData).GetRTStatisticEx(manRTFields(j), mnPeriodicity, mnCompression, True)
                 Next j
 
                 ' The short forms are measured against the autoscale lock area width. Without
