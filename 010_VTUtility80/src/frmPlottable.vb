@@ -4,7 +4,8 @@ Imports VTBase80
 ''' Edits a plottable: its parameter values (one box each) and its lines (colour, style, width),
 ''' as Initialize asks. OK takes the values into the plottable, unless a value is not a number or
 ''' the plottable finds its parameters invalid (ValidParameters): then its message is shown and the
-''' dialog stays open with the plottable unchanged. Cancel changes nothing.
+''' dialog stays open with the plottable unchanged. Cancel changes nothing. InitializeFulcrum edits
+''' the fulcrum plot's lines the same way.
 ''' </summary>
 Public Class frmPlottable
     Inherits VTBase80.frmBase
@@ -19,6 +20,7 @@ Public Class frmPlottable
     Private macmdColor() As Button = {}
     Private macboStyle() As ComboBox = {}
     Private manudWidth() As NumericUpDown = {}
+    Private matFulcrum() As CPlottableBase.TypeFulcrumPlotInfo
 
     Public Sub New()
         MyBase.New()
@@ -92,6 +94,31 @@ Public Class frmPlottable
         End If
     End Sub
 
+    ''' <summary>
+    ''' Shows the lines of the fulcrum plot (colour, style, width) for editing; OK takes them into
+    ''' atInfo itself, Cancel leaves it as it was.
+    ''' </summary>
+    Public Sub InitializeFulcrum(ByVal atInfo() As CPlottableBase.TypeFulcrumPlotInfo)
+        Dim nIndex As Integer
+
+        matFulcrum = atInfo
+        Me.Text = TL("Fulcrum Plot")
+        ReDim macmdColor(atInfo.Length - 1), macboStyle(atInfo.Length - 1), manudWidth(atInfo.Length - 1)
+        For nIndex = 0 To atInfo.Length - 1
+            macmdColor(nIndex) = New Button With {.Name = "cmdColor" & nIndex, .BackColor = ColorTranslator.FromOle(atInfo(nIndex).nColor), .Width = 40}
+            AddHandler macmdColor(nIndex).Click, AddressOf cmdColor_Click
+            macboStyle(nIndex) = New ComboBox With {.Name = "cboStyle" & nIndex, .DropDownStyle = ComboBoxStyle.DropDownList}
+            macboStyle(nIndex).Items.AddRange(New Object() {TL("Solid"), TL("Dash"), TL("Dot"), TL("Dash Dot"), TL("Dash Dot Dot")})
+            macboStyle(nIndex).SelectedIndex = CInt(atInfo(nIndex).nStyle)
+            manudWidth(nIndex) = New NumericUpDown With {.Name = "nudWidth" & nIndex, .Minimum = 1, .Maximum = 10, .Width = 40, .Value = Math.Max(1, Math.Min(10, CInt(atInfo(nIndex).nWidth)))}
+            moRows.Controls.Add(New Label With {.Text = atInfo(nIndex).sName, .AutoSize = True, .Anchor = AnchorStyles.Left}, 0, moRows.RowCount)
+            moRows.Controls.Add(macmdColor(nIndex), 1, moRows.RowCount)
+            moRows.Controls.Add(macboStyle(nIndex), 2, moRows.RowCount)
+            moRows.Controls.Add(manudWidth(nIndex), 3, moRows.RowCount)
+            moRows.RowCount += 1
+        Next
+    End Sub
+
     Private Sub cmdColor_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim cmdColor As Button = CType(sender, Button)
 
@@ -103,6 +130,17 @@ Public Class frmPlottable
         Dim afOld(matxtParam.Length - 1) As Single
         Dim sError As String = String.Empty
         Dim nIndex As Integer
+
+        If matFulcrum IsNot Nothing Then
+            For nIndex = 0 To matFulcrum.Length - 1
+                matFulcrum(nIndex).nColor = ColorTranslator.ToOle(macmdColor(nIndex).BackColor)
+                matFulcrum(nIndex).nStyle = CType(macboStyle(nIndex).SelectedIndex, enuLineStyle)
+                matFulcrum(nIndex).nWidth = CShort(manudWidth(nIndex).Value)
+            Next
+            Me.DialogResult = DialogResult.OK
+            Me.Close()
+            Exit Sub
+        End If
 
         For nIndex = 0 To matxtParam.Length - 1
             If Not IsNumeric(matxtParam(nIndex).Text) Then

@@ -17,6 +17,10 @@ End Enum
     ' The names the voting engine (018) uses for these values:
     [Short] = enuTermShort
     enuShortTerm = enuTermShort
+    ' The names the chart core (039) uses for these values:
+    enuMediumTerm = enuTermMedium
+    enuLongTerm = enuTermLong
+    enuTermIntermediate = enuTermMedium
     TERM_REGULAR = enuTermShort
     Medium = enuTermMedium
     MediumTerm = enuTermMedium

@@ -11,6 +11,9 @@ Imports VB = Microsoft.VisualBasic
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    ' The names the chart core (039) uses for these values:
+    eParamDouble = enuParamTypeFloat
+    eParamString = enuParamTypeString
     ' The names the voting engine (018) uses for these values:
     enuBoolean = enuParamTypeBoolean
     enuEnum = enuParamTypeEnum
@@ -85,6 +88,8 @@ End Enum
     ' Periods of their own: end of session, and a transform's period.
     EOS = -9
     Transform = -10
+    ' The names the chart core (039) uses for these values:
+    EOD_1 = EOS
     ' The same member under the name the GXTrader (Transcend) client uses.
     enuDay = enuPeriodDaily
     ' The same members under the names the data library (GalteRix) uses.
@@ -153,6 +158,10 @@ End Enum
     enuPlotTypeTradePlans
     enuPlotTypeMeasurement
     enuNumPlotTypes
+    ' The names the chart core (039) uses for these values:
+    PLOTTYPE_BACKLOG = 100
+    PLOTTYPE_DETAIL
+    PLOTTYPE_TIMESEGMENT
     ' The names the voting engine (018) uses for these values:
     ' The strategy manager draws on a trade system plot and hands it on to its blocks:
     TradeSystemPlot = enuPlotTypeSystem
@@ -402,6 +411,11 @@ End Enum
     enuRecalcChartSystemPlot = 1
     enuRecalcChartRefresh = 2
     enuRecalcChartAll = enuRecalcChartRefresh Or enuRecalcChartSystemPlot
+    ' The names the chart core (039) uses for these values:
+    enuRecalcChartTemplate = 4
+    enuRecalcChartPlotSizes = 8
+    eRecalcAxisAndIndependentPlots = enuRecalcChartAll
+    eRecalcDependentPlotsOnly = enuRecalcChartSystemPlot
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("1B463070-9D80-4042-9388-EC78CBCDB78D")> Public Enum enuScanList
@@ -473,6 +487,10 @@ End Enum
     BoundaryMask = PartialBuy Or PartialSell
     BreakOutMask = BreakOut
     Target = Divergence
+    ' The names the chart core (039) uses for these values:
+    eLong = enuSignalsLong
+    eShortCover = enuSignalsShort
+    eClosePosition = enuSignalsExit
     ' The names the voting engine (018) uses for these values:
     [Long] = enuSignalsLong
     clLongOpen = enuSignalsLong
@@ -511,6 +529,8 @@ End Enum
     enuAlways
     enuRTProfile
     enuManual
+    ' The names the chart core (039) uses for these values:
+    RTStartup_GoLive = enuAlways
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("933FBCB9-D640-4FDB-8536-556E746ECCC6")> Public Enum enuRTStatusCode

@@ -63,7 +63,7 @@ Public Class CSeasonalityModule
             If Not moFrm Is Nothing Then
                 ' The parent is applied to an existing form; otherwise the stored handle is used
                 ' when ShowUI creates one.
-                SetWindowLong(moFrm.Handle.ToInt32, GWL_HWNDPARENT, nParentHandle)
+                SetWindowLong(moFrm.Handle.ToInt32, GWW_HWNDPARENT, nParentHandle)
             End If
 
             If bLoadSettings Then LoadSettings()
@@ -350,7 +350,7 @@ Public Class CSeasonalityModule
 #End Region
 
 #Region " properties "
-    Public Property MarketRelative() As Boolean
+    Public Property MarketRelative() As Boolean Implements ISeasonalityModuleBase.MarketRelative
         Get
             Dim sTag As String = String.Empty
 
@@ -369,7 +369,7 @@ Public Class CSeasonalityModule
         End Set
     End Property
 
-    Public Property ReferenceSymbol() As String
+    Public Property ReferenceSymbol() As String Implements ISeasonalityModuleBase.ReferenceSymbol
         Get
             Dim sTag As String = String.Empty
 

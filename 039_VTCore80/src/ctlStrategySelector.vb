@@ -493,7 +493,7 @@ Friend Class ctlStrategySelector
             If (Not bIsLoaded) And (bEnabled) Then
                 oStrategyMain = moVote.AddStrategy(sStratFile)
                 moVote.EnableStrategy(sStr)
-                oStrategyMain.CompileStrategy(sStr, False)
+                oStrategyMain.CompileStrategy(sStr)
             End If
             If (bIsLoaded) And Not (bEnabled) Then
                 moVote.RemoveStrategy((sStratFile))

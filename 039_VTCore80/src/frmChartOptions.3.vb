@@ -26,7 +26,7 @@ Partial Friend Class frmChartOptions
     ''' Runs when the template reorders two colour rules in one pane area. The matching grid rows
     ''' are found by the ColorRule values at the old and new indexes.
     ''' </summary>
-    Private Sub moTemplate_ColorChartPriorityChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer)
+    Private Sub moTemplate_ColorChartPriorityChanged(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nNewRuleIndex As Integer) Handles moTemplate.ColorChartPriorityChanged
         Const sPROC_NAME As String = "moTemplate_ColorChartPriorityChanged"
         'Priority has changed, so refresh the row that corresponds to the new/old priorities
         Dim oChartPane As CColorPane
@@ -92,7 +92,7 @@ Partial Friend Class frmChartOptions
     ''' Runs after the template deletes a rule. It removes the matching grid row and renumbers the
     ''' priorities after it.
     ''' </summary>
-    Private Sub moTemplate_ColorChartRuleDeleted(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal nOldColor As Integer)
+    Private Sub moTemplate_ColorChartRuleDeleted(ByVal oChartTemplate As CChartTemplate, ByVal nPaneIndex As Integer, ByVal nAreaIndex As Integer, ByVal nRuleIndex As Integer, ByVal nOldPriority As Integer, ByVal sOldRule As String, ByVal nOldColor As Integer) Handles moTemplate.ColorChartRuleDeleted
         Const sPROC_NAME As String = "moTemplate_ColorChartRuleDeleted"
         'a rule was deleted from the template
         Dim i As Integer
@@ -494,10 +494,6 @@ Partial Friend Class frmChartOptions
         'we will use grid for color selection
         VTUtility80.CGrid.InitGrid(tdbStops)
 
-        'NOTE: Columns are already set up as locked in the form
-        'Set is as not-locked to debug if code change breaks resulting in row double clicks
-        tdbStops.Splits(0).DisplayColumns("Stop").Locked = True
-        tdbStops.Splits(0).DisplayColumns("ProgID").Locked = True
 
         'Set up the list of all available stops
         If Not mdtStops Is Nothing Then
@@ -523,6 +519,12 @@ Partial Friend Class frmChartOptions
             mdtStops.Rows.Add(New String() {sStop, sProgID})
         Next
         mdtStops.EndLoadData()
+
+        ' The grid's columns come from the table (the form's layout has none of its own), so they
+        ' are locked once it is bound.
+        tdbStops.DataSource = mdtStops
+        tdbStops.Splits(0).DisplayColumns("Stop").Locked = True
+        tdbStops.Splits(0).DisplayColumns("ProgID").Locked = True
 
         'Enable controls based on enabled flag
         StopsGridEnabled(moTemplate.ShowStops)

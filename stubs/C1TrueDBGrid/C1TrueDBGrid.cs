@@ -14,11 +14,13 @@ namespace C1.Win.C1TrueDBGrid
 {
     public enum MarqueeEnum { DottedCellBorder = 0, SolidCellBorder = 1, HighlightCell = 2, HighlightRow = 3, HighlightRowRaiseCell = 4, NoMarquee = 5, FloatingEditor = 6, DottedRowBorder = 7 }
     public enum RowSizingEnum { None = 0, AllRows = 1, IndividualRows = 2 }
-    public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3 }
+    public enum FlatModeEnum { Standard = 0, Flat = 1, Popup = 2, System = 3, Off = 4 }
+    public enum MultiSelectEnum { None = 0, Simple = 1, Extended = 2 }
+    public enum LineStyleEnum { None = 0, Single = 1, Double = 2, Raised = 3, Inset = 4 }
+    public enum PresentationEnum { Normal = 0, RadioButton = 1, ComboBox = 2, SortedComboBox = 3, CheckBox = 4 }
     public enum SortDirEnum { None = 0, Ascending = 1, Descending = 2 }
     public enum RowTypeEnum { DataRow = 0, CollapsedGroupRow = 1, ExpandedGroupRow = 2 }
     public enum DirectionAfterEnterEnum { MoveNone = 0, MoveRight = 1, MoveDown = 2, MoveLeft = 3, MoveUp = 4 }
-    public enum MultiSelectEnum { None = 0, Simple = 1, Extended = 2 }
 
     public class C1TrueDBGrid : UserControl, ISupportInitialize
     {
@@ -35,6 +37,8 @@ namespace C1.Win.C1TrueDBGrid
         private bool mbExtendRightColumn;
 
         public event EventHandler<BeforeColUpdateEventArgs> BeforeColUpdate;
+        /// <summary>Raised after the user sorted the rows by a column header.</summary>
+        public event EventHandler<FilterEventArgs> AfterSort;
         /// <summary>Raised as each data cell is painted; a handler that sets Handled draws the cell itself.</summary>
         public event OwnerDrawCellEventHandler OwnerDrawCell;
 
@@ -66,6 +70,7 @@ namespace C1.Win.C1TrueDBGrid
             View.DoubleClick += (s, e) => OnDoubleClick(e);
             View.DataBindingComplete += (s, e) => ApplyColumnSettings();
             View.CellValidating += View_CellValidating;
+            View.Sorted += (s, e) => AfterSort?.Invoke(this, new FilterEventArgs(View.SortedColumn == null ? "" : View.SortedColumn.DataPropertyName));
             View.CellPainting += View_CellPainting;
         }
 
@@ -77,17 +82,38 @@ namespace C1.Win.C1TrueDBGrid
         private void View_CellPainting(object sender, DataGridViewCellPaintingEventArgs e)
         {
             if (OwnerDrawCell == null || e.RowIndex < 0 || e.ColumnIndex < 0 || !IsOwnerDraw(View.Columns[e.ColumnIndex])) return;
-            var oArgs = new OwnerDrawCellEventArgs(e.Graphics, e.CellBounds, new GridStyle(e.CellStyle), Convert.ToString(e.FormattedValue), e.RowIndex, e.ColumnIndex);
+            var oArgs = new OwnerDrawCellEventArgs(e.Graphics, e.CellBounds, new GridStyle(e.CellStyle), Convert.ToString(e.FormattedValue), e.RowIndex, e.ColumnIndex) { Column = new C1DisplayColumn(this, View.Columns[e.ColumnIndex]) };
             OwnerDrawCell(this, oArgs);
             e.Handled = oArgs.Handled;
         }
 
+
+        internal bool InColUpdate;
+        internal bool HasPendingValue;
+        internal object PendingValue;
+
         private void View_CellValidating(object sender, DataGridViewCellValidatingEventArgs e)
         {
-            if (BeforeColUpdate == null || !View.IsCurrentCellDirty) return;
-            var oArgs = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, View.Columns[e.ColumnIndex]));
-            BeforeColUpdate(this, oArgs);
+            if (BeforeColUpdate == null || e.RowIndex < 0 || e.ColumnIndex < 0) return;
+            // An edit that changed the cell (Mono does not always mark the cell dirty, so the
+            // text typed is compared with the cell's).
+            DataGridViewCell oCell = View.Rows[e.RowIndex].Cells[e.ColumnIndex];
+            if (!View.IsCurrentCellDirty && string.Equals(Convert.ToString(e.FormattedValue), Convert.ToString(oCell.FormattedValue))) return;
+            var oArgs = new BeforeColUpdateEventArgs(new C1DisplayColumn(this, View.Columns[e.ColumnIndex]), e.ColumnIndex, View.Rows[e.RowIndex].Cells[e.ColumnIndex].Value);
+            InColUpdate = true;
+            HasPendingValue = false;
+            try { BeforeColUpdate(this, oArgs); }
+            finally { InColUpdate = false; }
             if (oArgs.Cancel) e.Cancel = true;
+            // A value the handler put in the cell (the old one, to undo the edit) replaces the
+            // typed one once the grid has taken that (after this message).
+            if (HasPendingValue)
+            {
+                HasPendingValue = false;
+                object oValue = PendingValue;
+                if (View.EditingControl != null) View.EditingControl.Text = Convert.ToString(oValue);
+                BeginInvoke(new MethodInvoker(() => oCell.Value = oValue));
+            }
         }
 
         private void ApplyColumnSettings()
@@ -167,6 +193,17 @@ namespace C1.Win.C1TrueDBGrid
         }
 
         public MarqueeEnum MarqueeStyle { get; set; } = MarqueeEnum.DottedCellBorder;
+
+        public bool GroupByAreaVisible { get; set; }
+        public bool AllowFilter { get; set; } = true;
+        public GridLines RowDivider => new GridLines(View);
+
+        /// <summary>The value of a cell (row, column index).</summary>
+        public object this[int row, int col] => View.Rows[row].Cells[col].Value;
+
+        /// <summary>The bookmark of a row is its index.</summary>
+        public int RowBookmark(int row) => row;
+
         public FlatModeEnum FlatStyle { get; set; } = FlatModeEnum.Standard;
         /// <summary>The filter bar row is not drawn here; the setting is kept for the callers.</summary>
         public bool FilterBar { get; set; }
@@ -321,6 +358,34 @@ namespace C1.Win.C1TrueDBGrid
         public int SplitSize { get; set; }
         public C1DisplayColumnCollection DisplayColumns { get; }
         public ViewRowCollection Rows { get; }
+        public GridStyle Style => new GridStyle(moGrid.View.DefaultCellStyle);
+        /// <summary>The look of selected rows.</summary>
+        public GridStyle SelectedStyle => new GridStyle(new DataGridViewCellStyle { BackColor = moGrid.View.DefaultCellStyle.SelectionBackColor, ForeColor = moGrid.View.DefaultCellStyle.SelectionForeColor, Font = moGrid.View.DefaultCellStyle.Font ?? moGrid.Font });
+    }
+
+    public class PreviewInfo
+    {
+        public Point Location { get; set; }
+        public Size Size { get; set; }
+        public double ZoomFactor { get; set; } = 100;
+    }
+
+    public class PrintInfo
+    {
+        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
+    }
+
+    /// <summary>The lines between the rows.</summary>
+    public class GridLines
+    {
+        private readonly DataGridView moView;
+        internal GridLines(DataGridView oView) { moView = oView; }
+        public Color Color { get { return moView.GridColor; } set { moView.GridColor = value; } }
+        public LineStyleEnum Style
+        {
+            get { return moView.CellBorderStyle == DataGridViewCellBorderStyle.None ? LineStyleEnum.None : LineStyleEnum.Single; }
+            set { moView.CellBorderStyle = value == LineStyleEnum.None ? DataGridViewCellBorderStyle.None : DataGridViewCellBorderStyle.Single; }
+        }
     }
 
     public class ViewRowCollection
@@ -357,6 +422,7 @@ namespace C1.Win.C1TrueDBGrid
         internal GridStyle(DataGridViewCellStyle oStyle) { moStyle = oStyle; }
         public Color BackColor { get { return moStyle.BackColor; } set { moStyle.BackColor = value; } }
         public Color ForeColor { get { return moStyle.ForeColor; } set { moStyle.ForeColor = value; } }
+        public Font Font { get { return moStyle.Font ?? Control.DefaultFont; } set { moStyle.Font = value; } }
     }
 
     public class C1DisplayColumn
@@ -383,18 +449,6 @@ namespace C1.Win.C1TrueDBGrid
         }
     }
 
-    public class PreviewInfo
-    {
-        public Point Location { get; set; }
-        public Size Size { get; set; }
-        public double ZoomFactor { get; set; } = 100;
-    }
-
-    public class PrintInfo
-    {
-        public System.Drawing.Printing.PageSettings PageSettings { get; set; }
-    }
-
     public class C1DataColumnCollection
     {
         private readonly C1TrueDBGrid moGrid;
@@ -402,6 +456,8 @@ namespace C1.Win.C1TrueDBGrid
         public int Count => moGrid.View.Columns.Count;
         public C1DataColumn this[int index] => new C1DataColumn(moGrid, moGrid.View.Columns[index]);
         public C1DataColumn this[string name] => new C1DataColumn(moGrid, Find(moGrid, name));
+        /// <summary>The columns of the designer's layout (PropBag) are not made here, so removing one of those does nothing.</summary>
+        public void RemoveAt(int index) { if (index < moGrid.View.Columns.Count) moGrid.View.Columns.RemoveAt(index); }
 
         /// <summary>A column by its data field or caption, ignoring case.</summary>
         internal static DataGridViewColumn Find(C1TrueDBGrid oGrid, string sName)
@@ -427,6 +483,40 @@ namespace C1.Win.C1TrueDBGrid
         public string Caption => moColumn.HeaderText;
         public string DataField => moColumn.DataPropertyName;
         public object CellValue(int row) => moGrid.View.Rows[row].Cells[moColumn.Index].Value;
+        /// <summary>The text a row's cell shows.</summary>
+        public string CellText(int row) => Convert.ToString(moGrid.View.Rows[row].Cells[moColumn.Index].FormattedValue);
+
+        /// <summary>The cell of the current row (the one being edited).</summary>
+        public object Value
+        {
+            get
+            {
+                int nRow = moGrid.Row;
+                if (nRow < 0) return null;
+                DataGridViewCell oCell = moGrid.View.Rows[nRow].Cells[moColumn.Index];
+                return oCell.IsInEditMode ? oCell.EditedFormattedValue : oCell.Value;
+            }
+            set
+            {
+                int nRow = moGrid.Row;
+                if (nRow < 0) return;
+                DataGridViewCell oCell = moGrid.View.Rows[nRow].Cells[moColumn.Index];
+                // During an edit (BeforeColUpdate) the value replaces the one being typed, which
+                // the grid then commits.
+                if (moGrid.InColUpdate)
+                {
+                    moGrid.PendingValue = value;
+                    moGrid.HasPendingValue = true;
+                }
+                else
+                {
+                    if (oCell.IsInEditMode) moGrid.View.CancelEdit();
+                    oCell.Value = value;
+                }
+            }
+        }
+
+        public ValueItems ValueItems => new ValueItems(moColumn);
 
         public SortDirEnum SortDirection
         {
@@ -440,6 +530,18 @@ namespace C1.Win.C1TrueDBGrid
                 // The sort glyph only: the data itself is sorted by the caller's DataView.
                 moColumn.HeaderCell.SortGlyphDirection = value == SortDirEnum.Descending ? SortOrder.Descending : value == SortDirEnum.Ascending ? SortOrder.Ascending : SortOrder.None;
             }
+        }
+    }
+
+    /// <summary>How a column's values show; a Boolean column shows check boxes by itself.</summary>
+    public class ValueItems
+    {
+        private readonly DataGridViewColumn moColumn;
+        internal ValueItems(DataGridViewColumn oColumn) { moColumn = oColumn; }
+        public PresentationEnum Presentation
+        {
+            get { return moColumn is DataGridViewCheckBoxColumn ? PresentationEnum.CheckBox : PresentationEnum.Normal; }
+            set { }
         }
     }
 
@@ -480,10 +582,21 @@ namespace C1.Win.C1TrueDBGrid
         }
     }
 
+    /// <summary>The column the rows were sorted or filtered by.</summary>
+    public class FilterEventArgs : EventArgs
+    {
+        public FilterEventArgs(string sCondition) { Condition = sCondition; }
+        public string Condition { get; }
+    }
+
     public class BeforeColUpdateEventArgs : EventArgs
     {
         public BeforeColUpdateEventArgs(C1DisplayColumn oColumn) { Column = oColumn; }
+        public BeforeColUpdateEventArgs(C1DisplayColumn oColumn, int nColIndex, object oOldValue) { Column = oColumn; ColIndex = nColIndex; OldValue = oOldValue; }
         public C1DisplayColumn Column { get; }
+        public int ColIndex { get; }
+        /// <summary>The cell's value before the edit.</summary>
+        public object OldValue { get; }
         public bool Cancel { get; set; }
     }
 
@@ -501,6 +614,10 @@ namespace C1.Win.C1TrueDBGrid
         public string Text { get; }
         public int Row { get; }
         public int Col { get; }
+        /// <summary>The grid has one split.</summary>
+        public int Split => 0;
+        /// <summary>The column of the cell.</summary>
+        public C1DisplayColumn Column { get; internal set; }
         public bool Handled { get; set; }
     }
 }
