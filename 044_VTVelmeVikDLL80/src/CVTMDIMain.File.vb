@@ -110,9 +110,8 @@ Partial Public Class CVTMDIMain
 
         ' The caption names the profile; the recent profile list gets it on top.
         moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)
-        ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity AuthorizedPRO,
-        ' AuthorizedEliteTrader); until that part is joined neither is granted.
-        moUI.EnableMenus(True, False, False)
+        ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity).
+        moUI.EnableMenus(True, AuthorizedPRO, AuthorizedEliteTrader)
         Log("Profile opened: {0}", sProfile)
     End Sub
 
@@ -128,7 +127,7 @@ Partial Public Class CVTMDIMain
         msProfilePath = String.Empty
 
         moUI.SetProfileCaption("", "", False)
-        moUI.EnableMenus(False, False, False)
+        moUI.EnableMenus(False, AuthorizedPRO, AuthorizedEliteTrader)
     End Sub
 
 #End Region

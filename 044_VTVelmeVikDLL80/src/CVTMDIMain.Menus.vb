@@ -40,15 +40,15 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The script IDE (028 VTVBA80), made on first use with the shipped scripts (AppPath\VBA) built; it
-    ''' opens on a script. The Pro licence (037 CSecurity.AuthorizedPRO) is not in the program yet and
-    ''' so not granted: the scripts open read-only.
+    ''' opens on a script. Without the Pro licence (037 CSecurity.AuthorizedPRO) the scripts open
+    ''' read-only.
     ''' </summary>
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
         If VTVBA80.goIDE Is Nothing Then
             Dim oIDE As New VTVBA80.CIDE
             If IO.Directory.Exists(IO.Path.Combine(msAppPath, "VBA")) Then oIDE.InitCompileGlobals()
         End If
-        VTVBA80.goIDE.ShowIDE(False)
+        VTVBA80.goIDE.ShowIDE(AuthorizedPRO)
     End Sub
 
     Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
@@ -651,12 +651,11 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuPopupChartBookPrintClick", "039 VTCore80 (chart book)")
     End Sub
 
+    ''' <summary>
+    ''' A symbol typed into the symbol box is charted; one the profile lacks is added to it.
+    ''' </summary>
     Public Sub txtSymbolKeyPress(ByVal sSymbol As String) Implements IVTMDIMain.txtSymbolKeyPress
-        NotJoined("txtSymbolKeyPress", "039 VTCore80 CChart")
-    End Sub
-
-    Public Sub ReplaceChart(ByVal sSymbol As String, ByVal bRequireInProfile As Boolean, ByVal bAddIfNotInProfile As Boolean) Implements IVTMDIMain.ReplaceChart
-        NotJoined("ReplaceChart", "039 VTCore80 CChart")
+        ReplaceChart(sSymbol, True, True)
     End Sub
 
     Public Sub mnuPopupColumnsAboveClick() Implements IVTMDIMain.mnuPopupColumnsAboveClick

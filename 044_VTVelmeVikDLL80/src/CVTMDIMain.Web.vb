@@ -32,9 +32,9 @@ Partial Public Class CVTMDIMain
             MsgBox(TL("The CD key %1 was not accepted; the program stays unregistered.", String.Join(", ", asRefused)), MsgBoxStyle.Exclamation, TL("Registration"))
         End If
 
-        ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity AuthorizedPRO,
-        ' AuthorizedEliteTrader); until that part is joined neither is granted.
-        moUI.EnableMenus(msProfilePath.Length > 0, False, False)
+        ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity), asked anew.
+        If Security IsNot Nothing Then Security.Initialize()
+        moUI.EnableMenus(msProfilePath.Length > 0, AuthorizedPRO, AuthorizedEliteTrader)
     End Sub
 
     ''' <summary>

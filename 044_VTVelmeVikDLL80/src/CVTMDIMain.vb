@@ -47,7 +47,9 @@ Partial Public Class CVTMDIMain
         goGlobals.goIni = New CIni(goGlobals.ConfigDatabasePath, INI_TABLE)
         goMainWindow = moUI.GetIWindowInfo()
         goProcess = New CProcessStatus
+        goGlobals.Mode = enuMode.REAL_MODE
         goBrokerManager = CreateBrokerManager()
+        If Not TypeOf goBrokerManager Is CNoBrokerage Then InitializeBrokerage()
 
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)
@@ -55,9 +57,10 @@ Partial Public Class CVTMDIMain
         ' No profile is open yet: only the File menu works until one is.
         moUI.SetProfileCaption("", "", False)
         moUI.UpdateRecentFileList("")
-        moUI.EnableMenus(False, False, False)
-        moUI.UpdateMenuStatus(False, False, False, False, False)
+        moUI.EnableMenus(False, AuthorizedPRO, AuthorizedEliteTrader)
+        UpdateMenuStatus()
         moUI.InitializeProfileList()
+        InitializeListMenus()
 
         moUI.Show()
         mbInitialized = True
@@ -76,6 +79,58 @@ Partial Public Class CVTMDIMain
         Log("[Info] The brokerage engine (VTBrokerageEngine80) is not installed; no broker is available.")
         Return New CNoBrokerage
     End Function
+
+    ''' <summary>
+    ''' The main window the core runs on.
+    ''' </summary>
+    Friend ReadOnly Property UI() As IVTMDIMainUI
+        Get
+            Return moUI
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The licences the menus follow (037 CSecurity, which asks the licence server): the Pro
+    ''' items (VBA), Elite Trader, Fulcrum, MoneyZone and the trade throttle of Group Trader.
+    ''' </summary>
+    Friend ReadOnly Property AuthorizedPRO() As Boolean
+        Get
+            Return Security IsNot Nothing AndAlso Security.AuthorizedPRO()
+        End Get
+    End Property
+
+    Friend ReadOnly Property AuthorizedEliteTrader() As Boolean
+        Get
+            Return Security IsNot Nothing AndAlso Security.AuthorizedEliteTrader()
+        End Get
+    End Property
+
+    Private ReadOnly Property Security() As VTBrokerageEngine80.CSecurity
+        Get
+            Return VTBrokerageEngine80.modBrokerageEngine.goSecurity
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The items of the geometry server (its setting), the fulcrum manager, MoneyZone and the
+    ''' trade throttle follow their licences. The Club forum needs a club membership, which no
+    ''' licence check of the program grants.
+    ''' </summary>
+    Private Sub UpdateMenuStatus()
+        Dim bSecurity As Boolean = Security IsNot Nothing
+        moUI.UpdateMenuStatus(goGlobals.GeometryServer, bSecurity AndAlso Security.AuthorizedFulcrum(), False, bSecurity AndAlso Security.AuthorizedMoneyZone(), bSecurity AndAlso Security.AuthorizedGroupTrader())
+    End Sub
+
+    Private Const MANUALS_FOLDER As String = "Manuals"
+
+    ''' <summary>
+    ''' Help > Manuals lists the manuals of AppPath\Manuals, and File > Import Symbols the symbol
+    ''' lists shipped in AppPath\Lists\US (and the earlier products installed), once each.
+    ''' </summary>
+    Private Sub InitializeListMenus()
+        If IO.Directory.Exists(IO.Path.Combine(msAppPath, MANUALS_FOLDER)) Then moUI.InitializeManuals()
+        If IO.Directory.Exists(IO.Path.Combine(msAppPath, "Lists", "US")) Then moUI.InitializeSymbolLists(False)
+    End Sub
 
 #Region "State"
 
