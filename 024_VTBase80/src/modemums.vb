@@ -11,6 +11,17 @@ Imports VB = Microsoft.VisualBasic
     enuParamTypeEnum
     enuParamTypePeriod
     enuParamTypePlot
+    ' The names the voting engine (018) uses for these values:
+    enuBoolean = enuParamTypeBoolean
+    enuEnum = enuParamTypeEnum
+    ciParamTypeBoolean = enuParamTypeBoolean
+    ciParamTypeString = enuParamTypeString
+    ptSingle = enuParamTypeFloat
+    ptInteger = enuParamTypeInteger
+    ptBoolean = enuParamTypeBoolean
+    ' A resolution in percent and an amount of money: not optimized.
+    eParamTypeResolutionPercent = 7
+    eParamTypeAmount = 8
 End Enum
 
 ''' <summary>
@@ -57,6 +68,40 @@ End Enum
     Volume = enuPeriodVolume
     ' The same member under the name the GXTrader (Transcend) client uses.
     enuDay = enuPeriodDaily
+    ' The same members under the names the data library (GalteRix) uses.
+    enuTickly = enuPeriodTicks
+    enuMinutely = enuPeriodMinutes
+    enuPeriodicityEOD = enuPeriodDaily
+    gcnDaily = enuPeriodDaily
+    ' The names the voting engine (018) uses for these values:
+    PERIOD_INVALID = enuPeriodInvalid
+    PERIOD_NONE = enuPeriodInvalid
+    Per_None = enuPeriodInvalid
+    Per_Null = enuPeriodInvalid
+    Per_Nothing = enuPeriodAll
+    Sequential = enuPeriodAll
+    PERIOD_TICK = enuPeriodTicks
+    pdTICK = enuPeriodTicks
+    pdtyTick = enuPeriodTicks
+    PERIOD_MINUTE = enuPeriodMinutes
+    pdtyMinute = enuPeriodMinutes
+    Intraday = enuPeriodMinutes
+    nspIntraday = enuPeriodMinutes
+    PERIOD_DAILY = enuPeriodDaily
+    pdDAILY = enuPeriodDaily
+    nptDAILY = enuPeriodDaily
+    Per_Day = enuPeriodDaily
+    enuPeriodicityfromActive = enuPeriodDaily
+    PERIOD_WEEKLY = enuPeriodWeekly
+    nptWEEKLY = enuPeriodWeekly
+    pdVOLUME = enuPeriodVolume
+    pdRANGE = enuPeriodRange
+    nptRangeBar = enuPeriodRange
+    pdTHREELINEBREAK = enuPeriodThreeLineBreak
+    pdRENKO = enuPeriodRenko
+    nptRenko = enuPeriodRenko
+    pdPOINTANDFIGURE = enuPeriodPointAndFigure
+    nptPointAndFigure = enuPeriodPointAndFigure
 End Enum
 
 ''' <summary>
@@ -90,6 +135,16 @@ End Enum
     enuPlotTypeTradePlans
     enuPlotTypeMeasurement
     enuNumPlotTypes
+    ' The names the voting engine (018) uses for these values:
+    ' The strategy manager draws on a trade system plot and hands it on to its blocks:
+    TradeSystemPlot = enuPlotTypeSystem
+    enuLineChart = enuPlotTypeSystem
+    eTracePlot = enuPlotTypeSystem
+    ciNone = enuPlotTypeNone
+    ciPlotSystem = enuPlotTypeSystem
+    ciPlotIndicators = enuPlotTypeIndicator
+    ciPlotMeasurement = enuPlotTypeMeasurement
+    ciStrategy = enuNumPlotTypes + 1
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("791B88BB-5DA0-4FD9-8C14-0B6BF4CA3CCF")> Public Enum enuPlotScale 'scale units or natural units - select ie custom or price or volume from scale thing at left corne of the dc (sketch of little custom icon), dc is arrowed with lots of options for sizin and scaling, -Xin which you can select price etc - MiscTab in drawing tools
@@ -148,6 +203,11 @@ End Enum
     ATR = enuPriceUnitATR
     Percent = enuPriceUnitPercent
     Shares = enuPriceUnitPoints
+    ' The names the voting engine (018) uses for these values:
+    ptPriceUnits = enuPriceUnitPoints
+    puPoints = enuPriceUnitPoints
+    puPercent = enuPriceUnitPercent
+    puATR = enuPriceUnitATR
 End Enum
 
 ''' <summary>
@@ -273,6 +333,16 @@ End Enum
     enuSetups = enuSetupFunc
     enuOptionsTargets = enuOptionTarget
     enuAllScriptTypes = enuAny
+    ' The names the voting engine (018) uses for these values:
+    ciVBAIndicatorScript = enuIndicator
+    ciVBASystemScript = enuSystem
+    ciVBAStopScript = enuStop
+    ciVTBase80_VBAScriptTypeStop = enuStop
+    ciVBAFilterScript = enuFilter
+    ciVBAMeasurementScript = enuMeasurement
+    TradePlans = enuTradePlans
+    ' A strategy's own scripts:
+    Strategy = 18
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("8E926723-CA2F-4375-8ABC-AABC921E580D")> Public Enum enumShutdownMethod
@@ -363,6 +433,15 @@ End Enum
     BoundaryMask = PartialBuy Or PartialSell
     BreakOutMask = BreakOut
     Target = Divergence
+    ' The names the voting engine (018) uses for these values:
+    [Long] = enuSignalsLong
+    clLongOpen = enuSignalsLong
+    [Short] = enuSignalsShort
+    clShortOpen = enuSignalsShort
+    X = enuSignalsExit
+    enuExitRecord = enuSignalsExit
+    ' The end of the current position of a trade plan step:
+    clCurrentPos = 2097152
 End Enum
 
 
@@ -436,6 +515,12 @@ End Enum
     enuGroup
     enuETF = 1 << 2
     enuOptionable = 1 << 3
+    ' A symbol whose members name it as their parent ([ParentSymbol]), as GroupTrader 3 groups do.
+    enuGroupParent = 1 << 4
+    ' The same members under the names the data library (GalteRix) uses.
+    knNA = enuInvalid
+    knParentGroup = enuGroup
+    knGroupParent = enuGroupParent
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("198420D4-34F7-48C3-862F-C3B2AE5A5AE6")> Public Enum enuSystemClass
@@ -444,6 +529,9 @@ End Enum
     enuSystemClassTrend
     enuSystemClassPattern
     enuSystemClassDivergence
+    ' The names the voting engine (018) uses for these values:
+    TradePlan = 5
+    enuStopsClass = 6
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("63A36ED4-53D7-43D0-A54A-F4BCE0706F56")> Public Enum enuSystemPalette

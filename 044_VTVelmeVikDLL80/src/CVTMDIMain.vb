@@ -49,6 +49,12 @@ Partial Public Class CVTMDIMain
         goProcess = New CProcessStatus
         goGlobals.Mode = enuMode.REAL_MODE
         goBrokerManager = CreateBrokerManager()
+        StartDataLibrary()
+        ' The libraries' busy cursor (VTBase80's) is the program's.
+        VTBase80.modMain.goMouse = VCheck.modGlobals.goMouse
+        ' The pattern engine (goPatternMgr) with its finders, under the licence the brokerage engine holds.
+        Dim oPatternMgr As New CPatternManager
+        oPatternMgr.Initialize()
         If Not TypeOf goBrokerManager Is CNoBrokerage Then InitializeBrokerage()
 
         ' Profiles live in the PROFILES folder of the program's folder.
@@ -129,7 +135,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub InitializeListMenus()
         If IO.Directory.Exists(IO.Path.Combine(msAppPath, MANUALS_FOLDER)) Then moUI.InitializeManuals()
-        If IO.Directory.Exists(IO.Path.Combine(msAppPath, "Lists", "US")) Then moUI.InitializeSymbolLists(False)
+        If IO.Directory.Exists(IO.Path.Combine(msAppPath, "Lists", "US")) Then moUI.InitializeSymbolLists(mbOmniScansOpen)
     End Sub
 
 #Region "State"

@@ -34,6 +34,17 @@ namespace DAO
     }
 
     /// <summary>Locking of OpenRecordset; SQLite locks the file while it writes either way.</summary>
+    /// <summary>How Update finds the row it writes (DAO's UpdateCriteriaEnum); the stand-in writes by row.</summary>
+    public enum UpdateCriteriaEnum
+    {
+        dbCriteriaKey = 1,
+        dbCriteriaModValues = 2,
+        dbCriteriaAllCols = 4,
+        dbCriteriaTimestamp = 8,
+        dbCriteriaDeleteInsert = 16,
+        dbCriteriaUpdate = 32
+    }
+
     public enum LockTypeEnum
     {
         dbPessimistic = 2
@@ -63,8 +74,23 @@ namespace DAO
         }
     }
 
+    public enum IdleEnum
+    {
+        dbFreeLocks = 1,
+        dbRefreshCache = 8
+    }
+
     public class DBEngine
     {
+        /// <summary>
+        /// Jet writes pending changes and drops its read cache here. Every change of this engine is
+        /// written to its file when it is made and every read goes to the file, so there is
+        /// nothing left to write or refresh.
+        /// </summary>
+        public void Idle(IdleEnum Action = IdleEnum.dbFreeLocks)
+        {
+        }
+
         public Database OpenDatabase(string Name, object Options = null, object ReadOnly = null, object Connect = null)
         {
             if (!File.Exists(Name))
@@ -92,7 +118,9 @@ namespace DAO
         internal Database(string sPath)
         {
             msName = sPath;
-            moConnection = new SqliteConnection("Data Source=" + sPath + ";Version=3;");
+            // Jet takes Windows paths; on other systems their backslashes are the folder separator.
+            string sFile = Path.DirectorySeparatorChar == '/' ? sPath.Replace('\\', '/') : sPath;
+            moConnection = new SqliteConnection("Data Source=" + sFile + ";Version=3;");
             moConnection.Open();
             using (var oCmd = moConnection.CreateCommand())
             {
@@ -250,6 +278,11 @@ namespace DAO
         {
             moDB = oDB;
             Name = sName;
+        }
+
+        /// <summary>A table to define (name and fields set afterwards) and append to a database's TableDefs.</summary>
+        public TableDef()
+        {
         }
 
         public string Name { get; set; }
