@@ -14,13 +14,30 @@ Partial Public Class CVTMDIMain
 
 #Region "Edit menu"
 
+    ''' <summary>
+    ''' The brokers' settings (037 CBrokerManager.EditSettings): connections, default broker and
+    ''' options; the engine connects the default broker the user chose.
+    ''' </summary>
     Public Sub mnuEditBrokerSettingsClick() Implements IVTMDIMain.mnuEditBrokerSettingsClick
-        NotJoined("mnuEditBrokerSettingsClick", "037 VTBrokerageEngine80 (goBrokerManager.EditSettings)")
+        goBrokerManager.EditSettings()
     End Sub
 
+    ''' <summary>
+    ''' The trade plan templates (047 ITradePlanManager.ManageTemplates) of the connected broker, or
+    ''' the program's own while none is connected.
+    ''' </summary>
     Public Sub mnuEditTradePlansClick() Implements IVTMDIMain.mnuEditTradePlansClick
-        NotJoined("mnuEditTradePlansClick", "038 VTBrokerageUtility80 / 037 trade plans")
+        Dim sError As String = String.Empty
+        If Not CurrentTradePlans().ManageTemplates(True, sError) AndAlso sError.Length > 0 Then
+            MsgBox(sError, MsgBoxStyle.Information, TL("Trade Plans"))
+        End If
     End Sub
+
+    Private Function CurrentTradePlans() As ITradePlanManager
+        Dim oTradePlans As ITradePlanManager = goBrokerManager.TradePlanManager
+        If oTradePlans Is Nothing Then oTradePlans = goBrokerManager.GlobalTradePlanManager
+        Return oTradePlans
+    End Function
 
     ''' <summary>
     ''' The pattern settings of the open profile, in the dialog the licence allows (009
@@ -38,8 +55,17 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuEditToDoListClick", "039 VTCore80 frmToDoList")
     End Sub
 
+    ''' <summary>
+    ''' The Elite Trader accounts of the connected broker (037 EditEliteTraderSettings), under the
+    ''' Elite Trader licence.
+    ''' </summary>
     Public Sub mnuEditEliteTraderClick() Implements IVTMDIMain.mnuEditEliteTraderClick
-        NotJoined("mnuEditEliteTraderClick", "037 VTBrokerageEngine80 (EditEliteTraderSettings)")
+        If Not AuthorizedEliteTrader Then
+            Log("[Info] Elite Trader is not licensed")
+            MsgBox(TL("Elite Trader is not licensed on this computer."), MsgBoxStyle.Information, TL("Elite Trader"))
+            Exit Sub
+        End If
+        goBrokerManager.EditEliteTraderSettings()
     End Sub
 
     Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
@@ -109,28 +135,72 @@ Partial Public Class CVTMDIMain
 
 #Region "View menu"
 
+    ''' <summary>
+    ''' The default broker's window on its accounts (037 ShowAccountInfo, 046 frmBrokerManager).
+    ''' </summary>
     Public Sub mnuViewBrokerageClick() Implements IVTMDIMain.mnuViewBrokerageClick
-        NotJoined("mnuViewBrokerageClick", "037 VTBrokerageEngine80")
+        goBrokerManager.ShowAccountInfo()
+        moUI.mnuViewBrokerageChecked = True
     End Sub
 
+    ''' <summary>
+    ''' The quick trade panel (047 ShowQuickTrade) on the charted symbol's bars of the main time
+    ''' frame (Nothing while no symbol is charted or its data is not there).
+    ''' </summary>
     Public Sub mnuViewQuickTradeClick() Implements IVTMDIMain.mnuViewQuickTradeClick
-        NotJoined("mnuViewQuickTradeClick", "037 VTBrokerageEngine80")
+        Dim oDP As CNSDPBase = Nothing
+        Dim oRow As Dictionary(Of String, Object) = FocusListRow(msChartSymbol, "")
+        If oRow IsNot Nothing Then oDP = goBrokerManager.DataManager.GetDP(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), goGlobals.MainPeriodicity, goGlobals.MainCompression)
+        CurrentTradePlans().ShowQuickTrade(oDP)
     End Sub
 
+    ''' <summary>
+    ''' The default broker's window on its positions (037 ShowPositionInfo).
+    ''' </summary>
     Public Sub mnuViewPositionsClick() Implements IVTMDIMain.mnuViewPositionsClick
-        NotJoined("mnuViewPositionsClick", "037 VTBrokerageEngine80 (ShowPositionInfo)")
+        goBrokerManager.ShowPositionInfo()
+        moUI.mnuViewPositionsChecked = True
     End Sub
 
+    ''' <summary>
+    ''' The fulcrums of the connected broker's trade plans (047 IFulcrumManager.ShowFulcrumList).
+    ''' </summary>
     Public Sub mnuViewFulcrumManagerClick() Implements IVTMDIMain.mnuViewFulcrumManagerClick
-        NotJoined("mnuViewFulcrumManagerClick", "037 VTBrokerageEngine80 (GlobalFulcrumManager)")
+        CurrentTradePlans().FulcrumManager.ShowFulcrumList()
     End Sub
 
+    ''' <summary>
+    ''' The trade throttle of the connected broker's trade plans (047 ShowTradeThrottle).
+    ''' </summary>
     Public Sub mnuViewTradeThrottleClick() Implements IVTMDIMain.mnuViewTradeThrottleClick
-        NotJoined("mnuViewTradeThrottleClick", "037 VTBrokerageEngine80")
+        CurrentTradePlans().ShowTradeThrottle()
     End Sub
 
+    ''' <summary>
+    ''' How fast the chart window's surface draws (010 CGDIPlus): the chart window (opened when
+    ''' closed) is rendered CHECK_SPEED_FRAMES times and the frames a second are told and logged.
+    ''' </summary>
     Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick
-        NotJoined("mnuViewCheckSpeedClick", "010 CGDIPlus")
+        Const CHECK_SPEED_FRAMES As Integer = 50
+        If Not moWindows.ContainsKey(CHARTS_WINDOW_ID) Then mnuViewChartsClick()
+        Dim oSurface As Control = CType(moWindows(CHARTS_WINDOW_ID), Control)
+        Dim oGDIPlus As New CGDIPlus
+        Dim oWatch As New Stopwatch
+
+        oGDIPlus.Initialize(oSurface)
+        Using oGraphics As Graphics = oSurface.CreateGraphics()
+            oGDIPlus.GraphicsObject = oGraphics
+            oWatch.Start()
+            For nFrame As Integer = 1 To CHECK_SPEED_FRAMES
+                oGDIPlus.Render()
+            Next
+            oWatch.Stop()
+        End Using
+        oGDIPlus.Terminate()
+
+        Dim fFramesPerSecond As Double = CHECK_SPEED_FRAMES / Math.Max(oWatch.Elapsed.TotalSeconds, 0.001)
+        Log("Video speed: {0} frames in {1} ms, {2:0} frames a second", CHECK_SPEED_FRAMES, oWatch.ElapsedMilliseconds, fFramesPerSecond)
+        MsgBox(TL("The chart window draws %1 frames a second.", Format(fFramesPerSecond, "0")), MsgBoxStyle.Information, TL("Check Video Card Speed"))
     End Sub
 
     Public Sub mnuViewListClick() Implements IVTMDIMain.mnuViewListClick
@@ -181,8 +251,17 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80")
     End Sub
 
+    ''' <summary>
+    ''' MoneyZone (035/029) goes on the chart under its licence (037 CSecurity.AuthorizedMoneyZone);
+    ''' the chart that shows it is 039's.
+    ''' </summary>
     Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
-        NotJoined("mnuToolsMoneyZoneClick", "035/029 MoneyZone")
+        If Security Is Nothing OrElse Not Security.AuthorizedMoneyZone() Then
+            Log("[Info] MoneyZone is not licensed")
+            MsgBox(TL("MoneyZone is not licensed on this computer."), MsgBoxStyle.Information, TL("MoneyZone"))
+            Exit Sub
+        End If
+        NotJoined("mnuToolsMoneyZoneClick", "039 VTCore80 (the chart that shows MoneyZone)")
     End Sub
 
     ''' <summary>
@@ -211,60 +290,101 @@ Partial Public Class CVTMDIMain
         Log("Disconnected from the data feed")
     End Sub
 
+    ''' <summary>
+    ''' The geometry server (the leading indicator clocks' analysis of 020) is switched on or off;
+    ''' the setting is kept in [Options] GeometryServer and the menus follow it.
+    ''' </summary>
     Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
-        NotJoined("mnuToolsEnableGeometryServerClick", "039 VTCore80 (geometry server)")
+        SetGeometryServer(True)
     End Sub
 
     Public Sub mnuToolsDisableGeometryServerClick() Implements IVTMDIMain.mnuToolsDisableGeometryServerClick
-        NotJoined("mnuToolsDisableGeometryServerClick", "039 VTCore80 (geometry server)")
+        SetGeometryServer(False)
+    End Sub
+
+    Private Sub SetGeometryServer(ByVal bEnable As Boolean)
+        goGlobals.GeometryServer = bEnable
+        goGlobals.goIni.SaveData(INI_SECT_OPTIONS, INI_ITEM_GEOMETRY_SERVER, bEnable)
+        UpdateMenuStatus()
+        Log("Geometry server {0}", If(bEnable, "enabled", "disabled"))
     End Sub
 
 #End Region
 
 #Region "Help menu"
 
+    ''' <summary>
+    ''' The club's forum (web.ini [WebPages] Club), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpDalrizaClubClick() Implements IVTMDIMain.mnuHelpDalrizaClubClick
-        NotJoined("mnuHelpDalrizaClubClick", "help files and web pages")
+        OpenWebPage("Club")
     End Sub
 
+    ''' <summary>
+    ''' A manual of AppPath\Manuals (Help > Manuals lists them), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpManualClick(ByVal sPath As String) Implements IVTMDIMain.mnuHelpManualClick
-        NotJoined("mnuHelpManualClick", "help files and web pages")
+        OpenDocument(sPath)
     End Sub
 
+    ''' <summary>
+    ''' The help's contents (web.ini [WebPages] Contents), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpContentsClick() Implements IVTMDIMain.mnuHelpContentsClick
-        NotJoined("mnuHelpContentsClick", "help files and web pages")
+        OpenWebPage("Contents")
     End Sub
 
+    ''' <summary>
+    ''' The help on the indicators and systems (web.ini [WebPages] Indicators), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpIndicatorsSystemsClick() Implements IVTMDIMain.mnuHelpIndicatorsSystemsClick
-        NotJoined("mnuHelpIndicatorsSystemsClick", "help files and web pages")
+        OpenWebPage("Indicators")
     End Sub
 
+    ''' <summary>
+    ''' What is new in this version (web.ini [WebPages] WhatsNew), through the system's opener.
+    ''' </summary>
     Public Sub mnuWhatsNewClick() Implements IVTMDIMain.mnuWhatsNewClick
-        NotJoined("mnuWhatsNewClick", "help files")
+        OpenWebPage("WhatsNew")
     End Sub
 
+    ''' <summary>
+    ''' The tutorials (web.ini [WebPages] Tutorials), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpTutorialsClick() Implements IVTMDIMain.mnuHelpTutorialsClick
-        NotJoined("mnuHelpTutorialsClick", "help files and web pages")
+        OpenWebPage("Tutorials")
     End Sub
 
+    ''' <summary>
+    ''' The product's home page (web.ini [WebPages] Home), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpVelmeVikHomeClick() Implements IVTMDIMain.mnuHelpVelmeVikHomeClick
-        NotJoined("mnuHelpVelmeVikHomeClick", "help files and web pages")
+        OpenWebPage("Home")
     End Sub
 
+    ''' <summary>
+    ''' The technical support page (web.ini [WebPages] Support), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpTechnicalSupportClick() Implements IVTMDIMain.mnuHelpTechnicalSupportClick
-        NotJoined("mnuHelpTechnicalSupportClick", "help files and web pages")
+        OpenWebPage("Support")
     End Sub
 
+    ''' <summary>
+    ''' The users' forum (web.ini [WebPages] Forum), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpForumClick() Implements IVTMDIMain.mnuHelpForumClick
-        NotJoined("mnuHelpForumClick", "help files and web pages")
+        OpenWebPage("Forum")
     End Sub
 
     Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
         NotJoined("mnuHelpAboutClick", "039 VTCore80 frmAbout")
     End Sub
 
+    ''' <summary>
+    ''' The GXTrader quick start (web.ini [WebPages] GXTraderQuickStart), through the system's opener.
+    ''' </summary>
     Public Sub mnuHelpGXTraderQuickStartClick() Implements IVTMDIMain.mnuHelpGXTraderQuickStartClick
-        NotJoined("mnuHelpGXTraderQuickStartClick", "037 VTBrokerageEngine80")
+        OpenWebPage("GXTraderQuickStart")
     End Sub
 
 #End Region
@@ -325,12 +445,28 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuTestProfilesClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
     End Sub
 
+    ''' <summary>
+    ''' The program runs under an international locale (decimal comma, day before month), to try
+    ''' how it reads and shows numbers and dates there; Reset to English goes back to en-US.
+    ''' </summary>
     Public Sub mnuTestLocaleSetToInternationalClick() Implements IVTMDIMain.mnuTestLocaleSetToInternationalClick
-        NotJoined("mnuTestLocaleSetToInternationalClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        SetTestLocale(INTERNATIONAL_LOCALE)
     End Sub
 
     Public Sub mnuTestLocaleResetToEnglishClick() Implements IVTMDIMain.mnuTestLocaleResetToEnglishClick
-        NotJoined("mnuTestLocaleResetToEnglishClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        SetTestLocale(ENGLISH_LOCALE)
+    End Sub
+
+    Private Const INTERNATIONAL_LOCALE As String = "de-DE"
+    Private Const ENGLISH_LOCALE As String = "en-US"
+
+    Private Sub SetTestLocale(ByVal sLocale As String)
+        Dim oCulture As New Globalization.CultureInfo(sLocale)
+        Threading.Thread.CurrentThread.CurrentCulture = oCulture
+        Application.CurrentCulture = oCulture
+        moUI.mnuTestLocaleSetToInternationalChecked = (sLocale = INTERNATIONAL_LOCALE)
+        moUI.mnuTestLocaleResetToEnglishChecked = (sLocale = ENGLISH_LOCALE)
+        Log("Locale: {0}", sLocale)
     End Sub
 
     Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
@@ -400,11 +536,13 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
-        NotJoined("mnuTestErrorHandlingReportingEngineSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTReportingEngine80.CReportingEngineLib
+        oLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
-        NotJoined("mnuTestErrorHandlingReportingEngineUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        Dim oLib As New VTReportingEngine80.CReportingEngineLib
+        oLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick

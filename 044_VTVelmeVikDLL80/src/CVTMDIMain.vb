@@ -11,6 +11,7 @@ Partial Public Class CVTMDIMain
     Private Const PROGRAM_DB As String = "VelmeVik.otd"
     Private Const INI_TABLE As String = "INI"
     Private Const INI_SECT_OPTIONS As String = "Options"
+    Private Const INI_ITEM_GEOMETRY_SERVER As String = "GeometryServer"
 
     Private ReadOnly msAppPath As String
     Private ReadOnly msCommandArgs As String
@@ -48,6 +49,7 @@ Partial Public Class CVTMDIMain
         goMainWindow = moUI.GetIWindowInfo()
         goProcess = New CProcessStatus
         goGlobals.Mode = enuMode.REAL_MODE
+        goGlobals.GeometryServer = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, INI_ITEM_GEOMETRY_SERVER, False)
         goBrokerManager = CreateBrokerManager()
         StartDataLibrary()
         ' The libraries' busy cursor (VTBase80's) is the program's.
@@ -69,6 +71,7 @@ Partial Public Class CVTMDIMain
         InitializeListMenus()
 
         moUI.Show()
+        CType(moUI, Control).BeginInvoke(New MethodInvoker(AddressOf CheckForNewMessages))
         mbInitialized = True
         Log("VelmeVik started in {0}", msAppPath)
         Return True
