@@ -32,8 +32,11 @@ Partial Public Class CVTMDIMain
     ''' A web address or a document, handed to the system's opener.
     ''' </summary>
     Private Sub OpenDocument(ByVal sTarget As String)
+        Dim bUnix As Boolean = Environment.OSVersion.Platform = PlatformID.Unix OrElse Environment.OSVersion.Platform = PlatformID.MacOSX
+        ' A file of the program's folder may be written with Windows separators (AppPath & "\...").
+        If bUnix AndAlso Not sTarget.Contains("://") Then sTarget = sTarget.Replace("\"c, IO.Path.DirectorySeparatorChar)
         Log("Opening {0}", sTarget)
-        If Environment.OSVersion.Platform = PlatformID.Unix OrElse Environment.OSVersion.Platform = PlatformID.MacOSX Then
+        If bUnix Then
             Process.Start(UNIX_OPENER, """" & sTarget & """")
         Else
             Process.Start(sTarget)

@@ -79,4 +79,110 @@ Partial Public Class ProgramTests
         Assert.Equal(100, oPaper.OpenPositionCollection.SubPositions.Single().AggregateQuantity)
     End Sub
 
+    ''' <summary>
+    ''' The text of a message box the program shows (Mono's message box window).
+    ''' </summary>
+    Private Function WithMessage(ByVal oOpen As Action) As String
+        Return WithDialog(oOpen, "MessageBoxForm", Function(oBox)
+                                                       Dim sText As String = Member(Of String)(oBox, "msgbox_text")
+                                                       oBox.DialogResult = DialogResult.OK
+                                                       Return sText
+                                                   End Function)
+    End Function
+
+    <Fact>
+    Public Sub EditBrokerSettingsListsTheUnlicensedBrokersAndEliteTraderStaysLicensed()
+        ' The engine's settings dialog offers the brokers it holds to set up a connection to:
+        ' without a licence there is none (MB Trading, Interactive Brokers, GXTrader).
+        Dim asBrokers As List(Of String) = WithDialog(Sub() P.Core.mnuEditBrokerSettingsClick(), "frmBrokerageSettings",
+                                                      Function(oDialog)
+                                                          Dim asItems As List(Of String) = Member(Of ComboBox)(oDialog, "cboBroker").Items.Cast(Of Object).Select(Function(o) o.ToString()).ToList()
+                                                          oDialog.DialogResult = DialogResult.Cancel
+                                                          Return asItems
+                                                      End Function)
+        Assert.Empty(asBrokers)
+
+        ' Elite Trader is hidden, and asked for all the same it is refused.
+        Assert.False(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuEditEliteTrader").Available))
+        Assert.Equal("Elite Trader is not licensed on this computer.", WithMessage(Sub() P.Core.mnuEditEliteTraderClick()))
+        Assert.False(P.UI(Function() Application.OpenForms.Cast(Of Form).Any(Function(f) f.GetType().Name = "frmEliteSettings")))
+    End Sub
+
+    <Fact>
+    Public Sub ToolsSwitchTheGeometryServerMeasureTheChartsAndKeepMoneyZoneLicensed()
+        P.UI(Sub() P.Core.mnuToolsEnableGeometryServerClick())
+        Assert.True(CType(P.Core.GetgoGlobals, Object).GeometryServer)
+        Assert.True(Ini.LoadData("Options", "GeometryServer", False))
+        Assert.True(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuToolsDisableGeometryServer").Available))
+        P.UI(Sub() P.Core.mnuToolsDisableGeometryServerClick())
+        Assert.False(Ini.LoadData("Options", "GeometryServer", True))
+        Assert.False(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuToolsDisableGeometryServer").Available))
+
+        ' Check Video Card Speed renders the chart window and tells how fast.
+        Assert.StartsWith("The chart window draws ", WithMessage(Sub() P.Core.mnuViewCheckSpeedClick()))
+        Assert.Contains("Video speed: 50 frames in", LogText())
+        P.UI(Sub() P.Core.mnuViewChartsClick())
+
+        Assert.Equal("MoneyZone is not licensed on this computer.", WithMessage(Sub() P.Core.mnuToolsMoneyZoneClick()))
+    End Sub
+
+    <Fact>
+    Public Sub HelpHandsItsPagesAndManualsToTheSystemsOpener()
+        Dim sBin As String = Path.Combine(P.AppDir, "bin")
+        Dim sOpened As String = Path.Combine(P.AppDir, "opened.txt")
+        Dim sOldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Directory.CreateDirectory(sBin)
+        File.WriteAllText(Path.Combine(sBin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> '" & sOpened & "'" & vbLf)
+        Process.Start("chmod", "+x '" & Path.Combine(sBin, "xdg-open") & "'").WaitForExit()
+        File.WriteAllText(Path.Combine(P.AppDir, "web.ini"), String.Join(vbCrLf, "[WebPages]", "Home=http://127.0.0.1/home", "Support=http://127.0.0.1/support?ask=1&topic=2",
+                                                                       "Forum=http://127.0.0.1/forum", "Club=http://127.0.0.1/club", "Contents=Help/Contents.html",
+                                                                       "Indicators=http://127.0.0.1/indicators", "Tutorials=http://127.0.0.1/tutorials", "GXTraderQuickStart=http://127.0.0.1/gx") & vbCrLf)
+        Environment.SetEnvironmentVariable("PATH", sBin & ":" & sOldPath)
+        Try
+            P.UI(Sub()
+                     P.Core.mnuHelpVelmeVikHomeClick()
+                     P.Core.mnuHelpTechnicalSupportClick()
+                     P.Core.mnuHelpForumClick()
+                     P.Core.mnuHelpDalrizaClubClick()
+                     P.Core.mnuHelpContentsClick()
+                     P.Core.mnuHelpIndicatorsSystemsClick()
+                     P.Core.mnuHelpTutorialsClick()
+                     P.Core.mnuHelpGXTraderQuickStartClick()
+                 End Sub)
+            ' Help > Manuals lists AppPath\Manuals; its item opens the manual.
+            P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuHelpManuals").DropDownItems.Cast(Of ToolStripItem).Single(Function(o) o.Text = "&Guide").PerformClick())
+            Dim dEnd As Date = Now.AddSeconds(20)
+            Do Until (File.Exists(sOpened) AndAlso File.ReadAllLines(sOpened).Length >= 9) OrElse Now > dEnd
+                Threading.Thread.Sleep(100)
+            Loop
+        Finally
+            Environment.SetEnvironmentVariable("PATH", sOldPath)
+        End Try
+        Assert.Equal(New String() {"http://127.0.0.1/club", "http://127.0.0.1/forum", "http://127.0.0.1/gx", "http://127.0.0.1/home", "http://127.0.0.1/indicators",
+                                   "http://127.0.0.1/support?ask=1&topic=2", "http://127.0.0.1/tutorials",
+                                   Path.Combine(P.AppDir, "Help/Contents.html"), Path.Combine(P.AppDir, "Manuals", "Guide.pdf")}.OrderBy(Function(x) x, StringComparer.Ordinal).ToArray(),
+                     File.ReadAllLines(sOpened).Select(Function(x) If(x.Contains("://"), x, Path.GetFullPath(x))).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TestMenuRunsTheLibrariesErrorHandlingAndSwitchesTheLocale()
+        P.UI(Sub() P.Core.mnuTestErrorHandlingReportingEngineSolvedClick())
+        P.UI(Sub() P.Core.mnuTestErrorHandlingReportingEngineUnsolvedClick())
+        Assert.Contains("ERROR -1: Testing error handling", LogText())
+        Assert.Contains("ERROR -2: Testing error handling", LogText())
+
+        ' (A delegate the test hands the window thread runs under the test's own culture: the
+        ' locale is looked at in the same call.)
+        Assert.Equal("1,5", P.UI(Function()
+                                     P.Core.mnuTestLocaleSetToInternationalClick()
+                                     Return (1.5).ToString()
+                                 End Function))
+        Assert.True(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuTestLocaleSetToInternational").Checked))
+        Assert.Equal("1.5", P.UI(Function()
+                                     P.Core.mnuTestLocaleResetToEnglishClick()
+                                     Return (1.5).ToString()
+                                 End Function))
+        Assert.False(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuTestLocaleSetToInternational").Checked))
+    End Sub
+
 End Class

@@ -19,6 +19,9 @@ Public Class ProgramFixture
     Public Sub New()
         AppDir = IO.Path.Combine(IO.Path.GetTempPath(), "VelmeVik80.Tests." & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(AppDir)
+        ' A manual as installed in AppPath\Manuals, which Help > Manuals lists.
+        IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "Manuals"))
+        IO.File.WriteAllText(IO.Path.Combine(AppDir, "Manuals", "Guide.pdf"), "%PDF-1.4")
         ' The launcher's part is loaded first, so that CreateObject finds CVTLaunch among the loaded parts.
         Dim tLauncher As Type = GetType(VTVelmeVikDLL80.CVTLaunch)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VelmeVik80.exe"), IO.Path.Combine(AppDir, "VelmeVik80.exe"))
