@@ -22,6 +22,12 @@ Public Class ProgramFixture
         ' A manual as installed in AppPath\Manuals, which Help > Manuals lists.
         IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "Manuals"))
         IO.File.WriteAllText(IO.Path.Combine(AppDir, "Manuals", "Guide.pdf"), "%PDF-1.4")
+        ' A symbol list as shipped in AppPath\Lists\US, which File > Import Symbols lists.
+        IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "Lists", "US"))
+        Dim oList As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(IO.Path.Combine(AppDir, "Lists", "US", "Dow.vtp"), ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        oList.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT)")
+        oList.Execute("INSERT INTO [FocusList] VALUES ('DD', 'US', 'NYSE', 1)")
+        oList.Close()
         ' The launcher's part is loaded first, so that CreateObject finds CVTLaunch among the loaded parts.
         Dim tLauncher As Type = GetType(VTVelmeVikDLL80.CVTLaunch)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VelmeVik80.exe"), IO.Path.Combine(AppDir, "VelmeVik80.exe"))

@@ -106,6 +106,8 @@ Public Class ProgramTests
         For Each sSource As String In New String() {sMap, sOtp, sText, sText}
             P.UI(Sub() P.Core.mnuFileImportBrowseClick(sSource))
         Next
+        ' File > Import Symbols lists the symbol lists shipped in Lists\US.
+        P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuFileMainImport").DropDownItems.Cast(Of ToolStripItem).Single(Function(o) o.Text = "Dow").PerformClick())
 
         Dim oDBTarget As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(sTarget)
         Dim rs As DAO.Recordset = oDBTarget.OpenRecordset("SELECT [Symbol] FROM [FocusList] ORDER BY [Symbol]")
@@ -116,7 +118,7 @@ Public Class ProgramTests
         Loop
         rs.Close()
         oDBTarget.Close()
-        Assert.Equal(New String() {"AAPL", "IBM", "MSFT", "OTHER", "SOURCE"}, asSymbols.ToArray())
+        Assert.Equal(New String() {"AAPL", "DD", "IBM", "MSFT", "OTHER", "SOURCE"}, asSymbols.ToArray())
     End Sub
 
     <Fact>
