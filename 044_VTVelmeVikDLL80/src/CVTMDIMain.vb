@@ -3,7 +3,8 @@
 ''' window and its chart windows comes here and is carried out here or by the part that holds the
 ''' job. Start joins the core to the main window (IVTMDIMainUI), loads the program's settings
 ''' (goGlobals.goIni, table INI of VelmeVik.otd in the program's folder) and shows the window.
-''' The members are split by menu: CVTMDIMain.File.vb, .Window.vb and .Menus.vb.
+''' The members are split by menu: CVTMDIMain.File.vb, .Window.vb, .Menus.vb and .Help.vb; the
+''' core as the program's signal watch (the brokerage engine's) is CVTMDIMain.SignalWatch.vb.
 ''' </summary>
 Partial Public Class CVTMDIMain
     Implements IVTMDIMain
