@@ -104,15 +104,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
-        NotJoined("mnuEditBackupGroupsLocationClick", "025 GalteRix (group locations)")
+        NotJoined("mnuEditBackupGroupsLocationClick", "039 VTCore80 (the places of the chart list's groups)")
     End Sub
 
     Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
-        NotJoined("mnuEditRestoreGroupsLocationClick", "025 GalteRix (group locations)")
+        NotJoined("mnuEditRestoreGroupsLocationClick", "039 VTCore80 (the places of the chart list's groups)")
     End Sub
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
-        NotJoined("mnuEditResetGroupsLocationClick", "025 GalteRix (group locations)")
+        NotJoined("mnuEditResetGroupsLocationClick", "039 VTCore80 (the places of the chart list's groups)")
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
