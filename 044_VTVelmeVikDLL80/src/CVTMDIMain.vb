@@ -3,7 +3,8 @@
 ''' window and its chart windows comes here and is carried out here or by the part that holds the
 ''' job. Start joins the core to the main window (IVTMDIMainUI), loads the program's settings
 ''' (goGlobals.goIni, table INI of VelmeVik.otd in the program's folder) and shows the window.
-''' The members are split by menu: CVTMDIMain.File.vb, .Window.vb and .Menus.vb.
+''' The members are split by menu: CVTMDIMain.File.vb, .Window.vb, .Menus.vb and .Help.vb; the
+''' core as the program's signal watch (the brokerage engine's) is CVTMDIMain.SignalWatch.vb.
 ''' </summary>
 Partial Public Class CVTMDIMain
     Implements IVTMDIMain
@@ -11,6 +12,7 @@ Partial Public Class CVTMDIMain
     Private Const PROGRAM_DB As String = "VelmeVik.otd"
     Private Const INI_TABLE As String = "INI"
     Private Const INI_SECT_OPTIONS As String = "Options"
+    Private Const INI_ITEM_GEOMETRY_SERVER As String = "GeometryServer"
 
     Private ReadOnly msAppPath As String
     Private ReadOnly msCommandArgs As String
@@ -47,6 +49,8 @@ Partial Public Class CVTMDIMain
         goGlobals.goIni = New CIni(goGlobals.ConfigDatabasePath, INI_TABLE)
         goMainWindow = moUI.GetIWindowInfo()
         goProcess = New CProcessStatus
+        goGlobals.Mode = enuMode.REAL_MODE
+        goGlobals.GeometryServer = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, INI_ITEM_GEOMETRY_SERVER, False)
         goBrokerManager = CreateBrokerManager()
         StartDataLibrary()
         ' The libraries' busy cursor (VTBase80's) is the program's.
@@ -58,6 +62,7 @@ Partial Public Class CVTMDIMain
         ' the same licence.
         VTVotingEngine80.CVotingEngineLib.Initialize(msAppPath, "VelmeVik.Log", New SortedList)
         StartProcessLibrary()
+        If Not TypeOf goBrokerManager Is CNoBrokerage Then InitializeBrokerage()
 
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)
@@ -65,11 +70,13 @@ Partial Public Class CVTMDIMain
         ' No profile is open yet: only the File menu works until one is.
         moUI.SetProfileCaption("", "", False)
         moUI.UpdateRecentFileList("")
-        moUI.EnableMenus(False, False, False)
-        moUI.UpdateMenuStatus(False, False, False, False, False)
+        moUI.EnableMenus(False, AuthorizedPRO, AuthorizedEliteTrader)
+        UpdateMenuStatus()
         moUI.InitializeProfileList()
+        InitializeListMenus()
 
         moUI.Show()
+        CType(moUI, Control).BeginInvoke(New MethodInvoker(AddressOf CheckForNewMessages))
         mbInitialized = True
         Log("VelmeVik started in {0}", msAppPath)
         Return True
@@ -86,6 +93,58 @@ Partial Public Class CVTMDIMain
         Log("[Info] The brokerage engine (VTBrokerageEngine80) is not installed; no broker is available.")
         Return New CNoBrokerage
     End Function
+
+    ''' <summary>
+    ''' The main window the core runs on.
+    ''' </summary>
+    Friend ReadOnly Property UI() As IVTMDIMainUI
+        Get
+            Return moUI
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The licences the menus follow (037 CSecurity, which asks the licence server): the Pro
+    ''' items (VBA), Elite Trader, Fulcrum, MoneyZone and the trade throttle of Group Trader.
+    ''' </summary>
+    Friend ReadOnly Property AuthorizedPRO() As Boolean
+        Get
+            Return Security IsNot Nothing AndAlso Security.AuthorizedPRO()
+        End Get
+    End Property
+
+    Friend ReadOnly Property AuthorizedEliteTrader() As Boolean
+        Get
+            Return Security IsNot Nothing AndAlso Security.AuthorizedEliteTrader()
+        End Get
+    End Property
+
+    Private ReadOnly Property Security() As VTBrokerageEngine80.CSecurity
+        Get
+            Return VTBrokerageEngine80.modBrokerageEngine.goSecurity
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The items of the geometry server (its setting), the fulcrum manager, MoneyZone and the
+    ''' trade throttle follow their licences. The Club forum needs a club membership, which no
+    ''' licence check of the program grants.
+    ''' </summary>
+    Private Sub UpdateMenuStatus()
+        Dim bSecurity As Boolean = Security IsNot Nothing
+        moUI.UpdateMenuStatus(goGlobals.GeometryServer, bSecurity AndAlso Security.AuthorizedFulcrum(), False, bSecurity AndAlso Security.AuthorizedMoneyZone(), bSecurity AndAlso Security.AuthorizedGroupTrader())
+    End Sub
+
+    Private Const MANUALS_FOLDER As String = "Manuals"
+
+    ''' <summary>
+    ''' Help > Manuals lists the manuals of AppPath\Manuals, and File > Import Symbols the symbol
+    ''' lists shipped in AppPath\Lists\US (and the earlier products installed), once each.
+    ''' </summary>
+    Private Sub InitializeListMenus()
+        If IO.Directory.Exists(IO.Path.Combine(msAppPath, MANUALS_FOLDER)) Then moUI.InitializeManuals()
+        If IO.Directory.Exists(IO.Path.Combine(msAppPath, "Lists", "US")) Then moUI.InitializeSymbolLists(mbOmniScansOpen)
+    End Sub
 
 #Region "State"
 
