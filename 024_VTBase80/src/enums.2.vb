@@ -54,6 +54,8 @@
     Other = enuSymbolTypeOption
     Composite1 = enuSymbolTypeComposite
     Composite2 = enuSymbolTypeOptionableEquity
+    ' An option on a future: a value of its own after the last one above.
+    eSymbolTypeFuturesOption = 15
 End Enum
 
 
