@@ -28,7 +28,15 @@ namespace DAO
         dbDenyRead = 2,
         dbReadOnly = 4,
         dbAppendOnly = 8,
+        dbFailOnError = 128,
+        dbForwardOnly = 256,
         dbSeeChanges = 512
+    }
+
+    /// <summary>Locking of OpenRecordset; SQLite locks the file while it writes either way.</summary>
+    public enum LockTypeEnum
+    {
+        dbPessimistic = 2
     }
 
     /// <summary>Jet errors come as COMException, with the number in the HRESULT and at the end of HelpLink, as DAO gives them.</summary>
