@@ -124,7 +124,7 @@ Public Class PatternEngineTests
 
         oMgr.AnalyzePatterns("Test", oDP, New CSeriesIndicators, New CPatternInfo)
         oMgr.PlotPatterns("Test", oDP, New CSeriesIndicators, oPlot.Instance, enuPatternPower.enuPatternPower1, Date.MinValue, Date.MinValue, "", "")
-        Assert.Equal(New String() {"AddGraph(VTPatternEngine80.CPatternPlotManager,enuChartZonePricePlot)"}, oPlot.Calls.ToArray())
+        Assert.Equal(New String() {"AddGraph(VTPatternEngine80.CPatternPlotManager," & enuPCDChartZone.enuChartZonePricePlot.ToString() & ")"}, oPlot.Calls.ToArray())
         oGraph = CType(oPlot.Args(0)(0), IOTGraph)
 
         oGraph.Initialize(oPicture.Instance, Nothing, oDP)
