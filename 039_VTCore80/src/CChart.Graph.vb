@@ -433,11 +433,14 @@ Partial Public Class CChart
     End Function
 
     ''' <summary>
-    ''' The first graph (topmost, the last added) that takes the click becomes the active one.
+    ''' The first graph (topmost, the last added) that takes the click becomes the active one. The
+    ''' graphs get the mouse in the user units of their own scale.
     ''' </summary>
     Private Function IOTGraphManager_MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseDown
+        Dim fUserX, fUserY As Single
         For i As Integer = mcolGraphs.Count - 1 To 0 Step -1
-            If mcolGraphs(i).MouseDown(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+            IOTPicture_PointDevToUser(fX, fY, fUserX, fUserY, False, mcolGraphs(i).GraphScale)
+            If mcolGraphs(i).MouseDown(nButton, nShift, fUserX, fUserY, 0, 0, 0, 0) Then
                 GraphDeActivate()
                 GraphActivate(mcolGraphs(i))
                 mbRender = True
@@ -450,8 +453,10 @@ Partial Public Class CChart
 
     Private Function IOTGraphManager_MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseMove
         Dim bHandled As Boolean
+        Dim fUserX, fUserY As Single
         For Each oGraph As IOTGraph In New List(Of IOTGraph)(mcolGraphs)
-            bHandled = oGraph.MouseMove(nButton, nShift, fX, fY, 0, 0, 0, 0) Or bHandled
+            IOTPicture_PointDevToUser(fX, fY, fUserX, fUserY, False, oGraph.GraphScale)
+            bHandled = oGraph.MouseMove(nButton, nShift, fUserX, fUserY, 0, 0, 0, 0) Or bHandled
         Next
         If bHandled Then mbRender = True
         Return bHandled
@@ -459,8 +464,10 @@ Partial Public Class CChart
 
     Private Function IOTGraphManager_MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseUp
         Dim bHandled As Boolean
+        Dim fUserX, fUserY As Single
         For Each oGraph As IOTGraph In New List(Of IOTGraph)(mcolGraphs)
-            bHandled = oGraph.MouseUp(nButton, nShift, fX, fY, 0, 0, 0, 0) Or bHandled
+            IOTPicture_PointDevToUser(fX, fY, fUserX, fUserY, False, oGraph.GraphScale)
+            bHandled = oGraph.MouseUp(nButton, nShift, fUserX, fUserY, 0, 0, 0, 0) Or bHandled
         Next
         If bHandled Then mbRender = True
         Return bHandled
@@ -604,6 +611,20 @@ Partial Public Class CChart
         mbDirtyGraphs = True
         mbRender = True
     End Sub
+
+    ''' <summary>
+    ''' The real-time data (020 CRTData) of the chart's symbol: its other time frames, name and
+    ''' statistics.
+    ''' </summary>
+    Public Property RTData() As VTProcess80.CRTData
+        Get
+            Return moRTData
+        End Get
+        Set(ByVal Value As VTProcess80.CRTData)
+            moRTData = Value
+            SetDirty("RTData")
+        End Set
+    End Property
 
     Public Sub SetMenuEvent(ByVal oEvent As INSChartMenuEvents) Implements INSChart.SetMenuEvent
         moMenuEvent = oEvent

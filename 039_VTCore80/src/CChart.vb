@@ -950,12 +950,12 @@ ERROR_HANDLER:
 	Private Property IOTPicture_BufferDrawing() As Boolean Implements VTBase80.IOTPicture.BufferDrawing
 		Get
 			
-			Err.Raise(ERROR_NOTIMPL, "CD3DPCD.IOTPicture_BufferDrawing", "Automation error: not implemented.")
+			Return moPicture.BufferDrawing
 			
 		End Get
 		Set(ByVal Value As Boolean)
 			
-			Err.Raise(ERROR_NOTIMPL, "CD3DPCD.IOTPicture_BufferDrawing", "Automation error: not implemented.")
+			moPicture.BufferDrawing = Value
 			
 		End Set
 	End Property

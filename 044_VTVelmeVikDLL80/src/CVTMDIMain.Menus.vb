@@ -251,7 +251,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick
-        NotJoined("mnuViewResetClick", "039 VTCore80 CChart")
+        ResetChartViews()
     End Sub
 
 #End Region

@@ -434,7 +434,7 @@ Partial Public Class CVTMDIMain
 
         msChartSymbol = sSymbol
         If Not moWindows.ContainsKey(CHARTS_WINDOW_ID) Then mnuViewChartsClick()
-        moWindows(CHARTS_WINDOW_ID).Refresh()
+        ShowChartSymbol(CHARTS_WINDOW_ID)
         Log("Charted {0}", sSymbol)
     End Sub
 

@@ -124,6 +124,8 @@ Partial Public Class CVTMDIMain
         Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
         oView.Chart.Template = oTemplates.GetTemplateEx(oTemplates.GetDefaultTemplate(), True)
         moChartViews(nWindowID) = oView
+        moUI.tmrRenderEnabled = True
+        ShowChartSymbol(nWindowID)
     End Sub
 
     ''' <summary>
@@ -132,6 +134,7 @@ Partial Public Class CVTMDIMain
     Private Sub DropChartView(ByVal nWindowID As Short)
         Dim oView As CChartView = Nothing
         If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        ReleaseChartData(nWindowID)
         moChartViews.Remove(nWindowID)
         CType(oView.Picture, IOTGraphManager).DeleteGraph(Nothing)
         oView.Picture.Terminate()
@@ -143,14 +146,22 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub RenderChartView(ByVal oView As CChartView)
         If oView.Window.IsDisposed OrElse oView.Window.ClientSize.Width <= 0 OrElse oView.Window.ClientSize.Height <= 0 Then Exit Sub
-        Using oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height), oGraphics As Graphics = Graphics.FromImage(oImage)
+        Dim oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height)
+        Using oGraphics As Graphics = Graphics.FromImage(oImage)
             oView.Picture.GraphicsObject = oGraphics
             oView.Picture.Render()
             oView.Picture.GraphicsObject = Nothing
-            Using oWindowGraphics As Graphics = oView.Window.CreateGraphics()
-                oWindowGraphics.DrawImage(oImage, 0, 0)
-            End Using
         End Using
+        ' The image goes on the window once its painting is over: Mono fills the window with its
+        ' background after what is drawn while it paints.
+        oView.Window.BeginInvoke(New MethodInvoker(Sub()
+                                                       Using oImage
+                                                           If oView.Window.IsDisposed Then Exit Sub
+                                                           Using oWindowGraphics As Graphics = oView.Window.CreateGraphics()
+                                                               oWindowGraphics.DrawImage(oImage, 0, 0)
+                                                           End Using
+                                                       End Using
+                                                   End Sub))
     End Sub
 
     ''' <summary>
@@ -193,6 +204,7 @@ Partial Public Class CVTMDIMain
     Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
         Dim oView As CChartView = Nothing
         If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseDown(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
+        If nButton = enuMouseButtons.enuRightButton Then ShowChartMenu(nWindowID, fX, fY)
     End Sub
 
     Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove
@@ -206,6 +218,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel
+        If moChartViews.ContainsKey(nWindowID) AndAlso CType(moChartViews(nWindowID).Chart, IOTGraph).MouseScroll(nDelta > 0, nShift, fX, fY, 0, 0) Then moChartViews(nWindowID).Window.Invalidate()
     End Sub
 
     Public Sub FormMouseLeave(ByVal nWindowID As Short) Implements IVTMDIMain.FormMouseLeave
@@ -223,11 +236,13 @@ Partial Public Class CVTMDIMain
 
 #Region "Timers"
 
-    ' The main window's timers are off until the parts that use them are joined: rendering and
-    ' animation (039 CChart), symbol and command processing (020 VTProcess80), the end-of-day
-    ' update (043 VTRTManager80) and the test runs (Test menu).
+    ' The render timer runs once a chart window has its chart (039 CChart); the other timers are
+    ' off until the parts that use them are joined: animation (039 CChart), symbol and command
+    ' processing (020 VTProcess80), the end-of-day update (043 VTRTManager80) and the test runs
+    ' (Test menu).
 
     Public Sub tmrRenderTimer() Implements IVTMDIMain.tmrRenderTimer
+        RenderDirtyCharts()
     End Sub
 
     Public Sub tmrAnimationTimer() Implements IVTMDIMain.tmrAnimationTimer

@@ -1,0 +1,195 @@
+''' <summary>
+''' The chart window's chart on the charted symbol: its bars come from the data server (020
+''' CRTData, loaded from the program's data files and moved by the data feed's trades), in the
+''' main time frame (daily while none is set); the chart is the data's listener, and the render
+''' timer draws a chart window again when its chart has something new. The chart's own menu (a right
+''' click) draws trend lines (003 VTGraphs80), adds indicators to its template and deletes graphs;
+''' the graphs drawn on a symbol's chart are kept in the profile (section ChartGraphs, by symbol)
+''' and come back with its chart. View > Reset View shows the last bars again.
+''' </summary>
+Partial Public Class CVTMDIMain
+
+    Private Const INI_SECT_CHART_GRAPHS As String = "ChartGraphs"
+    Private Const DEFAULT_CHART_BARS As Integer = 150
+
+    ''' <summary>
+    ''' The symbol data each chart window shows, by window id.
+    ''' </summary>
+    Private ReadOnly moChartData As New Dictionary(Of Short, VTProcess80.CRTData)
+    ''' <summary>
+    ''' The chart menu last shown (CChart.CreateChartMenus).
+    ''' </summary>
+    Private moChartMenu As Object
+
+    ''' <summary>
+    ''' The time frame the charts show: the main one once set, else daily bars.
+    ''' </summary>
+    Private Shared Sub ChartPeriod(ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short)
+        nPeriodicity = goGlobals.MainPeriodicity
+        nCompression = goGlobals.MainCompression
+        If nCompression < 1 Then
+            nPeriodicity = enuPeriodicity.Daily
+            nCompression = 1
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The chart window's chart shows the charted symbol of the open profile: its data (loaded and,
+    ''' while the feed is connected, opened on it) and the graphs kept for it.
+    ''' </summary>
+    Private Sub ShowChartSymbol(ByVal nWindowID As Short)
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        ReleaseChartData(nWindowID)
+        Dim oRow As Dictionary(Of String, Object) = FocusListRow(msChartSymbol, "")
+        If oRow Is Nothing Then Exit Sub
+
+        Dim nPeriodicity As enuPeriodicity, nCompression As Short
+        ChartPeriod(nPeriodicity, nCompression)
+        Dim oData As VTProcess80.CRTData = VTProcess80.modMain.goDataServer.GetReference(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), CType(oView.Chart, IOTDataNotify))
+        oData.AddPCToLoad(CProfile.GetPeriod(nPeriodicity, nCompression))
+        oData.LoadData("", 0)
+        If VTProcess80.modMain.goDataServer.RTManager IsNot Nothing Then goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.AddRTData, oData, nPeriodicity, nCompression, Date.MinValue, Date.MinValue, 0, enuSymbolTestPriority.enuPriorityBulk, 0, False, False)
+        moChartData(nWindowID) = oData
+        oView.Chart.RTData = oData
+        CType(oView.Chart, IOTGraph).DataObject = oData.DP(nPeriodicity, nCompression)
+        ' The template's plots again, on these bars (an indicator within the prices goes over them).
+        oView.Chart.Template = oView.Chart.Template
+        LoadChartGraphs(oView)
+        oView.Window.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' The chart lets go of its symbol: its graphs are kept in the profile, its data freed.
+    ''' </summary>
+    Private Sub ReleaseChartData(ByVal nWindowID As Short)
+        Dim oData As VTProcess80.CRTData = Nothing
+        If Not moChartData.TryGetValue(nWindowID, oData) Then Exit Sub
+        Dim oView As CChartView = moChartViews(nWindowID)
+        SaveChartGraphs(oView, oData.Symbol)
+        CType(oView.Chart, IOTGraphManager).DeleteGraph(Nothing)
+        oView.Chart.RTData = Nothing
+        CType(oView.Chart, IOTGraph).DataObject = Nothing
+        moChartData.Remove(nWindowID)
+        VTProcess80.modMain.goDataServer.FreeReference(oData, CType(oView.Chart, IOTDataNotify))
+    End Sub
+
+    ''' <summary>
+    ''' The chart's graphs (IOTGraphNotify.GraphData) as the profile keeps them for the symbol.
+    ''' </summary>
+    Private Sub SaveChartGraphs(ByVal oView As CChartView, ByVal sSymbol As String)
+        If goProfileIni Is Nothing Then Exit Sub
+        goProfileIni.SaveData(INI_SECT_CHART_GRAPHS, sSymbol, Convert.ToBase64String(CType(oView.Chart, IOTGraphNotify).GraphData()))
+    End Sub
+
+    ''' <summary>
+    ''' The graphs kept for the chart's symbol go on its chart again: for each its type, the length
+    ''' of its settings and the settings. Trend lines are the graphs the chart draws (003).
+    ''' </summary>
+    Private Sub LoadChartGraphs(ByVal oView As CChartView)
+        Dim sGraphs As String = goProfileIni.LoadData(INI_SECT_CHART_GRAPHS, CStr(oView.Chart.Name), "")
+        If sGraphs.Length = 0 Then Exit Sub
+        Using oReader As New IO.BinaryReader(New IO.MemoryStream(Convert.FromBase64String(sGraphs)))
+            Do While oReader.BaseStream.Position < oReader.BaseStream.Length
+                Dim nType As enuGraphType = CType(oReader.ReadInt32(), enuGraphType)
+                Dim abSettings() As Byte = oReader.ReadBytes(oReader.ReadInt32())
+                Select Case nType
+                    Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport
+                        Dim oLine As New VTGraphs80.CDrawTrendline
+                        CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+                        CType(oLine, IOTGraph).SetSettings(abSettings)
+                    Case Else
+                        Log("[Info] A graph of type {0} kept for {1} is not one the chart draws", nType, oView.Chart.Name)
+                End Select
+            Loop
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The render timer: a chart window whose chart has something new (a trade, new bars, a graph
+    ''' placed) is drawn again.
+    ''' </summary>
+    Private Sub RenderDirtyCharts()
+        For Each oView As CChartView In moChartViews.Values
+            If CType(oView.Chart, IOTGraph).Dirty Then oView.Window.Invalidate()
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A right click on a chart shows its menu (CChart.CreateChartMenus) at the mouse.
+    ''' </summary>
+    Private Sub ShowChartMenu(ByVal nWindowID As Short, ByVal fX As Single, ByVal fY As Single)
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        Dim oMenu As Object = CreateObject("VTCore80.CContextMenu")
+        oView.Chart.CreateChartMenus(oMenu)
+        Dim oEvent As Reflection.EventInfo = oMenu.GetType().GetEvent("ItemClick")
+        oEvent.AddEventHandler(oMenu, [Delegate].CreateDelegate(oEvent.EventHandlerType, New CChartMenuSink With {.Core = Me, .WindowID = nWindowID}, "ItemClick"))
+        moChartMenu = oMenu
+        oMenu.Show(oView.Window, New Point(CInt(fX), CInt(fY)))
+    End Sub
+
+    ''' <summary>
+    ''' The chart menu's clicks (its ItemClick event, joined late as the chart core is) go to the
+    ''' command of its chart window.
+    ''' </summary>
+    Private Class CChartMenuSink
+        Public Core As CVTMDIMain
+        Public WindowID As Short
+
+        Public Sub ItemClick(ByVal sKey As String)
+            Core.ChartMenuCommand(WindowID, sKey)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A command of the chart menu: a trend line to draw (placed by the next drag on the chart),
+    ''' an indicator, system or measurement added to the chart's template, a template applied, the
+    ''' selected graph or all graphs deleted, the data reloaded.
+    ''' </summary>
+    Private Sub ChartMenuCommand(ByVal nWindowID As Short, ByVal sKey As String)
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        Dim asKey() As String = sKey.Split("|"c)
+        Dim oGraphs As IOTGraphManager = CType(oView.Chart, IOTGraphManager)
+
+        Select Case asKey(0)
+            Case "mnuSegment", "mnuRay", "mnuLine", "mnuSupport"
+                Dim oLine As New VTGraphs80.CDrawTrendline
+                oLine.LineType = CType(Array.IndexOf(New String() {"mnuLine", "mnuSegment", "mnuRay", "mnuSupport"}, asKey(0)) + enuGraphType.enuGraphTypeLine, enuGraphType)
+                oGraphs.AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuAddIndicator", "mnuAddSystem", "mnuAddMeasurement"
+                Dim oTemplate As Object = oView.Chart.Template
+                oTemplate.AddPlot(asKey(1), If(asKey(0) = "mnuAddIndicator", enuPlotType.enuPlotTypeIndicator, If(asKey(0) = "mnuAddSystem", enuPlotType.enuPlotTypeSystem, enuPlotType.enuPlotTypeMeasurement)))
+                oTemplate.Save()
+                oTemplate.Refresh()
+            Case "mnuTemplateApply"
+                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+                oView.Chart.Template = oTemplates.GetTemplateEx(asKey(1), False)
+            Case "mnuDeleteGraph"
+                CType(oView.Chart, IOTGraph).Delete(0, 0, 0, 0, 0, 0)
+            Case "mnuDeleteAllAnnotations"
+                oGraphs.DeleteGraph(Nothing)
+            Case "mnuReloadData"
+                ShowChartSymbol(nWindowID)
+            Case Else
+                Log("[Info] Chart menu {0}: not joined", sKey)
+        End Select
+        oView.Window.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' View > Reset View: each chart shows its last bars again, as many as a new chart does, and
+    ''' scales itself.
+    ''' </summary>
+    Private Sub ResetChartViews()
+        For Each oView As CChartView In moChartViews.Values
+            Dim oDP As IOTDP = CType(oView.Chart, IOTGraph).DataObject
+            oView.Chart.NumRec = If(mnChartBars > 0, mnChartBars, DEFAULT_CHART_BARS)
+            oView.Chart.AutoScale = True
+            If oDP IsNot Nothing AndAlso oDP.NumRec > 0 Then oView.Chart.RightDate = oDP.Date(oDP.NumRec - 1)
+            oView.Window.Invalidate()
+        Next
+    End Sub
+
+End Class
