@@ -696,7 +696,18 @@ Partial Public Class CChart
     ''' A trade changes the last bar: it is drawn again.
     ''' </summary>
     Private Sub IOTDataNotify_NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+        TakeRTDataBars()
         If bTrade Then SetDirty("NotifyTick")
+    End Sub
+
+    ''' <summary>
+    ''' The symbol's data holds the bars of a time frame in a new data pack once it loaded or
+    ''' received them: the chart takes that pack.
+    ''' </summary>
+    Private Sub TakeRTDataBars()
+        If moRTData Is Nothing Then Exit Sub
+        Dim oDP As IOTDP = moRTData.DPObject(mnPeriodicity, mnCompression)
+        If oDP IsNot Nothing AndAlso oDP IsNot moDP Then IOTGraph_DataObject = oDP
     End Sub
 
     ''' <summary>
@@ -704,6 +715,7 @@ Partial Public Class CChart
     ''' </summary>
     Private Sub IOTDataNotify_NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
         If nPeriodicity <> mnPeriodicity OrElse nCompression <> mnCompression Then Exit Sub
+        TakeRTDataBars()
         If moDP IsNot Nothing AndAlso moDP.NumRec > nNumBars Then
             If moDP.FindRecordByDate(mdRightDate) >= moDP.NumRec - 1 - nNumBars Then mdRightDate = moDP.Date(moDP.NumRec - 1)
         End If
@@ -711,6 +723,7 @@ Partial Public Class CChart
     End Sub
 
     Private Sub IOTDataNotify_NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+        TakeRTDataBars()
         SetDirty("NotifyChange")
     End Sub
 

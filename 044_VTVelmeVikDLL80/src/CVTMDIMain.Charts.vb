@@ -34,12 +34,13 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The chart window's chart shows the charted symbol of the open profile: its data (loaded and,
-    ''' while the feed is connected, opened on it) and the graphs kept for it.
+    ''' The chart window's chart shows the charted symbol of the open profile (once): its data (loaded
+    ''' and, while the feed is connected, opened on it) and the graphs kept for it.
     ''' </summary>
     Private Sub ShowChartSymbol(ByVal nWindowID As Short)
         Dim oView As CChartView = Nothing
         If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        If moChartData.ContainsKey(nWindowID) AndAlso String.Equals(moChartData(nWindowID).Symbol, msChartSymbol, StringComparison.OrdinalIgnoreCase) Then Exit Sub
         ReleaseChartData(nWindowID)
         Dim oRow As Dictionary(Of String, Object) = FocusListRow(msChartSymbol, "")
         If oRow Is Nothing Then Exit Sub
@@ -171,7 +172,7 @@ Partial Public Class CVTMDIMain
             Case "mnuDeleteAllAnnotations"
                 oGraphs.DeleteGraph(Nothing)
             Case "mnuReloadData"
-                ShowChartSymbol(nWindowID)
+                If moChartData.ContainsKey(nWindowID) Then moChartData(nWindowID).ReloadData(False, False)
             Case Else
                 Log("[Info] Chart menu {0}: not joined", sKey)
         End Select

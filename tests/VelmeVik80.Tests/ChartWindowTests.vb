@@ -100,6 +100,16 @@ Partial Public Class ProgramTests
     End Function
 
     ''' <summary>
+    ''' The top row of the area where the colour is, or -1.
+    ''' </summary>
+    Private Shared Function TopMost(ByVal oImage As Bitmap, ByVal oColor As Color, ByVal oArea As Rectangle) As Integer
+        For y As Integer = oArea.Top To oArea.Bottom - 1
+            If CountColor(oImage, oColor, New Rectangle(oArea.Left, y, oArea.Width, 1)) > 0 Then Return y
+        Next
+        Return -1
+    End Function
+
+    ''' <summary>
     ''' The left-most column of the area where the colour is, or -1.
     ''' </summary>
     Private Shared Function LeftMost(ByVal oImage As Bitmap, ByVal oColor As Color, ByVal oArea As Rectangle) As Integer
@@ -181,7 +191,7 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' With the data feed connected (Tools > Connect, its stand-in here), a trade at 150 moves the
-    ''' charted symbol's last bar (closes up to 119): the chart redraws it high above the others.
+    ''' charted symbol's last bar (closes up to 119): the chart scales to it, the other bars lower.
     ''' </summary>
     <Fact>
     Public Sub ChartFollowsATradeOfTheDataFeed()
@@ -190,8 +200,9 @@ Partial Public Class ProgramTests
         Directory.CreateDirectory(sDir)
         Dim dStart As Date = Now
         ' Yesterday's trade (the feed's history), then one at 150 after the start.
-        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,RTC,T,118,100{2}{1:yyyy-MM-dd HH:mm:ss},RTC,T,150,100{2}", dStart.AddDays(-1), dStart.AddSeconds(2), vbLf))
-        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, 25)
+        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,RTC,T,118,100{2}{1:yyyy-MM-dd HH:mm:ss},RTC,T,150,100{2}", dStart.AddDays(-1), dStart.AddSeconds(1), vbLf))
+        ' The trade comes 4 s after the chart takes interest in the symbol.
+        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, 4000)
             oServer.Start(0)
             Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
             File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
@@ -203,23 +214,17 @@ Partial Public Class ProgramTests
                     Threading.Thread.Sleep(50)
                 Loop
                 Dim oWindow As Form = ChartSymbol("ChartFeed", "RTC", 20)
-                ' The last bar's column: its up colour reaches far higher once the trade is in.
-                Dim oLastBar As New Rectangle(250, 60, 14, 115)
-                Dim nBefore As Integer = CountColor(ChartImage(oWindow), UP_COLOR, oLastBar)
+                ' The bars before the last one: at the top of the price area, until the last one reaches 150.
+                Dim oBefore As New Rectangle(0, 60, 250, 115)
+                Dim nTop As Integer = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
                 Dim nAfter As Integer
                 dEnd = Now.AddSeconds(20)
                 Do
                     Threading.Thread.Sleep(500)
-                    nAfter = CountColor(ChartImage(oWindow), UP_COLOR, oLastBar)
-                Loop Until nAfter > nBefore * 3 OrElse Now > dEnd
-                Dim sDbg As String = P.UI(Function()
-                                               Dim oD = VTProcess80.modMain.goDataServer.GetReference("RTC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
-                                               Dim sText As String = String.Format("handle {0} last {1} close {2} conn {3} refs {4}", oD.Handle, oD.GetRTFieldDouble(enuField.enuFieldLast), oD.DPObject(enuPeriodicity.Daily, 1).Close(19), VTProcess80.modMain.goDataServer.RTConnected(enuService.enuServiceAll), oD.ReferenceCount)
-                                               VTProcess80.modMain.goDataServer.FreeReference(oD, Nothing)
-                                               Return sText
-                                           End Function)
+                    nAfter = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
+                Loop Until nAfter > nTop + 30 OrElse Now > dEnd
                 CloseCharts()
-                Assert.True(nAfter > nBefore * 3, String.Format("before {0} after {1} {2}", nBefore, nAfter, sDbg))
+                Assert.True(nAfter > nTop + 30, String.Format("The bars' top went from {0} to {1}", nTop, nAfter))
             Finally
                 P.UI(Sub() P.Core.mnuToolsDisconnectClick())
                 Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
