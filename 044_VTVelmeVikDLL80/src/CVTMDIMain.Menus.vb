@@ -64,9 +64,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
-        ' 039 frmToDoList edits the profile's strategy manager (goVote), which 020 VTProcess80 opens
-        ' with the profile, and the task dates the processing keeps.
-        NotJoined("mnuEditToDoListClick", "020 VTProcess80 (the profile's strategy manager) for 039 VTCore80 frmToDoList")
+        EditStrategies()
     End Sub
 
     ''' <summary>

@@ -1,0 +1,25 @@
+''' <summary>
+''' The voting engine's strategies in the program: Edit > Strategies opens the strategy settings
+''' (039 frmToDoList) of the open profile on its strategy manager (goVote), as a real-time profile
+''' opens them: the strategies of AppPath\Strategies to enable, make, edit (each block's own
+''' dialog) and delete, the strategy voting (018 frmStrategyManager) and the test settings.
+''' </summary>
+Partial Public Class CVTMDIMain
+
+    Private Sub EditStrategies()
+        If ProfilePath.Length = 0 Then Exit Sub
+        Dim frm As Object = CoreObject("frmToDoList", "mnuEditToDoListClick")
+        If frm Is Nothing Then Exit Sub
+        Dim bRunSignals, bTrain, bDirtySettings As Boolean
+        Dim nNumBarsLoaded As Integer
+        For i As Integer = 0 To goVote.NumPeriods - 1
+            nNumBarsLoaded = Math.Max(nNumBarsLoaded, goVote.Period(i).MinRecs)
+        Next
+        frm.ShowRT(ProfilePath, IO.Path.GetFileNameWithoutExtension(ProfilePath), 0, goVote, TL("Strategies"), nNumBarsLoaded, "", "", Nothing, bRunSignals, bTrain, bDirtySettings)
+        frm.Dispose()
+        Log("Strategies edited: {0} enabled, signals to run {1}, test settings changed {2}", goVote.NumStrategies, bRunSignals, bDirtySettings)
+        ' The focus lists of strategies newly enabled.
+        If bRunSignals Then goOTProcessCallback.UpdateAllStrategyTables()
+    End Sub
+
+End Class

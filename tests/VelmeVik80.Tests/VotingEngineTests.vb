@@ -1,0 +1,79 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports VTBase80
+Imports VTVotingEngine80
+
+''' <summary>
+''' The voting engine's strategies through the running program: Edit > Strategies on the profile's
+''' strategy manager, the strategy voting settings, and a genetic-algorithm strategy held back by
+''' its licence. Part of the program's tests, so that they run before the Exit test.
+''' </summary>
+Partial Public Class ProgramTests
+
+    ''' <summary>
+    ''' A strategy AppPath\Strategies\sName.ots of the blocks given, each fed by the one before, as
+    ''' the strategy maker lays it out (its voting tree).
+    ''' </summary>
+    Private Function NewStrategy(ByVal sName As String, ByVal ParamArray aoBlocks() As CStrategyBlockBase) As String
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
+        Dim sPath As String = Path.Combine(P.AppDir, "Strategies", sName & ".ots")
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New CVotingTree
+        Dim sInput As String = Nothing
+        For Each oBlock As CStrategyBlockBase In aoBlocks
+            oTree.AddBlock(oBlock, If(sInput Is Nothing, Nothing, New String() {sInput}))
+            sInput = oBlock.UniqueID
+        Next
+        oTree.Root = sInput
+        oTree.Save(sPath, "_VotingTree", "")
+        Return sPath
+    End Function
+
+    ''' Edit > Strategies lists the strategies of AppPath\Strategies; the one enabled joins the
+    ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
+    ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
+    ''' genetic-algorithm strategy stops at the ARM3 licence, which is refused here.
+    <Fact>
+    Public Sub EditStrategiesEnablesAStrategyEditsTheVotingAndKeepsTheGABlockLicensed()
+        Dim sProfile As String = P.ProfilePath("Voting")
+        ' The program's icon, which the block dialogs show, as installed beside the program.
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Bitmaps"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bitmaps", "VelmeVik.ico"), Path.Combine(P.AppDir, "Bitmaps", "VelmeVik.ico"), True)
+        P.UI(Sub()
+                 P.Core.mnuFileNewClick(sProfile)
+                 NewStrategy("Trend", New CBlockClassicOTVoting With {.UniqueID = "Systems"}, New CBlockStops With {.UniqueID = "Orders"})
+                 NewStrategy("Learner", New CBlockGASignals With {.UniqueID = "GA"})
+             End Sub)
+        Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
+
+        Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
+        Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Member(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oSelector, "tdbStrategies")
+        Assert.Equal(New String() {"Learner", "Trend"}, P.UI(Function() Enumerable.Range(0, 2).Select(Function(n) CStr(oGrid(n, 1))).ToArray()))
+        P.UI(Sub() oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Trend", True}))
+
+        WithDialog(Sub() Member(Of Button)(oSelector, "cmdStrategyVoting").PerformClick(), "frmStrategyManager",
+                                           Function(oDialog)
+                                               Member(Of CheckBox)(oDialog, "chkExitOnReversingSignals").Checked = False
+                                               Member(Of Button)(oDialog, "cmdOK").PerformClick()
+                                               Return True
+                                           End Function)
+
+        P.UI(Sub()
+                 oGrid.SelectedRows.Clear()
+                 oGrid.SelectedRows.Add(0)
+             End Sub)
+        Assert.Equal("You're not authorized to use ARM3.", WithMessage(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick()))
+        P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+
+        Assert.Equal(1, oVote.NumStrategies)
+        Assert.Equal("Trend", oVote.Strategy(0))
+        Assert.True(oVote.IsStrategyEnabled("Trend"))
+        Assert.False(oVote.IsStrategyEnabled("Learner"))
+        Dim oIni As New VCheck.CIni(sProfile, oVote.UniqueID)
+        Assert.False(oIni.LoadData("General", "UseReversing", True))
+        oIni.Dispose()
+        Assert.Contains("Strategies edited: 1 enabled, signals to run True", LogText())
+    End Sub
+
+End Class
