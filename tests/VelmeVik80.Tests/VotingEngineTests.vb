@@ -32,7 +32,8 @@ Partial Public Class ProgramTests
     ''' Edit > Strategies lists the strategies of AppPath\Strategies; the one enabled joins the
     ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
     ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
-    ''' genetic-algorithm strategy stops at the ARM3 licence, which is refused here.
+    ''' genetic-algorithm strategy stops at the ARM3 licence, which is refused here; editing the
+    ''' enabled one opens its stops block's dialog (frmBlockStops).
     <Fact>
     Public Sub EditStrategiesEnablesAStrategyEditsTheVotingAndKeepsTheGABlockLicensed()
         Dim sProfile As String = P.ProfilePath("Voting")
@@ -64,6 +65,19 @@ Partial Public Class ProgramTests
                  oGrid.SelectedRows.Add(0)
              End Sub)
         Assert.Equal("You're not authorized to use ARM3.", WithMessage(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick()))
+        ' Editing the enabled strategy (listed first now) opens its stops block's dialog, on the
+        ' stops the plug-in loader found.
+        P.UI(Sub()
+                 oGrid.SelectedRows.Clear()
+                 oGrid.SelectedRows.Add(0)
+             End Sub)
+        Dim asStops As List(Of String) = WithDialog(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick(), "frmBlockStops",
+                                                    Function(oDialog)
+                                                        Dim asNames = Member(Of DataGridView)(oDialog, "grdStops").Rows.Cast(Of DataGridViewRow).Where(Function(o) Not o.IsNewRow).Select(Function(o) CStr(o.Cells(0).Value)).ToList()
+                                                        Member(Of Button)(oDialog, "cmdCancel").PerformClick()
+                                                        Return asNames
+                                                    End Function)
+        Assert.Equal(New String() {"Fixed Loss", "Fixed Profit", "N-Bar", "Next Pivot Point"}, asStops.ToArray())
         P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
 
         Assert.Equal(1, oVote.NumStrategies)
