@@ -82,7 +82,7 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The vote time frames of the open profile (039 frmTimeframes on the profile's settings). The
-    ''' voting engine (018) reads them when it is joined.
+    ''' voting engine (018) reads them anew when they changed.
     ''' </summary>
     Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
         If ProfilePath.Length = 0 Then Exit Sub
@@ -92,6 +92,7 @@ Partial Public Class CVTMDIMain
         frm.ShowMe(ProfilePath, bDirty)
         frm.Dispose()
         If bDirty Then Log("[Info] The vote time frames of {0} changed", ProfilePath)
+        If bDirty Then VoteTimeframesChanged()
     End Sub
 
     ''' <summary>

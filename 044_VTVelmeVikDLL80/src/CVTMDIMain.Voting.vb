@@ -2,7 +2,8 @@
 ''' The voting engine's strategies in the program: Edit > Strategies opens the strategy settings
 ''' (039 frmToDoList) of the open profile on its strategy manager (goVote), as a real-time profile
 ''' opens them: the strategies of AppPath\Strategies to enable, make, edit (each block's own
-''' dialog) and delete, the strategy voting (018 frmStrategyManager) and the test settings.
+''' dialog) and delete, the strategy voting (018 frmStrategyManager) and the test settings; the
+''' profile's vote time frames, changed in Edit > Timeframes, reach the strategy manager.
 ''' </summary>
 Partial Public Class CVTMDIMain
 
@@ -20,6 +21,17 @@ Partial Public Class CVTMDIMain
         Log("Strategies edited: {0} enabled, signals to run {1}, test settings changed {2}", goVote.NumStrategies, bRunSignals, bDirtySettings)
         ' The focus lists of strategies newly enabled.
         If bRunSignals Then goOTProcessCallback.UpdateAllStrategyTables()
+    End Sub
+
+    ''' <summary>
+    ''' The profile's vote time frames changed (Edit > Timeframes): the strategy manager takes
+    ''' them, and its strategies and their focus lists are loaded on them.
+    ''' </summary>
+    Private Sub VoteTimeframesChanged()
+        goProfileIni.Reload()
+        LoadProfileTimeframes()
+        goVote.LoadStrategies(ProfilePath, enuProfileMode.enuRT, New VTProcess80.CSymbol, False)
+        goOTProcessCallback.UpdateAllStrategyTables()
     End Sub
 
 End Class

@@ -79,6 +79,10 @@ Partial Public Class ProgramTests
                                                     End Function)
         Assert.Equal(New String() {"Fixed Loss", "Fixed Profit", "N-Bar", "Next Pivot Point"}, asStops.ToArray())
         P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do Until LogText().Contains("Strategies edited") OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
 
         Assert.Equal(1, oVote.NumStrategies)
         Assert.Equal("Trend", oVote.Strategy(0))
@@ -88,6 +92,34 @@ Partial Public Class ProgramTests
         Assert.False(oIni.LoadData("General", "UseReversing", True))
         oIni.Dispose()
         Assert.Contains("Strategies edited: 1 enabled, signals to run True", LogText())
+    End Sub
+
+    ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
+    ''' the profile's strategy manager on OK.
+    <Fact>
+    Public Sub EditTimeframesGivesTheStrategyManagerTheProfilesTimeframes()
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Timeframes")))
+        Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
+        WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtBars").Text = "300"
+                       Member(Of Button)(oDialog, "cmdOK").PerformClick()
+                       Return True
+                   End Function)
+        P.UI(Sub()
+                 Member(Of DataTable)(oTimeframes, "mdtData").Rows(0)("Strategies") = True
+                 Member(Of Button)(oTimeframes, "cmdOK").PerformClick()
+             End Sub)
+
+        Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do Until P.UI(Function() oVote.NumPeriods > 0) OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal(1, oVote.NumPeriods)
+        Assert.Equal(enuPeriodicity.enuPeriodDaily, oVote.Period(0).Periodicity)
+        Assert.True(oVote.Period(0).AnalyzeStrategies)
+        Assert.Equal(300, oVote.Period(0).MinRecs)
     End Sub
 
 End Class
