@@ -33,7 +33,7 @@ Partial Public Class ProgramTests
     ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
     ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
     ''' genetic-algorithm strategy stops at the ARM3 licence, which is refused here; editing the
-    ''' enabled one opens its stops block's dialog (frmBlockStops).
+    ''' enabled one opens its stops block's dialog (frmBlockStops); Delete removes a strategy.
     <Fact>
     Public Sub EditStrategiesEnablesAStrategyEditsTheVotingAndKeepsTheGABlockLicensed()
         Dim sProfile As String = P.ProfilePath("Voting")
@@ -78,6 +78,18 @@ Partial Public Class ProgramTests
                                                         Return asNames
                                                     End Function)
         Assert.Equal(New String() {"Fixed Loss", "Fixed Profit", "N-Bar", "Next Pivot Point"}, asStops.ToArray())
+
+        ' Delete, answered Yes, removes the other strategy's file.
+        P.UI(Sub()
+                 oGrid.SelectedRows.Clear()
+                 oGrid.SelectedRows.Add(1)
+             End Sub)
+        Assert.Equal("Do you really want to delete the 'Learner' strategy?",
+                     WithDialog(Sub() Member(Of Button)(oSelector, "cmdDelete").PerformClick(), "MessageBoxForm",
+                                Function(oBox)
+                                    oBox.DialogResult = DialogResult.Yes
+                                    Return Member(Of String)(oBox, "msgbox_text")
+                                End Function))
         P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
         Dim dEnd As Date = Now.AddSeconds(10)
         Do Until LogText().Contains("Strategies edited") OrElse Now > dEnd
@@ -88,6 +100,8 @@ Partial Public Class ProgramTests
         Assert.Equal("Trend", oVote.Strategy(0))
         Assert.True(oVote.IsStrategyEnabled("Trend"))
         Assert.False(oVote.IsStrategyEnabled("Learner"))
+        Assert.False(File.Exists(Path.Combine(P.AppDir, "Strategies", "Learner.ots")))
+        Assert.True(File.Exists(Path.Combine(P.AppDir, "Results", "Voting.otr")))
         Dim oIni As New VCheck.CIni(sProfile, oVote.UniqueID)
         Assert.False(oIni.LoadData("General", "UseReversing", True))
         oIni.Dispose()
