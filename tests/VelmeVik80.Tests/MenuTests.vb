@@ -134,7 +134,7 @@ Partial Public Class ProgramTests
         Directory.CreateDirectory(sBin)
         File.WriteAllText(Path.Combine(sBin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> '" & sOpened & "'" & vbLf)
         Process.Start("chmod", "+x '" & Path.Combine(sBin, "xdg-open") & "'").WaitForExit()
-        File.WriteAllText(Path.Combine(P.AppDir, "web.ini"), String.Join(vbCrLf, "[WebPages]", "Home=http://127.0.0.1/home", "Support=http://127.0.0.1/support?ask=1&topic=2",
+        File.AppendAllText(Path.Combine(P.AppDir, "web.ini"), String.Join(vbCrLf, "[WebPages]", "Home=http://127.0.0.1/home", "Support=http://127.0.0.1/support?ask=1&topic=2",
                                                                        "Forum=http://127.0.0.1/forum", "Club=http://127.0.0.1/club", "Contents=Help/Contents.html",
                                                                        "Indicators=http://127.0.0.1/indicators", "Tutorials=http://127.0.0.1/tutorials", "GXTraderQuickStart=http://127.0.0.1/gx") & vbCrLf)
         Environment.SetEnvironmentVariable("PATH", sBin & ":" & sOldPath)
