@@ -53,7 +53,7 @@ Public Class frmOrderSetup
         txtCountry.Text = oOrder.Country
         txtExchange.Text = oOrder.Exchange
         cboSymbolType.SelectedItem = oOrder.SymbolType
-        If cboSymbolType.SelectedIndex < 0 Then cboSymbolType.SelectedItem = enuSymbolType.enuSymbolTypeStock
+        If cboSymbolType.SelectedIndex < 0 OrElse oOrder.SymbolType = enuSymbolType.Unknown Then cboSymbolType.SelectedItem = enuSymbolType.enuSymbolTypeStock
         FillOrderTypes()
         SelectItem(cboOrderType, oOrder.OrderType)
         FillSupport()
