@@ -644,7 +644,7 @@ Partial Public Class CVTMDIMain
 #Region "File menu: data import and reports"
 
     Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
-        NotJoined("mnuPrintReportsClick", "019 VTReportingEngine80 / 037 (goBrokerManager.GenerateReport)")
+        PrintReports()
     End Sub
 
 #End Region
