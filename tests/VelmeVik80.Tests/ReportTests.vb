@@ -28,4 +28,80 @@ Partial Public Class ProgramTests
         Assert.Contains(asLines, Function(s) s.StartsWith("Sum of "))
     End Sub
 
+    ''' <summary>
+    ''' A strategy of the program's folder: the MA crossover system's vote traded by the orders
+    ''' block (as the voting engine keeps a strategy: its voting tree and block settings).
+    ''' </summary>
+    Private Sub NewStrategy(ByVal sName As String)
+        Dim sPath As String = P.AppDir & "\Strategies\" & sName & ".ots"
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New VTVotingEngine80.CVotingTree
+        oTree.AddBlock(New VTVotingEngine80.CBlockClassicOTVoting With {.UniqueID = "Systems"}, Nothing)
+        oTree.AddBlock(New VTVotingEngine80.CBlockStops With {.UniqueID = "Orders"}, New String() {"Systems"})
+        oTree.Root = "Orders"
+        oTree.Save(sPath, "_VotingTree", "")
+        Dim oStrategy As New VTVotingEngine80.CStrategyMain With {.UniqueID = sName}
+        oStrategy.LoadSettings(sPath, "", P.AppDir & "\Results\Maker.otr", "")
+        oStrategy.GetClassicOTVotingBlock.AddSystem("MA Crossover", "MA Crossover", True)
+        oStrategy.SaveSettings(sPath, False)
+        CType(oStrategy, IDisposable).Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' The analysis of a profile whose data is kept for the reports stores each strategy's trades
+    ''' (019 COrders, in the results database of the strategy's results manager); Print Reports asks
+    ''' the reporting engine for the vote line report of the analysed time frame, which the program
+    ''' makes from those trades.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReportsPrintsTheVoteLineReportOfTheTradesTheAnalysisStored()
+        Const NUM_BARS As Integer = 300
+        Dim sProfile As String = P.ProfilePath("Votes")
+        Dim sFile As String = PrintedReport("Performance Summary Report")
+        P.UI(Sub() NewStrategy("Trend"))
+        P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
+        P.UI(Sub()
+                 VTUtility80.modUtilityMain.goVote.EnableStrategy("Trend")
+                 With VTUtility80.modUtilityMain.goProfileIni
+                     .SaveData("Timeframes", "NumTimeframes", 1)
+                     .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
+                     .SaveData("Timeframes", "Compression_0", 1)
+                     .SaveData("Timeframes", "Voting_0", True)
+                 End With
+             End Sub)
+        P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
+        Assert.Contains("Trend", P.UI(Function() Enumerable.Range(0, VTUtility80.modUtilityMain.goVote.NumStrategies).Select(Function(n) VTUtility80.modUtilityMain.goVote.Strategy(n)).ToList()))
+        VTUtility80.modUtilityMain.goProfile.EnableDataForReports = True
+
+        ' A wave of daily bars up to today.
+        P.UI(Sub()
+                 Dim oTP As INSTradePeriodPC = VTUtility80.modUtilityMain.goTradePeriodMgr.GetReference("WAVE", "US", "NYSE", enuPeriodicity.Daily, 1)
+                 Dim adDate(NUM_BARS - 1) As Date, afOpen(NUM_BARS - 1), afHigh(NUM_BARS - 1), afLow(NUM_BARS - 1), afClose(NUM_BARS - 1), afVolume(NUM_BARS - 1), afOI(NUM_BARS - 1) As Single
+                 For i As Integer = 0 To NUM_BARS - 1
+                     adDate(i) = oTP.DateBarsAfter(Now, i - NUM_BARS + 1)
+                     afClose(i) = CSng(100 + 10 * Math.Sin(i / 8.0))
+                     afOpen(i) = If(i = 0, afClose(i), afClose(i - 1))
+                     afHigh(i) = Math.Max(afOpen(i), afClose(i)) + 1
+                     afLow(i) = Math.Min(afOpen(i), afClose(i)) - 1
+                     afVolume(i) = 1000
+                 Next
+                 VTUtility80.modUtilityMain.goGlobals.goLoadSave.SaveData("WAVE", "US", "NYSE", enuSymbolType.Stock, "WAVE", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, NUM_BARS, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOI, 0)
+                 CType(P.Core, IOTSignalWatch).AddSymbol("WAVE", "US", "NYSE", enuSymbolType.Stock)
+                 VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", "WAVE", "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
+             End Sub)
+
+        File.Delete(sFile)
+        P.UI(Sub() P.Core.mnuPrintReportsClick())
+
+        Assert.True(File.Exists(sFile), LogText())
+        Dim asLines() As String = File.ReadAllLines(sFile)
+        Assert.Contains("PROFILE_NAME: Votes", asLines)
+        ' The trades of the one strategy are all the profile's (backtest, then forward test).
+        Dim asAll() As String = asLines.SkipWhile(Function(s) s <> "All Trades").First(Function(s) s.StartsWith("All Strategies ")).Substring(15).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim asTrend() As String = asLines.SkipWhile(Function(s) s <> "All Trades").First(Function(s) s.StartsWith("Trend ")).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray()
+        Assert.True(CInt(asTrend(0)) > 0, String.Join(vbLf, asLines))
+        Assert.Equal(asAll, asTrend)
+    End Sub
+
 End Class
