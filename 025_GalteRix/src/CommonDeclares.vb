@@ -84,7 +84,7 @@ Module modGUIDs
     Friend Const CSubscriptionCollectionEventID As String = "48F5923A-5E48-48EF-9497-15BC31078249"
 End Module
 
-Module modNSDataMain
+Public Module modNSDataMain
     Friend Const PROJECT_NAME As String = "DataFeed"
     Friend Const PROJECT_NAME_SHORT As String = "NSData"
     Friend Const PROJECT_NAMESPACE As String = "GalteRix"
@@ -123,7 +123,7 @@ Module modNSDataMain
     Friend goSecurity As CSecurity
     Friend gsDalrizaINI As String
     Friend gsOmniDataINI As String
-    Friend goSignalWatch As IOTSignalWatch
+    Public goSignalWatch As IOTSignalWatch
     ''' <summary>
     ''' Begins with a backslash, so join it to a folder path that has no trailing separator.
     ''' </summary>

@@ -24,6 +24,7 @@ Partial Public Class CVTMDIMain
         moProcessGlobals.goAnalyzeServer = New VTProcess80.CAnalyzeServer
         moProcessLib = New VTProcess80.CProcessLib
         moProcessLib.Init()
+        StartListsAndScans()
     End Sub
 
     ''' <summary>

@@ -822,16 +822,16 @@ Partial Public Class CVTMDIMain
 
     Private ReadOnly Property SignalWatch_CommandCount() As Integer Implements IOTSignalWatch.CommandCount
         Get
-            Throw NotInProgram("CommandCount", "020 VTProcess80 (command queue)")
+            Return goOTProcessCallback.ProcessSymbolCmdCount()
         End Get
     End Property
 
     Private Property SignalWatch_Strategy() As String Implements IOTSignalWatch.Strategy
         Get
-            Throw NotInProgram("Strategy", "018 VTVotingEngine80 (strategies)")
+            Return goVote.BestStrategy
         End Get
         Set(ByVal sValue As String)
-            Throw NotInProgram("Strategy", "018 VTVotingEngine80 (strategies)")
+            goVote.BestStrategy = sValue
         End Set
     End Property
 
@@ -870,7 +870,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Private Sub SignalWatch_SetDataService(ByVal sServiceID As String, ByVal sUserName As String, ByVal sPassword As String, ByVal bEndOfDay As Boolean, ByVal bIntraday As Boolean, ByVal bRealtime As Boolean, ByVal nTab As Short) Implements IOTSignalWatch.SetDataService
-        Throw NotInProgram("SetDataService", "026 NSDataSettings / 025 GalteRix (data services)")
+        SetDataService(sServiceID, sUserName, sPassword)
     End Sub
 
     Private Sub SignalWatch_SetDataSettings(ByVal nOnDemand As IOTSignalWatch.enuCheckState, ByVal nAllowIntraday As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.SetDataSettings
@@ -878,27 +878,27 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Private Sub SignalWatch_RunAutoMode(ByVal nNumProfiles As Integer, ByRef asProfiles() As String, ByVal nCollectData As IOTSignalWatch.enuCheckState, ByVal nUpdatePortfolio As IOTSignalWatch.enuCheckState, ByVal nAnalyze As IOTSignalWatch.enuCheckState, ByVal nOptionAsNeeded As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.RunAutoMode
-        Throw NotInProgram("RunAutoMode", "020 VTProcess80 (auto mode)")
+        RunAutoMode(asProfiles.Take(nNumProfiles).ToArray(), nCollectData <> IOTSignalWatch.enuCheckState.enuUnchecked, nAnalyze <> IOTSignalWatch.enuCheckState.enuUnchecked, nOptionAsNeeded <> IOTSignalWatch.enuCheckState.enuUnchecked)
     End Sub
 
     Private Function SignalWatch_GetFLQuery(ByVal sList As String) As String Implements IOTSignalWatch.GetFLQuery
-        Throw NotInProgram("GetFLQuery", "025 GalteRix (symbol lists)")
+        Return ScanListQuery(sList)
     End Function
 
     Private Sub SignalWatch_GetFLLists(ByVal bEnabledOnly As Boolean, ByRef lNumLists As Integer, ByRef asLists() As String) Implements IOTSignalWatch.GetFLLists
-        Throw NotInProgram("GetFLLists", "025 GalteRix (symbol lists)")
+        asLists = ScanListNames(bEnabledOnly) : lNumLists = asLists.Length
     End Sub
 
     Private Function SignalWatch_FLListExists(ByVal sList As String, ByVal bEnabledOnly As Boolean) As Boolean Implements IOTSignalWatch.FLListExists
-        Throw NotInProgram("FLListExists", "025 GalteRix (symbol lists)")
+        Return ScanListNames(bEnabledOnly).Contains(sList, StringComparer.OrdinalIgnoreCase)
     End Function
 
     Private Sub SignalWatch_GetListSymbols(ByVal sList As String, ByVal bFilter As Boolean, ByRef atSymbols() As tSymbol, ByRef nNumSymbols As Integer) Implements IOTSignalWatch.GetListSymbols
-        Throw NotInProgram("GetListSymbols", "025 GalteRix (symbol lists)")
+        nNumSymbols = 0 : If FindScanList(sList) IsNot Nothing Then FindScanList(sList).GetSymbolsUsedInVb60(atSymbols, nNumSymbols)
     End Sub
 
     Private Function SignalWatch_InList(ByVal sListName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Boolean Implements IOTSignalWatch.InList
-        Throw NotInProgram("InList", "025 GalteRix (symbol lists)")
+        Return InScanList(sListName, sSymbol, sCountry, sExchange, nSymbolType)
     End Function
 
     Private Function SignalWatch_ImportList(ByVal sProfile As String, ByVal sListName As String) As Boolean Implements IOTSignalWatch.ImportList
@@ -906,7 +906,7 @@ Partial Public Class CVTMDIMain
     End Function
 
     Private Function SignalWatch_RefreshList(ByVal sListID As String) As Boolean Implements IOTSignalWatch.RefreshList
-        Throw NotInProgram("RefreshList", "025 GalteRix (symbol lists)")
+        Return FindScanList(sListID) IsNot Nothing AndAlso moOmniScans.AnalyzeList(FindScanList(sListID), True, "")
     End Function
 
     Private Sub SignalWatch_CreateListSymbolsTable(ByVal sTableName As String, ByVal sListName As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTSignalWatch.CreateListSymbolsTable
@@ -918,27 +918,27 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Private Function SignalWatch_GetProfileTimeframes(ByVal sProfile As String, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Int32, ByRef abAnalysis() As Boolean) As Integer Implements IOTSignalWatch.GetProfileTimeframes
-        Throw NotInProgram("GetProfileTimeframes", "018 VTVotingEngine80 (strategy time frames)")
+        Return ProfileTimeframes(sProfile, anPeriodicity, anCompression, abAnalysis)
     End Function
 
     Private Function SignalWatch_GetProfileEnabledStrategies(ByVal sProfile As String) As String() Implements IOTSignalWatch.GetProfileEnabledStrategies
-        Throw NotInProgram("GetProfileEnabledStrategies", "018 VTVotingEngine80 (strategies)")
+        Return EnabledStrategies(sProfile)
     End Function
 
     Private Function SignalWatch_GetProfileLists(ByVal sProfile As String) As String() Implements IOTSignalWatch.GetProfileLists
-        Throw NotInProgram("GetProfileLists", "025 GalteRix (symbol lists)")
+        Return ProfileScanLists(sProfile)
     End Function
 
     Private Function SignalWatch_GetParameterList() As CSFData Implements IOTSignalWatch.GetParameterList
-        Throw NotInProgram("GetParameterList", "018 VTVotingEngine80 (strategies)")
+        Return goVote.GetSFParameterList()
     End Function
 
     Private Sub SignalWatch_SetParameters(ByVal oData As CSFData) Implements IOTSignalWatch.SetParameters
-        Throw NotInProgram("SetParameters", "018 VTVotingEngine80 (strategies)")
+        goVote.SetSFParameters(oData)
     End Sub
 
     Private Sub SignalWatch_SaveStrategy(ByVal sStrategy As String) Implements IOTSignalWatch.SaveStrategy
-        Throw NotInProgram("SaveStrategy", "018 VTVotingEngine80 (strategies)")
+        CType(goVote, VTVotingEngine80.CStrategyManager).Strategy(sStrategy).SaveSettings("", False)
     End Sub
 
     Private Function SignalWatch_GetPerformanceDetailReport(ByVal sStrategy As String) As CSFData Implements IOTSignalWatch.GetPerformanceDetailReport
@@ -946,7 +946,7 @@ Partial Public Class CVTMDIMain
     End Function
 
     Private Function SignalWatch_GetAnalyzeSettings(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IOTSignalWatch.GetAnalyzeSettings
-        Throw NotInProgram("GetAnalyzeSettings", "020 VTProcess80 (analysis)")
+        Return goProfile IsNot Nothing AndAlso goProfile.GetAnalyzeSettings(Nothing, nPeriodicity, nCompression, tSettings)
     End Function
 
     Private Function SignalWatch_CreatePage(ByVal sPageName As String) As Boolean Implements IOTSignalWatch.CreatePage
@@ -970,11 +970,11 @@ Partial Public Class CVTMDIMain
     End Function
 
     Private Function SignalWatch_TimeZoneMgr() As INSTimeZoneMgr Implements IOTSignalWatch.TimeZoneMgr
-        Throw NotInProgram("TimeZoneMgr", "020 VTProcess80 (time zones)")
+        Return goTradePeriodMgr.TimeZoneMgr
     End Function
 
     Private Sub SignalWatch_GetWebINIFile(ByVal bRetry As Boolean) Implements IOTSignalWatch.GetWebINIFile
-        Throw NotInProgram("GetWebINIFile", "025 GalteRix (web start settings)")
+        goOTProcessCallback.DownloadWEBIniFile(bRetry)
     End Sub
 
 #End Region

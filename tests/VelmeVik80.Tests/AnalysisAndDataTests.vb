@@ -1,0 +1,98 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports VTBase80
+
+''' <summary>
+''' The analysis and the data jobs through the running program's signal watch (the core): the auto
+''' mode collecting OmniData from the data service's stand-in and analysing the focus list, and the
+''' symbol lists as the signal watch gives them. Part of the program's tests, so that they run
+''' before the Exit test.
+''' </summary>
+Partial Public Class ProgramTests
+
+    Private ReadOnly Property Watch() As IOTSignalWatch
+        Get
+            Return CType(P.Core, IOTSignalWatch)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The data service's stand-in (an account and a day of stock quotes) and OmniData with its
+    ''' stocks database in a folder of its own, which DALRIZA.INI names; the program logs on to it.
+    ''' </summary>
+    Private Function StartOmniData(ByVal sDir As String) As OmniDataServer.Server
+        Dim sRoot As String = Path.Combine(sDir, "OmniData")
+        Dim sServer As String = Path.Combine(sDir, "Server")
+        Directory.CreateDirectory(Path.Combine(sRoot, "US"))
+        Directory.CreateDirectory(Path.Combine(sServer, "US", "Stocks"))
+        File.WriteAllText(Path.Combine(sServer, "accounts.txt"), "demo,secret" & vbCrLf)
+        File.WriteAllText(Path.Combine(sServer, "US", "Stocks", "Q20240102.txt"), "AAA,NYSE,10,11,9,10.5,1000" & vbCrLf)
+        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(Path.Combine(sRoot, "US", "Stocks.osd"), ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        oDB.Execute("CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1))")
+        oDB.Close()
+        File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), "[OmniData]" & vbCrLf & "Path=" & sRoot & vbCrLf)
+        Dim oServer As New OmniDataServer.Server(sServer)
+        oServer.Start(0, 0)
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Database"))
+        File.WriteAllText(Path.Combine(P.AppDir, "Database", "OmniData.ini"), "[OmniData]" & vbCrLf & "GatewaySrv=127.0.0.1:" & oServer.GatewayPort & vbCrLf)
+        Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
+        P.UI(Sub() Watch.SetDataService("OmniData", "demo", "secret", True, False, False, 0))
+        Return oServer
+    End Function
+
+    <Fact>
+    Public Sub RunAutoModeCollectsTheDataAndAnalysesTheFocusList()
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Dim oServer As OmniDataServer.Server = StartOmniData(Path.Combine(P.AppDir, "AutoMode"))
+        Try
+            ' A profile analysing daily bars, with AAA and sixty days of its bars in the program's store.
+            Dim sProfile As String = P.ProfilePath("Auto")
+            P.UI(Sub()
+                     P.Core.mnuFileNewClick(sProfile)
+                     Watch.AddSymbol("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                     For Each sItem As String In {"NumTimeframes=1", "Periodicity_0=" & CInt(enuPeriodicity.Daily), "Compression_0=1", "Voting_0=True"}
+                         VTUtility80.goProfileIni.SaveData("Timeframes", sItem.Split("="c)(0), sItem.Split("="c)(1))
+                     Next
+                     Dim oTP As INSTradePeriodPC = VTUtility80.goTradePeriodMgr.GetReference("AAA", "US", "NYSE", enuPeriodicity.Daily, 1)
+                     Dim adDate(59) As Date, afOpen(59), afHigh(59), afLow(59), afClose(59), afVolume(59), afOI(59) As Single
+                     For i As Integer = 0 To 59
+                         adDate(i) = oTP.DateBarsAfter(Now, i - 59)
+                         afClose(i) = 100 + i : afOpen(i) = afClose(i) - 0.5! : afHigh(i) = afClose(i) + 1 : afLow(i) = afClose(i) - 1 : afVolume(i) = 1000
+                     Next
+                     VTUtility80.goGlobals.goLoadSave.SaveData("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "AAA", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, 60, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOI, 0)
+                 End Sub)
+
+            ' Collect data and analyse; the funds' history, not installed, is offered once: no, and not again.
+            Dim sOffer As String = WithDialog(Sub() Watch.RunAutoMode(1, {sProfile}, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked),
+                                              "frmDownloadInstallData", Function(f)
+                                                                            Member(Of CheckBox)(f, "chkDontAskAgain").Checked = True
+                                                                            Member(Of RadioButton)(f, "optNo").Checked = True
+                                                                            Member(Of Button)(f, "cmdOK").PerformClick()
+                                                                            Return Member(Of Label)(f, "lblMessage").Text
+                                                                        End Function)
+            Assert.Contains("don't have OmniData history installed", sOffer)
+            Dim dEnd As Date = Now.AddSeconds(60)
+            Do Until LogText().Contains("[Process] Analysis of 1 symbols done.")
+                If Now > dEnd Then Throw New TimeoutException("The auto mode did not end: " & LogText())
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.Contains("[Process] Analyzing 1 of 1 symbols...", LogText())
+
+            ' The day downloaded is in the OmniData files the process library reads.
+            Dim adBars() As Date = Nothing, af1() As Single = Nothing, af2() As Single = Nothing, af3() As Single = Nothing, afLoaded() As Single = Nothing, af5() As Single = Nothing, af6() As Single = Nothing, dUpdated As Date
+            Assert.Equal(1, P.UI(Function() VTUtility80.goOTProcessCallback.GetLoadSave("OmniData", "").LoadData("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 0, Now, enuPeriodicity.Daily, 1, adBars, af1, af2, af3, afLoaded, af5, af6, dUpdated)))
+            Assert.Equal(10.5!, afLoaded(0))
+            ' The vote of all strategies on AAA is stored in the profile's focus list of that strategy.
+            Assert.True(P.UI(Function()
+                                 Dim rs As DAO.Recordset = VTUtility80.goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol] FROM [FocusList_All Strategies_2_1]")
+                                 Dim bFound As Boolean = Not rs.EOF AndAlso CStr(rs.Fields(0).Value) = "AAA"
+                                 rs.Close()
+                                 Return bFound
+                             End Function), LogText())
+        Finally
+            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            oServer.Stop()
+        End Try
+    End Sub
+
+End Class
