@@ -19,6 +19,8 @@ Public Class ProgramFixture
     Public Sub New()
         AppDir = IO.Path.Combine(IO.Path.GetTempPath(), "VelmeVik80.Tests." & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(AppDir)
+        ' The machine's shared data folder (DALRIZA.INI, the data library's settings) is the temp folder too.
+        Environment.SetEnvironmentVariable("XDG_DATA_DIRS", AppDir)
         ' The web service (data corrections when a profile opens) is on this machine, where none answers.
         IO.File.WriteAllText(IO.Path.Combine(AppDir, "web.ini"), "[WebService]" & vbCrLf & "URL=http://127.0.0.1:9/Service.asmx" & vbCrLf)
         ' A manual as installed in AppPath\Manuals, which Help > Manuals lists.
