@@ -32,15 +32,8 @@ Partial Public Class ProgramTests
     ''' A strategy of the program's folder: the MA crossover system's vote traded by the orders
     ''' block (as the voting engine keeps a strategy: its voting tree and block settings).
     ''' </summary>
-    Private Sub NewStrategy(ByVal sName As String)
-        Dim sPath As String = P.AppDir & "\Strategies\" & sName & ".ots"
-        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
-        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
-        Dim oTree As New VTVotingEngine80.CVotingTree
-        oTree.AddBlock(New VTVotingEngine80.CBlockClassicOTVoting With {.UniqueID = "Systems"}, Nothing)
-        oTree.AddBlock(New VTVotingEngine80.CBlockStops With {.UniqueID = "Orders"}, New String() {"Systems"})
-        oTree.Root = "Orders"
-        oTree.Save(sPath, "_VotingTree", "")
+    Private Sub NewVotedStrategy(ByVal sName As String)
+        Dim sPath As String = NewStrategy(sName, New VTVotingEngine80.CBlockClassicOTVoting With {.UniqueID = "Systems"}, New VTVotingEngine80.CBlockStops With {.UniqueID = "Orders"})
         Dim oStrategy As New VTVotingEngine80.CStrategyMain With {.UniqueID = sName}
         oStrategy.LoadSettings(sPath, "", P.AppDir & "\Results\Maker.otr", "")
         oStrategy.GetClassicOTVotingBlock.AddSystem("MA Crossover", "MA Crossover", True)
@@ -59,10 +52,10 @@ Partial Public Class ProgramTests
         Const NUM_BARS As Integer = 300
         Dim sProfile As String = P.ProfilePath("Votes")
         Dim sFile As String = PrintedReport("Performance Summary Report")
-        P.UI(Sub() NewStrategy("Trend"))
+        P.UI(Sub() NewVotedStrategy("Reported"))
         P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
         P.UI(Sub()
-                 VTUtility80.modUtilityMain.goVote.EnableStrategy("Trend")
+                 VTUtility80.modUtilityMain.goVote.EnableStrategy("Reported")
                  With VTUtility80.modUtilityMain.goProfileIni
                      .SaveData("Timeframes", "NumTimeframes", 1)
                      .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
@@ -71,7 +64,7 @@ Partial Public Class ProgramTests
                  End With
              End Sub)
         P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
-        Assert.Contains("Trend", P.UI(Function() Enumerable.Range(0, VTUtility80.modUtilityMain.goVote.NumStrategies).Select(Function(n) VTUtility80.modUtilityMain.goVote.Strategy(n)).ToList()))
+        Assert.Contains("Reported", P.UI(Function() Enumerable.Range(0, VTUtility80.modUtilityMain.goVote.NumStrategies).Select(Function(n) VTUtility80.modUtilityMain.goVote.Strategy(n)).ToList()))
         VTUtility80.modUtilityMain.goProfile.EnableDataForReports = True
 
         ' A wave of daily bars up to today.
@@ -99,7 +92,7 @@ Partial Public Class ProgramTests
         Assert.Contains("PROFILE_NAME: Votes", asLines)
         ' The trades of the one strategy are all the profile's (backtest, then forward test).
         Dim asAll() As String = asLines.SkipWhile(Function(s) s <> "All Trades").First(Function(s) s.StartsWith("All Strategies ")).Substring(15).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-        Dim asTrend() As String = asLines.SkipWhile(Function(s) s <> "All Trades").First(Function(s) s.StartsWith("Trend ")).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray()
+        Dim asTrend() As String = asLines.SkipWhile(Function(s) s <> "All Trades").First(Function(s) s.StartsWith("Reported ")).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray()
         Assert.True(CInt(asTrend(0)) > 0, String.Join(vbLf, asLines))
         Assert.Equal(asAll, asTrend)
     End Sub
