@@ -27,4 +27,17 @@ Public MustInherit Class CLibraryBase
         modOTError.InitError(sPath, sLogFileName)
     End Sub
 
+    ''' <summary>
+    ''' The Test menu's error handling test: error -1 (a solved bug) or -2 (an unsolved one) goes
+    ''' through the library's handler into the program's log.
+    ''' </summary>
+    Public Sub TestErrorHandling(ByVal bErrorHasBeenSolved As Boolean)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), Name & ".TestErrorHandling", "Testing error handling")
+        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
 End Class

@@ -152,8 +152,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Public Sub mnuFileImportFromOtherProductsClick(ByVal bScans As Boolean, ByVal sFile As String) Implements IVTMDIMain.mnuFileImportFromOtherProductsClick
         If bScans Then
-            ' OmniScans groups and lists: 025 GalteRix COmniScans.
-            NotJoined("mnuFileImportFromOtherProductsClick (OmniScans lists)", "025 GalteRix COmniScans")
+            ImportOmniScansList()
             Exit Sub
         End If
         If sFile.Length = 0 Then Exit Sub

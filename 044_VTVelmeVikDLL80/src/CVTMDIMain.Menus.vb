@@ -64,9 +64,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
-        ' 039 frmToDoList edits the profile's strategy manager (goVote), which 020 VTProcess80 opens
-        ' with the profile, and the task dates the processing keeps.
-        NotJoined("mnuEditToDoListClick", "020 VTProcess80 (the profile's strategy manager) for 039 VTCore80 frmToDoList")
+        ShowToDoList()
     End Sub
 
     ''' <summary>
@@ -438,21 +436,19 @@ Partial Public Class CVTMDIMain
 #Region "Test menu"
 
     Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean Implements IVTMDIMain.RunSmokeTest
-        NotJoined("RunSmokeTest", "Test menu: smoke test")
-        Return False
+        Return RunErrorHandlingTests(False, sDiagnosticMsg, fTotalRunTime)
     End Function
 
     Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean Implements IVTMDIMain.RunFullTest
-        NotJoined("RunFullTest", "Test menu: full test")
-        Return False
+        Return RunErrorHandlingTests(True, sDiagnosticMsg, fTotalRunTime)
     End Function
 
     Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
-        NotJoined("mnuTestAllFullRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(True)
     End Sub
 
     Public Sub mnuTestAllShortRunClick() Implements IVTMDIMain.mnuTestAllShortRunClick
-        NotJoined("mnuTestAllShortRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(False)
     End Sub
 
     Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
@@ -476,11 +472,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
-        NotJoined("mnuTestSmokeClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(False)
     End Sub
 
     Public Sub mnuTestFullTestClick() Implements IVTMDIMain.mnuTestFullTestClick
-        NotJoined("mnuTestFullTestClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(True)
     End Sub
 
     Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
@@ -520,11 +516,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
-        NotJoined("mnuTestErrorHandlingSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingUnsolvedClick
-        NotJoined("mnuTestErrorHandlingUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
@@ -548,27 +544,27 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
-        NotJoined("mnuTestErrorHandlingIndicatorSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Indicator").TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingIndicatorUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorUnsolvedClick
-        NotJoined("mnuTestErrorHandlingIndicatorUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Indicator").TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingMeasureSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureSolvedClick
-        NotJoined("mnuTestErrorHandlingMeasureSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Measure").TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingMeasureUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureUnsolvedClick
-        NotJoined("mnuTestErrorHandlingMeasureUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Measure").TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingLoadSaveSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveSolvedClick
-        NotJoined("mnuTestErrorHandlingLoadSaveSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        moProcessLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingLoadSaveUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveUnsolvedClick
-        NotJoined("mnuTestErrorHandlingLoadSaveUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        moProcessLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
