@@ -45,8 +45,11 @@ Partial Public Class CVTMDIMain
             frm.Controls.Add(ctlLists)
             frm.Controls.Add(cmdOK)
             frm.AcceptButton = cmdOK
-            If frm.ShowDialog(CType(moUI, IWin32Window)) <> DialogResult.OK OrElse ctlLists.SelectedList Is Nothing Then Return 0
-            If Not ctlLists.SelectedList.GetSymbolsUsedInVb60(atSymbols, nSymbols) Then Return 0
+            ' The list picked, while the dialog still shows it.
+            Dim oList As GalteRix.CSymbolList = Nothing
+            AddHandler frm.FormClosing, Sub() oList = ctlLists.SelectedList
+            If frm.ShowDialog(CType(moUI, IWin32Window)) <> DialogResult.OK OrElse oList Is Nothing Then Return 0
+            If Not oList.GetSymbolsUsedInVb60(atSymbols, nSymbols) Then Return 0
         End Using
 
         Dim rsTarget As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset(FOCUS_LIST_TABLE)

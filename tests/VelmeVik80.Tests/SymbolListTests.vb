@@ -8,25 +8,7 @@ Partial Public Class ProgramTests
 
     <Fact>
     Public Sub EditSymbolListOpensTheListsOfTheInstalledOmniData()
-        Dim sDatabase As String = Path.Combine(P.AppDir, "OmniData", "US", "Stocks.osd")
-        Directory.CreateDirectory(Path.GetDirectoryName(sDatabase))
-        Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(sDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
-        For Each sSQL As String In New String() {
-            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Type] SHORT, [Status] TEXT(1))",
-            "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
-            "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
-            "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
-            "CREATE TABLE [FundamentalCriteria] ([Abbreviation] TEXT(20), [Name] TEXT(80), [Description] TEXT(255))",
-            "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(80), [Script] MEMO)",
-            "CREATE TABLE [Version] ([Number] TEXT(20))",
-            "INSERT INTO [Version] VALUES ('2.0')",
-            "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')"}
-            oDB.Execute(sSQL)
-        Next
-        oDB.Close()
-        Dim oSettings As New VCheck.CIni(sDatabase, "Settings")
-        oSettings.SaveData("OmniScan", "Version", "2.0")
-        oSettings.Dispose()
+        InstallOmniData()
 
         ' The window shows the database's folders and My Symbols; a list made there is kept.
         P.UI(Sub() P.Core.mnuEditSymbolListClick())
@@ -47,6 +29,32 @@ Partial Public Class ProgramTests
                                                           oLists.FindForm().Close()
                                                           Return asSymbols.OrderBy(Function(x) x).ToArray()
                                                       End Function))
+    End Sub
+
+    ''' <summary>
+    ''' OmniData installed in the program's folder (its US stocks database), once.
+    ''' </summary>
+    Private Sub InstallOmniData()
+        Dim sDatabase As String = Path.Combine(P.AppDir, "OmniData", "US", "Stocks.osd")
+        If File.Exists(sDatabase) Then Exit Sub
+        Directory.CreateDirectory(Path.GetDirectoryName(sDatabase))
+        Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(sDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        For Each sSQL As String In New String() {
+            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Type] SHORT, [Status] TEXT(1))",
+            "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
+            "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
+            "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
+            "CREATE TABLE [FundamentalCriteria] ([Abbreviation] TEXT(20), [Name] TEXT(80), [Description] TEXT(255))",
+            "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(80), [Script] MEMO)",
+            "CREATE TABLE [Version] ([Number] TEXT(20))",
+            "INSERT INTO [Version] VALUES ('2.0')",
+            "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')"}
+            oDB.Execute(sSQL)
+        Next
+        oDB.Close()
+        Dim oSettings As New VCheck.CIni(sDatabase, "Settings")
+        oSettings.SaveData("OmniScan", "Version", "2.0")
+        oSettings.Dispose()
     End Sub
 
     Private Shared Function SymbolListsWindow() As GalteRix.ctlOmniScans
