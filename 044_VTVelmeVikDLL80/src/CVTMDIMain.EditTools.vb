@@ -1,30 +1,10 @@
 ''' <summary>
-''' Edit, File > Import and Test items joined here: Edit > Strategies (the to-do list of the
-''' real-time program, 039 frmToDoList on the profile's strategy manager), the import of an
-''' OmniScans list (025 ctlOmniScans) into the open profile, and the Test menu's error handling
-''' tests, one library at a time or all of them (the smoke and full tests).
+''' File > Import and Test items joined here: the import of an OmniScans list (025 ctlOmniScans)
+''' into the open profile; the Test menu's error handling tests, one library at a time or all of
+''' them (the smoke and full tests), and the program's own runs (links, profiles, trade bar
+''' offsets).
 ''' </summary>
 Partial Public Class CVTMDIMain
-
-    ''' <summary>
-    ''' Edit > Strategies: the profile's strategies and test settings (039 frmToDoList.ShowRT on
-    ''' goVote, the bars loaded the most of its time frames). Changed settings, or a training asked
-    ''' for, analyse the loaded symbols again (020 CAnalyzeServer).
-    ''' </summary>
-    Private Sub ShowToDoList()
-        If ProfilePath.Length = 0 Then Exit Sub
-        Dim frm As Object = CoreObject("frmToDoList", "mnuEditToDoListClick")
-        If frm Is Nothing Then Exit Sub
-        Dim bRunSignals, bTrain, bDirtySettings As Boolean
-        Dim nNumBarsLoaded As Integer
-        For nIndex As Integer = 0 To goVote.NumPeriods - 1
-            nNumBarsLoaded = Math.Max(nNumBarsLoaded, goVote.Period(nIndex).MinRecs)
-        Next
-        frm.ShowRT(ProfilePath, IO.Path.GetFileNameWithoutExtension(ProfilePath), 0, goVote, TL("Strategies"), nNumBarsLoaded, "", "", Nothing, bRunSignals, bTrain, bDirtySettings)
-        frm.Dispose()
-        Log("Strategies: run signals {0}, train {1}, test settings changed {2}", bRunSignals, bTrain, bDirtySettings)
-        If bRunSignals OrElse bTrain Then VTProcess80.modMain.goAnalyzeServer.RunAllAnalysisQueued(enuSymbolCommand.enuSymbolAnalyze)
-    End Sub
 
     ''' <summary>
     ''' File > Import Symbols > OT Scans Groups/Lists: the list picked among OmniScans' lists
@@ -152,6 +132,72 @@ Partial Public Class CVTMDIMain
         Dim fTotalRunTime As Single
         Dim bPassed As Boolean = If(bFull, RunFullTest(sDiagnosticMsg, fTotalRunTime, ""), RunSmokeTest(sDiagnosticMsg, fTotalRunTime))
         MsgBox(sDiagnosticMsg, If(bPassed, MsgBoxStyle.Information, MsgBoxStyle.Exclamation), TL(If(bFull, "Full Test", "Smoke Test")))
+    End Sub
+
+#End Region
+
+#Region "Test menu: the program's own runs"
+
+    ''' <summary>
+    ''' The pages of the Help menu (web.ini [WebPages]).
+    ''' </summary>
+    Private Shared ReadOnly masHelpPages() As String = {"Contents", "Indicators", "Tutorials", "WhatsNew", "Home", "Support", "Forum", "Club", "GXTraderQuickStart"}
+
+    ''' <summary>
+    ''' Test > Links to WWW: each page of the Help menu goes to the system's opener; a page without
+    ''' an address fails.
+    ''' </summary>
+    Private Sub TestLinks()
+        Dim colFailed As New List(Of String)
+        For Each sPage As String In masHelpPages
+            If WebPage(sPage).Length = 0 Then colFailed.Add(TL("%1: no address", sPage)) Else OpenWebPage(sPage)
+        Next
+        ShowTestResult(TL("Links to WWW"), colFailed)
+    End Sub
+
+    ''' <summary>
+    ''' Test > Profiles: a test profile made, saved under a second name, opened again and both
+    ''' deleted through the File menu's members; a step that leaves the wrong profile open or the
+    ''' wrong files fails.
+    ''' </summary>
+    Private Sub TestProfiles()
+        Dim sFirst As String = IO.Path.Combine(ProfilesFolder, "Test Profile" & PROFILE_EXT)
+        Dim sSecond As String = IO.Path.Combine(ProfilesFolder, "Test Profile 2" & PROFILE_EXT)
+        Dim colFailed As New List(Of String)
+        mnuFileNewClick(sFirst)
+        If msProfilePath <> sFirst Then colFailed.Add(TL("New"))
+        mnuFileSaveAsClick(sSecond)
+        If msProfilePath <> sSecond OrElse Not IO.File.Exists(sFirst) Then colFailed.Add(TL("Save As"))
+        mnuFileOpenClick(sFirst)
+        If msProfilePath <> sFirst Then colFailed.Add(TL("Open"))
+        mnuFileDeleteClick(sFirst)
+        mnuFileDeleteClick(sSecond)
+        If IO.File.Exists(sFirst) OrElse IO.File.Exists(sSecond) OrElse msProfilePath.Length > 0 Then colFailed.Add(TL("Delete"))
+        ShowTestResult(TL("Profiles"), colFailed)
+    End Sub
+
+    ''' <summary>
+    ''' Test > TBOs: over the last year of the main time frame's default trade period (020
+    ''' CTradePeriodMgr), each trade bar offset turned into its date turns back into itself.
+    ''' </summary>
+    Private Sub TestTBOs()
+        Dim oTP As INSTradePeriodPC = goTradePeriodMgr.DefaultTP(goGlobals.MainPeriodicity, goGlobals.MainCompression)
+        Dim colFailed As New List(Of String)
+        Dim nLast As Integer = oTP.ConvertDateToTBO(Today)
+        For nTBO As Integer = nLast - oTP.NumTradeBarsBetween(Today.AddYears(-1), Today) To nLast
+            Dim dDate As Date = oTP.ConvertTBOToDate(nTBO)
+            If oTP.ConvertDateToTBO(dDate) <> nTBO Then colFailed.Add(TL("%1 gives %2, which gives %3", nTBO, dDate, oTP.ConvertDateToTBO(dDate)))
+        Next
+        ShowTestResult(TL("TBOs"), colFailed)
+    End Sub
+
+    ''' <summary>
+    ''' The result of a Test menu run, logged and told.
+    ''' </summary>
+    Private Sub ShowTestResult(ByVal sTest As String, ByVal colFailed As List(Of String))
+        Dim sResult As String = If(colFailed.Count = 0, TL("%1: passed.", sTest), TL("%1: failed:", sTest) & vbCrLf & String.Join(vbCrLf, colFailed))
+        Log("Test {0}", sResult)
+        MsgBox(sResult, If(colFailed.Count = 0, MsgBoxStyle.Information, MsgBoxStyle.Exclamation), sTest)
     End Sub
 
 #End Region

@@ -64,7 +64,9 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
-        ShowToDoList()
+        ' 039 frmToDoList edits the profile's strategy manager (goVote), which 020 VTProcess80 opens
+        ' with the profile, and the task dates the processing keeps.
+        NotJoined("mnuEditToDoListClick", "020 VTProcess80 (the profile's strategy manager) for 039 VTCore80 frmToDoList")
     End Sub
 
     ''' <summary>
@@ -118,11 +120,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
-        NotJoined("mnuEditTransformClick", "039 VTCore80 CTransformMultiplier")
+        NotJoined("mnuEditTransformClick", "039 VTCore80 frmEditTransform")
     End Sub
 
     Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
-        NotJoined("mnuEditDataSettingsClick", "026 NSDataSettings")
+        NotJoined("mnuEditDataSettingsClick", "026 NSDataSettings (CDataSettings)")
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
@@ -138,7 +140,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
-        NotJoined("mnuEditMapOptionsClick", "039 VTCore80")
+        NotJoined("mnuEditMapOptionsClick", "039 VTCore80 frmEditMapProperties")
     End Sub
 
     ''' <summary>
@@ -153,11 +155,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditNewLeadingIndicatorClick() Implements IVTMDIMain.mnuEditNewLeadingIndicatorClick
-        NotJoined("mnuEditNewLeadingIndicatorClick", "039 VTCore80 (leading indicator)")
+        NotJoined("mnuEditNewLeadingIndicatorClick", "039 VTCore80 frmAddLeadingIndicator")
     End Sub
 
     Public Sub mnuEditLeadingIndicatorClick() Implements IVTMDIMain.mnuEditLeadingIndicatorClick
-        NotJoined("mnuEditLeadingIndicatorClick", "039 VTCore80 (leading indicator)")
+        NotJoined("mnuEditLeadingIndicatorClick", "039 VTCore80 frmEditClockOptions")
     End Sub
 
 #End Region
@@ -280,7 +282,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
-        NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80")
+        NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80 frmImportSettings")
     End Sub
 
     ''' <summary>
@@ -452,23 +454,23 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
-        NotJoined("mnuTestAlertsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestAlertsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
-        NotJoined("mnuTestChartBookClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestChartBookClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
-        NotJoined("mnuTestChartingClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestChartingClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestDataFeedsClick() Implements IVTMDIMain.mnuTestDataFeedsClick
-        NotJoined("mnuTestDataFeedsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestDataFeedsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
-        NotJoined("mnuTestSizingClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestSizingClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
@@ -480,11 +482,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
-        NotJoined("mnuTestTBOsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestTBOs()
     End Sub
 
     Public Sub mnuTestProfilesClick() Implements IVTMDIMain.mnuTestProfilesClick
-        NotJoined("mnuTestProfilesClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestProfiles()
     End Sub
 
     ''' <summary>
@@ -512,7 +514,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
-        NotJoined("mnuTestEditListClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestEditListClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
@@ -588,51 +590,51 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
-        NotJoined("mnuTestExchangeInfoClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestExchangeInfoClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
-        NotJoined("mnuTestFileMenusClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestFileMenusClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestGraphicalObjectsClick() Implements IVTMDIMain.mnuTestGraphicalObjectsClick
-        NotJoined("mnuTestGraphicalObjectsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestGraphicalObjectsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
-        NotJoined("mnuTestIndicatorsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestIndicatorsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
-        NotJoined("mnuTestLinksClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLinks()
     End Sub
 
     Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
-        NotJoined("mnuTestTransformsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestTransformsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestMeasurementsAllShortRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllShortRunClick
-        NotJoined("mnuTestMeasurementsAllShortRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestMeasurementsAllShortRunClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestMeasurementsAllFullRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllFullRunClick
-        NotJoined("mnuTestMeasurementsAllFullRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestMeasurementsAllFullRunClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestMeasurementSpecificClick(ByVal sMeasurement As String) Implements IVTMDIMain.mnuTestMeasurementSpecificClick
-        NotJoined("mnuTestMeasurementSpecificClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestMeasurementSpecificClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
-        NotJoined("mnuTestUserInterfaceRandomClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestUserInterfaceRandomClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
-        NotJoined("mnuTestUserInterfaceSpecificRandomClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestUserInterfaceSpecificRandomClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
-        NotJoined("mnuTestPageUpDownClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestPageUpDownClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
 #End Region

@@ -2,8 +2,9 @@ Imports System.IO
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Edit > Strategies, File > Import Symbols (an OT Scans list, the submenu parents that no handler
-''' has) and the Test menu's error handling and smoke test, through the running program.
+''' File > Import Symbols (an OT Scans list, and the submenu parents that no handler has) and the
+''' Test menu (error handling per library, the smoke test, the program's own runs), through the
+''' running program.
 ''' </summary>
 Partial Public Class ProgramTests
 
@@ -17,22 +18,6 @@ Partial Public Class ProgramTests
             Threading.Thread.Sleep(100)
         Loop
         Assert.Contains(sText, LogText())
-    End Sub
-
-    <Fact>
-    Public Sub EditStrategiesSavesTheProfilesTestSettingsAndAnalysesAgain()
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Strategies")))
-        VTUtility80.modUtilityMain.goProfileIni.SaveData("Time Periods", "LenBT", 200)
-        Dim sShown As String = WithDialog(Sub() P.Core.mnuEditToDoListClick(), "frmToDoList",
-                                          Function(oDialog)
-                                              Dim sText As String = Find(Of TextBox)(oDialog, "txtBackTest").Text
-                                              Find(Of TextBox)(oDialog, "txtBackTest").Text = "150"
-                                              Find(Of Button)(oDialog, "cmdOK").PerformClick()
-                                              Return sText
-                                          End Function)
-        Assert.Equal("200", sShown)
-        WaitForLog("Strategies: run signals True, train False, test settings changed True")
-        Assert.Equal(150, CInt(VTUtility80.modUtilityMain.goProfileIni.LoadData("Time Periods", "LenBT", 0)))
     End Sub
 
     <Fact>
@@ -93,6 +78,12 @@ Partial Public Class ProgramTests
         Assert.Equal("8 libraries passed.", WithMessage(Sub()
                                                          End Sub))
         WaitForLog("Smoke test: 8 libraries passed.")
+
+        ' The program's own runs: a test profile through the File menu's members, and the trade bar
+        ' offsets of the main time frame turned into dates and back.
+        Assert.Equal("Profiles: passed.", WithMessage(Sub() P.Core.mnuTestProfilesClick()))
+        Assert.False(File.Exists(P.ProfilePath("Test Profile")))
+        Assert.Equal("TBOs: passed.", WithMessage(Sub() P.Core.mnuTestTBOsClick()))
     End Sub
 
 End Class

@@ -136,7 +136,8 @@ Partial Public Class ProgramTests
         Process.Start("chmod", "+x '" & Path.Combine(sBin, "xdg-open") & "'").WaitForExit()
         File.WriteAllText(Path.Combine(P.AppDir, "web.ini"), String.Join(vbCrLf, "[WebPages]", "Home=http://127.0.0.1/home", "Support=http://127.0.0.1/support?ask=1&topic=2",
                                                                        "Forum=http://127.0.0.1/forum", "Club=http://127.0.0.1/club", "Contents=Help/Contents.html",
-                                                                       "Indicators=http://127.0.0.1/indicators", "Tutorials=http://127.0.0.1/tutorials", "GXTraderQuickStart=http://127.0.0.1/gx") & vbCrLf)
+                                                                       "Indicators=http://127.0.0.1/indicators", "Tutorials=http://127.0.0.1/tutorials", "GXTraderQuickStart=http://127.0.0.1/gx",
+                                                                       "[WebService]", "URL=http://127.0.0.1:9/Service.asmx") & vbCrLf)
         Environment.SetEnvironmentVariable("PATH", sBin & ":" & sOldPath)
         Try
             P.UI(Sub()
