@@ -2503,6 +2503,7 @@ Partial Public Class CBlockGASignals
         Next nInput
 
         oFrm = New frmBlockGASignalsProbe(mcolGenes, oGAProbe, moGeneticAlgorithm.FitnessType, msStrategyPath, msUniqueID, moStopNBar, moStopNPP, anSignalType)
+        oFrm.GeneticAlgorithm = moGeneticAlgorithm
         oFrm.ShowDialog()
 
     End Sub

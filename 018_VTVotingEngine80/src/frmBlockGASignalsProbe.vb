@@ -8,13 +8,24 @@ Imports VTGeneticAlgorithmSolver80
 ''' <summary>
 ''' The GA block's probe on one bar: the rule that signalled there (its side, number, hit rate,
 ''' fitness, profit, APR, hits, deviation) and, for each gene of that side, its value on the bar,
-''' the bin it falls in and the bin the rule asks for (any, when the rule ignores the gene).
+''' the bin it falls in and the bin the rule asks for (any, when the rule ignores the gene). Report
+''' shows the rule's report: the samples of the GA's data that the rule selects (the GA solver's
+''' DisplayRuleInfo, on the block's GA).
 ''' </summary>
 Public Class frmBlockGASignalsProbe
     Inherits VTBase80.frmBase
 
     Friend txtProbe As New TextBox
     Friend cmdClose As New Button
+    Friend WithEvents cmdReport As New Button
+
+    Private moProbe As CAIProbe
+    Private manSignalType() As Integer
+
+    ''' <summary>
+    ''' The block's GA, whose rule the probe found.
+    ''' </summary>
+    Public Property GeneticAlgorithm As CGeneticAlgorithm
 
     Public Sub New(ByVal colGenes As Collection, ByVal oProbe As CAIProbe, ByVal nFitness As CGeneticAlgorithm.enuFitnessType, ByVal sPath As String, ByVal sUniqueID As String, _
                    ByVal oStopNBar As CStopBase, ByVal oStopNPP As CStopBase, ByVal anSignalType() As Integer)
@@ -34,7 +45,11 @@ Public Class frmBlockGASignalsProbe
         cmdClose.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
         cmdClose.DialogResult = DialogResult.Cancel
         CancelButton = cmdClose
-        Controls.AddRange(New Control() {txtProbe, cmdClose})
+        cmdReport.SetBounds(316, 327, 75, 25)
+        cmdReport.Anchor = AnchorStyles.Bottom Or AnchorStyles.Right
+        Controls.AddRange(New Control() {txtProbe, cmdReport, cmdClose})
+        moProbe = oProbe
+        manSignalType = anSignalType
         txtProbe.Text = ProbeText(colGenes, oProbe, nFitness, oStopNBar, oStopNPP)
         txtProbe.Select(0, 0)
     End Sub
@@ -42,6 +57,11 @@ Public Class frmBlockGASignalsProbe
     Protected Overrides Sub TranslateForm()
         Text = TL("Genetic Algorithm Probe")
         cmdClose.Text = TL("Close")
+        cmdReport.Text = TL("&Report")
+    End Sub
+
+    Private Sub cmdReport_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdReport.Click
+        GeneticAlgorithm.DisplayRuleInfo(moProbe.Rule, moProbe.LongSig, manSignalType)
     End Sub
 
     Public ReadOnly Property ProbeResult() As String

@@ -104,4 +104,67 @@ Partial Public Class ProgramTests
         Assert.Equal(asAll, asTrend)
     End Sub
 
+    ''' <summary>
+    ''' The GA block's probe found a rule of the block's GA (trained here by its run window on
+    ''' samples where only gene 1 on with gene 2 in its third state is profitable): Report shows the
+    ''' rule's report, the samples the rule selects.
+    ''' </summary>
+    <Fact>
+    Public Sub GAProbeReportShowsTheSamplesOfTheRule()
+        Const NUM_SAMPLES As Integer = 600
+        Dim sPath As String = Path.Combine(P.AppDir, "Learner.ots")
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New VTVotingEngine80.CVotingTree
+        Dim oBlock As New VTVotingEngine80.CBlockGASignals With {.UniqueID = "GA"}
+        oTree.AddBlock(oBlock, Nothing)
+        oTree.Save(sPath, "_VotingTree", "")
+        P.UI(Sub() oBlock.LoadSettings(sPath, "", "", ""))
+        Dim oRandom As New Random(5)
+        Dim afData(3, NUM_SAMPLES - 1) As Single, asInfo(1, NUM_SAMPLES - 1) As String
+        Dim afLong(6, NUM_SAMPLES - 1) As Single, afShort(6, NUM_SAMPLES - 1) As Single
+        For n As Integer = 0 To NUM_SAMPLES - 1
+            afData(1, n) = oRandom.Next(2)
+            afData(2, n) = oRandom.Next(3)
+            afData(3, n) = CSng(oRandom.NextDouble * 100)
+            asInfo(0, n) = "ABC" : asInfo(1, n) = "2023-01-02"
+            afLong(1, n) = If(afData(1, n) = 1 And afData(2, n) = 2, 5, -1) : afLong(2, n) = afLong(1, n)
+        Next
+        Dim oGA As New VTGeneticAlgorithmSolver80.CGeneticAlgorithm("GA", 3, sPath)
+        oGA.CreateDataTable(3)
+        oGA.SaveDataToTable(afData, asInfo, afLong, afShort, New Integer(NUM_SAMPLES - 1) {})
+        oGA.RunFor = VTGeneticAlgorithmSolver80.CGeneticAlgorithm.enuRunFor.rfLong
+        oGA.PopulationSize = 40 : oGA.NoOfRules = 10 : oGA.Iterations = 5 : oGA.Discretization = 4
+        For nGene As Integer = 0 To 2
+            oGA.SetGeneType(nGene, nGene + 1, 3, True)
+        Next
+        Dim atRules(0) As CChromosome
+        P.UI(Sub()
+                 Using oRun As New VTVotingEngine80.frmGARun(oGA)
+                     oRun.Show()
+                     Assert.True(oRun.Run(oGA, {0, 0, 0, 0}, False))
+                 End Using
+                 ReDim atRules(oGA.CountRules(True) - 1)
+                 For n As Integer = 0 To atRules.Length - 1
+                     atRules(n) = New CChromosome With {.Genes = New Integer(2) {}}
+                 Next
+                 oGA.LoadRules(True, "GA", 3, New Boolean(3) {}, atRules)
+             End Sub)
+        Dim oProbe As New VTUtility80.CAIProbe With {.Rule = atRules(0).RuleNumber, .LongSig = True}
+
+        Dim asLines() As String = P.UI(Function()
+                                           Using oForm As New VTVotingEngine80.frmBlockGASignalsProbe(New Collection, oProbe, oGA.FitnessType, sPath, "GA", Nothing, Nothing, {0, 0, 0, 0})
+                                               oForm.GeneticAlgorithm = oGA
+                                               oForm.Show()
+                                               Member(Of Windows.Forms.Button)(oForm, "cmdReport").PerformClick()
+                                           End Using
+                                           Dim oView As Windows.Forms.Form = Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).Single(Function(f) f.Text = "GA Rule Report - GA Rule " & oProbe.Rule)
+                                           Dim sText As String = oView.Controls(0).Controls(0).Text
+                                           oView.Close()
+                                           Return sText.Split(New String() {Environment.NewLine}, StringSplitOptions.None)
+                                       End Function)
+        Assert.True(asLines.Contains("RULE: " & oProbe.Rule), String.Join(vbLf, asLines))
+        Assert.True(asLines.Count(Function(s) s.StartsWith("ABC ")) > 0, String.Join(vbLf, asLines))
+        Assert.Contains("Average of Profit: " & 5.0.ToString("N2"), asLines)
+    End Sub
+
 End Class
