@@ -1,0 +1,139 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports VTBase80
+Imports VTVotingEngine80
+
+''' <summary>
+''' The voting engine's strategies through the running program: Edit > Strategies on the profile's
+''' strategy manager, the strategy voting settings, and a genetic-algorithm strategy held back by
+''' its licence. Part of the program's tests, so that they run before the Exit test.
+''' </summary>
+Partial Public Class ProgramTests
+
+    ''' <summary>
+    ''' A strategy AppPath\Strategies\sName.ots of the blocks given, each fed by the one before, as
+    ''' the strategy maker lays it out (its voting tree).
+    ''' </summary>
+    Private Function NewStrategy(ByVal sName As String, ByVal ParamArray aoBlocks() As CStrategyBlockBase) As String
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
+        Dim sPath As String = Path.Combine(P.AppDir, "Strategies", sName & ".ots")
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New CVotingTree
+        Dim sInput As String = Nothing
+        For Each oBlock As CStrategyBlockBase In aoBlocks
+            oTree.AddBlock(oBlock, If(sInput Is Nothing, Nothing, New String() {sInput}))
+            sInput = oBlock.UniqueID
+        Next
+        oTree.Root = sInput
+        oTree.Save(sPath, "_VotingTree", "")
+        Return sPath
+    End Function
+
+    ''' Edit > Strategies lists the strategies of AppPath\Strategies; the one enabled joins the
+    ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
+    ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
+    ''' genetic-algorithm strategy stops at the ARM3 licence, which is refused here; editing the
+    ''' enabled one opens its stops block's dialog (frmBlockStops); Delete removes a strategy.
+    <Fact>
+    Public Sub EditStrategiesEnablesAStrategyEditsTheVotingAndKeepsTheGABlockLicensed()
+        Dim sProfile As String = P.ProfilePath("Voting")
+        ' The program's icon, which the block dialogs show, as installed beside the program.
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Bitmaps"))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bitmaps", "VelmeVik.ico"), Path.Combine(P.AppDir, "Bitmaps", "VelmeVik.ico"), True)
+        P.UI(Sub()
+                 P.Core.mnuFileNewClick(sProfile)
+                 NewStrategy("Trend", New CBlockClassicOTVoting With {.UniqueID = "Systems"}, New CBlockStops With {.UniqueID = "Orders"})
+                 NewStrategy("Learner", New CBlockGASignals With {.UniqueID = "GA"})
+             End Sub)
+        Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
+
+        Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
+        Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Member(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oSelector, "tdbStrategies")
+        Assert.Equal(New String() {"Learner", "Trend"}, P.UI(Function() Enumerable.Range(0, 2).Select(Function(n) CStr(oGrid(n, 1))).ToArray()))
+        P.UI(Sub() oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Trend", True}))
+
+        WithDialog(Sub() Member(Of Button)(oSelector, "cmdStrategyVoting").PerformClick(), "frmStrategyManager",
+                                           Function(oDialog)
+                                               Member(Of CheckBox)(oDialog, "chkExitOnReversingSignals").Checked = False
+                                               Member(Of Button)(oDialog, "cmdOK").PerformClick()
+                                               Return True
+                                           End Function)
+
+        P.UI(Sub()
+                 oGrid.SelectedRows.Clear()
+                 oGrid.SelectedRows.Add(0)
+             End Sub)
+        Assert.Equal("You're not authorized to use ARM3.", WithMessage(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick()))
+        ' Editing the enabled strategy (listed first now) opens its stops block's dialog, on the
+        ' stops the plug-in loader found.
+        P.UI(Sub()
+                 oGrid.SelectedRows.Clear()
+                 oGrid.SelectedRows.Add(0)
+             End Sub)
+        Dim asStops As List(Of String) = WithDialog(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick(), "frmBlockStops",
+                                                    Function(oDialog)
+                                                        Dim asNames = Member(Of DataGridView)(oDialog, "grdStops").Rows.Cast(Of DataGridViewRow).Where(Function(o) Not o.IsNewRow).Select(Function(o) CStr(o.Cells(0).Value)).ToList()
+                                                        Member(Of Button)(oDialog, "cmdCancel").PerformClick()
+                                                        Return asNames
+                                                    End Function)
+        Assert.Equal(New String() {"Fixed Loss", "Fixed Profit", "N-Bar", "Next Pivot Point"}, asStops.ToArray())
+
+        ' Delete, answered Yes, removes the other strategy's file.
+        P.UI(Sub()
+                 oGrid.SelectedRows.Clear()
+                 oGrid.SelectedRows.Add(1)
+             End Sub)
+        Assert.Equal("Do you really want to delete the 'Learner' strategy?",
+                     WithDialog(Sub() Member(Of Button)(oSelector, "cmdDelete").PerformClick(), "MessageBoxForm",
+                                Function(oBox)
+                                    oBox.DialogResult = DialogResult.Yes
+                                    Return Member(Of String)(oBox, "msgbox_text")
+                                End Function))
+        P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do Until LogText().Contains("Strategies edited") OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+
+        Assert.Equal(1, oVote.NumStrategies)
+        Assert.Equal("Trend", oVote.Strategy(0))
+        Assert.True(oVote.IsStrategyEnabled("Trend"))
+        Assert.False(oVote.IsStrategyEnabled("Learner"))
+        Assert.False(File.Exists(Path.Combine(P.AppDir, "Strategies", "Learner.ots")))
+        Assert.True(File.Exists(Path.Combine(P.AppDir, "Results", "Voting.otr")))
+        Dim oIni As New VCheck.CIni(sProfile, oVote.UniqueID)
+        Assert.False(oIni.LoadData("General", "UseReversing", True))
+        oIni.Dispose()
+        Assert.Contains("Strategies edited: 1 enabled, signals to run True", LogText())
+    End Sub
+
+    ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
+    ''' the profile's strategy manager on OK.
+    <Fact>
+    Public Sub EditTimeframesGivesTheStrategyManagerTheProfilesTimeframes()
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Timeframes")))
+        Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
+        WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtBars").Text = "300"
+                       Member(Of Button)(oDialog, "cmdOK").PerformClick()
+                       Return True
+                   End Function)
+        P.UI(Sub()
+                 Member(Of DataTable)(oTimeframes, "mdtData").Rows(0)("Strategies") = True
+                 Member(Of Button)(oTimeframes, "cmdOK").PerformClick()
+             End Sub)
+
+        Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do Until P.UI(Function() oVote.NumPeriods > 0) OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal(1, oVote.NumPeriods)
+        Assert.Equal(enuPeriodicity.enuPeriodDaily, oVote.Period(0).Periodicity)
+        Assert.True(oVote.Period(0).AnalyzeStrategies)
+        Assert.Equal(300, oVote.Period(0).MinRecs)
+    End Sub
+
+End Class
