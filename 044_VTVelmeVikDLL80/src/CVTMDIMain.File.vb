@@ -41,7 +41,8 @@ Partial Public Class CVTMDIMain
         If IO.File.Exists(sProfile) Then IO.File.Delete(sProfile)
 
         Dim oDB As DAO.Database = goDBEngine.CreateDatabase(sProfile, ";LANGID=0x0409;CP=1252;COUNTRY=0")
-        oDB.Execute("CREATE TABLE [" & FOCUS_LIST_TABLE & "] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT)")
+        oDB.Execute("CREATE TABLE [" & FOCUS_LIST_TABLE & "] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT, [Name] TEXT(50), [NVIndustry] TEXT(50))")
+        CreateAlertTables(oDB)
         oDB.Close()
         Log("Profile created: {0}", sProfile)
 
@@ -109,6 +110,7 @@ Partial Public Class CVTMDIMain
         msProfilePath = sProfile
         goPatternMgr.LoadSettings(sProfile)
         SetProcessProfile(sProfile)
+        OpenProfileAlerts()
 
         ' The caption names the profile; the recent profile list gets it on top.
         moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)

@@ -672,19 +672,19 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
-        NotJoined("mnuPopupPositionsClosePositionClick", "037 VTBrokerageEngine80 (positions)")
+        CloseChartPositions()
     End Sub
 
     Public Sub mnuPopupPositionsPropertiesClick() Implements IVTMDIMain.mnuPopupPositionsPropertiesClick
-        NotJoined("mnuPopupPositionsPropertiesClick", "037 VTBrokerageEngine80 (positions)")
+        goBrokerManager.ShowPositionInfo()
     End Sub
 
     Public Sub mnuPopupAlertsDeleteClick() Implements IVTMDIMain.mnuPopupAlertsDeleteClick
-        NotJoined("mnuPopupAlertsDeleteClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) String.Equals(oAlert.Symbol, msChartSymbol, StringComparison.OrdinalIgnoreCase))
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllClick
-        NotJoined("mnuPopupAlertsDeleteAllClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) True)
     End Sub
 
     Public Sub mnuPopupLoadAllDataClick() Implements IVTMDIMain.mnuPopupLoadAllDataClick
@@ -692,15 +692,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllWatchlistItemsClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllWatchlistItemsClick
-        NotJoined("mnuPopupAlertsDeleteAllWatchlistItemsClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteWatchList()
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllAcknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllAcknowledgedClick
-        NotJoined("mnuPopupAlertsDeleteAllAcknowledgedClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) oAlert.Acknowledged)
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllUnacknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllUnacknowledgedClick
-        NotJoined("mnuPopupAlertsDeleteAllUnacknowledgedClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) Not oAlert.Acknowledged)
     End Sub
 
     Public Sub mnuPopupFLPlotClick() Implements IVTMDIMain.mnuPopupFLPlotClick
@@ -796,11 +796,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupTradeBasketClick() Implements IVTMDIMain.mnuPopupTradeBasketClick
-        NotJoined("mnuPopupTradeBasketClick", "037 VTBrokerageEngine80 (trade basket)")
+        TradeBasket(False)
     End Sub
 
     Public Sub mnuPopupCloseBasketPositionsClick() Implements IVTMDIMain.mnuPopupCloseBasketPositionsClick
-        NotJoined("mnuPopupCloseBasketPositionsClick", "037 VTBrokerageEngine80 (trade basket)")
+        TradeBasket(True)
     End Sub
 
     Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick

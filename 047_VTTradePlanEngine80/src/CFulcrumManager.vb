@@ -5,7 +5,7 @@
 ''' available.
 ''' </summary>
 Public Class CFulcrumManager
-    Implements IFulcrumManager
+    Implements IFulcrumManager, INSAnalyzeNotify
 
     Private mcolFulcrums As New SortedList
 
@@ -94,5 +94,25 @@ Public Class CFulcrumManager
     Private Sub Dispose() Implements IDisposable.Dispose
         mcolFulcrums.Clear()
     End Sub
+
+#Region " INSAnalyzeNotify "
+
+    ' A bar's vote (lab mode, the analysis) evaluates the fulcrums of the symbol: there are none here.
+    Private ReadOnly Property NotifyName() As String Implements INSAnalyzeNotify.Name
+        Get
+            Return "FulcrumManager"
+        End Get
+    End Property
+
+    Private Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
+    End Sub
+
+    Private Sub NotifyPattern(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByRef atPatternInfo() As TypePatternInfo) Implements INSAnalyzeNotify.NotifyPattern
+    End Sub
+
+    Private Sub NotifyThrottle() Implements INSAnalyzeNotify.NotifyThrottle
+    End Sub
+
+#End Region
 
 End Class

@@ -9,7 +9,7 @@ Imports System.IO
 ''' nothing to close and whatever would make or edit a plan answers that it is not available.
 ''' </summary>
 Public Class CTradePlanManager
-    Implements ITradePlanManager
+    Implements ITradePlanManager, INSAnalyzeNotify
 
     Friend Shared ReadOnly NOT_AVAILABLE As String = TL("Trade plans are not available in this version.")
 
@@ -304,4 +304,25 @@ Public Class CTradePlanManager
     Private Function FindOptionPlan(ByVal oTemplate As ITradePlanTemplate, ByVal oDP As COTDPBase, ByVal nRec As Integer, ByVal bLong As Boolean, ByVal fInitialQuantity As Single) As ITradePlan Implements ITradePlanManager.FindOptionPlan
         Return Nothing
     End Function
+
+#Region " INSAnalyzeNotify "
+
+    ' A bar's vote (lab mode, the analysis) evaluates the trade plans of the symbol: there are none here.
+    Private ReadOnly Property NotifyName() As String Implements INSAnalyzeNotify.Name
+        Get
+            Return "TradePlanManager"
+        End Get
+    End Property
+
+    Private Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
+    End Sub
+
+    Private Sub NotifyPattern(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByRef atPatternInfo() As TypePatternInfo) Implements INSAnalyzeNotify.NotifyPattern
+    End Sub
+
+    Private Sub NotifyThrottle() Implements INSAnalyzeNotify.NotifyThrottle
+    End Sub
+
+#End Region
+
 End Class

@@ -1,0 +1,155 @@
+Imports System.Windows.Forms
+Imports VTBase80
+
+''' <summary>
+''' The brokerage engine (037) the program started, through the running program: paper orders from
+''' the broker window, the broker settings, the licence that keeps the FIX and MB Trading clients
+''' off, lab and game sessions, and the alerts of a chart with their context menu.
+''' </summary>
+Partial Public Class ProgramTests
+
+    Private Function Broker(ByVal sName As String) As IBrokerClient
+        Return VTUtility80.modUtilityMain.goBrokerManager.BrokerClients.Client(sName)
+    End Function
+
+    <Fact>
+    Public Sub BrokerageWindowPlacesEditsAndCancelsAPaperOrder()
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Orders")))
+        Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("XYZ", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        P.UI(Function() oPaper.AddAccount("Orders", "Orders", 10000, Nothing, 1, True, ""))
+        P.UI(Sub() P.Core.mnuViewBrokerageClick())
+        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(f) f.GetType().Name = "frmBrokerManager" AndAlso f.Visible))
+        P.UI(Sub()
+                 Dim oOrders As TabPage = Member(Of TabPage)(oWindow, "tabOrders")
+                 CType(oOrders.Parent, TabControl).SelectedTab = oOrders
+                 Member(Of ComboBox)(oWindow, "cboAccount").SelectedItem = "Orders"
+             End Sub)
+
+        ' Place...: a limit buy of 100 XYZ at 20 waits, acknowledged, in the account.
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "xyz"
+                       Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuLimit
+                       Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuBuy
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                       Member(Of TextBox)(oDialog, "txtLimitPrice").Text = "20"
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        Dim oOrder As IOrder = WaitFor(Function() oPaper.OpenOrderCollection.OrdersByAccount("Orders").FirstOrDefault())
+        Assert.Equal({"XYZ", "100", "20"}, {oOrder.Symbol, CStr(oOrder.Quantity), CStr(oOrder.LimitPrice)})
+        Assert.Equal(IOrder.enuOrderEvent.enuOrderAcknowleged, oOrder.OrderEvent)
+
+        ' Edit...: the limit goes to 21; Cancel: the order leaves the open orders, cancelled.
+        P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenOrders").Items(0).Selected = True)
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdEditOrder").PerformClick(), "frmOrderSetup",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtLimitPrice").Text = "21"
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        WaitFor(Function() oPaper.OpenOrderCollection.OrdersByAccount("Orders").Any(Function(o) o.LimitPrice = 21))
+        P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenOrders").Items(0).Selected = True)
+        P.UI(Sub() Member(Of Button)(oWindow, "cmdCancelOrder").PerformClick())
+        Assert.Empty(oPaper.OpenOrderCollection.OrdersByAccount("Orders"))
+        Assert.Equal(IOrder.enuOrderEvent.enuOrderCanceled, oPaper.HistOrderCollection.Orders.Last(Function(o) o.AccountName = "Orders").OrderEvent)
+    End Sub
+
+    ''' <summary>
+    ''' Polls the program's objects (on its window thread) until fnValue gives something.
+    ''' </summary>
+    Private Function WaitFor(Of T)(ByVal fnValue As Func(Of T)) As T
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do
+            Dim oValue As T = P.UI(fnValue)
+            If oValue IsNot Nothing AndAlso Not oValue.Equals(False) Then Return oValue
+            If Now > dEnd Then Throw New TimeoutException(LogText())
+            Threading.Thread.Sleep(100)
+        Loop
+    End Function
+
+    <Fact>
+    Public Sub EditBrokerSettingsSavesItsOptionsAndReadsThemBack()
+        For Each bChecked As Boolean In {True, False}
+            WithDialog(Sub() P.Core.mnuEditBrokerSettingsClick(), "frmBrokerageSettings",
+                       Function(oDialog)
+                           Member(Of CheckBox)(oDialog, "chkNoBrokerWarnings").Checked = bChecked
+                           oDialog.DialogResult = DialogResult.OK
+                           Return True
+                       End Function)
+            Assert.Equal(bChecked, WithDialog(Sub() P.Core.mnuEditBrokerSettingsClick(), "frmBrokerageSettings",
+                                              Function(oDialog)
+                                                  oDialog.DialogResult = DialogResult.Cancel
+                                                  Return Member(Of CheckBox)(oDialog, "chkNoBrokerWarnings").Checked
+                                              End Function))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The licence server's stand-in refuses: the FIX (GXTrader) and MB Trading clients are not
+    ''' made, so neither can be chosen as broker; the paper clients are there.
+    ''' </summary>
+    <Fact>
+    Public Sub TheRefusedLicenceKeepsTheFIXAndMBTradingBrokersOff()
+        Dim oBrokers As IBrokerClientCollection = VTUtility80.modUtilityMain.goBrokerManager.BrokerClients
+        Assert.False(VTBrokerageEngine80.modBrokerageEngine.goSecurity.AuthorizedBrokerage)
+        Assert.False(oBrokers.ContainsClient("GXTrader"))
+        Assert.False(oBrokers.ContainsClient("MB Trading"))
+        Assert.Equal({"Paper", "Paper-GameMode", "Simulation", "SimulationMode"}, oBrokers.Clients.Select(Function(o) o.Name).OrderBy(Function(s) s).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub LabAndGameSessionsStartAdvanceAndEndOnThePaperClients()
+        Dim oLab As ILabControl = VTUtility80.modUtilityMain.goBrokerManager.LabControl
+        P.UI(Sub() oLab.StartLabSession(#1/2/2020#, 25000))
+        Assert.True(oLab.Client.Connected)
+        Assert.Equal(25000.0, oLab.Client.AccountCollection.Account("Lab Mode").CurrentCash)
+        P.UI(Sub() oLab.AdvanceBar(enuPeriodicity.enuPeriodDaily, 1))
+        P.UI(Sub() oLab.EndLabSession())
+        Assert.False(oLab.Client.Connected)
+
+        Dim oGame As IGameControl = VTUtility80.modUtilityMain.goBrokerManager.GameControl
+        Dim dCash, dLongs, dShorts, dMargin, dEquity As Double
+        P.UI(Sub() oGame.StartGameSession(#1/2/2020#, 10000, 100, False))
+        P.UI(Sub() oGame.GetAccountValues(dCash, dLongs, dShorts, dMargin, dEquity))
+        Assert.Equal({10000.0, 10000.0}, {dCash, dEquity})
+        P.UI(Sub() oGame.EndGameSession())
+        Assert.Empty(oGame.Client.OpenOrderCollection.OrdersByAccount(oGame.GameModeAccountName))
+    End Sub
+
+    ''' <summary>
+    ''' A chart's trendline alert is made by the program's alert manager in the profile; a price
+    ''' that reaches the line fires it; the chart's alerts menu deletes the acknowledged, then all.
+    ''' </summary>
+    <Fact>
+    Public Sub AChartsTrendlineAlertFiresAtItsPriceAndTheAlertsMenuDeletesIt()
+        Dim oAlerts As VTBrokerageEngine80.CVTAlertManager = CType(VTUtility80.modUtilityMain.goBrokerManager.AlertManager, VTBrokerageEngine80.CVTAlertManager)
+        Dim nBand As Short, bAbove As Boolean
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Alerts")))
+        P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("ABC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        ' A flat line at 20, under the last price known (none here: the line's own price).
+        Dim anIDs() As Integer = P.UI(Function() {1, 2}.Select(Function(n) CType(oAlerts, IAlertManager).AddTrendlineAlertEx("ABC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 1, Today, Today.AddDays(-10), 20, Today, 20, 0, nBand, bAbove)).ToArray())
+        Dim oAlert As VTBrokerageEngine80.CVTAlert = oAlerts.GetAlert(anIDs(0))
+        P.UI(Sub() oAlert.CheckAlert(20.5F, Today, oAlert.Mode))
+        Assert.False(oAlert.Fired)
+        P.UI(Sub() oAlert.CheckAlert(19.5F, Today, oAlert.Mode))
+        Assert.True(oAlert.Fired)
+        Assert.Equal({"True", "19.5"}, P.UI(Function() ProfileRow("SELECT [Fired], [FiredAt] FROM [Alerts] WHERE [AlertID] = " & anIDs(0))))
+
+        P.UI(Sub() oAlerts.Acknowledge(anIDs(0)))
+        P.UI(Sub() P.Core.mnuPopupAlertsDeleteAllAcknowledgedClick())
+        Assert.Equal({anIDs(1)}, oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Select(Function(o) o.AlertID).ToArray())
+        P.UI(Sub() P.Core.mnuPopupAlertsDeleteAllClick())
+        Assert.Equal(0, oAlerts.Alerts.Count)
+        Assert.Equal({"0"}, P.UI(Function() ProfileRow("SELECT COUNT(*) FROM [Alerts]")))
+    End Sub
+
+    Private Function ProfileRow(ByVal sSQL As String) As String()
+        Dim rs As DAO.Recordset = CType(CType(P.Core.GetgoGlobals, Object).gdbProfile, DAO.Database).OpenRecordset(sSQL)
+        Dim asRow() As String = rs.Fields.Cast(Of DAO.Field).Select(Function(o) CStr(o.Value)).ToArray()
+        rs.Close()
+        Return asRow
+    End Function
+
+End Class
