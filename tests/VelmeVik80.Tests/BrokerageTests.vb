@@ -12,10 +12,20 @@ Partial Public Class ProgramTests
         Return VTUtility80.modUtilityMain.goBrokerManager.BrokerClients.Client(sName)
     End Function
 
+    ''' <summary>
+    ''' View > Brokerage of a paper account: a limit order placed, edited and cancelled in the
+    ''' window; a market order filled at XYZ's last close (the program's data store), and the
+    ''' chart's positions menu closing the position.
+    ''' </summary>
     <Fact>
-    Public Sub BrokerageWindowPlacesEditsAndCancelsAPaperOrder()
+    Public Sub BrokerageWindowTradesAPaperAccountAndTheChartsMenuClosesItsPosition()
         Dim oPaper As IBrokerClient = Broker("Paper")
+        Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", "XYZ_1_2_1.csv")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sBars))
+        IO.File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Orders")))
+        ' The main time frame, which orders take: daily bars.
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
         Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("XYZ", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
         P.UI(Function() oPaper.AddAccount("Orders", "Orders", 10000, Nothing, 1, True, ""))
         P.UI(Sub() P.Core.mnuViewBrokerageClick())
@@ -54,6 +64,22 @@ Partial Public Class ProgramTests
         P.UI(Sub() Member(Of Button)(oWindow, "cmdCancelOrder").PerformClick())
         Assert.Empty(oPaper.OpenOrderCollection.OrdersByAccount("Orders"))
         Assert.Equal(IOrder.enuOrderEvent.enuOrderCanceled, oPaper.HistOrderCollection.Orders.Last(Function(o) o.AccountName = "Orders").OrderEvent)
+
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "XYZ"
+                       Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
+                       Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuBuy
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Orders").Any())
+        Assert.Equal(7500.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
+        P.UI(Sub() P.Core.ReplaceChart("XYZ", True, False))
+        P.UI(Sub() P.Core.mnuPopupPositionsClosePositionClick())
+        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Orders"))
+        Assert.Equal(10000.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
     End Sub
 
     ''' <summary>
