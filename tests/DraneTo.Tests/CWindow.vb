@@ -37,6 +37,25 @@ Public Class CWindow
         AddHandler Application.Idle, fnIdle
     End Sub
 
+    ''' Runs oWork; a message box that shows meanwhile (a refusal, which would wait for a user
+    ''' and hang the test) is closed, and the texts of those closed are returned.
+    Public Shared Function MessagesOf(ByVal oWork As Action) As List(Of String)
+        Dim colTexts As New List(Of String)
+        Dim fnClose As EventHandler = Sub(sender, e)
+                                          Dim oBox As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible)
+                                          If oBox Is Nothing Then Exit Sub
+                                          colTexts.Add(CStr(oBox.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(oBox)))
+                                          oBox.Close()
+                                      End Sub
+        AddHandler Application.Idle, fnClose
+        Try
+            oWork()
+        Finally
+            RemoveHandler Application.Idle, fnClose
+        End Try
+        Return colTexts
+    End Function
+
     ''' The first list of the page with that caption, its first row selected.
     Public Shared Sub SelectFirst(ByVal oForm As Form, ByVal sPage As String)
         Dim oList As ListView = Find(Of ListView)(Find(Of TabPage)(oForm, sPage), Nothing)

@@ -23,13 +23,13 @@ Public Class PaperTradingTests
                                                                   CWindow.FieldAfter(oDialog, "Quantity:").Text = "100"
                                                                   CWindow.FieldAfter(oDialog, "Limit price:").Text = "40"
                                                               End Sub)
-        CWindow.Find(Of Button)(oWindow, "Place...").PerformClick()
+        Assert.Empty(CWindow.MessagesOf(Sub() CWindow.Find(Of Button)(oWindow, "Place...").PerformClick()))
         Assert.Equal(1, oClient.OpenOrderCollection.NumOrders)
         Assert.Equal(IOrder.enuOrderEvent.enuOrderAcknowleged, oClient.OpenOrderCollection.Orders(0).OrderEvent)
 
         CWindow.WhenShown(Of VTBrokerageUI80.frmOrderSetup)(Sub(oDialog) CWindow.FieldAfter(oDialog, "Limit price:").Text = "55")
         CWindow.SelectFirst(oWindow, "Orders")
-        CWindow.Find(Of Button)(oWindow, "Edit...").PerformClick()
+        Assert.Empty(CWindow.MessagesOf(Sub() CWindow.Find(Of Button)(oWindow, "Edit...").PerformClick()))
         Assert.Equal(0, oClient.OpenOrderCollection.NumOrders)
         Dim oFilled As IOrder = oClient.HistOrderCollection.Orders(0)
         Assert.Equal(IOrder.enuOrderEvent.enuOrderExecuted, oFilled.OrderEvent)
