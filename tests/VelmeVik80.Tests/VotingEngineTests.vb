@@ -10,25 +10,6 @@ Imports VTVotingEngine80
 ''' </summary>
 Partial Public Class ProgramTests
 
-    ''' <summary>
-    ''' A strategy AppPath\Strategies\sName.ots of the blocks given, each fed by the one before, as
-    ''' the strategy maker lays it out (its voting tree).
-    ''' </summary>
-    Private Function NewStrategy(ByVal sName As String, ByVal ParamArray aoBlocks() As CStrategyBlockBase) As String
-        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
-        Dim sPath As String = Path.Combine(P.AppDir, "Strategies", sName & ".ots")
-        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
-        Dim oTree As New CVotingTree
-        Dim sInput As String = Nothing
-        For Each oBlock As CStrategyBlockBase In aoBlocks
-            oTree.AddBlock(oBlock, If(sInput Is Nothing, Nothing, New String() {sInput}))
-            sInput = oBlock.UniqueID
-        Next
-        oTree.Root = sInput
-        oTree.Save(sPath, "_VotingTree", "")
-        Return sPath
-    End Function
-
     ''' Edit > Strategies lists the strategies of AppPath\Strategies; the one enabled joins the
     ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
     ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
@@ -42,16 +23,21 @@ Partial Public Class ProgramTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bitmaps", "VelmeVik.ico"), Path.Combine(P.AppDir, "Bitmaps", "VelmeVik.ico"), True)
         P.UI(Sub()
                  P.Core.mnuFileNewClick(sProfile)
-                 NewStrategy("Trend", New CBlockClassicOTVoting With {.UniqueID = "Systems"}, New CBlockStops With {.UniqueID = "Orders"})
-                 NewStrategy("Learner", New CBlockGASignals With {.UniqueID = "GA"})
+                 NewStrategy("Swing")
+                 ' A strategy of one genetic-algorithm block.
+                 Dim sLearner As String = P.AppDir & "\Strategies\Learner.ots"
+                 VCheck.modGlobals.goDBEngine.CreateDatabase(sLearner, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+                 Dim oTree As New CVotingTree
+                 oTree.AddBlock(New CBlockGASignals With {.UniqueID = "GA"}, Nothing)
+                 oTree.Save(sLearner, "_VotingTree", "")
              End Sub)
         Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
 
         Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
         Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
         Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Member(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oSelector, "tdbStrategies")
-        Assert.Equal(New String() {"Learner", "Trend"}, P.UI(Function() Enumerable.Range(0, 2).Select(Function(n) CStr(oGrid(n, 1))).ToArray()))
-        P.UI(Sub() oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Trend", True}))
+        Assert.Equal(New String() {"Learner", "Swing"}, P.UI(Function() Enumerable.Range(0, 2).Select(Function(n) CStr(oGrid(n, 1))).ToArray()))
+        P.UI(Sub() oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Swing", True}))
 
         WithDialog(Sub() Member(Of Button)(oSelector, "cmdStrategyVoting").PerformClick(), "frmStrategyManager",
                                            Function(oDialog)
@@ -97,8 +83,8 @@ Partial Public Class ProgramTests
         Loop
 
         Assert.Equal(1, oVote.NumStrategies)
-        Assert.Equal("Trend", oVote.Strategy(0))
-        Assert.True(oVote.IsStrategyEnabled("Trend"))
+        Assert.Equal("Swing", oVote.Strategy(0))
+        Assert.True(oVote.IsStrategyEnabled("Swing"))
         Assert.False(oVote.IsStrategyEnabled("Learner"))
         Assert.False(File.Exists(Path.Combine(P.AppDir, "Strategies", "Learner.ots")))
         Assert.True(File.Exists(Path.Combine(P.AppDir, "Results", "Voting.otr")))
