@@ -2,7 +2,8 @@
 ''' The voting engine's strategies in the program: Edit > Strategies opens the strategy settings
 ''' (039 frmToDoList) of the open profile on its strategy manager (goVote), as a real-time profile
 ''' opens them: the strategies of AppPath\Strategies to enable, make, edit (each block's own
-''' dialog) and delete, the strategy voting (018 frmStrategyManager) and the test settings; the
+''' dialog) and delete, the strategy voting (018 frmStrategyManager) and the test settings (a
+''' change analyses the symbols in use again, 020 CAnalyzeServer); the
 ''' profile's vote time frames, changed in Edit > Timeframes, reach the strategy manager.
 ''' </summary>
 Partial Public Class CVTMDIMain
@@ -19,8 +20,9 @@ Partial Public Class CVTMDIMain
         frm.ShowRT(ProfilePath, IO.Path.GetFileNameWithoutExtension(ProfilePath), 0, goVote, TL("Strategies"), nNumBarsLoaded, "", "", Nothing, bRunSignals, bTrain, bDirtySettings)
         frm.Dispose()
         Log("Strategies edited: {0} enabled, signals to run {1}, test settings changed {2}", goVote.NumStrategies, bRunSignals, bDirtySettings)
-        ' The focus lists of strategies newly enabled.
+        ' The focus lists of strategies newly enabled, and the symbols in use analysed again.
         If bRunSignals Then goOTProcessCallback.UpdateAllStrategyTables()
+        If bRunSignals OrElse bTrain Then VTProcess80.modMain.goAnalyzeServer.RunAllAnalysisQueued(enuSymbolCommand.enuSymbolAnalyze)
     End Sub
 
     ''' <summary>

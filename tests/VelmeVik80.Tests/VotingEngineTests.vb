@@ -95,10 +95,14 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
-    ''' the profile's strategy manager on OK.
+    ''' the profile's strategy manager on OK. A strategy then enabled in Edit > Strategies analyses
+    ''' the symbol in use (as a chart holds it) again: its vote stands in the strategy's focus list.
     <Fact>
-    Public Sub EditTimeframesGivesTheStrategyManagerTheProfilesTimeframes()
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Timeframes")))
+    Public Sub EditTimeframesAndStrategiesAnalyseTheSymbolInUseAgain()
+        P.UI(Sub()
+                 NewStrategy("Rotation")
+                 P.Core.mnuFileNewClick(P.ProfilePath("Timeframes"))
+             End Sub)
         Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
         WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
                    Function(oDialog)
@@ -120,6 +124,37 @@ Partial Public Class ProgramTests
         Assert.Equal(enuPeriodicity.enuPeriodDaily, oVote.Period(0).Periodicity)
         Assert.True(oVote.Period(0).AnalyzeStrategies)
         Assert.Equal(300, oVote.Period(0).MinRecs)
+
+        ' Daily bars of ROT up to today (a wave), in use by the analysis server.
+        Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function()
+                                                        Dim oTP As INSTradePeriodPC = VTUtility80.modUtilityMain.goTradePeriodMgr.GetReference("ROT", "US", "NYSE", enuPeriodicity.Daily, 1)
+                                                        Dim adDate(299) As Date, afClose(299), afHigh(299), afLow(299), afNone(299) As Single
+                                                        For i As Integer = 0 To 299
+                                                            adDate(i) = oTP.DateBarsAfter(Now, i - 299)
+                                                            afClose(i) = CSng(100 + 10 * Math.Sin(i / 8.0))
+                                                            afHigh(i) = afClose(i) + 1
+                                                            afLow(i) = afClose(i) - 1
+                                                        Next
+                                                        VTUtility80.modUtilityMain.goGlobals.goLoadSave.SaveData("ROT", "US", "NYSE", enuSymbolType.Stock, "ROT", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, 300, adDate, afClose, afHigh, afLow, afClose, afNone, afNone, 0)
+                                                        CType(P.Core, IOTSignalWatch).AddSymbol("ROT", "US", "NYSE", enuSymbolType.Stock)
+                                                        Return VTProcess80.modMain.goAnalyzeServer.GetReference("ROT", "US", "NYSE", enuSymbolType.Stock, Nothing)
+                                                    End Function)
+        WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList",
+                   Function(oList)
+                       Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
+                       oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Rotation", True})
+                       Member(Of Button)(oList, "cmdOK").PerformClick()
+                       Return True
+                   End Function)
+        dEnd = Now.AddSeconds(30)
+        Do Until LogText().Contains("ROT: Analyzing") OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        P.UI(Sub() VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing))
+        Dim rs As DAO.Recordset = P.UI(Function() VTUtility80.modUtilityMain.goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol] FROM [FocusList_Rotation_2_1]"))
+        Assert.False(rs.EOF, LogText())
+        Assert.Equal("ROT", CStr(rs.Fields(0).Value))
+        rs.Close()
     End Sub
 
 End Class
