@@ -10,25 +10,6 @@ Imports VTVotingEngine80
 ''' </summary>
 Partial Public Class ProgramTests
 
-    ''' <summary>
-    ''' A strategy AppPath\Strategies\sName.ots of the blocks given, each fed by the one before, as
-    ''' the strategy maker lays it out (its voting tree).
-    ''' </summary>
-    Private Function NewStrategy(ByVal sName As String, ByVal ParamArray aoBlocks() As CStrategyBlockBase) As String
-        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
-        Dim sPath As String = Path.Combine(P.AppDir, "Strategies", sName & ".ots")
-        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
-        Dim oTree As New CVotingTree
-        Dim sInput As String = Nothing
-        For Each oBlock As CStrategyBlockBase In aoBlocks
-            oTree.AddBlock(oBlock, If(sInput Is Nothing, Nothing, New String() {sInput}))
-            sInput = oBlock.UniqueID
-        Next
-        oTree.Root = sInput
-        oTree.Save(sPath, "_VotingTree", "")
-        Return sPath
-    End Function
-
     ''' Edit > Strategies lists the strategies of AppPath\Strategies; the one enabled joins the
     ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
     ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
@@ -42,16 +23,21 @@ Partial Public Class ProgramTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bitmaps", "VelmeVik.ico"), Path.Combine(P.AppDir, "Bitmaps", "VelmeVik.ico"), True)
         P.UI(Sub()
                  P.Core.mnuFileNewClick(sProfile)
-                 NewStrategy("Trend", New CBlockClassicOTVoting With {.UniqueID = "Systems"}, New CBlockStops With {.UniqueID = "Orders"})
-                 NewStrategy("Learner", New CBlockGASignals With {.UniqueID = "GA"})
+                 NewStrategy("Swing")
+                 ' A strategy of one genetic-algorithm block.
+                 Dim sLearner As String = P.AppDir & "\Strategies\Learner.ots"
+                 VCheck.modGlobals.goDBEngine.CreateDatabase(sLearner, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+                 Dim oTree As New CVotingTree
+                 oTree.AddBlock(New CBlockGASignals With {.UniqueID = "GA"}, Nothing)
+                 oTree.Save(sLearner, "_VotingTree", "")
              End Sub)
         Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
 
         Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
         Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
         Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Member(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oSelector, "tdbStrategies")
-        Assert.Equal(New String() {"Learner", "Trend"}, P.UI(Function() Enumerable.Range(0, 2).Select(Function(n) CStr(oGrid(n, 1))).ToArray()))
-        P.UI(Sub() oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Trend", True}))
+        Assert.Equal(New String() {"Learner", "Swing"}, P.UI(Function() Enumerable.Range(0, 2).Select(Function(n) CStr(oGrid(n, 1))).ToArray()))
+        P.UI(Sub() oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Swing", True}))
 
         WithDialog(Sub() Member(Of Button)(oSelector, "cmdStrategyVoting").PerformClick(), "frmStrategyManager",
                                            Function(oDialog)
@@ -97,8 +83,8 @@ Partial Public Class ProgramTests
         Loop
 
         Assert.Equal(1, oVote.NumStrategies)
-        Assert.Equal("Trend", oVote.Strategy(0))
-        Assert.True(oVote.IsStrategyEnabled("Trend"))
+        Assert.Equal("Swing", oVote.Strategy(0))
+        Assert.True(oVote.IsStrategyEnabled("Swing"))
         Assert.False(oVote.IsStrategyEnabled("Learner"))
         Assert.False(File.Exists(Path.Combine(P.AppDir, "Strategies", "Learner.ots")))
         Assert.True(File.Exists(Path.Combine(P.AppDir, "Results", "Voting.otr")))
@@ -109,10 +95,14 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
-    ''' the profile's strategy manager on OK.
+    ''' the profile's strategy manager on OK. A strategy then enabled in Edit > Strategies analyses
+    ''' the symbol in use (as a chart holds it) again: its vote stands in the strategy's focus list.
     <Fact>
-    Public Sub EditTimeframesGivesTheStrategyManagerTheProfilesTimeframes()
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Timeframes")))
+    Public Sub EditTimeframesAndStrategiesAnalyseTheSymbolInUseAgain()
+        P.UI(Sub()
+                 NewStrategy("Rotation")
+                 P.Core.mnuFileNewClick(P.ProfilePath("Timeframes"))
+             End Sub)
         Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
         WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
                    Function(oDialog)
@@ -134,6 +124,37 @@ Partial Public Class ProgramTests
         Assert.Equal(enuPeriodicity.enuPeriodDaily, oVote.Period(0).Periodicity)
         Assert.True(oVote.Period(0).AnalyzeStrategies)
         Assert.Equal(300, oVote.Period(0).MinRecs)
+
+        ' Daily bars of ROT up to today (a wave), in use by the analysis server.
+        Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function()
+                                                        Dim oTP As INSTradePeriodPC = VTUtility80.modUtilityMain.goTradePeriodMgr.GetReference("ROT", "US", "NYSE", enuPeriodicity.Daily, 1)
+                                                        Dim adDate(299) As Date, afClose(299), afHigh(299), afLow(299), afNone(299) As Single
+                                                        For i As Integer = 0 To 299
+                                                            adDate(i) = oTP.DateBarsAfter(Now, i - 299)
+                                                            afClose(i) = CSng(100 + 10 * Math.Sin(i / 8.0))
+                                                            afHigh(i) = afClose(i) + 1
+                                                            afLow(i) = afClose(i) - 1
+                                                        Next
+                                                        VTUtility80.modUtilityMain.goGlobals.goLoadSave.SaveData("ROT", "US", "NYSE", enuSymbolType.Stock, "ROT", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, 300, adDate, afClose, afHigh, afLow, afClose, afNone, afNone, 0)
+                                                        CType(P.Core, IOTSignalWatch).AddSymbol("ROT", "US", "NYSE", enuSymbolType.Stock)
+                                                        Return VTProcess80.modMain.goAnalyzeServer.GetReference("ROT", "US", "NYSE", enuSymbolType.Stock, Nothing)
+                                                    End Function)
+        WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList",
+                   Function(oList)
+                       Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
+                       oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Rotation", True})
+                       Member(Of Button)(oList, "cmdOK").PerformClick()
+                       Return True
+                   End Function)
+        dEnd = Now.AddSeconds(30)
+        Do Until LogText().Contains("ROT: Analyzing") OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        P.UI(Sub() VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing))
+        Dim rs As DAO.Recordset = P.UI(Function() VTUtility80.modUtilityMain.goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol] FROM [FocusList_Rotation_2_1]"))
+        Assert.False(rs.EOF, LogText())
+        Assert.Equal("ROT", CStr(rs.Fields(0).Value))
+        rs.Close()
     End Sub
 
 End Class
