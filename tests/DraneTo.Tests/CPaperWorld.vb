@@ -71,7 +71,7 @@ Public Class CPaperWorld
             adDates(nBar) = Today.AddDays(nBar - 10)
         Next
         If Not Symbols.Contains(sSymbol) Then Symbols.Add(sSymbol)
-        Bars(sSymbol) = New CBarsDP(adDates, afBars.Select(Function(a) a(0)).ToArray(), afBars.Select(Function(a) a(1)).ToArray(), afBars.Select(Function(a) a(2)).ToArray(), afBars.Select(Function(a) a(3)).ToArray())
+        Bars(sSymbol) = New CSeriesDP(adDates, afBars.Select(Function(a) a(0)).ToArray(), afBars.Select(Function(a) a(1)).ToArray(), afBars.Select(Function(a) a(2)).ToArray(), afBars.Select(Function(a) a(3)).ToArray(), New Single(nCount - 1) {}, enuPeriodicity.enuPeriodDaily, 0.01)
     End Sub
 
     ''' A paper account with a flat commission of 5 a trade.

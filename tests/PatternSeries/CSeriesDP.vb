@@ -1,9 +1,22 @@
-''' <summary>A data pack over bars a test builds, one bar a day from 2 Jan 2020.</summary>
+''' <summary>
+''' The tests' data pack (in the program, 018's CDP): bars a test builds, one bar a day from 2 Jan 2020
+''' unless their dates, periodicity and tick size are given.
+''' </summary>
 Public Class CSeriesDP
     Inherits COTDPBase
 
     Private ReadOnly moOpen As New List(Of Single), moHigh As New List(Of Single), moLow As New List(Of Single)
-    Private ReadOnly moClose As New List(Of Single), moVolume As New List(Of Single)
+    Private ReadOnly moClose As New List(Of Single), moVolume As New List(Of Single), moDate As New List(Of Date)
+    Private ReadOnly mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily
+    Private ReadOnly mdTickSize As Double = 0.01
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal adDate() As Date, ByVal afOpen() As Single, ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal afVolume() As Single, ByVal nPeriodicity As enuPeriodicity, ByVal dTickSize As Double)
+        moDate.AddRange(adDate) : moOpen.AddRange(afOpen) : moHigh.AddRange(afHigh) : moLow.AddRange(afLow) : moClose.AddRange(afClose) : moVolume.AddRange(afVolume)
+        mnPeriodicity = nPeriodicity : mdTickSize = dTickSize
+    End Sub
 
     Public Overloads Sub AddBar(ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, Optional ByVal fVolume As Single = 1000)
         moOpen.Add(fOpen) : moHigh.Add(fHigh) : moLow.Add(fLow) : moClose.Add(fClose) : moVolume.Add(fVolume)
@@ -47,7 +60,20 @@ Public Class CSeriesDP
     End Property
     Public Overrides ReadOnly Property [Date](ByVal nRec As Integer) As Date
         Get
-            Return #1/2/2020#.AddDays(nRec)
+            Return If(nRec < moDate.Count, moDate(nRec), #1/2/2020#.AddDays(nRec))
+        End Get
+    End Property
+    Public Overrides Function ArrDate() As Date()
+        Return Enumerable.Range(0, NumRec).Select(Function(n) [Date](n)).ToArray
+    End Function
+    Public Overrides ReadOnly Property Periodicity() As enuPeriodicity
+        Get
+            Return mnPeriodicity
+        End Get
+    End Property
+    Public Overrides ReadOnly Property TickSize() As Double
+        Get
+            Return mdTickSize
         End Get
     End Property
     Public Overrides Function ArrOpen() As Single()
@@ -218,17 +244,7 @@ Public Class CSeriesDP
             Throw New NotSupportedException()
         End Get
     End Property
-    Public Overrides ReadOnly Property Periodicity() As enuPeriodicity
-        Get
-            Throw New NotSupportedException()
-        End Get
-    End Property
     Public Overrides ReadOnly Property Compression() As Short
-        Get
-            Throw New NotSupportedException()
-        End Get
-    End Property
-    Public Overrides ReadOnly Property TickSize() As Double
         Get
             Throw New NotSupportedException()
         End Get
@@ -238,9 +254,6 @@ Public Class CSeriesDP
             Throw New NotSupportedException()
         End Get
     End Property
-    Public Overrides Function ArrDate() As Date()
-        Throw New NotSupportedException()
-    End Function
     Public Overrides ReadOnly Property ArrOpenInt() As Single()
         Get
             Throw New NotSupportedException()

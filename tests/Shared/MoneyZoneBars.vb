@@ -9,14 +9,14 @@ Imports VTBase80
 ''' </summary>
 Public Module MoneyZoneBars
 
-    Public Function ThreeSessions(Optional ByVal nPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodMinutes, Optional ByVal dTickSize As Double = 1) As CTestDP
+    Public Function ThreeSessions(Optional ByVal nPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodMinutes, Optional ByVal dTickSize As Double = 1) As CSeriesDP
         Dim adDate() As Date = {#1/5/2024 9:30:00 AM#, #1/5/2024 9:31:00 AM#, #1/5/2024 9:32:00 AM#, #1/8/2024 9:30:00 AM#, #1/8/2024 9:31:00 AM#, #1/9/2024 9:30:00 AM#}
         Dim afOpen() As Single = {11, 11, 12, 13, 13, 15}
         Dim afHigh() As Single = {12, 11, 14, 13, 15, 16}
         Dim afLow() As Single = {10, 11, 12, 13, 12, 14}
         Dim afClose() As Single = {11, 11, 13, 13, 14, 15}
         Dim afVolume() As Single = {300, 200, 60, 100, 400, 30}
-        Return New CTestDP(adDate, afOpen, afHigh, afLow, afClose, afVolume, nPeriodicity, dTickSize)
+        Return New CSeriesDP(adDate, afOpen, afHigh, afLow, afClose, afVolume, nPeriodicity, dTickSize)
     End Function
 
     ''' <summary>

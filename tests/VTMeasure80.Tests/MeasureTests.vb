@@ -3,18 +3,18 @@ Imports VTBase80
 Public Class MeasureTests
 
     ' Eight daily bars; high and low are the larger and smaller of open and close.
-    Private Shared Function MakeDP(Optional ByVal nCloses As Integer = 8) As CTestDP
+    Private Shared Function MakeDP() As CSeriesDP
         Dim afOpen() As Single = {10, 11, 12, 12, 14, 16, 14, 12}
-        Dim afClose() As Single = New Single() {10, 12, 11, 13, 16, 15, 12, 11}.Take(nCloses).ToArray
+        Dim afClose() As Single = {10, 12, 11, 13, 16, 15, 12, 11}
         Dim afVolume() As Single = {100, 200, 100, 300, 300, 150, 150, 300}
         Dim adDate(7) As Date
         Dim afHigh(7), afLow(7) As Single
         For i As Integer = 0 To 7
             adDate(i) = #1/1/2024#.AddDays(i)
-            afHigh(i) = Math.Max(afOpen(i), afClose(Math.Min(i, nCloses - 1)))
-            afLow(i) = Math.Min(afOpen(i), afClose(Math.Min(i, nCloses - 1)))
+            afHigh(i) = Math.Max(afOpen(i), afClose(i))
+            afLow(i) = Math.Min(afOpen(i), afClose(i))
         Next
-        Return New CTestDP(adDate, afOpen, afHigh, afLow, afClose, afVolume, enuPeriodicity.enuPeriodDaily, 0.01)
+        Return New CSeriesDP(adDate, afOpen, afHigh, afLow, afClose, afVolume, enuPeriodicity.enuPeriodDaily, 0.01)
     End Function
 
     ' Name: parameters (short term 2, mid 3, long 4 records), then the values worked by hand.
@@ -72,8 +72,20 @@ Public Class MeasureTests
         IO.Directory.CreateDirectory(sDir)
         modOTError.InitError(sDir, "Measure.Log")
         Dim afLong() As Single = Nothing, afShort() As Single = Nothing
-        Assert.False(New VTMeasure80.CMeasureVelocity().GetEntryFilterData(MakeDP(nCloses:=5), Nothing, afLong, afShort, False))
+        Dim oDP As New CShortDP
+        oDP.AddClose(10) : oDP.AddClose(12)
+        Assert.False(New VTMeasure80.CMeasureVelocity().GetEntryFilterData(oDP, Nothing, afLong, afShort, False))
         Assert.Contains("IndexOutOfRangeException", IO.File.ReadAllText(IO.Path.Combine(sDir, "Measure.Log")))
     End Sub
+
+    ''' A data pack that counts three records more than it holds.
+    Private Class CShortDP
+        Inherits CSeriesDP
+        Public Overrides ReadOnly Property NumRec() As Integer
+            Get
+                Return MyBase.NumRec + 3
+            End Get
+        End Property
+    End Class
 
 End Class

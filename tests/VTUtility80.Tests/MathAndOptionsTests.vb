@@ -19,9 +19,9 @@ Public Class MathAndOptionsTests
         Assert.Equal(2, NumDecimals(1.25))
         Assert.Equal(0, NumDecimals(3.0))
         Assert.Equal(8, NumDecimals(1.0 / 3.0))
-        Dim oCheap As New FakeDP(New Single(,) {{1.5F, 1.75F, 1.25F, 1.5F}})
-        Dim oMid As New FakeDP(New Single(,) {{5.5F, 6.0F, 5.0F, 5.5F}})
-        Dim oDear As New FakeDP(New Single(,) {{50.0F, 51.125F, 49.5F, 50.5F}})
+        Dim oCheap As CSeriesDP = Bar(1.5F, 1.75F, 1.25F, 1.5F)
+        Dim oMid As CSeriesDP = Bar(5.5F, 6.0F, 5.0F, 5.5F)
+        Dim oDear As CSeriesDP = Bar(50.0F, 51.125F, 49.5F, 50.5F)
         Assert.Equal(4, GetDPPricePrecission(oCheap, 0))
         Assert.Equal(3, GetDPPricePrecission(oMid, 0))
         Assert.Equal(3, GetDPPricePrecission(oDear, 0))
@@ -57,5 +57,10 @@ Public Class MathAndOptionsTests
         Assert.False(ParseOptionSymbol("IBM/133116P47.5", bCall, sUnderlying, dExpiration, fStrike))
         Assert.False(ParseOptionSymbol("MSFT  220121X00025000", bCall, sUnderlying, dExpiration, fStrike))
     End Sub
+
+    Private Shared Function Bar(ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single) As CSeriesDP
+        Bar = New CSeriesDP
+        Bar.AddBar(fOpen, fHigh, fLow, fClose)
+    End Function
 
 End Class

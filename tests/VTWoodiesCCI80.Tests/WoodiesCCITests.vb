@@ -5,7 +5,7 @@ Public Class WoodiesCCITests
     ' Typical price = close (high and low one point either side). Worked by hand with CCI 3, TCCI 2,
     ' LSMA 3: CCI = 0, 0, 100, 100, 100, 28.57, -100, -100; TCCI > 0 on records 1-4, < 0 on 5-7;
     ' LSMA = -, -, 12.83, 15.83, 19.83, 19.83, 17.17, 14.17.
-    Private Shared Function MakeDP() As CTestDP
+    Private Shared Function MakeDP() As CSeriesDP
         Dim afClose() As Single = {10, 11, 13, 16, 20, 19, 17, 14}
         Dim nNum As Integer = afClose.Length
         Dim adDate(nNum - 1) As Date
@@ -15,7 +15,7 @@ Public Class WoodiesCCITests
             afHigh(i) = afClose(i) + 1
             afLow(i) = afClose(i) - 1
         Next
-        Return New CTestDP(adDate, afClose, afHigh, afLow, afClose, afVolume, enuPeriodicity.enuPeriodDaily, 0.01)
+        Return New CSeriesDP(adDate, afClose, afHigh, afLow, afClose, afVolume, enuPeriodicity.enuPeriodDaily, 0.01)
     End Function
 
     ' As the script function WoodiesCCI does: the class by its ProgID, its four parameters, then
