@@ -32,8 +32,15 @@ Partial Public Class ProgramTests
     ''' A strategy of the program's folder: the MA crossover system's vote traded by the orders
     ''' block (as the voting engine keeps a strategy: its voting tree and block settings).
     ''' </summary>
-    Private Sub NewVotedStrategy(ByVal sName As String)
-        Dim sPath As String = NewStrategy(sName, New VTVotingEngine80.CBlockClassicOTVoting With {.UniqueID = "Systems"}, New VTVotingEngine80.CBlockStops With {.UniqueID = "Orders"})
+    Private Sub NewStrategy(ByVal sName As String)
+        Dim sPath As String = P.AppDir & "\Strategies\" & sName & ".ots"
+        Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
+        VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
+        Dim oTree As New VTVotingEngine80.CVotingTree
+        oTree.AddBlock(New VTVotingEngine80.CBlockClassicOTVoting With {.UniqueID = "Systems"}, Nothing)
+        oTree.AddBlock(New VTVotingEngine80.CBlockStops With {.UniqueID = "Orders"}, New String() {"Systems"})
+        oTree.Root = "Orders"
+        oTree.Save(sPath, "_VotingTree", "")
         Dim oStrategy As New VTVotingEngine80.CStrategyMain With {.UniqueID = sName}
         oStrategy.LoadSettings(sPath, "", P.AppDir & "\Results\Maker.otr", "")
         oStrategy.GetClassicOTVotingBlock.AddSystem("MA Crossover", "MA Crossover", True)
@@ -52,7 +59,7 @@ Partial Public Class ProgramTests
         Const NUM_BARS As Integer = 300
         Dim sProfile As String = P.ProfilePath("Votes")
         Dim sFile As String = PrintedReport("Performance Summary Report")
-        P.UI(Sub() NewVotedStrategy("Reported"))
+        P.UI(Sub() NewStrategy("Reported"))
         P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
         P.UI(Sub()
                  VTUtility80.modUtilityMain.goVote.EnableStrategy("Reported")
