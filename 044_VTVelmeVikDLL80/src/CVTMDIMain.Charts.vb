@@ -180,6 +180,26 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
+    ''' Renders a chart window's surface (with its chart) nFrames times onto the window; the time it took.
+    ''' </summary>
+    Private Function RenderChartFrames(ByVal nWindowID As Short, ByVal nFrames As Integer) As Stopwatch
+        Dim oWatch As New Stopwatch
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Return oWatch
+        Using oGraphics As Graphics = oView.Window.CreateGraphics()
+            oView.Picture.GraphicsObject = oGraphics
+            oWatch.Start()
+            For nFrame As Integer = 1 To nFrames
+                CType(oView.Chart, INSChart).SetDirty("CheckSpeed")
+                oView.Picture.Render()
+            Next
+            oWatch.Stop()
+            oView.Picture.GraphicsObject = Nothing
+        End Using
+        Return oWatch
+    End Function
+
+    ''' <summary>
     ''' View > Reset View: each chart shows its last bars again, as many as a new chart does, and
     ''' scales itself.
     ''' </summary>

@@ -207,26 +207,14 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' How fast the chart window's surface draws (010 CGDIPlus): the chart window (opened when
-    ''' closed) is rendered CHECK_SPEED_FRAMES times and the frames a second are told and logged.
+    ''' How fast the chart window's surface draws (010 CGDIPlus) with its chart: the chart window
+    ''' (opened when closed) is rendered CHECK_SPEED_FRAMES times and the frames a second are told
+    ''' and logged.
     ''' </summary>
     Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick
         Const CHECK_SPEED_FRAMES As Integer = 50
         If Not moWindows.ContainsKey(CHARTS_WINDOW_ID) Then mnuViewChartsClick()
-        Dim oSurface As Control = CType(moWindows(CHARTS_WINDOW_ID), Control)
-        Dim oGDIPlus As New CGDIPlus
-        Dim oWatch As New Stopwatch
-
-        oGDIPlus.Initialize(oSurface)
-        Using oGraphics As Graphics = oSurface.CreateGraphics()
-            oGDIPlus.GraphicsObject = oGraphics
-            oWatch.Start()
-            For nFrame As Integer = 1 To CHECK_SPEED_FRAMES
-                oGDIPlus.Render()
-            Next
-            oWatch.Stop()
-        End Using
-        oGDIPlus.Terminate()
+        Dim oWatch As Stopwatch = RenderChartFrames(CHARTS_WINDOW_ID, CHECK_SPEED_FRAMES)
 
         Dim fFramesPerSecond As Double = CHECK_SPEED_FRAMES / Math.Max(oWatch.Elapsed.TotalSeconds, 0.001)
         Log("Video speed: {0} frames in {1} ms, {2:0} frames a second", CHECK_SPEED_FRAMES, oWatch.ElapsedMilliseconds, fFramesPerSecond)
