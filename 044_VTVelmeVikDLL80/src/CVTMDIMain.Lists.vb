@@ -131,7 +131,8 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The data service's logon: OmniData's user and password are kept in the product's settings
-    ''' file (DALRIZA.INI [OmniData], TripleDES as Base64), and the batch download logs on with them.
+    ''' file (DALRIZA.INI [OmniData], TripleDES as Base64), the batch download logs on with them and
+    ''' the symbol lists open over its data.
     ''' The program has no other data service.
     ''' </summary>
     Private Sub SetDataService(ByVal sServiceID As String, ByVal sUserName As String, ByVal sPassword As String)
@@ -143,6 +144,7 @@ Partial Public Class CVTMDIMain
         CIni.SaveStringToIni(sIni, "OmniData", "UserID", Convert.ToBase64String(GalteRix.EncryptTripleDES(sUserName)))
         CIni.SaveStringToIni(sIni, "OmniData", "Password", Convert.ToBase64String(GalteRix.EncryptTripleDES(sPassword)))
         goGlobals.goOmniDataBatchDownload.Initialize(CIni.LoadStringFromIni(sIni, "OmniData", "Path", IO.Path.Combine(msAppPath, "OmniData")), sUserName, sPassword, False)
+        StartOmniScans()
     End Sub
 
     ''' <summary>

@@ -26,10 +26,31 @@ Partial Public Class ProgramTests
         Directory.CreateDirectory(Path.Combine(sRoot, "US"))
         Directory.CreateDirectory(Path.Combine(sServer, "US", "Stocks"))
         File.WriteAllText(Path.Combine(sServer, "accounts.txt"), "demo,secret" & vbCrLf)
-        File.WriteAllText(Path.Combine(sServer, "US", "Stocks", "Q20240102.txt"), "AAA,NYSE,10,11,9,10.5,1000" & vbCrLf)
-        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(Path.Combine(sRoot, "US", "Stocks.osd"), ";LANGID=0x0409;CP=1252;COUNTRY=0")
-        oDB.Execute("CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1))")
+        File.WriteAllText(Path.Combine(sServer, "US", "Stocks", "Q20240102.txt"), "AAA,NYSE,10,11,9,10.5,1000" & vbCrLf & "BBB,NYSE,5,6,4,5.5,300" & vbCrLf)
+        ' The stocks database with its OmniScan tables: the folder and list of all stocks, AAA and BBB.
+        Dim sDatabase As String = Path.Combine(sRoot, "US", "Stocks.osd")
+        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(sDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        For Each sSQL As String In {
+            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [OmniDataClass] TEXT(10), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG, [PE] DOUBLE)",
+            "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
+            "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
+            "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
+            "CREATE TABLE [FundamentalCriteria] ([Abbreviation] TEXT(20), [Name] TEXT(80), [Description] TEXT(255))",
+            "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(80), [Script] MEMO)",
+            "CREATE TABLE [ScanSortValues] ([ListId] LONG, [Symbol] TEXT(20), [Value] DOUBLE)",
+            "CREATE TABLE [Version] ([Number] TEXT(20))",
+            "INSERT INTO [Version] VALUES ('2.0')",
+            "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')",
+            "INSERT INTO [Lists] ([ListID],[FolderID],[FolderLookupID],[ParentListID],[ListName],[Description],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased],[BasedOn],[TotalCount],[Periodicity],[Compression],[SQLText],[Script]) VALUES (5, 1, 0, 5, 'All Stocks', 'All Stocks', False, True, False, True, True, True, 'F', 0, 2, 1, '[Type] = 1', '')",
+            "INSERT INTO [Symbols] ([Symbol],[Name],[Country],[Exchange],[Type],[Status],[PE]) VALUES ('AAA', 'Aaa Corp', 'US', 'NYSE', 1, 'A', 10)",
+            "INSERT INTO [Symbols] ([Symbol],[Name],[Country],[Exchange],[Type],[Status],[PE]) VALUES ('BBB', 'Bbb Inc', 'US', 'NYSE', 1, 'A', 40)"}
+            oDB.Execute(sSQL)
+        Next
         oDB.Close()
+        Dim oSettings As New VCheck.CIni(sDatabase, "Settings")
+        oSettings.SaveData("OmniScan", "Version", "2.0")
+        oSettings.SaveData("Database", "Version", "2.0")
+        oSettings.Dispose()
         File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), "[OmniData]" & vbCrLf & "Path=" & sRoot & vbCrLf)
         Dim oServer As New OmniDataServer.Server(sServer)
         oServer.Start(0, 0)
@@ -89,6 +110,41 @@ Partial Public Class ProgramTests
                                  rs.Close()
                                  Return bFound
                              End Function), LogText())
+        Finally
+            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            oServer.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Edit > Symbol List over the OmniData the data service gives: a scan of all stocks on a data
+    ''' field keeps those that pass it; the signal watch gives the list, its symbols and membership.
+    ''' </summary>
+    <Fact>
+    Public Sub SymbolListDataScanIsListedThroughTheSignalWatch()
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Dim oServer As OmniDataServer.Server = StartOmniData(Path.Combine(P.AppDir, "Scans"))
+        Try
+            P.UI(Sub() P.Core.mnuEditSymbolListClick())
+            Dim asPassed() As String = P.UI(Function()
+                                                Dim oLists As GalteRix.ctlOmniScans = SymbolListsWindow()
+                                                oLists.NewFolder("Scans")
+                                                oLists.NewList("Low PE")
+                                                oLists.AddStartList("All Stocks")
+                                                oLists.AddRule("[PE] < 30")
+                                                oLists.RunScan()
+                                                Return oLists.ListedSymbols()
+                                            End Function)
+            Assert.Equal({"AAA"}, asPassed)
+
+            Dim nLists As Integer, asLists() As String = Nothing, atSymbols() As tSymbol = Nothing, nSymbols As Integer
+            P.UI(Sub() Watch.GetFLLists(False, nLists, asLists))
+            Assert.Contains("Low PE", asLists)
+            P.UI(Sub() Watch.GetListSymbols("Low PE", True, atSymbols, nSymbols))
+            Assert.Equal({"AAA"}, atSymbols.Take(nSymbols).Select(Function(t) t.sSymbol).ToArray())
+            Assert.True(P.UI(Function() Watch.InList("Low PE", "AAA", "", "", CType(-1, enuSymbolType))))
+            Assert.False(P.UI(Function() Watch.InList("Low PE", "BBB", "", "", CType(-1, enuSymbolType))))
+            P.UI(Sub() SymbolListsWindow().FindForm().Close())
         Finally
             Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
             oServer.Stop()
