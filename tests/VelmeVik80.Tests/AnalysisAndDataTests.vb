@@ -83,8 +83,9 @@ Partial Public Class ProgramTests
                      VTUtility80.goGlobals.goLoadSave.SaveData("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "AAA", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, 60, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOI, 0)
                  End Sub)
 
-            ' Collect data and analyse; the funds' history, not installed, is offered once: no, and not again.
-            Dim sOffer As String = WithDialog(Sub() Watch.RunAutoMode(1, {sProfile}, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked),
+            ' Collect data, update the options data and analyse; the funds' history, not installed, is
+            ' offered once: no, and not again.
+            Dim sOffer As String = WithDialog(Sub() Watch.RunAutoMode(1, {sProfile}, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuGreyed),
                                               "frmDownloadInstallData", Function(f)
                                                                             Member(Of CheckBox)(f, "chkDontAskAgain").Checked = True
                                                                             Member(Of RadioButton)(f, "optNo").Checked = True
@@ -98,6 +99,12 @@ Partial Public Class ProgramTests
                 Threading.Thread.Sleep(100)
             Loop
             Assert.Contains("[Process] Analyzing 1 of 1 symbols...", LogText())
+            ' The options data needs the options module, whose licence stays refused.
+            Assert.Contains("Auto mode: the options data was not updated", LogText())
+            Dim anPeriodicity() As enuPeriodicity = Nothing, anCompression() As Integer = Nothing, abAnalysis() As Boolean = Nothing
+            Assert.Equal(1, P.UI(Function() Watch.GetProfileTimeframes(sProfile, anPeriodicity, anCompression, abAnalysis)))
+            Assert.Equal({enuPeriodicity.Daily}, anPeriodicity)
+            Assert.True(abAnalysis(0))
 
             ' The day downloaded is in the OmniData files the process library reads.
             Dim adBars() As Date = Nothing, af1() As Single = Nothing, af2() As Single = Nothing, af3() As Single = Nothing, afLoaded() As Single = Nothing, af5() As Single = Nothing, af6() As Single = Nothing, dUpdated As Date
