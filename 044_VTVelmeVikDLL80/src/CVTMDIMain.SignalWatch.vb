@@ -6,8 +6,9 @@
 ''' subscribers of the broker's events (CBrokerageEvents). The symbol objects and data come from the
 ''' data server's part (020 VTProcess80: CSymbol and the data pack manager CDPMgr), made by their
 ''' ProgIds when that part is in the program's folder.
-''' The members whose part is not in the program yet (charts and chart book of 039, strategies,
-''' analysis and lists of 018/020/025) say which part they wait for (NotInProgram).
+''' The lists, strategies and analysis (025/018/020) are reached through CVTMDIMain.Lists. The
+''' members whose part is not in the program yet (charts and chart book of 039), or that no part
+''' holds, say so (NotInProgram).
 ''' </summary>
 Partial Public Class CVTMDIMain
     Implements IOTSignalWatch
@@ -874,7 +875,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Private Sub SignalWatch_SetDataSettings(ByVal nOnDemand As IOTSignalWatch.enuCheckState, ByVal nAllowIntraday As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.SetDataSettings
-        Throw NotInProgram("SetDataSettings", "026 NSDataSettings / 025 GalteRix (data services)")
+        Throw NotInProgram("SetDataSettings", "026 NSDataSettings (on-demand and intraday data settings; no part holds them)")
     End Sub
 
     Private Sub SignalWatch_RunAutoMode(ByVal nNumProfiles As Integer, ByRef asProfiles() As String, ByVal nCollectData As IOTSignalWatch.enuCheckState, ByVal nUpdatePortfolio As IOTSignalWatch.enuCheckState, ByVal nAnalyze As IOTSignalWatch.enuCheckState, ByVal nOptionAsNeeded As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.RunAutoMode
@@ -902,7 +903,7 @@ Partial Public Class CVTMDIMain
     End Function
 
     Private Function SignalWatch_ImportList(ByVal sProfile As String, ByVal sListName As String) As Boolean Implements IOTSignalWatch.ImportList
-        Throw NotInProgram("ImportList", "025 GalteRix (symbol lists)")
+        Throw NotInProgram("ImportList", "a list import from another profile (no part holds it)")
     End Function
 
     Private Function SignalWatch_RefreshList(ByVal sListID As String) As Boolean Implements IOTSignalWatch.RefreshList
@@ -910,11 +911,11 @@ Partial Public Class CVTMDIMain
     End Function
 
     Private Sub SignalWatch_CreateListSymbolsTable(ByVal sTableName As String, ByVal sListName As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTSignalWatch.CreateListSymbolsTable
-        Throw NotInProgram("CreateListSymbolsTable", "025 GalteRix (symbol lists)")
+        Throw NotInProgram("CreateListSymbolsTable", "a profile table of a list's symbols (no part holds it)")
     End Sub
 
     Private Sub SignalWatch_DeleteListSymbolsTable(ByVal sTableName As String) Implements IOTSignalWatch.DeleteListSymbolsTable
-        Throw NotInProgram("DeleteListSymbolsTable", "025 GalteRix (symbol lists)")
+        Throw NotInProgram("DeleteListSymbolsTable", "a profile table of a list's symbols (no part holds it)")
     End Sub
 
     Private Function SignalWatch_GetProfileTimeframes(ByVal sProfile As String, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Int32, ByRef abAnalysis() As Boolean) As Integer Implements IOTSignalWatch.GetProfileTimeframes
