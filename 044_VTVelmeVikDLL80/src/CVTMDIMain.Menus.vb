@@ -64,9 +64,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
-        ' 039 frmToDoList edits the profile's strategy manager (goVote), which 020 VTProcess80 opens
-        ' with the profile, and the task dates the processing keeps.
-        NotJoined("mnuEditToDoListClick", "020 VTProcess80 (the profile's strategy manager) for 039 VTCore80 frmToDoList")
+        EditStrategies()
     End Sub
 
     ''' <summary>
@@ -84,7 +82,7 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The vote time frames of the open profile (039 frmTimeframes on the profile's settings). The
-    ''' voting engine (018) reads them when it is joined.
+    ''' voting engine (018) reads them anew when they changed.
     ''' </summary>
     Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
         If ProfilePath.Length = 0 Then Exit Sub
@@ -94,6 +92,7 @@ Partial Public Class CVTMDIMain
         frm.ShowMe(ProfilePath, bDirty)
         frm.Dispose()
         If bDirty Then Log("[Info] The vote time frames of {0} changed", ProfilePath)
+        If bDirty Then VoteTimeframesChanged()
     End Sub
 
     ''' <summary>
@@ -120,11 +119,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
-        NotJoined("mnuEditTransformClick", "039 VTCore80 CTransformMultiplier")
+        NotJoined("mnuEditTransformClick", "039 VTCore80 frmEditTransform")
     End Sub
 
     Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
-        NotJoined("mnuEditDataSettingsClick", "026 NSDataSettings")
+        NotJoined("mnuEditDataSettingsClick", "026 NSDataSettings (CDataSettings)")
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
@@ -140,7 +139,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
-        NotJoined("mnuEditMapOptionsClick", "039 VTCore80")
+        NotJoined("mnuEditMapOptionsClick", "039 VTCore80 frmEditMapProperties")
     End Sub
 
     ''' <summary>
@@ -155,11 +154,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditNewLeadingIndicatorClick() Implements IVTMDIMain.mnuEditNewLeadingIndicatorClick
-        NotJoined("mnuEditNewLeadingIndicatorClick", "039 VTCore80 (leading indicator)")
+        NotJoined("mnuEditNewLeadingIndicatorClick", "039 VTCore80 frmAddLeadingIndicator")
     End Sub
 
     Public Sub mnuEditLeadingIndicatorClick() Implements IVTMDIMain.mnuEditLeadingIndicatorClick
-        NotJoined("mnuEditLeadingIndicatorClick", "039 VTCore80 (leading indicator)")
+        NotJoined("mnuEditLeadingIndicatorClick", "039 VTCore80 frmEditClockOptions")
     End Sub
 
 #End Region
@@ -282,7 +281,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
-        NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80")
+        NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80 frmImportSettings")
     End Sub
 
     ''' <summary>
@@ -438,57 +437,55 @@ Partial Public Class CVTMDIMain
 #Region "Test menu"
 
     Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean Implements IVTMDIMain.RunSmokeTest
-        NotJoined("RunSmokeTest", "Test menu: smoke test")
-        Return False
+        Return RunErrorHandlingTests(False, sDiagnosticMsg, fTotalRunTime)
     End Function
 
     Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean Implements IVTMDIMain.RunFullTest
-        NotJoined("RunFullTest", "Test menu: full test")
-        Return False
+        Return RunErrorHandlingTests(True, sDiagnosticMsg, fTotalRunTime)
     End Function
 
     Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
-        NotJoined("mnuTestAllFullRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(True)
     End Sub
 
     Public Sub mnuTestAllShortRunClick() Implements IVTMDIMain.mnuTestAllShortRunClick
-        NotJoined("mnuTestAllShortRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(False)
     End Sub
 
     Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
-        NotJoined("mnuTestAlertsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestAlertsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
-        NotJoined("mnuTestChartBookClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestChartBookClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
-        NotJoined("mnuTestChartingClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestChartingClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestDataFeedsClick() Implements IVTMDIMain.mnuTestDataFeedsClick
-        NotJoined("mnuTestDataFeedsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestDataFeedsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
-        NotJoined("mnuTestSizingClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestSizingClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
-        NotJoined("mnuTestSmokeClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(False)
     End Sub
 
     Public Sub mnuTestFullTestClick() Implements IVTMDIMain.mnuTestFullTestClick
-        NotJoined("mnuTestFullTestClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        ShowTestRun(True)
     End Sub
 
     Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
-        NotJoined("mnuTestTBOsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestTBOs()
     End Sub
 
     Public Sub mnuTestProfilesClick() Implements IVTMDIMain.mnuTestProfilesClick
-        NotJoined("mnuTestProfilesClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestProfiles()
     End Sub
 
     ''' <summary>
@@ -516,15 +513,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
-        NotJoined("mnuTestEditListClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestEditListClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
-        NotJoined("mnuTestErrorHandlingSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingUnsolvedClick
-        NotJoined("mnuTestErrorHandlingUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
@@ -548,27 +545,27 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
-        NotJoined("mnuTestErrorHandlingIndicatorSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Indicator").TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingIndicatorUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorUnsolvedClick
-        NotJoined("mnuTestErrorHandlingIndicatorUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Indicator").TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingMeasureSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureSolvedClick
-        NotJoined("mnuTestErrorHandlingMeasureSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Measure").TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingMeasureUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureUnsolvedClick
-        NotJoined("mnuTestErrorHandlingMeasureUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLibrary("Measure").TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingLoadSaveSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveSolvedClick
-        NotJoined("mnuTestErrorHandlingLoadSaveSolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        moProcessLib.TestErrorHandling(True)
     End Sub
 
     Public Sub mnuTestErrorHandlingLoadSaveUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveUnsolvedClick
-        NotJoined("mnuTestErrorHandlingLoadSaveUnsolvedClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        moProcessLib.TestErrorHandling(False)
     End Sub
 
     Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
@@ -592,51 +589,51 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
-        NotJoined("mnuTestExchangeInfoClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestExchangeInfoClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
-        NotJoined("mnuTestFileMenusClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestFileMenusClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestGraphicalObjectsClick() Implements IVTMDIMain.mnuTestGraphicalObjectsClick
-        NotJoined("mnuTestGraphicalObjectsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestGraphicalObjectsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
-        NotJoined("mnuTestIndicatorsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestIndicatorsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
-        NotJoined("mnuTestLinksClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        TestLinks()
     End Sub
 
     Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
-        NotJoined("mnuTestTransformsClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestTransformsClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestMeasurementsAllShortRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllShortRunClick
-        NotJoined("mnuTestMeasurementsAllShortRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestMeasurementsAllShortRunClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestMeasurementsAllFullRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllFullRunClick
-        NotJoined("mnuTestMeasurementsAllFullRunClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestMeasurementsAllFullRunClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestMeasurementSpecificClick(ByVal sMeasurement As String) Implements IVTMDIMain.mnuTestMeasurementSpecificClick
-        NotJoined("mnuTestMeasurementSpecificClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestMeasurementSpecificClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
-        NotJoined("mnuTestUserInterfaceRandomClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestUserInterfaceRandomClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
-        NotJoined("mnuTestUserInterfaceSpecificRandomClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestUserInterfaceSpecificRandomClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
     Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
-        NotJoined("mnuTestPageUpDownClick", "Test menu: the libraries' TestErrorHandling/InitError and test runs")
+        NotJoined("mnuTestPageUpDownClick", "039 VTCore80 CTesting (the program's test runs)")
     End Sub
 
 #End Region
@@ -644,7 +641,7 @@ Partial Public Class CVTMDIMain
 #Region "File menu: data import and reports"
 
     Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
-        NotJoined("mnuPrintReportsClick", "019 VTReportingEngine80 / 037 (goBrokerManager.GenerateReport)")
+        PrintReports()
     End Sub
 
 #End Region
@@ -672,19 +669,19 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
-        NotJoined("mnuPopupPositionsClosePositionClick", "037 VTBrokerageEngine80 (positions)")
+        CloseChartPositions()
     End Sub
 
     Public Sub mnuPopupPositionsPropertiesClick() Implements IVTMDIMain.mnuPopupPositionsPropertiesClick
-        NotJoined("mnuPopupPositionsPropertiesClick", "037 VTBrokerageEngine80 (positions)")
+        goBrokerManager.ShowPositionInfo()
     End Sub
 
     Public Sub mnuPopupAlertsDeleteClick() Implements IVTMDIMain.mnuPopupAlertsDeleteClick
-        NotJoined("mnuPopupAlertsDeleteClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) String.Equals(oAlert.Symbol, msChartSymbol, StringComparison.OrdinalIgnoreCase))
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllClick
-        NotJoined("mnuPopupAlertsDeleteAllClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) True)
     End Sub
 
     Public Sub mnuPopupLoadAllDataClick() Implements IVTMDIMain.mnuPopupLoadAllDataClick
@@ -692,15 +689,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllWatchlistItemsClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllWatchlistItemsClick
-        NotJoined("mnuPopupAlertsDeleteAllWatchlistItemsClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteWatchList()
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllAcknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllAcknowledgedClick
-        NotJoined("mnuPopupAlertsDeleteAllAcknowledgedClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) oAlert.Acknowledged)
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllUnacknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllUnacknowledgedClick
-        NotJoined("mnuPopupAlertsDeleteAllUnacknowledgedClick", "037 VTBrokerageEngine80 (alerts)")
+        DeleteAlerts(Function(oAlert) Not oAlert.Acknowledged)
     End Sub
 
     Public Sub mnuPopupFLPlotClick() Implements IVTMDIMain.mnuPopupFLPlotClick
@@ -796,11 +793,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupTradeBasketClick() Implements IVTMDIMain.mnuPopupTradeBasketClick
-        NotJoined("mnuPopupTradeBasketClick", "037 VTBrokerageEngine80 (trade basket)")
+        TradeBasket(False)
     End Sub
 
     Public Sub mnuPopupCloseBasketPositionsClick() Implements IVTMDIMain.mnuPopupCloseBasketPositionsClick
-        NotJoined("mnuPopupCloseBasketPositionsClick", "037 VTBrokerageEngine80 (trade basket)")
+        TradeBasket(True)
     End Sub
 
     Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick
