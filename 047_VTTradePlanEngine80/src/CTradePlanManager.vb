@@ -291,7 +291,18 @@ Public Class CTradePlanManager
     Private Sub DisplayBasketUI(ByVal sGroup As String, ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByRef asName() As String) Implements ITradePlanManager.DisplayBasketUI
         MsgBox(NOT_AVAILABLE, MsgBoxStyle.Information)
     End Sub
+    ''' <summary>
+    ''' The client closes its positions in the basket's symbols, in every account (their open
+    ''' orders are cancelled first).
+    ''' </summary>
     Private Sub CloseBasketPositions(ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType) Implements ITradePlanManager.CloseBasketPositions
+        Dim sError As String = String.Empty
+        If moBrokerClient Is Nothing OrElse asSymbol Is Nothing Then Exit Sub
+        For nSymbol As Integer = 0 To asSymbol.Length - 1
+            For Each oAccount As IAccount In moBrokerClient.AccountCollection.Accounts
+                moBrokerClient.CloseEntirePosition(oAccount.AccountName, asSymbol(nSymbol), asCountry(nSymbol), asExchange(nSymbol), anSymbolType(nSymbol), True, sError)
+            Next
+        Next
     End Sub
     Private Function UpdateOptionFinder(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements ITradePlanManager.UpdateOptionFinder
         Return False

@@ -15,7 +15,7 @@ Partial Public Class ProgramTests
     ''' <summary>
     ''' View > Brokerage of a paper account: a limit order placed, edited and cancelled in the
     ''' window; a market order filled at XYZ's last close (the program's data store), and the
-    ''' chart's positions menu closing the position.
+    ''' chart's positions menu and the trade basket closing the position.
     ''' </summary>
     <Fact>
     Public Sub BrokerageWindowTradesAPaperAccountAndTheChartsMenuClosesItsPosition()
@@ -65,21 +65,25 @@ Partial Public Class ProgramTests
         Assert.Empty(oPaper.OpenOrderCollection.OrdersByAccount("Orders"))
         Assert.Equal(IOrder.enuOrderEvent.enuOrderCanceled, oPaper.HistOrderCollection.Orders.Last(Function(o) o.AccountName = "Orders").OrderEvent)
 
-        WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
-                   Function(oDialog)
-                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "XYZ"
-                       Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
-                       Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuBuy
-                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
-                       oDialog.DialogResult = DialogResult.OK
-                       Return True
-                   End Function)
-        WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Orders").Any())
-        Assert.Equal(7500.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
+        ' A market buy of 100 fills at 25; the chart's positions menu, then the trade basket's
+        ' Close Positions (the profile's list), sell it at 25 again.
         P.UI(Sub() P.Core.ReplaceChart("XYZ", True, False))
-        P.UI(Sub() P.Core.mnuPopupPositionsClosePositionClick())
-        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Orders"))
-        Assert.Equal(10000.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
+        For Each oClose As Action In {Sub() P.Core.mnuPopupPositionsClosePositionClick(), Sub() P.Core.mnuPopupCloseBasketPositionsClick()}
+            WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
+                       Function(oDialog)
+                           Member(Of TextBox)(oDialog, "txtSymbol").Text = "XYZ"
+                           Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
+                           Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuBuy
+                           Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                           oDialog.DialogResult = DialogResult.OK
+                           Return True
+                       End Function)
+            WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Orders").Any())
+            Assert.Equal(7500.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
+            P.UI(oClose)
+            Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Orders"))
+            Assert.Equal(10000.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
+        Next
     End Sub
 
     ''' <summary>
