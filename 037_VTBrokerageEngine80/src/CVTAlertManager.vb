@@ -293,7 +293,7 @@ Imports VTBrokerageUI80
                                       oRS.Fields("Price1").Value, _
                         CDate(oRS.Fields("Date2").Value), _
                                       oRS.Fields("Price2").Value, _
-                                      False, oRS.Fields("PriceAbove").Value, _
+                                      False, CBool(oRS.Fields("PriceAbove").Value), _
                                       moDataManager)
         End If
 

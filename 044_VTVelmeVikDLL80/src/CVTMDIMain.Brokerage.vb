@@ -89,10 +89,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The alert manager loads the open profile's alerts and watch list.
+    ''' The alert manager loads the open profile's alerts and watch list, and drops them when the
+    ''' profile closes.
     ''' </summary>
     Private Sub OpenProfileAlerts()
         If TypeOf goBrokerManager.AlertManager Is VTBrokerageEngine80.CVTAlertManager Then ProgramAlertManager.Initialize()
+    End Sub
+
+    Private Sub CloseProfileAlerts()
+        If TypeOf goBrokerManager.AlertManager Is VTBrokerageEngine80.CVTAlertManager Then ProgramAlertManager.Terminate()
     End Sub
 
 End Class

@@ -41,7 +41,7 @@ Partial Public Class CVTMDIMain
         If IO.File.Exists(sProfile) Then IO.File.Delete(sProfile)
 
         Dim oDB As DAO.Database = goDBEngine.CreateDatabase(sProfile, ";LANGID=0x0409;CP=1252;COUNTRY=0")
-        oDB.Execute("CREATE TABLE [" & FOCUS_LIST_TABLE & "] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT, [Name] TEXT(50), [NVIndustry] TEXT(50))")
+        oDB.Execute("CREATE TABLE [" & FOCUS_LIST_TABLE & "] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT, [Name] TEXT(50) DEFAULT '', [NVIndustry] TEXT(50) DEFAULT '')")
         CreateAlertTables(oDB)
         oDB.Close()
         Log("Profile created: {0}", sProfile)
@@ -126,6 +126,7 @@ Partial Public Class CVTMDIMain
         goPatternMgr.CloseProfile()
         If goProfileIni IsNot Nothing Then goProfileIni.Dispose()
         goProfileIni = Nothing
+        CloseProfileAlerts()
         If goGlobals.gdbProfile IsNot Nothing Then goGlobals.gdbProfile.Close()
         goGlobals.gdbProfile = Nothing
         SetProcessProfile("")

@@ -165,7 +165,13 @@ Partial Public Class ProgramTests
         Assert.False(oAlert.Fired)
         P.UI(Sub() oAlert.CheckAlert(19.5F, Today, oAlert.Mode))
         Assert.True(oAlert.Fired)
+        ' The chart is told that its alert line fired (it is switched off).
+        Assert.Contains("Alert " & anIDs(0) & " of ABC disabled", LogText())
         Assert.Equal({"True", "19.5"}, P.UI(Function() ProfileRow("SELECT [Fired], [FiredAt] FROM [Alerts] WHERE [AlertID] = " & anIDs(0))))
+        ' Opened again, the profile's alerts come back from it.
+        P.UI(Sub() P.Core.mnuFileOpenClick(P.ProfilePath("Alerts")))
+        Assert.Equal(anIDs, oAlerts.Alerts.Keys.Cast(Of Integer).ToArray())
+        Assert.True(oAlerts.GetAlert(anIDs(0)).Fired)
 
         P.UI(Sub() oAlerts.Acknowledge(anIDs(0)))
         P.UI(Sub() P.Core.mnuPopupAlertsDeleteAllAcknowledgedClick())
