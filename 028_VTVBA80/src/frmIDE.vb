@@ -114,7 +114,7 @@ Public Class frmIDE
         cmdCompileAll.Enabled = bAuthorizedPro
         cmdDelete.Enabled = bAuthorizedPro
         txtEditor.ReadOnly = Not bAuthorizedPro
-        If Not bAuthorizedPro Then ShowBuildMessage(TL("The Pro licence is needed to change and build scripts.") & vbCrLf, False)
+        If Not bAuthorizedPro Then ShowBuildMessage(TL("The Pro licence is needed to change and build scripts.") & vbCrLf, True)
     End Sub
 
     ''' <summary>
