@@ -30,7 +30,15 @@ Partial Public Class ProgramTests
         Dim dEnd As Date = Now.AddSeconds(30)
         Do
             Dim oForm As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.GetType().Name = sFormType AndAlso f.Visible))
-            If oForm IsNot Nothing Then Return P.UI(Function() fnAnswer(oForm))
+            If oForm IsNot Nothing Then
+                Dim oResult As TResult = P.UI(Function() fnAnswer(oForm))
+                ' A dialog answered has closed before the next one is looked for.
+                Dim dClosed As Date = Now.AddSeconds(3)
+                Do While P.UI(Function() oForm.Visible) AndAlso Now < dClosed
+                    Threading.Thread.Sleep(50)
+                Loop
+                Return oResult
+            End If
             If Now > dEnd Then Throw New TimeoutException(sFormType & " did not show: " & LogText())
             Threading.Thread.Sleep(100)
         Loop
