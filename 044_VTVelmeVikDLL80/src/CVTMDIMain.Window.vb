@@ -110,8 +110,8 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' A new chart window gets its chart when the chart core (039 VTCore80) is in the program;
-    ''' without it the window stays empty. The chart shows a symbol's data once the data server
-    ''' (020 VTProcess80) hands it one; until then it says it has no data.
+    ''' without it the window stays empty. The chart shows the charted symbol's data from the data
+    ''' server (020 VTProcess80, ShowChartSymbol); without one it says it has no data.
     ''' </summary>
     Public Sub HandleCreated(ByVal nWindowID As Short, ByVal hWnd As Integer) Implements IVTMDIMain.HandleCreated
         Dim oWindow As Control = Control.FromHandle(New IntPtr(hWnd))

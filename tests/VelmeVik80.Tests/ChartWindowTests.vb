@@ -122,14 +122,21 @@ Partial Public Class ProgramTests
     ''' <summary>
     ''' A right click on the chart opens its menu; the item of the key is clicked and the menu closed.
     ''' </summary>
-    Private Sub ClickChartMenu(ByVal sKey As String)
-        P.UI(Sub() P.Core.FormMouseDown(1, enuMouseButtons.enuRightButton, 0, 150, 100))
+    Private Sub ClickChartMenu(ByVal oWindow As Form, ByVal sKey As String)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
         P.UI(Sub()
                  Dim oMenu As Object = Member(Of Object)(P.Core, "moChartMenu")
                  Dim oItem As ToolStripMenuItem = CType(CallByName(oMenu, "Menu", CallType.Get, sKey), ToolStripMenuItem)
                  GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oItem, New Object() {EventArgs.Empty})
                  CType(CallByName(oMenu, "Strip", CallType.Get), ContextMenuStrip).Close()
              End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The chart window's own mouse or key event (OnMouseDown and the like), as the window gets it.
+    ''' </summary>
+    Private Sub WindowEvent(ByVal oWindow As Form, ByVal sMethod As String, ByVal oArgs As EventArgs)
+        P.UI(Sub() GetType(Control).GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {oArgs}))
     End Sub
 
     Private Sub CloseCharts()
@@ -159,7 +166,7 @@ Partial Public Class ProgramTests
     Public Sub ChartTemplateTakesAnIndicatorFromTheMenuAndDrawsIt()
         Dim oWindow As Form = ChartSymbol("ChartIndicator", "IND", 40)
         Assert.Equal(0, CountColor(ChartImage(oWindow), PLOT_COLOR, New Rectangle(0, 0, 300, 200)))
-        ClickChartMenu("mnuAddIndicator|VTIndi80.CExpMovAvg")
+        ClickChartMenu(oWindow, "mnuAddIndicator|VTIndi80.CExpMovAvg")
         Dim oImage As Bitmap = ChartImage(oWindow)
         CloseCharts()
         Assert.True(CountColor(oImage, PLOT_COLOR, New Rectangle(0, 60, 264, 115)) > 40)
@@ -174,10 +181,10 @@ Partial Public Class ProgramTests
         Dim oWindow As Form = ChartSymbol("ChartKeys", "KEY", 40)
         Dim oPrices As New Rectangle(0, 60, 264, 115)
         Dim nLeft As Integer = LeftMost(ChartImage(oWindow), UP_COLOR, oPrices)
-        P.UI(Sub() P.Core.FormKeyDown(1, CShort(Keys.Subtract), 0))
+        WindowEvent(oWindow, "OnKeyDown", New KeyEventArgs(Keys.Subtract))
         Assert.True(LeftMost(ChartImage(oWindow), UP_COLOR, oPrices) > nLeft)
-        P.UI(Sub() P.Core.FormMouseWheel(1, 0, 0, 120, 100, 100))
-        P.UI(Sub() P.Core.FormMouseWheel(1, 0, 0, 120, 100, 100))
+        WindowEvent(oWindow, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 100, 100, 120))
+        WindowEvent(oWindow, "OnMouseWheel", New MouseEventArgs(MouseButtons.None, 0, 100, 100, 120))
         Assert.True(LeftMost(ChartImage(oWindow), UP_COLOR, oPrices) < nLeft)
         P.UI(Sub() P.Core.mnuViewResetClick())
         Assert.Equal(nLeft, LeftMost(ChartImage(oWindow), UP_COLOR, oPrices))
@@ -242,12 +249,10 @@ Partial Public Class ProgramTests
         Dim oWindow As Form = ChartSymbol("ChartLines", "TLN", 40)
         Dim oArea As New Rectangle(0, 60, 264, 115)
         Assert.Equal(0, CountColor(ChartImage(oWindow), LINE_COLOR, oArea))
-        ClickChartMenu("mnuSegment")
-        P.UI(Sub()
-                 P.Core.FormMouseDown(1, enuMouseButtons.enuLeftButton, 0, 150, 160)
-                 P.Core.FormMouseMove(1, enuMouseButtons.enuLeftButton, 0, 200, 120)
-                 P.Core.FormMouseUp(1, enuMouseButtons.enuLeftButton, 0, 250, 80)
-             End Sub)
+        ClickChartMenu(oWindow, "mnuSegment")
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 150, 160, 0))
+        WindowEvent(oWindow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 200, 120, 0))
+        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 250, 80, 0))
         ' The line just drawn is the selected graph.
         Assert.True(CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea) > 40)
         CloseCharts()
