@@ -43,7 +43,8 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' The analysis of a profile whose data is kept for the reports stores each strategy's trades
-    ''' (019 COrders, in the results database of the strategy's results manager); Print Reports asks
+    ''' (019 COrders, in the results database of the strategy's results manager) and, at chart speed
+    ''' Live, the symbol's vote line (033 CResultsMgr of the voting engine); Print Reports asks
     ''' the reporting engine for the vote line report of the analysed time frame, which the program
     ''' makes from those trades.
     ''' </summary>
@@ -66,6 +67,9 @@ Partial Public Class ProgramTests
         P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
         Assert.Contains("Reported", P.UI(Function() Enumerable.Range(0, VTUtility80.modUtilityMain.goVote.NumStrategies).Select(Function(n) VTUtility80.modUtilityMain.goVote.Strategy(n)).ToList()))
         VTUtility80.modUtilityMain.goProfile.EnableDataForReports = True
+        ' Options > Chart speed Live: the analysis keeps each symbol's vote line in the results.
+        Dim nChartSpeed As enuChartSpeed = VTUtility80.modUtilityMain.goGlobals.ChartSpeed
+        VTUtility80.modUtilityMain.goGlobals.ChartSpeed = enuChartSpeed.Live
 
         ' A wave of daily bars up to today.
         P.UI(Sub()
@@ -83,6 +87,10 @@ Partial Public Class ProgramTests
                  CType(P.Core, IOTSignalWatch).AddSymbol("WAVE", "US", "NYSE", enuSymbolType.Stock)
                  VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", "WAVE", "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
              End Sub)
+
+        VTUtility80.modUtilityMain.goGlobals.ChartSpeed = nChartSpeed
+        ' The voting engine's results manager stored the symbol's results (its vote line).
+        Assert.True(P.UI(Function() CInt(VTDataStoreAPI80.modResultsDB.goDBResults().OpenRecordset("SELECT COUNT(*) FROM [Results_VotingEngine] WHERE [Symbol] = 'WAVE' AND [Item] = '_VoteLine'").Fields(0).Value)) > 0)
 
         File.Delete(sFile)
         P.UI(Sub() P.Core.mnuPrintReportsClick())
