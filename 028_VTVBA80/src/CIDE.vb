@@ -3100,8 +3100,8 @@ Public Class CIDE
         Dim asFiles() As String
         Dim asNetFiles() As String
 
-        '  Get .txt files in the specified directory
-        asFiles = System.IO.Directory.GetFiles(sDirectory, "*" & VBA_EXTENSION)
+        '  Get .txt files in the specified directory, whatever the extension's case (the lists' technical formulas are saved as .TXT)
+        asFiles = System.IO.Directory.GetFiles(sDirectory).Where(Function(sFile) String.Equals(System.IO.Path.GetExtension(sFile), VBA_EXTENSION, StringComparison.OrdinalIgnoreCase)).ToArray()
 
         '  Optionally add .vb files in the specified directory
         If bIncludeVBNetFiles Then
