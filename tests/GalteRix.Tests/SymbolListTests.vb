@@ -114,4 +114,44 @@ Public Class SymbolListTests
         End Using
     End Sub
 
+    ''' A technical formula rule is built by the script IDE as the list's project and run on each
+    ''' symbol's bars: only the symbols whose last close passes it stay.
+    <Fact>
+    Public Sub TechnicalScanKeepsTheSymbolsWhoseBarsPassTheFormula()
+        goProcess = New CProcessStatus
+        Directory.CreateDirectory(Path.Combine(moFixture.Folder.AppFolder, "VBA"))
+        VTVBA80.goIDE = New VTVBA80.CIDE
+        VTVBA80.goIDE.InitCompileGlobals()
+        VTUtility80.goTradePeriodMgr = New VTProcess80.CTradePeriodMgr
+        modNSDataMain.goDPMgr = New VTProcess80.CDPMgr
+        modNSDataMain.goIndiLib = New VTIndi80.CIndicatorLib
+        goGlobals.goOptionsDataManager = New COptionsDataManager
+        For Each oData In {New With {.sSymbol = "BBB", .sExchange = "NASDAQ", .fClose = 12.0F}, New With {.sSymbol = "CCC", .sExchange = "NYSE", .fClose = 8.0F}}
+            Dim atBars(1) As TypeBar
+            atBars(0).dDate = Date.Today.AddDays(-1) : atBars(0).tQuote.fClose = 10.5F
+            atBars(1).dDate = Date.Today : atBars(1).tQuote.fClose = oData.fClose
+            modDataGlobal.SaveNewHistory(New TypeSymbol(oData.sSymbol, "US", oData.sExchange, enuSymbolType.enuSymbolTypeStock), atBars, 2, True)
+        Next
+        Try
+            Using oControl As New ctlOmniScans
+                oControl.Reload()
+                Assert.True(oControl.SelectItem(CSymbolListManager.MYSYMBOLS_FOLDER_NAME))
+                oControl.NewList("Pair")
+                Assert.True(oControl.AddSymbols(New String() {"BBB", "CCC"}))
+                oControl.NewFolder("Technical")
+                oControl.NewList("Above 10")
+                Assert.True(oControl.AddStartList("Pair"))
+                Dim oRule As CCriteriaRule = oControl.AddRule("Close > 10", True)
+                Assert.True(oControl.RunScan())
+                Assert.Equal(1, oRule.SymbolCount)
+                Assert.Equal(New String() {"BBB"}, oControl.ListedSymbols())
+                Assert.True(oControl.SelectItem("Pair"))
+                Assert.True(oControl.DeleteSelected(True))
+            End Using
+        Finally
+            VTVBA80.goIDE.Dispose()
+            VTVBA80.goIDE = Nothing
+        End Try
+    End Sub
+
 End Class
