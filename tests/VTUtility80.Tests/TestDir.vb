@@ -1,3 +1,6 @@
+' One test at a time: Mono's runtime has been seen to crash loading these parts on parallel test threads.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' A fresh folder under the temp folder for one test's files.
 ''' </summary>
