@@ -31,7 +31,9 @@ Public Class CCOTData
             SyncLock mcolCommodities
                 If mcolCommodities.TryGetValue(sCommodity, oData) Then Return oData
                 If Not bLoad Then Return Nothing
-                Dim rs As dao.Recordset = moDB.OpenRecordset("SELECT * FROM COT WHERE Commodity='" & SQLFixup(sCommodity) & "' ORDER BY [Date]")
+                Dim oQuery As dao.QueryDef = moDB.CreateQueryDef("", "PARAMETERS [parCOMMODITY] Text; SELECT * FROM COT WHERE Commodity=[parCOMMODITY] ORDER BY [Date]")
+                oQuery.Parameters("parCOMMODITY").Value = sCommodity
+                Dim rs As dao.Recordset = oQuery.OpenRecordset()
                 Try
                     If Not rs.EOF Then oData = New CCOTCommodityData(rs)
                 Finally

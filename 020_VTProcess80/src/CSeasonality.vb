@@ -31,7 +31,9 @@ Public Class CSeasonality
             SyncLock mcolCommodities
                 If mcolCommodities.TryGetValue(sCommodity, oData) Then Return oData
                 If Not bLoad Then Return Nothing
-                Dim rs As dao.Recordset = moDB.OpenRecordset("SELECT * FROM Seasonality WHERE Commodity='" & SQLFixup(sCommodity) & "' ORDER BY [Day]")
+                Dim oQuery As dao.QueryDef = moDB.CreateQueryDef("", "PARAMETERS [parCOMMODITY] Text; SELECT * FROM Seasonality WHERE Commodity=[parCOMMODITY] ORDER BY [Day]")
+                oQuery.Parameters("parCOMMODITY").Value = sCommodity
+                Dim rs As dao.Recordset = oQuery.OpenRecordset()
                 Try
                     If Not rs.EOF Then
                         Dim afData(365) As Single

@@ -137,6 +137,11 @@ namespace DAO
         public Parameters Parameters => moParameters;
         public int RecordsAffected { get; private set; }
 
+        public Recordset OpenRecordset(object Type = null, object Options = null, object LockEdit = null)
+        {
+            return new Recordset(moDB, msBody, moParameters);
+        }
+
         public void Execute(object Options = null)
         {
             var oAttached = new List<string>();

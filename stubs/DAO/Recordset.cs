@@ -28,9 +28,12 @@ namespace DAO
         private readonly Dictionary<string, object> moBuffer = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         private readonly Fields moFields;
 
-        internal Recordset(Database oDB, string sName)
+        private readonly Parameters moParameters;
+
+        internal Recordset(Database oDB, string sName, Parameters oParameters = null)
         {
             moDB = oDB;
+            moParameters = oParameters;
             var oAttached = new List<string>();
             if (!Regex.IsMatch(sName, @"^\s*SELECT\b", RegexOptions.IgnoreCase))
             {
@@ -59,6 +62,13 @@ namespace DAO
                 using (var oCmd = moDB.Connection.CreateCommand())
                 {
                     oCmd.CommandText = msSQL;
+                    // A query's parameters ([parX] in its statement) are bound as values.
+                    if (moParameters != null)
+                        foreach (Parameter oParam in moParameters)
+                        {
+                            oCmd.CommandText = Regex.Replace(oCmd.CommandText, @"\[" + Regex.Escape(oParam.Name) + @"\]", "@" + oParam.Name, RegexOptions.IgnoreCase);
+                            oCmd.Parameters.AddWithValue("@" + oParam.Name, ToParameter(oParam.Value));
+                        }
                     using (var oReader = oCmd.ExecuteReader())
                     {
                         for (int i = 0; i < oReader.FieldCount; i++)
