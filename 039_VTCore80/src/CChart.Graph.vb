@@ -156,7 +156,8 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' The keys of a chart: the graphs take them first; otherwise Left and Right scroll by a bar,
-    ''' Home and End go to the first and last bar, and + and - zoom; Delete removes the selection.
+    ''' Page Up and Page Down by a screen of bars, Home and End go to the first and last bar, and
+    ''' + and - zoom; Delete removes the selection.
     ''' </summary>
     Private Function IOTGraph_KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraph.KeyDown
         If IOTGraphManager_KeyDown(nKeyCode, nShift) Then Return True
@@ -173,6 +174,10 @@ Partial Public Class CChart
                 nRec = Math.Min(moDP.NumRec - 1, mlNumRec - 1)
             Case Keys.End
                 nRec = moDP.NumRec - 1
+            Case Keys.PageUp
+                nRec = Math.Max(Math.Min(moDP.NumRec - 1, mlNumRec - 1), nRec - mlNumRec)
+            Case Keys.PageDown
+                nRec = Math.Min(moDP.NumRec - 1, nRec + mlNumRec)
             Case Keys.Add, Keys.Oemplus
                 mlNumRec = Math.Max(10, mlNumRec - Math.Max(1, mlNumRec \ 10))
             Case Keys.Subtract, Keys.OemMinus

@@ -229,10 +229,6 @@ Partial Public Class CVTMDIMain
         NotJoined("mnuViewList2Click", "039 VTCore80 (list window)")
     End Sub
 
-    Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
-        NotJoined("mnuViewPlaybackFeatureClick", "039 VTCore80 (playback)")
-    End Sub
-
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
         NotJoined("mnuViewPatternsFeatureClick", "039 VTCore80 (the charts' patterns feature)")
     End Sub
@@ -441,7 +437,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
-        NotJoined("mnuTestAlertsClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunProfileTest(TL("Alerts"), AddressOf TestAlerts)
     End Sub
 
     Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
@@ -449,15 +445,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
-        NotJoined("mnuTestChartingClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Charting"), "Charting")
     End Sub
 
     Public Sub mnuTestDataFeedsClick() Implements IVTMDIMain.mnuTestDataFeedsClick
-        NotJoined("mnuTestDataFeedsClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Data Feeds"), "DataFeeds")
     End Sub
 
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
-        NotJoined("mnuTestSizingClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Sizing"), "Sizing")
     End Sub
 
     Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
@@ -501,7 +497,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
-        NotJoined("mnuTestEditListClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunProfileTest(TL("Edit List"), AddressOf TestEditList)
     End Sub
 
     Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
@@ -577,19 +573,19 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
-        NotJoined("mnuTestExchangeInfoClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Exchange Info"), "ExchangeInfo")
     End Sub
 
     Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
-        NotJoined("mnuTestFileMenusClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunProfileTest(TL("File Menus"), AddressOf TestFileMenus)
     End Sub
 
     Public Sub mnuTestGraphicalObjectsClick() Implements IVTMDIMain.mnuTestGraphicalObjectsClick
-        NotJoined("mnuTestGraphicalObjectsClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Graphical Objects"), "GraphicalObjects")
     End Sub
 
     Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
-        NotJoined("mnuTestIndicatorsClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Indicators"), "Indicators")
     End Sub
 
     Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
@@ -597,31 +593,31 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
-        NotJoined("mnuTestTransformsClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Transforms"), "Transforms")
     End Sub
 
     Public Sub mnuTestMeasurementsAllShortRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllShortRunClick
-        NotJoined("mnuTestMeasurementsAllShortRunClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Measurements"), "Measurements")
     End Sub
 
     Public Sub mnuTestMeasurementsAllFullRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllFullRunClick
-        NotJoined("mnuTestMeasurementsAllFullRunClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Measurements"), "Measurements", True)
     End Sub
 
     Public Sub mnuTestMeasurementSpecificClick(ByVal sMeasurement As String) Implements IVTMDIMain.mnuTestMeasurementSpecificClick
-        NotJoined("mnuTestMeasurementSpecificClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(sMeasurement, "Measurements:" & sMeasurement, True)
     End Sub
 
     Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
-        NotJoined("mnuTestUserInterfaceRandomClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunProfileTest(TL("User Interface Random"), Sub(oTesting, sProfile, colFailed) TestUserInterfaceRandom(oTesting, Environment.TickCount And &HFFFF, colFailed))
     End Sub
 
     Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
-        NotJoined("mnuTestUserInterfaceSpecificRandomClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunProfileTest(TL("User Interface Specific Random"), Sub(oTesting, sProfile, colFailed) TestUserInterfaceRandom(oTesting, CInt(goGlobals.goIni.LoadData(INI_SECT_TESTING, "Seed", 0)), colFailed))
     End Sub
 
     Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
-        NotJoined("mnuTestPageUpDownClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunCoreTests(TL("Page Up/Down"), "PageUpDown")
     End Sub
 
 #End Region
@@ -646,14 +642,6 @@ Partial Public Class CVTMDIMain
 
     Public Sub mnuPopupEditTransformMultiplierClick() Implements IVTMDIMain.mnuPopupEditTransformMultiplierClick
         NotJoined("mnuPopupEditTransformMultiplierClick", "039 VTCore80 CTransformMultiplier")
-    End Sub
-
-    Public Sub mnuPopupPlaybackBookmarksClick() Implements IVTMDIMain.mnuPopupPlaybackBookmarksClick
-        NotJoined("mnuPopupPlaybackBookmarksClick", "039 VTCore80 (playback)")
-    End Sub
-
-    Public Sub mnuPopupPlaybackLabmodeClick() Implements IVTMDIMain.mnuPopupPlaybackLabmodeClick
-        NotJoined("mnuPopupPlaybackLabmodeClick", "039 VTCore80 (playback)")
     End Sub
 
     Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
@@ -742,22 +730,6 @@ Partial Public Class CVTMDIMain
 
     Public Sub mnuPopupLeadingIndicatorDisableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorDisableGeometryServerClick
         NotJoined("mnuPopupLeadingIndicatorDisableGeometryServerClick", "039 VTCore80 (leading indicator clocks)")
-    End Sub
-
-    Public Sub mnuPopupPlaybackPropertiesClick() Implements IVTMDIMain.mnuPopupPlaybackPropertiesClick
-        NotJoined("mnuPopupPlaybackPropertiesClick", "039 VTCore80 (playback)")
-    End Sub
-
-    Public Sub mnuPopupPlaybackPauseClick() Implements IVTMDIMain.mnuPopupPlaybackPauseClick
-        NotJoined("mnuPopupPlaybackPauseClick", "039 VTCore80 (playback)")
-    End Sub
-
-    Public Sub mnuPopupPlaybackPlayClick() Implements IVTMDIMain.mnuPopupPlaybackPlayClick
-        NotJoined("mnuPopupPlaybackPlayClick", "039 VTCore80 (playback)")
-    End Sub
-
-    Public Sub mnuPopupPlaybackStopClick() Implements IVTMDIMain.mnuPopupPlaybackStopClick
-        NotJoined("mnuPopupPlaybackStopClick", "039 VTCore80 (playback)")
     End Sub
 
     Public Sub mnuPopupAddGroupClick() Implements IVTMDIMain.mnuPopupAddGroupClick

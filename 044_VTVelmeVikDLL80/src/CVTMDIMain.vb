@@ -74,6 +74,7 @@ Partial Public Class CVTMDIMain
         UpdateMenuStatus()
         moUI.InitializeProfileList()
         InitializeListMenus()
+        InitializeTestMenus()
 
         moUI.Show()
         CType(moUI, Control).BeginInvoke(New MethodInvoker(AddressOf CheckForNewMessages))
