@@ -246,6 +246,7 @@ Public Class CCommoditySelectionIndex
 
     Protected Overrides Function Compute(ByVal oDP As CNSDPBase, ByVal oLib As CIndicatorLibBase, ByVal nNum As Integer, ByRef afLong() As Single, ByRef afShort() As Single) As Boolean
         Dim oSym As INSSymbol = CType(oDP, COTDPBase).GetSymbolObject()
+        If oSym Is Nothing Then Return False
         Return oLib.indCommoditySelectionIndex(0, nNum, oDP.ArrHigh(), oDP.ArrLow(), oDP.ArrClose(), CSng(oSym.Margin), CSng(oSym.PriceFactor), P(0), mafParamValue(1), afLong)
     End Function
 

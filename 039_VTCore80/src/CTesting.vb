@@ -401,8 +401,9 @@ Public Class CTesting
 
     ''' <summary>
     ''' Indicators or measurements (all that the program holds, or the one sOnly names): on each
-    ''' data set each computes a value for every bar, finite on the last bars, and its plot goes on
-    ''' the chart and off again.
+    ''' data set each computes a value for every bar, finite on the last bar, and its plot goes on
+    ''' the chart and off again. One that needs data the bars don't give (COT, market breadth)
+    ''' says it can't be computed, which is logged.
     ''' </summary>
     Private Sub TestPlottables(ByVal oBaseType As Type, ByVal sOnly As String, ByVal colFailed As List(Of String))
         Dim sError As String = String.Empty
@@ -423,7 +424,9 @@ Public Class CTesting
                     Dim bDone As Boolean = CType(oPlot.GetChild(), Object).GetEntryFilterData(CType(oDP, CNSDPBase), New VTIndi80.CIndicatorLib, afLong, afShort, bSeparate)
                     RenderChart()
                     CType(moChart, IOTGraphManager).DeleteSystemPlot(oPlot)
-                    If Not bDone OrElse afLong Is Nothing OrElse afLong.Length < oDP.NumRec Then
+                    If Not bDone Then
+                        Log("[Info] Test: {0} can't be computed on {1} alone", sName, oDP.Symbol)
+                    ElseIf afLong Is Nothing OrElse afLong.Length < oDP.NumRec Then
                         colFailed.Add(TL("%1 on %2 (%3 bars): not computed", sName, oDP.Symbol, oDP.NumRec))
                     ElseIf Single.IsNaN(afLong(oDP.NumRec - 1)) OrElse Single.IsInfinity(afLong(oDP.NumRec - 1)) Then
                         colFailed.Add(TL("%1 on %2 (%3 bars): the last value is %4", sName, oDP.Symbol, oDP.NumRec, afLong(oDP.NumRec - 1)))

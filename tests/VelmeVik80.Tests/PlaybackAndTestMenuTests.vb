@@ -23,7 +23,6 @@ Partial Public Class ProgramTests
             {"File Menus", Sub() P.Core.mnuTestFileMenusClick()}, {"Alerts", Sub() P.Core.mnuTestAlertsClick()},
             {"User Interface Random", Sub() P.Core.mnuTestUserInterfaceRandomClick()}}
         Dim asActual As List(Of String) = colRuns.Values.Select(Function(o) WithMessage(o)).ToList()
-        IO.File.WriteAllLines("/tmp/pb_actual.txt", asActual) 'DEBUG
         Assert.Equal(colRuns.Keys.Select(Function(s) s & ": passed.").ToList(), asActual)
 
         Dim asMeasurements As List(Of String) = P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuTestMeasurements").DropDownItems.Cast(Of ToolStripItem).Select(Function(o) o.Text).ToList())
@@ -34,6 +33,94 @@ Partial Public Class ProgramTests
         Assert.Equal("User Interface Specific Random: passed.", WithMessage(Sub() P.Core.mnuTestUserInterfaceSpecificRandomClick()))
         Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(LogText(), "random run, seed " & sSeed & "\b").Count)
         Assert.Empty(IO.Directory.GetFiles(IO.Path.Combine(P.AppDir, "PROFILES"), "Test *.vtp"))
+    End Sub
+
+    ''' <summary>
+    ''' The chart of the window played back (its right date is the bar shown last).
+    ''' </summary>
+    Private Function PlayedDate(ByVal oWindow As Form) As Date
+        Return P.UI(Function() CDate(CallByName(Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).First(Function(o) o.Window Is oWindow).Chart, "RightDate", CallType.Get)))
+    End Function
+
+    ''' <summary>
+    ''' With View > Playback Feature on, a right click shows the chart's playback menu. Play replays
+    ''' the bars from the first of the screen, Pause holds them, Play goes on, Stop shows them all; a
+    ''' bookmark added at the played bar plays from it again; Lab Mode starts the simulator at the
+    ''' played bar, whose dates it follows, and ends it; Properties opens the options' Playback page.
+    ''' </summary>
+    <Fact>
+    Public Sub PlaybackReplaysTheChartsBarsOneByOne()
+        Dim oWindow As Form = ChartSymbol("Playback", "PLAY", 60)
+        Dim dFirst As Date = Date.MaxValue, dLast As Date = Today
+        Do While dLast.DayOfWeek = DayOfWeek.Saturday OrElse dLast.DayOfWeek = DayOfWeek.Sunday
+            dLast = dLast.AddDays(-1)
+        Loop
+        Try
+            P.UI(Sub() P.Core.mnuViewPlaybackFeatureClick())
+            Assert.True(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuViewPlaybackFeature").Checked))
+            WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+            Dim oPopup As ContextMenuStrip = P.UI(Function() Member(Of ContextMenuStrip)(oWindow, "mnuPopupPlayback"))
+            Assert.True(P.UI(Function() oPopup.Visible))
+            P.UI(Sub() oPopup.Close())
+
+            P.UI(Sub() P.Core.mnuPopupPlaybackPlayClick())
+            dFirst = PlayedDate(oWindow)
+            Threading.Thread.Sleep(1200)
+            P.UI(Sub() P.Core.mnuPopupPlaybackPauseClick())
+            Dim dPaused As Date = PlayedDate(oWindow)
+            Assert.InRange(dPaused, dFirst.AddDays(1), dLast.AddDays(-1))
+            Threading.Thread.Sleep(600)
+            Assert.Equal(dPaused, PlayedDate(oWindow))
+
+            ' A bookmark of the played bar; after more bars, Go To plays from it again.
+            WithDialog(Sub() P.Core.mnuPopupPlaybackBookmarksClick(), "frmDateBookmarks", Function(oDialog)
+                                                                                               Member(Of Button)(oDialog, "cmdAdd").PerformClick()
+                                                                                               oDialog.DialogResult = DialogResult.Cancel
+                                                                                               Return True
+                                                                                           End Function)
+            P.UI(Sub() P.Core.mnuPopupPlaybackPlayClick())
+            Threading.Thread.Sleep(600)
+            Assert.True(PlayedDate(oWindow) > dPaused)
+            WithDialog(Sub() P.Core.mnuPopupPlaybackBookmarksClick(), "frmDateBookmarks", Function(oDialog)
+                                                                                               Member(Of ListBox)(oDialog, "lstDates").SelectedIndex = 0
+                                                                                               Member(Of Button)(oDialog, "cmdGoTo").PerformClick()
+                                                                                               Return True
+                                                                                           End Function)
+            P.UI(Sub() P.Core.mnuPopupPlaybackPauseClick())
+            Assert.Equal(dPaused, PlayedDate(oWindow))
+
+            ' Lab mode: a new session at the played bar, in the simulator's lab account.
+            WithDialog(Sub() P.Core.mnuPopupPlaybackLabmodeClick(), "frmLabModeBegin", Function(oDialog)
+                                                                                           Member(Of Button)(oDialog, "cmdOK").PerformClick()
+                                                                                           Return True
+                                                                                       End Function)
+            Dim oGlobals As Object = P.Core.GetgoGlobals
+            Assert.True(CBool(oGlobals.LabModeBegin))
+            Assert.Equal(dPaused, CDate(oGlobals.LabMarketDate))
+            Assert.NotNull(VTUtility80.modUtilityMain.goBrokerManager.LabControl.Client.AccountCollection.Account("Lab Mode"))
+            P.UI(Sub() P.Core.mnuPopupPlaybackPlayClick())
+            Threading.Thread.Sleep(600)
+            P.UI(Sub() P.Core.mnuPopupPlaybackPauseClick())
+            Assert.Equal(PlayedDate(oWindow), CDate(oGlobals.LabMarketDate))
+            P.UI(Sub() P.Core.mnuPopupPlaybackLabmodeClick())
+            Assert.False(CBool(oGlobals.LabModeBegin))
+
+            P.UI(Sub() P.Core.mnuPopupPlaybackStopClick())
+            Assert.Equal(dLast, PlayedDate(oWindow))
+            Assert.Equal("tabPlayback", WithDialog(Sub() P.Core.mnuPopupPlaybackPropertiesClick(), "frmOptions", Function(oDialog)
+                                                                                                            Dim sTab As String = Member(Of TabControl)(oDialog, "TabControlMain").SelectedTab.Name
+                                                                                                            oDialog.DialogResult = DialogResult.Cancel
+                                                                                                            Return sTab
+                                                                                                        End Function))
+        Finally
+            P.UI(Sub()
+                     If P.Field(Of ToolStripMenuItem)("mnuViewPlaybackFeature").Checked Then P.Core.mnuViewPlaybackFeatureClick()
+                 End Sub)
+            Ini.DeleteSection("DateBookmarks")
+            Ini.DeleteSection("LabMode")
+            CloseCharts()
+        End Try
+        Assert.True(dFirst < dLast)
     End Sub
 
 End Class
