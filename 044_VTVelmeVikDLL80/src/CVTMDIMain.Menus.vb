@@ -441,7 +441,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
-        NotJoined("mnuTestChartBookClick", "039 VTCore80 CTesting (the program's test runs)")
+        RunProfileTest(TL("Chart Book"), AddressOf TestChartBook)
     End Sub
 
     Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
@@ -762,30 +762,6 @@ Partial Public Class CVTMDIMain
 
     Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick
         NotJoined("mnuRemoveGroupOrSymbolClick", "039 VTCore80 CChart (focus list)")
-    End Sub
-
-    Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
-        NotJoined("mnuPopupChartBookAddClick", "039 VTCore80 (chart book)")
-    End Sub
-
-    Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
-        NotJoined("mnuPopupChartBookDeleteClick", "039 VTCore80 (chart book)")
-    End Sub
-
-    Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
-        NotJoined("mnuPopupChartBookNewPageClick", "039 VTCore80 (chart book)")
-    End Sub
-
-    Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
-        NotJoined("mnuPopupChartBookCopyLayoutClick", "039 VTCore80 (chart book)")
-    End Sub
-
-    Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
-        NotJoined("mnuPopupChartBookRenameClick", "039 VTCore80 (chart book)")
-    End Sub
-
-    Public Sub mnuPopupChartBookPrintClick() Implements IVTMDIMain.mnuPopupChartBookPrintClick
-        NotJoined("mnuPopupChartBookPrintClick", "039 VTCore80 (chart book)")
     End Sub
 
     ''' <summary>

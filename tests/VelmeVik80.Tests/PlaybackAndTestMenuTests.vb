@@ -21,7 +21,7 @@ Partial Public Class ProgramTests
             {"Transforms", Sub() P.Core.mnuTestTransformsClick()}, {"Exchange Info", Sub() P.Core.mnuTestExchangeInfoClick()},
             {"Data Feeds", Sub() P.Core.mnuTestDataFeedsClick()}, {"Edit List", Sub() P.Core.mnuTestEditListClick()},
             {"File Menus", Sub() P.Core.mnuTestFileMenusClick()}, {"Alerts", Sub() P.Core.mnuTestAlertsClick()},
-            {"User Interface Random", Sub() P.Core.mnuTestUserInterfaceRandomClick()}}
+            {"User Interface Random", Sub() P.Core.mnuTestUserInterfaceRandomClick()}, {"Chart Book", Sub() P.Core.mnuTestChartBookClick()}}
         Dim asActual As List(Of String) = colRuns.Values.Select(Function(o) WithMessage(o)).ToList()
         Assert.Equal(colRuns.Keys.Select(Function(s) s & ": passed.").ToList(), asActual)
 
@@ -121,6 +121,44 @@ Partial Public Class ProgramTests
             CloseCharts()
         End Try
         Assert.True(dFirst < dLast)
+    End Sub
+
+    ''' <summary>
+    ''' The chart book: a new page takes the chart's layout, is renamed through its dialog, copied
+    ''' to a new page with the same layouts, printed in a preview and deleted with its copy; the
+    ''' settings keep the book.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartBookKeepsPagesOfTheChartsLayouts()
+        Dim oWindow As Form = ChartSymbol("Book", "BOOK", 40)
+        Try
+            P.UI(Sub()
+                     P.Core.mnuPopupChartBookNewPageClick()
+                     P.Core.mnuPopupChartBookAddClick()
+                 End Sub)
+            WithDialog(Sub() P.Core.mnuPopupChartBookRenameClick(), "Form", Function(oDialog)
+                                                                                oDialog.Controls("txtName").Text = "Book Test"
+                                                                                oDialog.DialogResult = DialogResult.OK
+                                                                                Return True
+                                                                            End Function)
+            P.UI(Sub() P.Core.mnuPopupChartBookCopyLayoutClick())
+            Dim asPages() As String = Ini.LoadData("ChartBookPages", "Book Test", "").Split("|"c)
+            Assert.Equal("BOOK", asPages(0))
+            Assert.Equal(Ini.LoadData("ChartBookPages", "Book Test", ""), Ini.LoadData("ChartBookPages", "Book Test (1)", "-"))
+
+            Assert.True(WithDialog(Sub() P.Core.mnuPopupChartBookPrintClick(), "PrintPreviewDialog", Function(oDialog)
+                                                                                                        oDialog.DialogResult = DialogResult.Cancel
+                                                                                                        Return True
+                                                                                                    End Function))
+            P.UI(Sub()
+                     P.Core.mnuPopupChartBookDeleteClick()
+                     P.Core.mnuPopupChartBookDeleteClick()
+                 End Sub)
+            Assert.Equal("", Ini.LoadData("ChartBookPages", "Book Test", ""))
+        Finally
+            Ini.DeleteSection("ChartBookPages")
+            CloseCharts()
+        End Try
     End Sub
 
 End Class

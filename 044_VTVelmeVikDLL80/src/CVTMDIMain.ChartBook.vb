@@ -1,0 +1,138 @@
+''' <summary>
+''' The chart window's chart book commands (039 CBook, kept in the program's settings): a new page,
+''' the chart's layout (its symbol, template and bars shown) added to the current page, the page
+''' copied to a new one, renamed (asked), deleted, and printed: each layout charted in the chart
+''' window in turn and put on a page of its own, in a print preview.
+''' </summary>
+Partial Public Class CVTMDIMain
+
+    Private moBook As Object
+
+    ''' <summary>
+    ''' The chart book as kept (loaded once); Nothing without the chart core.
+    ''' </summary>
+    Private Function ChartBook(ByVal sMember As String) As Object
+        If moBook Is Nothing Then
+            moBook = CoreObject("CBook", sMember)
+            If moBook IsNot Nothing Then moBook.Load()
+        End If
+        Return moBook
+    End Function
+
+    ''' <summary>
+    ''' The chart window's layout: symbol|template|bars (Nothing without a charted symbol).
+    ''' </summary>
+    Private Function ChartLayout() As String
+        Dim oView As CChartView = moChartViews.Values.FirstOrDefault(Function(o) CType(o.Chart, IOTGraph).DataObject IsNot Nothing)
+        If oView Is Nothing Then Return Nothing
+        Return String.Join("|", CType(oView.Chart, IOTGraph).DataObject.Symbol, CStr(oView.Chart.Template.Name), CStr(oView.Chart.NumRec))
+    End Function
+
+    Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
+        Dim oBook As Object = ChartBook("mnuPopupChartBookNewPageClick")
+        If oBook Is Nothing Then Exit Sub
+        oBook.NewPage()
+        oBook.Save()
+    End Sub
+
+    Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
+        Dim oBook As Object = ChartBook("mnuPopupChartBookAddClick")
+        Dim sLayout As String = ChartLayout()
+        If oBook Is Nothing OrElse sLayout Is Nothing Then Exit Sub
+        oBook.AddLayout(sLayout)
+        oBook.Save()
+    End Sub
+
+    Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
+        Dim oBook As Object = ChartBook("mnuPopupChartBookCopyLayoutClick")
+        If oBook Is Nothing Then Exit Sub
+        oBook.CopyPage()
+        oBook.Save()
+    End Sub
+
+    Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
+        Dim oBook As Object = ChartBook("mnuPopupChartBookRenameClick")
+        If oBook Is Nothing Then Exit Sub
+        Dim sName As String = oBook.AskPageName(CType(moUI, IWin32Window))
+        If sName.Length = 0 Then Exit Sub
+        If oBook.RenamePage(sName) Then
+            oBook.Save()
+        Else
+            MsgBox(TL("A page is named %1 already.", sName), MsgBoxStyle.Exclamation)
+        End If
+    End Sub
+
+    Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
+        Dim oBook As Object = ChartBook("mnuPopupChartBookDeleteClick")
+        If oBook Is Nothing Then Exit Sub
+        oBook.DeletePage()
+        oBook.Save()
+    End Sub
+
+    ''' <summary>
+    ''' The current page's layouts, one a printed page, in a print preview; the chart window shows
+    ''' each layout while it is drawn, then its own chart again.
+    ''' </summary>
+    Public Sub mnuPopupChartBookPrintClick() Implements IVTMDIMain.mnuPopupChartBookPrintClick
+        Dim oBook As Object = ChartBook("mnuPopupChartBookPrintClick")
+        If oBook Is Nothing OrElse oBook.CurrentPage Is Nothing OrElse moChartViews.Count = 0 Then Exit Sub
+        Dim asLayouts() As String = CType(oBook.CurrentPage.Layouts, List(Of String)).ToArray()
+        If asLayouts.Length = 0 Then Exit Sub
+        Dim sSymbol As String = msChartSymbol
+        Dim nLayout As Integer
+        Using oDocument As New Printing.PrintDocument With {.DocumentName = CStr(oBook.CurrentPage.Name)}
+            AddHandler oDocument.BeginPrint, Sub() nLayout = 0
+            AddHandler oDocument.PrintPage, Sub(sender As Object, e As Printing.PrintPageEventArgs)
+                                                Dim asLayout() As String = asLayouts(nLayout).Split("|"c)
+                                                txtSymbolKeyPress(asLayout(0))
+                                                Dim oView As CChartView = moChartViews.Values.First()
+                                                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+                                                oView.Chart.Template = oTemplates.GetTemplateEx(asLayout(1), True)
+                                                oView.Chart.NumRec = CInt(asLayout(2))
+                                                Using oImage As New Bitmap(e.MarginBounds.Width, e.MarginBounds.Height)
+                                                    Using oGraphics As Graphics = Graphics.FromImage(oImage)
+                                                        oView.Picture.GraphicsObject = oGraphics
+                                                        oView.Picture.Render()
+                                                        oView.Picture.GraphicsObject = Nothing
+                                                    End Using
+                                                    e.Graphics.DrawImage(oImage, e.MarginBounds.Location)
+                                                End Using
+                                                e.Graphics.DrawString(asLayout(0), SystemFonts.DefaultFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top - 20)
+                                                nLayout += 1
+                                                e.HasMorePages = nLayout < asLayouts.Length
+                                            End Sub
+            Using frm As New PrintPreviewDialog With {.Document = oDocument}
+                frm.ShowDialog(CType(moUI, IWin32Window))
+            End Using
+        End Using
+        If sSymbol.Length > 0 Then txtSymbolKeyPress(sSymbol)
+    End Sub
+
+    ''' <summary>
+    ''' Test > Chart Book: the test profile's first two symbols charted and added to a new page,
+    ''' the page copied and renamed, the book kept and read again as it was, the pages deleted.
+    ''' </summary>
+    Private Sub TestChartBook(ByVal oTesting As IOTTesting, ByVal sProfile As String, ByVal colFailed As List(Of String))
+        Dim oBook As Object = ChartBook("mnuTestChartBookClick")
+        Dim nPages As Integer = oBook.Pages.Count
+        mnuPopupChartBookNewPageClick()
+        For Each sSymbol As String In {"TEST0", "TEST1"}
+            txtSymbolKeyPress(sSymbol)
+            mnuPopupChartBookAddClick()
+        Next
+        Dim sPage As String = CStr(oBook.CurrentPage.Name)
+        If Not CType(oBook.CurrentPage.Layouts, List(Of String)).Select(Function(s) s.Split("|"c)(0)).SequenceEqual({"TEST0", "TEST1"}) Then colFailed.Add(TL("Add Layout: the page holds %1", String.Join(", ", oBook.CurrentPage.Layouts)))
+        mnuPopupChartBookCopyLayoutClick()
+        If Not oBook.RenamePage("Test Book Copy") Then colFailed.Add(TL("Rename: refused"))
+        oBook.Save()
+        Dim oRead As Object = CoreObject("CBook", "mnuTestChartBookClick")
+        oRead.Load()
+        Dim nCopy As Integer = CType(oRead.Pages, IList).Cast(Of Object).ToList().FindIndex(Function(o) CStr(o.Name) = "Test Book Copy")
+        If oRead.Pages.Count <> nPages + 2 OrElse nCopy < 0 OrElse oRead.Pages(nCopy).Layouts.Count <> 2 Then colFailed.Add(TL("The book is not kept: %1 pages", oRead.Pages.Count))
+        mnuPopupChartBookDeleteClick()
+        oBook.CurrentIndex = CType(oBook.Pages, IList).Cast(Of Object).ToList().FindIndex(Function(o) CStr(o.Name) = sPage)
+        mnuPopupChartBookDeleteClick()
+        If oBook.Pages.Count <> nPages Then colFailed.Add(TL("Delete: %1 pages are left", oBook.Pages.Count))
+    End Sub
+
+End Class
