@@ -209,9 +209,9 @@ Public Module modAIUtils
                 If Not oPlottable Is Nothing Then
                     Dim nNumber As Integer = CInt(oRow("Number"))
                     If dtParams.Select("Number = " & nNumber).Length <> oPlottable.NumParameters Then
-                        oConn.ExecuteNonQuery("DELETE FROM [" & sUniqueID & "_SystemParams] WHERE [Number] = " & nNumber)
+                        oConn.ExecuteNonQuery("PARAMETERS [parNumber] Long; DELETE FROM [" & sUniqueID & "_SystemParams] WHERE [Number] = [parNumber]", nNumber)
                         For nParam As Integer = 0 To oPlottable.NumParameters - 1
-                            oConn.ExecuteNonQuery("INSERT INTO [" & sUniqueID & "_SystemParams] ([Number], [Parameter], [ParameterName], [Value]) VALUES (" & nNumber & ", " & nParam & ", '" & modDBUtils.SQLFixup(oPlottable.ParameterName(nParam)) & "', " & modDBUtils.NumericToUS(oPlottable.ParameterValue(nParam)) & ")")
+                            oConn.ExecuteNonQuery("PARAMETERS [parNumber] Long, [parParameter] Long, [parName] Text, [parValue] Double; INSERT INTO [" & sUniqueID & "_SystemParams] ([Number], [Parameter], [ParameterName], [Value]) VALUES ([parNumber], [parParameter], [parName], [parValue])", nNumber, nParam, oPlottable.ParameterName(nParam), oPlottable.ParameterValue(nParam))
                         Next nParam
                     End If
                     oPlottable.Dispose()

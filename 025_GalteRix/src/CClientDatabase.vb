@@ -119,7 +119,7 @@ Public Class CClientDatabase
     ''' The symbol's row of the Symbols table: its identity, name, class and industry group codes.
     ''' </summary>
     Public Function GetSymbolInfo(ByVal sSymbol As String, ByRef tInfo As TypeHistoryInfo) As Boolean
-        Dim oTable As DataTable = GetDataTable("SELECT * FROM [Symbols] WHERE [Symbol] = '" & VTUtility80.modDBUtils.SQLFixup(sSymbol) & "'", "Symbols")
+        Dim oTable As DataTable = GetDataTable("PARAMETERS [parSymbol] Text; SELECT * FROM [Symbols] WHERE [Symbol] = [parSymbol]", "Symbols", sSymbol)
         If oTable.Rows.Count = 0 Then Return False
         tInfo = New TypeHistoryInfo
         tInfo.tSymbol = SymbolFromRow(oTable.Rows(0), mnSymbolType)

@@ -314,7 +314,7 @@ Public Class CFileDatabase
     Public Function GetFieldDouble(ByVal tSymbol As TypeSymbol, ByVal sField As String, ByRef dValue As Double) As Boolean
         Dim oDB As CClientDatabase = GetSymbolsDatabase(CountryOf(tSymbol), If(tSymbol.nType = 0, enuSymbolType.enuSymbolTypeStock, tSymbol.nType))
         If oDB Is Nothing OrElse Not oDB.FieldExists("Symbols", sField) Then Return False
-        Dim oValue As Object = oDB.ExecuteScalar("SELECT [" & sField & "] FROM [Symbols] WHERE [Symbol] = '" & VTUtility80.modDBUtils.SQLFixup(tSymbol.sSymbol) & "'")
+        Dim oValue As Object = oDB.ExecuteScalar("PARAMETERS [parSymbol] Text; SELECT [" & sField & "] FROM [Symbols] WHERE [Symbol] = [parSymbol]", tSymbol.sSymbol)
         If oValue Is Nothing OrElse IsDBNull(oValue) Then Return False
         dValue = CDbl(oValue)
         Return True

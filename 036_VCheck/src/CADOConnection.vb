@@ -96,15 +96,32 @@ Namespace Global.VTUtility80
             Return modDBUtils.DAOTableExists(moDB, sTableName)
         End Function
 
-        ''' <summary>Runs a statement that returns no rows and returns the number of rows it changed.</summary>
-        Public Function ExecuteNonQuery(ByVal sSQL As String) As Integer
-            moDB.Execute(sSQL)
-            Return moDB.RecordsAffected
+        ''' <summary>
+        ''' Runs a statement that returns no rows and returns the number of rows it changed. A
+        ''' statement that declares PARAMETERS takes their values in order.
+        ''' </summary>
+        Public Function ExecuteNonQuery(ByVal sSQL As String, ByVal ParamArray aoValues() As Object) As Integer
+            If aoValues.Length = 0 Then
+                moDB.Execute(sSQL)
+                Return moDB.RecordsAffected
+            End If
+            Dim oQuery As dao.QueryDef = ParameterQuery(sSQL, aoValues)
+            oQuery.Execute()
+            Return oQuery.RecordsAffected
+        End Function
+
+        ''' <summary>A temporary query of the statement, with its PARAMETERS set in order.</summary>
+        Private Function ParameterQuery(ByVal sSQL As String, ByVal aoValues() As Object) As dao.QueryDef
+            Dim oQuery As dao.QueryDef = moDB.CreateQueryDef("", sSQL)
+            For nParam As Integer = 0 To aoValues.Length - 1
+                oQuery.Parameters(nParam).Value = aoValues(nParam)
+            Next nParam
+            Return oQuery
         End Function
 
         ''' <summary>The first column of the first row of a query; Nothing when it returns no rows.</summary>
-        Public Function ExecuteScalar(ByVal sSQL As String) As Object
-            Dim oTable As DataTable = GetDataTable(sSQL, "")
+        Public Function ExecuteScalar(ByVal sSQL As String, ByVal ParamArray aoValues() As Object) As Object
+            Dim oTable As DataTable = GetDataTable(sSQL, "", aoValues)
             If oTable.Rows.Count = 0 OrElse oTable.Columns.Count = 0 Then Return Nothing
             Return oTable.Rows(0)(0)
         End Function
@@ -118,7 +135,7 @@ Namespace Global.VTUtility80
         ''' The rows of a query, as a table named sTableName. Each column takes the type of its
         ''' values (Object when the query returns no rows).
         ''' </summary>
-        Public Function GetDataTable(ByVal sSQL As String, ByVal sTableName As String) As DataTable
+        Public Function GetDataTable(ByVal sSQL As String, ByVal sTableName As String, ByVal ParamArray aoParameters() As Object) As DataTable
             ' Like a data adapter, it opens a closed connection for the query and closes it again.
             Dim bOpened As Boolean = (moDB Is Nothing)
             If bOpened Then Open()
@@ -128,7 +145,7 @@ Namespace Global.VTUtility80
             Dim aoValues() As Object
 
             Try
-                oRecordset = moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenSnapshot)
+                oRecordset = If(aoParameters.Length = 0, moDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenSnapshot), ParameterQuery(sSQL, aoParameters).OpenRecordset())
                 For nField = 0 To oRecordset.Fields.Count - 1
                     oTable.Columns.Add(oRecordset.Fields(nField).Name, GetType(Object))
                 Next nField
@@ -247,7 +264,7 @@ Namespace Global.VTUtility80
 
         ''' <summary>The columns of a table as the engine declares them: name, type and pk.</summary>
         Private Function TableColumns(ByVal sTableName As String) As DataTable
-            Return GetDataTable("SELECT name, type, pk FROM pragma_table_info('" & modDBUtils.SQLFixup(sTableName) & "')", sTableName)
+            Return GetDataTable("PARAMETERS [parTable] Text; SELECT name, type, pk FROM pragma_table_info([parTable])", sTableName, sTableName)
         End Function
 
         Private Function FindColumn(ByVal oColumns As DataTable, ByVal sFieldName As String) As DataRow

@@ -96,15 +96,20 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The script IDE (028 VTVBA80), made on first use with the shipped scripts (AppPath\VBA) built; it
-    ''' opens on a script. Without the Pro licence (037 CSecurity.AuthorizedPRO) the scripts open
-    ''' read-only.
+    ''' The script IDE (028 VTVBA80), made at the program's start with its global scripts built.
+    ''' </summary>
+    Private Sub StartScriptIDE()
+        If VTVBA80.goIDE IsNot Nothing Then Exit Sub
+        Dim oIDE As New VTVBA80.CIDE
+        oIDE.InitCompileGlobals()
+    End Sub
+
+    ''' <summary>
+    ''' The script IDE opens on a script. Without the Pro licence (037 CSecurity.AuthorizedPRO) the
+    ''' scripts open read-only.
     ''' </summary>
     Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
-        If VTVBA80.goIDE Is Nothing Then
-            Dim oIDE As New VTVBA80.CIDE
-            If IO.Directory.Exists(IO.Path.Combine(msAppPath, "VBA")) Then oIDE.InitCompileGlobals()
-        End If
+        StartScriptIDE()
         VTVBA80.goIDE.ShowIDE(AuthorizedPRO)
     End Sub
 

@@ -58,6 +58,8 @@ Partial Public Class CVTMDIMain
         ' The pattern engine (goPatternMgr) with its finders, under the licence the brokerage engine holds.
         Dim oPatternMgr As New CPatternManager
         oPatternMgr.Initialize()
+        ' The script IDE (goIDE), which builds the strategies', scans' and indicators' scripts.
+        StartScriptIDE()
         ' The voting engine with the plug-ins of the program's Dlls, Plugins and SDK folders, under
         ' the same licence.
         VTVotingEngine80.CVotingEngineLib.Initialize(msAppPath, "VelmeVik.Log", New SortedList)

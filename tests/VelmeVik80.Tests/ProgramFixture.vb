@@ -26,6 +26,9 @@ Public Class ProgramFixture
         ' A manual as installed in AppPath\Manuals, which Help > Manuals lists.
         IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "Manuals"))
         IO.File.WriteAllText(IO.Path.Combine(AppDir, "Manuals", "Guide.pdf"), "%PDF-1.4")
+        ' A script as shipped in AppPath\VBA, which the script IDE builds at the program's start.
+        IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "VBA", "Indicators"))
+        IO.File.WriteAllText(IO.Path.Combine(AppDir, "VBA", "Indicators", "Range.txt"), "#Indicator" & vbCrLf & "Return High - Low")
         ' A symbol list as shipped in AppPath\Lists\US, which File > Import Symbols lists.
         IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "Lists", "US"))
         Dim oList As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(IO.Path.Combine(AppDir, "Lists", "US", "Dow.vtp"), ";LANGID=0x0409;CP=1252;COUNTRY=0")

@@ -151,14 +151,10 @@ Public Class ProgramTests
         Assert.Equal(240, Ini.LoadData("frmDirectX_1", "Height", 0))
     End Sub
 
-    ''' Edit > VBA makes the script IDE, builds the shipped scripts (AppPath\VBA) and opens the IDE on
-    ''' a script; without the Pro licence it is read-only.
+    ''' Edit > VBA opens the script IDE, which built the shipped scripts (AppPath\VBA) at the start,
+    ''' on a script; without the Pro licence it is read-only.
     <Fact>
     Public Sub EditVBAOpensTheScriptIDEOnAScript()
-        Dim sScripts As String = IO.Path.Combine(P.AppDir, "VBA", "Indicators")
-        IO.Directory.CreateDirectory(sScripts)
-        IO.File.WriteAllText(IO.Path.Combine(sScripts, "Range.txt"), "#Indicator" & vbCrLf & "Return High - Low")
-
         P.UI(Sub() P.Core.mnuEditVBAClick())
         Dim asIDE() As String = P.UI(Function()
                                            Dim frmIDE As Form = Application.OpenForms.Cast(Of Form).First(Function(f) f.Name = "frmIDE")

@@ -32,13 +32,14 @@ Partial Public Class ProgramTests
         Assert.Contains("VTMeasure80.CMeasureVelocity", VTVotingEngine80.modSDK.gcolAllMeasurements.Values.Cast(Of String).ToList)
     End Sub
 
-    ''' Edit > VBA, on its first use, builds the user's scripts: one that does not compile is listed
-    ''' in the IDE with its file and line, and without the Pro licence the IDE cannot save or build.
+    ''' The script IDE, made anew (as at the program's start), builds the user's scripts: one that does
+    ''' not compile is listed in the IDE with its file and line, and without the Pro licence the IDE
+    ''' cannot save or build.
     <Fact>
     Public Sub EditVBABuildsTheUsersScriptAndListsItsErrorByLine()
         Dim sScripts As String = Path.Combine(P.AppDir, "VBA", "Indicators")
-        Directory.CreateDirectory(sScripts)
         File.WriteAllText(Path.Combine(sScripts, "Broken.txt"), "#Indicator" & vbCrLf & "Return High - Factor")
+        P.UI(Sub() VTVBA80.goIDE.Dispose())
         Try
             P.UI(Sub() P.Core.mnuEditVBAClick())
             Dim asIDE() As String = P.UI(Function()
@@ -49,9 +50,13 @@ Partial Public Class ProgramTests
             Assert.Contains("The Pro licence is needed to change and build scripts.", asIDE(0))
             Assert.Equal({"False", "False"}, asIDE.Skip(1).ToArray)
         Finally
-            ' The next use of Edit > VBA makes the IDE again.
+            ' The IDE is made again without the broken script.
             File.Delete(Path.Combine(sScripts, "Broken.txt"))
-            P.UI(Sub() VTVBA80.goIDE.Dispose())
+            P.UI(Sub()
+                     VTVBA80.goIDE.Dispose()
+                     P.Core.mnuEditVBAClick()
+                     Application.OpenForms.Cast(Of Form).First(Function(f) f.Name = "frmIDE").Close()
+                 End Sub)
         End Try
     End Sub
 End Class

@@ -32,6 +32,39 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' A technical scan of Edit > Symbol List in the program as it started: the script IDE made at
+    ''' the start builds the rule's formula, and only the symbol whose last close passes it stays.
+    ''' </summary>
+    <Fact>
+    Public Sub EditSymbolListTechnicalScanIsBuiltByTheProgramsScriptIDE()
+        InstallOmniData()
+        P.UI(Sub() P.Core.mnuEditSymbolListClick())
+        Dim asPassed() As String = P.UI(Function()
+                                       For Each oData In {New With {.sSymbol = "TTA", .fClose = 12.0F}, New With {.sSymbol = "TTB", .fClose = 8.0F}}
+                                           Dim atBars(1) As GalteRix.TypeBar
+                                           atBars(0).dDate = Date.Today.AddDays(-1) : atBars(0).tQuote.fClose = 10.5F
+                                           atBars(1).dDate = Date.Today : atBars(1).tQuote.fClose = oData.fClose
+                                           GalteRix.modDataGlobal.SaveNewHistory(New GalteRix.TypeSymbol(oData.sSymbol, "US", "NYSE", VTBase80.enuSymbolType.enuSymbolTypeStock), atBars, 2, True)
+                                       Next
+                                       Dim oLists As GalteRix.ctlOmniScans = SymbolListsWindow()
+                                       oLists.SelectItem(GalteRix.CSymbolListManager.MYSYMBOLS_FOLDER_NAME)
+                                       oLists.NewList("Pair")
+                                       oLists.AddSymbols(New String() {"TTA", "TTB"})
+                                       oLists.NewFolder("Technical")
+                                       oLists.NewList("Above 10")
+                                       oLists.AddStartList("Pair")
+                                       oLists.AddRule("Close > 10", True)
+                                       oLists.RunScan()
+                                       Dim asSymbols() As String = oLists.ListedSymbols()
+                                       If oLists.SelectItem("Technical") Then oLists.DeleteSelected(True)
+                                       If oLists.SelectItem("Pair") Then oLists.DeleteSelected(True)
+                                       oLists.FindForm().Close()
+                                       Return asSymbols
+                                   End Function)
+        Assert.True({"TTA"}.SequenceEqual(asPassed), LogText())
+    End Sub
+
+    ''' <summary>
     ''' OmniData installed in the program's folder (its US stocks database), once.
     ''' </summary>
     Private Sub InstallOmniData()
@@ -40,12 +73,15 @@ Partial Public Class ProgramTests
         Directory.CreateDirectory(Path.GetDirectoryName(sDatabase))
         Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(sDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
         For Each sSQL As String In New String() {
-            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Type] SHORT, [Status] TEXT(1))",
+            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [OmniDataClass] TEXT(10), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG)",
+            "INSERT INTO [Symbols] ([Symbol],[Country],[Exchange],[Type],[Status]) VALUES ('TTA', 'US', 'NYSE', 1, 'A')",
+            "INSERT INTO [Symbols] ([Symbol],[Country],[Exchange],[Type],[Status]) VALUES ('TTB', 'US', 'NYSE', 1, 'A')",
             "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
             "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
             "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
             "CREATE TABLE [FundamentalCriteria] ([Abbreviation] TEXT(20), [Name] TEXT(80), [Description] TEXT(255))",
             "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(80), [Script] MEMO)",
+            "CREATE TABLE [ScanSortValues] ([ListId] LONG, [Symbol] TEXT(20), [Value] DOUBLE)",
             "CREATE TABLE [Version] ([Number] TEXT(20))",
             "INSERT INTO [Version] VALUES ('2.0')",
             "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')"}
