@@ -355,13 +355,14 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' A plot of an indicator, system or stop (oChild, a plottable) on the chart. Indicators that
-    ''' overlay prices go in the price area; the others get a pane of their own.
+    ''' overlay prices and the patterns (drawn on the bars) go in the price area; the others get a
+    ''' pane of their own.
     ''' </summary>
     Private Function IOTGraphManager_CreateSystemPlot(ByVal oDP As IOTDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sCaption As String, ByVal sName As String, ByVal nPlotType As enuPlotType, ByVal sProgId As String, ByVal oChild As Object) As IOTSystemPlotEx Implements IOTGraphManager.CreateSystemPlot
         Dim oPlot As New CSystemPlot
         Dim nArea As enuPCDChartZone
 
-        If IsPriceOverlay(oChild) Then
+        If nPlotType = enuPlotType.enuPlotTypePatterns OrElse IsPriceOverlay(oChild) Then
             nArea = enuPCDChartZone.enuChartZonePricePlot
         Else
             nArea = IOTPicture_GetPlotArea(sCaption, nPlotType)

@@ -60,14 +60,15 @@ Friend Class CSystemPlot
     End Sub
 
     ''' <summary>
-    ''' Clears what the plot drew; without bGraphsOnly it also lets go of its buffers and graphs.
+    ''' Clears what the plot drew; without bGraphsOnly it also lets go of its buffers and graphs
+    ''' (which leave the chart with it).
     ''' </summary>
     Friend Sub Terminate(ByVal bGraphsOnly As Boolean) Implements IOTSystemPlotEx.Terminate
         If moPicture Is Nothing Then Exit Sub
         ClearPlot()
         If bGraphsOnly Then Exit Sub
-        For Each oGraph As IOTGraph In mcolGraphs
-            oGraph.Terminate()
+        For Each oGraph As Object In mcolGraphs
+            moManager.DeleteGraph(oGraph)
         Next
         mcolGraphs.Clear()
         moPicture.DestroyBuffer(mnBuffer)

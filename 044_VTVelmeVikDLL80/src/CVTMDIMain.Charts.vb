@@ -57,6 +57,7 @@ Partial Public Class CVTMDIMain
         ' The template's plots again, on these bars (an indicator within the prices goes over them).
         oView.Chart.Template = oView.Chart.Template
         LoadChartGraphs(oView)
+        ShowChartPatterns(nWindowID)
         oView.Window.Invalidate()
     End Sub
 

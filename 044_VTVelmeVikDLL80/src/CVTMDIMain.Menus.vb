@@ -234,7 +234,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
-        NotJoined("mnuViewPatternsFeatureClick", "039 VTCore80 (the charts' patterns feature)")
+        TogglePatternsFeature()
     End Sub
 
     Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick

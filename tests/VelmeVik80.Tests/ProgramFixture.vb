@@ -32,6 +32,12 @@ Public Class ProgramFixture
         oList.Execute("CREATE TABLE [FocusList] ([Symbol] TEXT(20), [Country] TEXT(5), [ExchangeName] TEXT(20), [Type] SHORT)")
         oList.Execute("INSERT INTO [FocusList] VALUES ('DD', 'US', 'NYSE', 1)")
         oList.Close()
+        ' The pattern classifications shipped in AppPath\Database (a gap down's hits and average profit).
+        IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, "Database"))
+        Dim oPatterns As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(IO.Path.Combine(AppDir, "Database", "Assistants.otd"), ";LANGID=0x0409;CP=1252;COUNTRY=0")
+        oPatterns.Execute("CREATE TABLE [Classifications] ([PatternName] TEXT(50), [PatternKey] TEXT(50), [Hits] LONG, [AvgProfit] SINGLE)")
+        oPatterns.Execute("INSERT INTO [Classifications] VALUES ('Gap', '-_D_0_0', 12, 9)")
+        oPatterns.Close()
         ' The launcher's part is loaded first, so that CreateObject finds CVTLaunch among the loaded parts.
         Dim tLauncher As Type = GetType(VTVelmeVikDLL80.CVTLaunch)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VelmeVik80.exe"), IO.Path.Combine(AppDir, "VelmeVik80.exe"))
