@@ -35,7 +35,8 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The chart window's chart shows the charted symbol of the open profile (once): its data (loaded
-    ''' and, while the feed is connected, opened on it) and the graphs kept for it.
+    ''' and, while the feed is connected, opened on it), the graphs kept for it and, while View >
+    ''' Patterns Feature is ticked, its patterns.
     ''' </summary>
     Private Sub ShowChartSymbol(ByVal nWindowID As Short)
         Dim oView As CChartView = Nothing
