@@ -146,15 +146,22 @@ Partial Public Class ProgramTests
                        Member(Of Button)(oList, "cmdOK").PerformClick()
                        Return True
                    End Function)
+        ' The analysis stores the symbol in the strategy's focus-list table once it has analysed it.
+        Dim sStored As String = Nothing
         dEnd = Now.AddSeconds(30)
-        Do Until LogText().Contains("ROT: Analyzing") OrElse Now > dEnd
+        Do Until sStored IsNot Nothing OrElse Now > dEnd
             Threading.Thread.Sleep(100)
+            sStored = P.UI(Function()
+                               Dim oDB As DAO.Database = VTUtility80.modUtilityMain.goGlobals.gdbProfile
+                               If Not VTUtility80.modDBUtils.DAOTableExists(oDB, "FocusList_Rotation_2_1") Then Return Nothing
+                               Dim rs As DAO.Recordset = oDB.OpenRecordset("SELECT [Symbol] FROM [FocusList_Rotation_2_1]")
+                               Dim sSymbol As String = If(rs.EOF, Nothing, CStr(rs.Fields(0).Value))
+                               rs.Close()
+                               Return sSymbol
+                           End Function)
         Loop
         P.UI(Sub() VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing))
-        Dim rs As DAO.Recordset = P.UI(Function() VTUtility80.modUtilityMain.goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol] FROM [FocusList_Rotation_2_1]"))
-        Assert.False(rs.EOF, LogText())
-        Assert.Equal("ROT", CStr(rs.Fields(0).Value))
-        rs.Close()
+        Assert.True(sStored = "ROT", LogText())
     End Sub
 
 End Class
