@@ -1,13 +1,15 @@
 Imports System.Runtime.Remoting.Messaging
 Imports System.Runtime.Remoting.Proxies
 
-''' Stands in for an interface the client is handed by the program (OT utility, process status,
-''' symbol, window): it records each call and answers through a handler set for that member, which
-''' may also fill ByRef arguments, else with the default of the member's type.
+''' Stands in for an interface a broker client is handed by the program (OT utility, process status,
+''' a symbol's information, window): it records each call with its arguments and answers the value
+''' set for that member, or what its handler returns (a handler may fill ByRef arguments), else the
+''' default of the member's type.
 Public Class CFake(Of T)
     Inherits RealProxy
 
     Public ReadOnly Calls As New List(Of String)
+    Public ReadOnly Answers As New Dictionary(Of String, Object)
     Public ReadOnly Handlers As New Dictionary(Of String, Func(Of Object(), Object))
 
     Public Sub New()
@@ -32,7 +34,7 @@ Public Class CFake(Of T)
         End SyncLock
         If Handlers.TryGetValue(oMethod.Name, fnHandler) Then
             oResult = fnHandler(aoArgs)
-        ElseIf oMethod.ReturnType.IsValueType AndAlso oMethod.ReturnType IsNot GetType(Void) Then
+        ElseIf Not Answers.TryGetValue(oMethod.Name, oResult) AndAlso oMethod.ReturnType.IsValueType AndAlso oMethod.ReturnType IsNot GetType(Void) Then
             oResult = Activator.CreateInstance(oMethod.ReturnType)
         End If
         Return New ReturnMessage(oResult, aoArgs, aoArgs.Length, oCall.LogicalCallContext, oCall)
