@@ -9,7 +9,8 @@ Imports VTGeneticAlgorithmSolver80
 ''' The settings of a GA block: its genes (ctlAIEditor), how the genetic algorithm runs
 ''' (population, survivors, iterations, mutation rate, bins, which sides, what fitness, don't-care
 ''' genes, retraining) and the two stops that end the trades it learns from (their parameters).
-''' The GA and stops given are edited on copies; GetValues hands the edits back after OK.
+''' The GA and stops given are edited on copies; GetValues hands the edits back after OK. Reset
+''' deletes the GA's knowledge bases and/or data samples at once, as chosen in frmGAReset (005).
 ''' </summary>
 Public Class frmBlockGASignals
     Inherits VTBase80.frmBase
@@ -31,6 +32,7 @@ Public Class frmBlockGASignals
     Friend grdStops As New DataGridView
     Friend cmdOK As New Button
     Friend cmdCancel As New Button
+    Friend WithEvents cmdReset As New Button
 
     Private mbBlockReadOnly As Boolean
     Private msPath As String = ""
@@ -89,7 +91,9 @@ Public Class frmBlockGASignals
         cmdCancel.DialogResult = DialogResult.Cancel
         AcceptButton = cmdOK
         CancelButton = cmdCancel
-        Controls.AddRange(New Control() {tabSettings, cmdOK, cmdCancel})
+        cmdReset.SetBounds(8, 346, 75, 25)
+        cmdReset.Anchor = AnchorStyles.Bottom Or AnchorStyles.Left
+        Controls.AddRange(New Control() {tabSettings, cmdOK, cmdCancel, cmdReset})
     End Sub
 
     Private Shared Sub AddField(ByVal oPage As TabPage, ByVal oField As Control, ByVal nRow As Integer, ByVal nMin As Integer, ByVal nMax As Integer)
@@ -121,6 +125,7 @@ Public Class frmBlockGASignals
         chkReRun.Text = TL("Train again on the next analysis")
         cmdOK.Text = TL("OK")
         cmdCancel.Text = TL("Cancel")
+        cmdReset.Text = TL("&Reset...")
     End Sub
 
     ''' <summary>True shows the settings without letting them change (OK then cancels).</summary>
@@ -130,7 +135,7 @@ Public Class frmBlockGASignals
         End Get
         Set(ByVal value As Boolean)
             mbBlockReadOnly = value
-            For Each oControl As Control In New Control() {nudPopulation, nudSurvivors, nudIterations, nudMutation, nudDiscretization, cboRunFor, cboFitness, chkDontCare, chkReRun}
+            For Each oControl As Control In New Control() {nudPopulation, nudSurvivors, nudIterations, nudMutation, nudDiscretization, cboRunFor, cboFitness, chkDontCare, chkReRun, cmdReset}
                 oControl.Enabled = Not value
             Next oControl
             grdStops.ReadOnly = value
@@ -176,6 +181,25 @@ Public Class frmBlockGASignals
         Next oStop
         grdStops.DataSource = mdtStops
         If grdStops.Columns.Contains("Index") Then grdStops.Columns("Index").Visible = False
+    End Sub
+
+    ''' <summary>
+    ''' The user picks what to delete of what the GA has (its rules tables, its samples table) and
+    ''' confirms it; the tables go from the strategy database at once. The block sees missing
+    ''' samples when its dialog closes.
+    ''' </summary>
+    Private Sub cmdReset_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdReset.Click
+        Dim bLong, bShort, bSamples As Boolean
+        Dim bDeleteKBs, bDeleteSamples As Boolean
+
+        moGA.CheckKBs(bLong, bShort, bSamples)
+        Using fc As New frmGAReset
+            fc.Initialize(bLong Or bShort, bSamples)
+            If fc.ShowDialog() <> DialogResult.OK Then Exit Sub
+            fc.GetValues(bDeleteKBs, bDeleteSamples)
+        End Using
+        If bDeleteKBs Then moGA.DeleteKBs()
+        If bDeleteSamples Then moGA.DeleteSamples()
     End Sub
 
     Private Shared Sub SetValue(ByVal nud As NumericUpDown, ByVal nValue As Decimal)

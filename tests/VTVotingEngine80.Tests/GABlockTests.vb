@@ -87,4 +87,50 @@ Public Class GABlockTests
         End Using
     End Sub
 
+    ''' The GA block's settings (behind its licence, as its dialog opens them on the block's GA):
+    ''' Reset offers what the GA has, asks to confirm, and deletes the knowledge bases chosen from
+    ''' the strategy file while the samples stay.
+    <Fact>
+    Public Sub GASettingsResetDeletesTheChosenKnowledgeBases()
+        Using oFolder As New CEngineFolder(False)
+            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+            Dim sLearner As String = oFolder.NewGAStrategy("Learner", "Trend ST", "Velocity")
+            Dim oGA As New CGeneticAlgorithm("GA", 2, sLearner)
+            oGA.CreateDataTable(2)
+            oGA.CreateRulesTable(True, 2)
+            Dim sQuestion As String = ""
+            Dim bBothOffered As Boolean
+
+            Using oForm As New frmBlockGASignals
+                oForm.Initialize(sLearner, "GA", New Collection, Nothing, Nothing, oGA, "", "", "")
+                oForm.Show()
+                Dim oTimer As New Timer With {.Interval = 200}
+                AddHandler oTimer.Tick,
+                    Sub()
+                        Dim oReset As frmGAReset = Application.OpenForms.OfType(Of frmGAReset)().FirstOrDefault(Function(f) f.Visible)
+                        Dim oBox As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f IsNot oForm AndAlso f IsNot oReset)
+                        If oBox IsNot Nothing Then
+                            sQuestion = oBox.Text
+                            oBox.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick()
+                        ElseIf oReset IsNot Nothing AndAlso sQuestion = "" Then
+                            bBothOffered = oReset.Controls("chkResetKBs").Enabled And oReset.Controls("chkResetSamples").Enabled
+                            CType(oReset.Controls("chkResetKBs"), CheckBox).Checked = True
+                            oReset.BeginInvoke(New MethodInvoker(AddressOf oReset.cmdOK.PerformClick))
+                        End If
+                    End Sub
+                oTimer.Start()
+                oForm.cmdReset.PerformClick()
+                oTimer.Stop()
+            End Using
+
+            Dim bLong, bShort, bSamples As Boolean
+            oGA.CheckKBs(bLong, bShort, bSamples)
+            Assert.True(bBothOffered)
+            Assert.Equal("Reset", sQuestion)
+            Assert.False(bLong)
+            Assert.True(bSamples)
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
 End Class
