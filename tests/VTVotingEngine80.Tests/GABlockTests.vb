@@ -133,4 +133,49 @@ Public Class GABlockTests
         End Using
     End Sub
 
+    ''' The GA block's own training, as its rerun pass runs it behind its licence check: on the
+    ''' samples a data pass stored (long trades pay only when the first gene is high), the block's
+    ''' GA typed from its genes is run, its rules saved to the strategy file, and the block loads
+    ''' them back, all profitable.
+    <Fact>
+    Public Sub GABlockTrainsItsGAAndLoadsTheRulesBack()
+        Using oFolder As New CEngineFolder(False)
+            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+            Dim sLearner As String = oFolder.NewGAStrategy("Learner", "Trend ST", "Velocity")
+            Dim oBlock As New CBlockGASignals With {.UniqueID = "GA"}
+            oBlock.LoadSettings(sLearner, "", "", "")
+            Dim oFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim oGA As CGeneticAlgorithm = CType(GetType(CBlockGASignals).GetField("moGeneticAlgorithm", oFlags).GetValue(oBlock), CGeneticAlgorithm)
+            Dim colGenes As Collection = CType(GetType(CBlockGASignals).GetField("mcolGenes", oFlags).GetValue(oBlock), Collection)
+
+            Const NUM_SAMPLES As Integer = 600
+            Dim oRandom As New Random(7)
+            Dim afData(2, NUM_SAMPLES - 1) As Single, asInfo(1, NUM_SAMPLES - 1) As String
+            Dim afLong(6, NUM_SAMPLES - 1) As Single, afShort(6, NUM_SAMPLES - 1) As Single
+            For n As Integer = 0 To NUM_SAMPLES - 1
+                afData(1, n) = CSng(oRandom.NextDouble * 100)
+                afData(2, n) = CSng(oRandom.NextDouble * 100)
+                asInfo(0, n) = "ABC" : asInfo(1, n) = "2023-01-02"
+                afLong(1, n) = If(afData(1, n) > 75, 5, -1) : afLong(2, n) = afLong(1, n)
+            Next
+            oGA.CreateDataTable(2)
+            oGA.SaveDataToTable(afData, asInfo, afLong, afShort, New Integer(NUM_SAMPLES - 1) {})
+            oGA.RunFor = CGeneticAlgorithm.enuRunFor.rfLong
+            oGA.PopulationSize = 40 : oGA.NoOfRules = 10 : oGA.Iterations = 5 : oGA.Discretization = 4
+
+            GetType(CBlockGASignals).GetMethod("SetGeneTypes", oFlags).Invoke(oBlock, Nothing)
+            Using oRun As New frmGARun(oGA)
+                oRun.Show()
+                Assert.True(oRun.Run(oGA, modAIUtils.GetSignalTypes(colGenes), False))
+            End Using
+            GetType(CBlockGASignals).GetMethod("GetRules", oFlags).Invoke(oBlock, Nothing)
+
+            Dim atRules() As CChromosome = CType(GetType(CBlockGASignals).GetField("matLongRules", oFlags).GetValue(oBlock), CChromosome())
+            Assert.True(atRules.Length > 0)
+            Assert.Equal(oGA.CountRules(True), atRules.Length)
+            Assert.All(atRules, Sub(oRule) Assert.True(oRule.Profit > 0))
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
 End Class
