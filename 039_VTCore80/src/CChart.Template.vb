@@ -60,9 +60,10 @@ Partial Public Class CChart
         End If
 
         If bPlots Or nUpdate = CChartTemplate.enuTemplateUpdate.enuAllPlots Then
-            ' The template's plots that are on replace the chart's.
+            ' The template's plots that are on replace those made from it (a plottable's ProgID);
+            ' the plots that others add to the chart (its patterns) stay.
             For Each oPlot As IOTSystemPlotEx In New List(Of IOTSystemPlotEx)(mcolPlots)
-                IOTGraphManager_DeleteSystemPlot(oPlot)
+                If oPlot.ProgID <> "" Then IOTGraphManager_DeleteSystemPlot(oPlot)
             Next
             For i As Integer = 0 To moTemplate.NumPlots - 1
                 Dim oTemplatePlot As CTemplatePlot = moTemplate.Plot(i)
