@@ -134,7 +134,16 @@ Partial Public Class CProfile
     Public Sub UpdatePlots() Implements IWorld.UpdatePlots
     End Sub
 
+    ''' <summary>
+    ''' A click on a chart's vote line goes to the strategy manager (goVote) on the bar clicked,
+    ''' with the symbol's result and the analysis's signals of the time frame (all strategies').
+    ''' </summary>
     Public Sub ClickVote(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal nRec As Integer, ByVal oDP As IOTDP, ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IWorld.ClickVote
+        If goVote Is Nothing OrElse oAnalyze Is Nothing Then Exit Sub
+        Dim tSettings As TypeAnalyzeSettings
+        GetAnalyzeSettings(Nothing, nPeriodicity, nCompression, tSettings)
+        Dim oSignals As CVotingSignalsBase = CObj(oAnalyze).SignalsPC("", nPeriodicity, nCompression)
+        CType(goVote, CStrategyBlockBase).ClickVote(nButton, nShift, "", "", oDP, goVote.GetResult(oAnalyze.Symbol, oAnalyze.Country, oAnalyze.Exchange, oAnalyze.SymbolType), oSignals, tSettings, Nothing, nPeriodicity, nCompression, nRec, "")
     End Sub
 
     Public Sub ResetDataLoadStatistics(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IWorld.ResetDataLoadStatistics

@@ -114,10 +114,19 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' A click on the chart: the graph under it is selected (the first that takes it); a right
-    ''' click keeps the selection for the context menu.
+    ''' click keeps the selection for the context menu. A click on the vote line (the signals under
+    ''' the bars) goes to the world (the strategies) on the bar under it.
     ''' </summary>
     Private Function IOTGraph_MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseDown
         mbWasRightClicked = (nButton = enuMouseButtons.enuRightButton)
+        Dim fLeft, fTop, fRight, fBottom, fTBO, fValue As Single
+        GetAreaCoordinates(enuChartArea.enuChartAreaSignals, fLeft, fTop, fRight, fBottom)
+        If mbSignalsVisible AndAlso moAnalyze IsNot Nothing AndAlso goWorld IsNot Nothing AndAlso fX >= fLeft AndAlso fX <= fRight AndAlso fY >= fTop AndAlso fY <= fBottom Then
+            ConvertCoordinates(enuChartArea.enuChartAreaSignals, False, fX, fY, fTBO, fValue)
+            Dim nRec As Integer = moDP.FindRecordByTBO(CInt(Math.Round(fTBO)))
+            If nRec >= 0 Then goWorld.ClickVote(nButton, nShift, nRec, moDP, moAnalyze, mnPeriodicity, mnCompression)
+            Return True
+        End If
         Return IOTGraphManager_MouseDown(nButton, nShift, fX, fY)
     End Function
 
