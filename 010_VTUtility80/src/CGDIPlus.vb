@@ -187,8 +187,8 @@ Partial Public Class CGDIPlus
 			'will be changing every time the user redraws the screen.
 			matScales(nScale).tDevScale.fOriginX = 0
 			matScales(nScale).tDevScale.fOriginY = 0
-			matScales(nScale).tDevScale.fWidth = moSurface.Width
-			matScales(nScale).tDevScale.fHeight = moSurface.Height
+			matScales(nScale).tDevScale.fWidth = moSurface.ClientSize.Width
+			matScales(nScale).tDevScale.fHeight = moSurface.ClientSize.Height
 
 			matScales(nScale).tUserScale.fOriginX = 0
 			matScales(nScale).tUserScale.fOriginY = 0

@@ -623,13 +623,16 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' The real-time data (020 CRTData) of the chart's symbol: its other time frames, name and
-    ''' statistics.
+    ''' statistics. The chart listens to the symbol's analysis (its vote line) while it shows it.
     ''' </summary>
     Public Property RTData() As VTProcess80.CRTData
         Get
             Return moRTData
         End Get
         Set(ByVal Value As VTProcess80.CRTData)
+            If moAnalyze IsNot Nothing Then VTProcess80.modMain.goAnalyzeServer.FreeReference(moAnalyze, Me)
+            moAnalyze = Nothing
+            If Value IsNot Nothing Then moAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference(Value.Symbol, Value.Country, Value.Exchange, Value.SymbolType, Me)
             moRTData = Value
             SetDirty("RTData")
         End Set
