@@ -18,49 +18,54 @@ Partial Public Class ProgramTests
                  NewStrategy("Prober")
                  P.Core.mnuFileNewClick(P.ProfilePath("Probes"))
              End Sub)
-        Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
-        WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
-                   Function(oDialog)
-                       Member(Of TextBox)(oDialog, "txtBars").Text = "300"
-                       Member(Of Button)(oDialog, "cmdOK").PerformClick()
-                       Return True
-                   End Function)
-        P.UI(Sub()
-                 Member(Of DataTable)(oTimeframes, "mdtData").Rows(0)("Strategies") = True
-                 Member(Of Button)(oTimeframes, "cmdOK").PerformClick()
-             End Sub)
-        Dim oVote As VTVotingEngine80.CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager)
-        Dim dEnd As Date = Now.AddSeconds(10)
-        Do Until P.UI(Function() oVote.NumPeriods > 0) OrElse Now > dEnd
-            Threading.Thread.Sleep(100)
-        Loop
+        Try
+            Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
+            WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
+                       Function(oDialog)
+                           Member(Of TextBox)(oDialog, "txtBars").Text = "300"
+                           Member(Of Button)(oDialog, "cmdOK").PerformClick()
+                           Return True
+                       End Function)
+            P.UI(Sub()
+                     Member(Of DataTable)(oTimeframes, "mdtData").Rows(0)("Strategies") = True
+                     Member(Of Button)(oTimeframes, "cmdOK").PerformClick()
+                 End Sub)
+            Dim oVote As VTVotingEngine80.CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager)
+            Dim dEnd As Date = Now.AddSeconds(10)
+            Do Until P.UI(Function() oVote.NumPeriods > 0) OrElse Now > dEnd
+                Threading.Thread.Sleep(100)
+            Loop
 
-        ' The symbol charted as the symbol box does (the chart takes its analysis), then the
-        ' strategy enabled.
-        P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("PRB", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
-        P.UI(Sub() P.Core.txtSymbolKeyPress("prb"))
-        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_1"))
-        Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function() VTProcess80.modMain.goAnalyzeServer.GetReference("PRB", "US", "NYSE", enuSymbolType.Stock, Nothing))
-        WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList",
-                   Function(oList)
-                       Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
-                       oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Prober", True})
-                       Member(Of Button)(oList, "cmdOK").PerformClick()
-                       Return True
-                   End Function)
-        dEnd = Now.AddSeconds(30)
-        Do Until P.UI(Function() oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1) IsNot Nothing) OrElse Now > dEnd
-            Threading.Thread.Sleep(100)
-        Loop
-        P.UI(Sub() VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing))
+            ' The symbol charted as the symbol box does (the chart takes its analysis), then the
+            ' strategy enabled.
+            P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("PRB", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+            P.UI(Sub() P.Core.txtSymbolKeyPress("prb"))
+            Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_1"))
+            Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function() VTProcess80.modMain.goAnalyzeServer.GetReference("PRB", "US", "NYSE", enuSymbolType.Stock, Nothing))
+            WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList",
+                       Function(oList)
+                           Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
+                           oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Prober", True})
+                           Member(Of Button)(oList, "cmdOK").PerformClick()
+                           Return True
+                       End Function)
+            dEnd = Now.AddSeconds(30)
+            Do Until P.UI(Function() oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1) IsNot Nothing) OrElse Now > dEnd
+                Threading.Thread.Sleep(100)
+            Loop
+            P.UI(Sub() VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing))
 
-        ' The chart laid out in the window: its vote line is the bottom 14 pixels.
-        P.UI(Sub() oWindow.Refresh())
-        Dim nY As Integer = P.UI(Function() oWindow.ClientSize.Height) - 7
-        Dim sMessage As String = WithMessage(Sub() GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 150, nY, 0)}))
-        P.UI(Sub() CType(CallByName(Member(Of Object)(P.Core, "moChartMenu"), "Strip", CallType.Get), ContextMenuStrip).Close())
-        CloseCharts()
-        Assert.Equal("The vote probe for multiple strategies is not yet implemented. Please click on the individual strategies vote line.", sMessage)
+            ' The chart laid out in the window: its vote line is the bottom 14 pixels.
+            P.UI(Sub() oWindow.Refresh())
+            Dim nY As Integer = P.UI(Function() oWindow.ClientSize.Height) - 7
+            Dim sMessage As String = WithMessage(Sub() GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 150, nY, 0)}))
+            P.UI(Sub() CType(CallByName(Member(Of Object)(P.Core, "moChartMenu"), "Strip", CallType.Get), ContextMenuStrip).Close())
+            Assert.Equal("The vote probe for multiple strategies is not yet implemented. Please click on the individual strategies vote line.", sMessage)
+        Finally
+            ' The strategy goes (the other tests list AppPath\Strategies).
+            CloseCharts()
+            P.UI(Sub() CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager).DeleteStrategy("Prober"))
+        End Try
     End Sub
 
 End Class
