@@ -122,7 +122,21 @@ Public MustInherit Class CVotingBlockBase
     Public Overrides Sub Plot(ByVal sUniqueID As String, ByVal sName As String, ByVal oDP As CNSDPBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nStartRec As Integer, ByVal nNumRec As Integer, ByVal oSymbol As INSSymbol, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal oPlot As CSystemPlotExBase, ByVal oDisplaySettings As INSDisplaySettings, ByRef tSettings As TypeAnalyzeSettings)
     End Sub
 
+    ''' <summary>
+    ''' A probe of the block's vote (a right or shift click on its vote line): the systems that vote
+    ''' on the bar clicked, with their side.
+    ''' </summary>
     Public Overrides Sub ClickVote(ByVal nButton As Short, ByVal nShift As Short, ByVal sStrategyID As String, ByVal sBlockID As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByRef tSettings As TypeAnalyzeSettings, ByVal oSymbol As INSSymbol, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal lRec As Integer, ByVal sStrategyPath As String)
+        If Not (nButton = 1 And nShift = 1 Or nButton = 2) OrElse oSignals Is Nothing OrElse lRec < 0 OrElse lRec >= oDP.NumRec Then Exit Sub
+        Using oForm As New Form, oProbe As New ctlBlockSystemTestingProbe
+            oForm.Text = TL("Systems Probe")
+            oForm.StartPosition = FormStartPosition.CenterParent
+            oForm.ClientSize = oProbe.Size
+            oProbe.Dock = DockStyle.Fill
+            oForm.Controls.Add(oProbe)
+            oProbe.SetupVoteProbe(oSignals, Date.MaxValue, oDP, lRec, 0)
+            oForm.ShowDialog()
+        End Using
     End Sub
 
     Public Overrides Sub ClickTrack(ByVal nButton As Short, ByVal nShift As Short, ByVal sUniqueID As String, ByVal oDP As CNSDPBase, ByVal oResult As CVotingResultBase, ByVal oSignals As CVotingSignalsBase, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings, ByVal sName As String, ByVal nType As enuTrackType)

@@ -60,6 +60,9 @@ Partial Public Class CChart
 
     Private Sub IOTGraph_Terminate() Implements IOTGraph.Terminate
         If moPicture Is Nothing Then Exit Sub
+        ' The template (shared by the charts) no longer reaches this one.
+        If moHookedTemplate IsNot Nothing Then RemoveHandler moHookedTemplate.Refreshed, AddressOf Template_Refreshed
+        moHookedTemplate = Nothing
 
         For Each oPlot As IOTSystemPlotEx In New List(Of IOTSystemPlotEx)(mcolPlots)
             oPlot.Terminate(False)
@@ -370,7 +373,7 @@ Partial Public Class CChart
         Dim oPlot As New CSystemPlot
         Dim nArea As enuPCDChartZone
 
-        If IsPriceOverlay(oChild) Then
+        If IsPriceOverlay(oChild) OrElse TypeOf oChild Is CStrategyBlockBase Then
             nArea = enuPCDChartZone.enuChartZonePricePlot
         Else
             nArea = IOTPicture_GetPlotArea(sCaption, nPlotType)
@@ -401,6 +404,21 @@ Partial Public Class CChart
             FixFullPlotSize(mfTotalUsableHeight)
         End If
         SetDirty("DeleteSystemPlot")
+    End Sub
+
+    ''' <summary>
+    ''' The strategies' plot (oVote, the strategy manager) draws the trades of the chart's symbol
+    ''' that its analysis voted in the chart's time frame: each order by the strategy that made it,
+    ''' with its stops and trade plans, over the prices.
+    ''' </summary>
+    Friend Sub PlotStrategies(ByVal oVote As CStrategyBlockBase, ByVal oPlot As CSystemPlotExBase)
+        If moAnalyze Is Nothing OrElse moDP Is Nothing OrElse moDP.NumRec = 0 Then Exit Sub
+        Dim oSignals As CVotingSignalsBase = moAnalyze.SignalsPC("", mnPeriodicity, mnCompression)
+        If oSignals Is Nothing Then Exit Sub
+        Dim tSettings As TypeAnalyzeSettings
+        With moAnalyze
+            oVote.Plot("", .Symbol, moDP, mnPeriodicity, mnCompression, 0, moDP.NumRec, Nothing, goVote.GetResult(.Symbol, .Country, .Exchange, .SymbolType), oSignals, oPlot, goProfileIni, tSettings)
+        End With
     End Sub
 
     Private ReadOnly Property IOTGraphManager_SelectedGraph() As IOTGraph Implements IOTGraphManager.SelectedGraph

@@ -74,6 +74,8 @@ Partial Public Class CChart
                 oPlot.LineStyle = oTemplatePlot.LineStyle
                 oPlot.LineWidth = oTemplatePlot.LineWidth
             Next
+            ' A template that plots stops shows the strategies' trades (their stops and plans).
+            If moTemplate.ShowStops AndAlso goVote IsNot Nothing Then IOTGraphManager_CreateSystemPlot(moDP, mnPeriodicity, mnCompression, TL("Strategies"), "", enuPlotType.TradeSystemPlot, "", goVote)
         End If
 
         SetDirty("ApplyTemplate")

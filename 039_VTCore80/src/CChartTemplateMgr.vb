@@ -94,6 +94,8 @@ Public Class CChartTemplateMgr
     ''' Nothing when there is none, unless bCreateIfMissing makes (and saves) a new one.
     ''' </summary>
     Public Function GetTemplateEx(ByVal sName As String, ByVal bCreateIfMissing As Boolean) As CChartTemplate
+        ' The program's charts share the templates of goChartTemplateMgr (the one Chart Options edits).
+        If Me IsNot goChartTemplateMgr Then Return goChartTemplateMgr.GetTemplateEx(sName, bCreateIfMissing)
         Dim oTemplate As CChartTemplate = Nothing
         Dim oIni As VCheck.CIni = Ini
         If mcolTemplates.TryGetValue(sName, oTemplate) Then Return oTemplate

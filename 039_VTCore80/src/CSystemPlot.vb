@@ -2,9 +2,11 @@
 ''' A plot on a chart (IOTSystemPlotEx): what one plottable (an indicator, system or stop) draws,
 ''' in the price area, the volume area or a pane of its own. Everything is recorded in user
 ''' coordinates (TBO across, values up) into the plot's buffer on the chart's picture, and a pane's
-''' value scale follows what is drawn in it. Plot computes the plottable on the chart's bars.
+''' value scale follows what is drawn in it. Plot computes the plottable on the chart's bars. As a
+''' trade system plot (CSystemPlotExBase) it takes what the strategies draw: their stops and plans.
 ''' </summary>
 Friend Class CSystemPlot
+    Inherits CSystemPlotExBase
     Implements IOTSystemPlotEx
 
     Private Const DEFAULT_LINE_COLOR As Integer = &HC00000
@@ -160,13 +162,13 @@ Friend Class CSystemPlot
         End Get
     End Property
 
-    Friend ReadOnly Property PlotType() As enuPlotType Implements IOTSystemPlotEx.PlotType
+    Public Overrides ReadOnly Property PlotType() As enuPlotType Implements IOTSystemPlotEx.PlotType
         Get
             Return mnPlotType
         End Get
     End Property
 
-    Friend Property Name() As String Implements IOTSystemPlotEx.Name
+    Public Overrides Property Name() As String Implements IOTSystemPlotEx.Name
         Get
             Return msName
         End Get
@@ -192,6 +194,11 @@ Friend Class CSystemPlot
     Friend Sub Plot()
         If moPicture Is Nothing Then Exit Sub
         ClearPlot()
+        ' The strategies (the strategy manager) draw their trades through the chart.
+        If TypeOf moChild Is CStrategyBlockBase Then
+            If Not mbDisablePlotting AndAlso moChart IsNot Nothing Then moChart.PlotStrategies(CType(moChild, CStrategyBlockBase), Me)
+            Exit Sub
+        End If
         Dim oIndicator As CIndicatorBase = TryCast(moChild, CIndicatorBase)
         Dim oDP As CNSDPBase = TryCast(moDP, CNSDPBase)
         If mbDisablePlotting OrElse oIndicator Is Nothing OrElse oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
@@ -372,11 +379,15 @@ Friend Class CSystemPlot
 
 #Region "Price plots"
 
-    Private Sub PlotPriceSignals(ByVal oSignals As IOTSignals) Implements IOTSystemPlotEx.PlotPriceSignals
+    Public Overrides Sub PlotPriceSignals(ByVal oSignals As CSignalsBase)
         DrawSignals(enuPCDChartZone.enuChartZonePricePlot, oSignals)
     End Sub
 
-    Private Sub PlotPriceLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal lLineWidth As Short) Implements IOTSystemPlotEx.PlotPriceLine
+    Private Overloads Sub PlotPriceSignals(ByVal oSignals As IOTSignals) Implements IOTSystemPlotEx.PlotPriceSignals
+        DrawSignals(enuPCDChartZone.enuChartZonePricePlot, oSignals)
+    End Sub
+
+    Public Overrides Sub PlotPriceLine(ByVal lStartRecord As Integer, ByVal fStartValue As Single, ByVal lEndRecord As Integer, ByVal fEndValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal lLineWidth As Short) Implements IOTSystemPlotEx.PlotPriceLine
         DrawLine(enuPCDChartZone.enuChartZonePricePlot, lStartRecord, fStartValue, lEndRecord, fEndValue, lLineColor, nLineStyle)
     End Sub
 
@@ -400,7 +411,7 @@ Friend Class CSystemPlot
         DrawMultiPolyLine(enuPCDChartZone.enuChartZonePricePlot, afX, afY, anNumPoints, nNumLines, alLineColor, anLineStyle)
     End Sub
 
-    Private Sub PlotPriceVerticalMarker(ByVal lRecords As Integer, ByVal fHigh As Single, ByVal fLow As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal lLineWidth As Short) Implements IOTSystemPlotEx.PlotPriceVerticalMarker
+    Public Overrides Sub PlotPriceVerticalMarker(ByVal lRecords As Integer, ByVal fHigh As Single, ByVal fLow As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal lLineWidth As Short) Implements IOTSystemPlotEx.PlotPriceVerticalMarker
         DrawLine(enuPCDChartZone.enuChartZonePricePlot, lRecords, fLow, lRecords, fHigh, lLineColor, nLineStyle)
     End Sub
 
@@ -422,7 +433,7 @@ Friend Class CSystemPlot
         DrawLine(enuPCDChartZone.enuChartZonePricePlot, lStartRecord, fStartValue, lEndRecord, fEndValue, lLineColor, nLineStyle)
     End Sub
 
-    Private Sub PlotPriceEngulfRect(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal fHighValue As Single, ByVal fLowValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short) Implements IOTSystemPlotEx.PlotPriceEngulfRect
+    Public Overrides Sub PlotPriceEngulfRect(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByVal fHighValue As Single, ByVal fLowValue As Single, ByVal lLineColor As Integer, ByVal nLineStyle As enuLineStyle, ByVal nLineWidth As Short) Implements IOTSystemPlotEx.PlotPriceEngulfRect
         If lStartRec < 0 OrElse lEndRec >= moDP.NumRec OrElse lStartRec > lEndRec Then Exit Sub
         BeginDraw(enuPCDChartZone.enuChartZonePricePlot, nLineStyle)
         moPicture.Line(enuLineFlags.RectFrame, RecordX(lStartRec) - 0.5F, fLowValue, RecordX(lEndRec) + 0.5F, fHighValue, lLineColor)

@@ -24,14 +24,15 @@ Partial Public Class ProgramTests
     ''' nBars daily bars of a stock of exchange NYSE up to today's trade date (closes 100, 101, ...,
     ''' high close + 1, low close - 1, volume 1000 + 100 a bar), in the store's file.
     ''' </summary>
-    Private Sub WriteDailyBars(ByVal sSymbol As String, ByVal nBars As Integer)
+    Private Sub WriteDailyBars(ByVal sSymbol As String, ByVal nBars As Integer, Optional ByVal fnClose As Func(Of Integer, Single) = Nothing)
         Dim dDay As Date = Today
         Dim colLines As New List(Of String)
         For i As Integer = nBars - 1 To 0 Step -1
             Do While dDay.DayOfWeek = DayOfWeek.Saturday OrElse dDay.DayOfWeek = DayOfWeek.Sunday
                 dDay = dDay.AddDays(-1)
             Loop
-            colLines.Insert(0, String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 00:00:00,{1},{2},{3},{4},{5},0", dDay, 99.5 + i, 101 + i, 99 + i, 100 + i, 1000 + 100 * i))
+            Dim fClose As Single = If(fnClose Is Nothing, 100 + i, fnClose(i))
+            colLines.Insert(0, String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 00:00:00,{1},{2},{3},{4},{5},0", dDay, fClose - 0.5, fClose + 1, fClose - 1, fClose, 1000 + 100 * i))
             dDay = dDay.AddDays(-1)
         Next
         Dim sDir As String = Path.Combine(P.AppDir, "Data", "US", "NYSE")

@@ -32,7 +32,7 @@ Partial Public Class ProgramTests
     ''' A strategy of the program's folder: the MA crossover system's vote traded by the orders
     ''' block (as the voting engine keeps a strategy: its voting tree and block settings).
     ''' </summary>
-    Private Sub NewStrategy(ByVal sName As String)
+    Private Sub NewStrategy(ByVal sName As String, ByVal ParamArray asStops() As String)
         Dim sPath As String = P.AppDir & "\Strategies\" & sName & ".ots"
         Directory.CreateDirectory(Path.Combine(P.AppDir, "Strategies"))
         VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
@@ -44,8 +44,19 @@ Partial Public Class ProgramTests
         Dim oStrategy As New VTVotingEngine80.CStrategyMain With {.UniqueID = sName}
         oStrategy.LoadSettings(sPath, "", P.AppDir & "\Results\Maker.otr", "")
         oStrategy.GetClassicOTVotingBlock.AddSystem("MA Crossover", "MA Crossover", True)
+        ' The stops named are switched on (the trades then end at a stop, at the close).
+        Dim colStops As New SortedList
+        For Each sStop As String In asStops
+            colStops.Add(sStop, New SortedList From {{"Enabled", True}})
+        Next
+        If colStops.Count > 0 Then oStrategy.GetStopsBlock.SetParameters(colStops)
         oStrategy.SaveSettings(sPath, False)
         CType(oStrategy, IDisposable).Dispose()
+        If colStops.Count > 0 Then
+            Dim oIni As New VCheck.CIni(sPath, "Orders")
+            oIni.SaveData("Execution", "ExitExecution", CInt(VTVotingEngine80.CBlockStops.enumExitExecution.enuMarketOnClose))
+            oIni.Dispose()
+        End If
     End Sub
 
     ''' <summary>
