@@ -123,7 +123,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
-        NotJoined("mnuEditDataSettingsClick", "026 NSDataSettings (CDataSettings)")
+        EditDataSettings()
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
@@ -269,7 +269,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
-        NotJoined("mnuToolsImportPriorSettingsClick", "039 VTCore80 frmImportSettings")
+        ImportPriorSettings()
     End Sub
 
     ''' <summary>
@@ -737,11 +737,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorEnableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableGeometryServerClick
-        NotJoined("mnuPopupLeadingIndicatorEnableGeometryServerClick", "039 VTCore80 (leading indicator clocks)")
+        SetGeometryServer(True)
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorDisableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorDisableGeometryServerClick
-        NotJoined("mnuPopupLeadingIndicatorDisableGeometryServerClick", "039 VTCore80 (leading indicator clocks)")
+        SetGeometryServer(False)
     End Sub
 
     Public Sub mnuPopupPlaybackPropertiesClick() Implements IVTMDIMain.mnuPopupPlaybackPropertiesClick
@@ -777,7 +777,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupViewOptionChainClick() Implements IVTMDIMain.mnuPopupViewOptionChainClick
-        NotJoined("mnuPopupViewOptionChainClick", "025 GalteRix (option chain)")
+        ViewOptionChain()
     End Sub
 
     Public Sub mnuPopupTradeBasketClick() Implements IVTMDIMain.mnuPopupTradeBasketClick
