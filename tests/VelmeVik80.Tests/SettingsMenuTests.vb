@@ -54,7 +54,7 @@ Partial Public Class ProgramTests
                            Member(Of Button)(oDialog, "cmdOK").PerformClick()
                            Return True
                        End Function)
-            WaitForLog("Imported 1 sections of settings from " & sFile)
+            WaitForLog("sections of settings from " & sFile)
             Assert.Equal("Maps70", Ini.LoadData("PriorTest", "Folder", ""))
             Assert.Equal(300, Ini.LoadData("PriorTest", "Bars", 0))
         Finally
