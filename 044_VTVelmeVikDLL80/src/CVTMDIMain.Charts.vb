@@ -35,7 +35,8 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The chart window's chart shows the charted symbol of the open profile (once): its data (loaded
-    ''' and, while the feed is connected, opened on it) and the graphs kept for it.
+    ''' and, while the feed is connected, opened on it), the graphs kept for it and, while View >
+    ''' Patterns Feature is ticked, its patterns.
     ''' </summary>
     Private Sub ShowChartSymbol(ByVal nWindowID As Short)
         Dim oView As CChartView = Nothing
@@ -57,6 +58,7 @@ Partial Public Class CVTMDIMain
         ' The template's plots again, on these bars (an indicator within the prices goes over them).
         oView.Chart.Template = oView.Chart.Template
         LoadChartGraphs(oView)
+        ShowChartPatterns(nWindowID)
         oView.Window.Invalidate()
     End Sub
 

@@ -87,4 +87,95 @@ Public Class GABlockTests
         End Using
     End Sub
 
+    ''' The GA block's settings (behind its licence, as its dialog opens them on the block's GA):
+    ''' Reset offers what the GA has, asks to confirm, and deletes the knowledge bases chosen from
+    ''' the strategy file while the samples stay.
+    <Fact>
+    Public Sub GASettingsResetDeletesTheChosenKnowledgeBases()
+        Using oFolder As New CEngineFolder(False)
+            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+            Dim sLearner As String = oFolder.NewGAStrategy("Learner", "Trend ST", "Velocity")
+            Dim oGA As New CGeneticAlgorithm("GA", 2, sLearner)
+            oGA.CreateDataTable(2)
+            oGA.CreateRulesTable(True, 2)
+            Dim sQuestion As String = ""
+            Dim bBothOffered As Boolean
+
+            Using oForm As New frmBlockGASignals
+                oForm.Initialize(sLearner, "GA", New Collection, Nothing, Nothing, oGA, "", "", "")
+                oForm.Show()
+                Dim oTimer As New Timer With {.Interval = 200}
+                AddHandler oTimer.Tick,
+                    Sub()
+                        Dim oReset As frmGAReset = Application.OpenForms.OfType(Of frmGAReset)().FirstOrDefault(Function(f) f.Visible)
+                        Dim oBox As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f IsNot oForm AndAlso f IsNot oReset)
+                        If oBox IsNot Nothing Then
+                            sQuestion = oBox.Text
+                            oBox.Controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Yes").PerformClick()
+                        ElseIf oReset IsNot Nothing AndAlso sQuestion = "" Then
+                            bBothOffered = oReset.Controls("chkResetKBs").Enabled And oReset.Controls("chkResetSamples").Enabled
+                            CType(oReset.Controls("chkResetKBs"), CheckBox).Checked = True
+                            oReset.BeginInvoke(New MethodInvoker(AddressOf oReset.cmdOK.PerformClick))
+                        End If
+                    End Sub
+                oTimer.Start()
+                oForm.cmdReset.PerformClick()
+                oTimer.Stop()
+            End Using
+
+            Dim bLong, bShort, bSamples As Boolean
+            oGA.CheckKBs(bLong, bShort, bSamples)
+            Assert.True(bBothOffered)
+            Assert.Equal("Reset", sQuestion)
+            Assert.False(bLong)
+            Assert.True(bSamples)
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
+    ''' The GA block's own training, as its rerun pass runs it behind its licence check: on the
+    ''' samples a data pass stored (long trades pay only when the first gene is high), the block's
+    ''' GA typed from its genes is run, its rules saved to the strategy file, and the block loads
+    ''' them back, all profitable.
+    <Fact>
+    Public Sub GABlockTrainsItsGAAndLoadsTheRulesBack()
+        Using oFolder As New CEngineFolder(False)
+            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+            Dim sLearner As String = oFolder.NewGAStrategy("Learner", "Trend ST", "Velocity")
+            Dim oBlock As New CBlockGASignals With {.UniqueID = "GA"}
+            oBlock.LoadSettings(sLearner, "", "", "")
+            Dim oFlags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim oGA As CGeneticAlgorithm = CType(GetType(CBlockGASignals).GetField("moGeneticAlgorithm", oFlags).GetValue(oBlock), CGeneticAlgorithm)
+            Dim colGenes As Collection = CType(GetType(CBlockGASignals).GetField("mcolGenes", oFlags).GetValue(oBlock), Collection)
+
+            Const NUM_SAMPLES As Integer = 600
+            Dim oRandom As New Random(7)
+            Dim afData(2, NUM_SAMPLES - 1) As Single, asInfo(1, NUM_SAMPLES - 1) As String
+            Dim afLong(6, NUM_SAMPLES - 1) As Single, afShort(6, NUM_SAMPLES - 1) As Single
+            For n As Integer = 0 To NUM_SAMPLES - 1
+                afData(1, n) = CSng(oRandom.NextDouble * 100)
+                afData(2, n) = CSng(oRandom.NextDouble * 100)
+                asInfo(0, n) = "ABC" : asInfo(1, n) = "2023-01-02"
+                afLong(1, n) = If(afData(1, n) > 75, 5, -1) : afLong(2, n) = afLong(1, n)
+            Next
+            oGA.CreateDataTable(2)
+            oGA.SaveDataToTable(afData, asInfo, afLong, afShort, New Integer(NUM_SAMPLES - 1) {})
+            oGA.RunFor = CGeneticAlgorithm.enuRunFor.rfLong
+            oGA.PopulationSize = 40 : oGA.NoOfRules = 10 : oGA.Iterations = 5 : oGA.Discretization = 4
+
+            GetType(CBlockGASignals).GetMethod("SetGeneTypes", oFlags).Invoke(oBlock, Nothing)
+            Using oRun As New frmGARun(oGA)
+                oRun.Show()
+                Assert.True(oRun.Run(oGA, modAIUtils.GetSignalTypes(colGenes), False))
+            End Using
+            GetType(CBlockGASignals).GetMethod("GetRules", oFlags).Invoke(oBlock, Nothing)
+
+            Dim atRules() As CChromosome = CType(GetType(CBlockGASignals).GetField("matLongRules", oFlags).GetValue(oBlock), CChromosome())
+            Assert.True(atRules.Length > 0)
+            Assert.Equal(oGA.CountRules(True), atRules.Length)
+            Assert.All(atRules, Sub(oRule) Assert.True(oRule.Profit > 0))
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
 End Class
