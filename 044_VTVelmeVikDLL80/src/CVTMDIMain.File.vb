@@ -117,6 +117,7 @@ Partial Public Class CVTMDIMain
         ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity).
         moUI.EnableMenus(True, AuthorizedPRO, AuthorizedEliteTrader)
         Log("Profile opened: {0}", sProfile)
+        RefreshFocusLists()
     End Sub
 
     Private Sub CloseProfile()
@@ -132,6 +133,7 @@ Partial Public Class CVTMDIMain
         SetProcessProfile("")
         Log("Profile closed: {0}", msProfilePath)
         msProfilePath = String.Empty
+        RefreshFocusLists()
 
         moUI.SetProfileCaption("", "", False)
         moUI.EnableMenus(False, AuthorizedPRO, AuthorizedEliteTrader)

@@ -127,15 +127,15 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
-        NotJoined("mnuEditBackupGroupsLocationClick", "039 VTCore80 (the places of the chart list's groups)")
+        GroupsCall("BackupGroupsLocation")
     End Sub
 
     Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
-        NotJoined("mnuEditRestoreGroupsLocationClick", "039 VTCore80 (the places of the chart list's groups)")
+        GroupsCall("RestoreGroupsLocation")
     End Sub
 
     Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
-        NotJoined("mnuEditResetGroupsLocationClick", "039 VTCore80 (the places of the chart list's groups)")
+        GroupsCall("ResetGroupsLocation")
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
@@ -222,11 +222,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuViewListClick() Implements IVTMDIMain.mnuViewListClick
-        NotJoined("mnuViewListClick", "039 VTCore80 (list window)")
+        ToggleFocusList(LIST_WINDOW_ID, TL("List"))
     End Sub
 
     Public Sub mnuViewList2Click() Implements IVTMDIMain.mnuViewList2Click
-        NotJoined("mnuViewList2Click", "039 VTCore80 (list window)")
+        ToggleFocusList(LIST2_WINDOW_ID, TL("List 2"))
     End Sub
 
     Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
@@ -637,11 +637,11 @@ Partial Public Class CVTMDIMain
 #Region "Chart window: symbol box and context menus"
 
     Public Sub mnuPopupAddSymbolClick() Implements IVTMDIMain.mnuPopupAddSymbolClick
-        NotJoined("mnuPopupAddSymbolClick", "039 VTCore80 CChart (focus list)")
+        AddFocusListSymbols()
     End Sub
 
     Public Sub mnuPopupFLPasteSymbolsClick(ByVal pasteAction As IVTMDIMain.enuPasteSymbolsAction) Implements IVTMDIMain.mnuPopupFLPasteSymbolsClick
-        NotJoined("mnuPopupFLPasteSymbolsClick", "039 VTCore80 CChart (focus list)")
+        PasteFocusListSymbols(pasteAction)
     End Sub
 
     Public Sub mnuPopupEditTransformMultiplierClick() Implements IVTMDIMain.mnuPopupEditTransformMultiplierClick
@@ -673,7 +673,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupLoadAllDataClick() Implements IVTMDIMain.mnuPopupLoadAllDataClick
-        NotJoined("mnuPopupLoadAllDataClick", "039 VTCore80 CChart (focus list)")
+        If ActiveFocusList() IsNot Nothing Then ActiveFocusList().LoadAllData()
     End Sub
 
     Public Sub mnuPopupAlertsDeleteAllWatchlistItemsClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllWatchlistItemsClick
@@ -689,19 +689,19 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupFLPlotClick() Implements IVTMDIMain.mnuPopupFLPlotClick
-        NotJoined("mnuPopupFLPlotClick", "039 VTCore80 CChart (focus list)")
+        PlotFocusListSymbol(False)
     End Sub
 
     Public Sub mnuPopupFLPlotFloatingClick() Implements IVTMDIMain.mnuPopupFLPlotFloatingClick
-        NotJoined("mnuPopupFLPlotFloatingClick", "039 VTCore80 CChart (focus list)")
+        PlotFocusListSymbol(True)
     End Sub
 
     Public Sub mnuPopupReloadClick() Implements IVTMDIMain.mnuPopupReloadClick
-        NotJoined("mnuPopupReloadClick", "039 VTCore80 CChart (focus list)")
+        If ActiveFocusList() IsNot Nothing Then ActiveFocusList().ReloadData(False)
     End Sub
 
     Public Sub mnuPopupReloadAllDataClick() Implements IVTMDIMain.mnuPopupReloadAllDataClick
-        NotJoined("mnuPopupReloadAllDataClick", "039 VTCore80 CChart (focus list)")
+        If ActiveFocusList() IsNot Nothing Then ActiveFocusList().ReloadData(True)
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorPropertiesClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorPropertiesClick
@@ -761,19 +761,19 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupAddGroupClick() Implements IVTMDIMain.mnuPopupAddGroupClick
-        NotJoined("mnuPopupAddGroupClick", "039 VTCore80 CChart (focus list)")
+        AddFocusListGroup()
     End Sub
 
     Public Sub mnuPopupAddToWatchListClick() Implements IVTMDIMain.mnuPopupAddToWatchListClick
-        NotJoined("mnuPopupAddToWatchListClick", "039 VTCore80 CChart (focus list)")
+        AddFocusListSymbolToWatchList()
     End Sub
 
     Public Sub mnuPopupRenameGroupClick() Implements IVTMDIMain.mnuPopupRenameGroupClick
-        NotJoined("mnuPopupRenameGroupClick", "039 VTCore80 CChart (focus list)")
+        RenameFocusListGroup()
     End Sub
 
     Public Sub mnuPopupShowDataSourceClick() Implements IVTMDIMain.mnuPopupShowDataSourceClick
-        NotJoined("mnuPopupShowDataSourceClick", "039 VTCore80 CChart (focus list)")
+        ShowFocusListDataSource()
     End Sub
 
     Public Sub mnuPopupViewOptionChainClick() Implements IVTMDIMain.mnuPopupViewOptionChainClick
@@ -789,7 +789,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick
-        NotJoined("mnuRemoveGroupOrSymbolClick", "039 VTCore80 CChart (focus list)")
+        RemoveFocusListGroupOrSymbol()
     End Sub
 
     Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
@@ -824,239 +824,239 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupColumnsAboveClick() Implements IVTMDIMain.mnuPopupColumnsAboveClick
-        NotJoined("mnuPopupColumnsAboveClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Above")
     End Sub
 
     Public Sub mnuPopupColumnsBelowClick() Implements IVTMDIMain.mnuPopupColumnsBelowClick
-        NotJoined("mnuPopupColumnsBelowClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Below")
     End Sub
 
     Public Sub mnuPopupColumnsBodyClick() Implements IVTMDIMain.mnuPopupColumnsBodyClick
-        NotJoined("mnuPopupColumnsBodyClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Body")
     End Sub
 
     Public Sub mnuPopupColumnsRoofClick() Implements IVTMDIMain.mnuPopupColumnsRoofClick
-        NotJoined("mnuPopupColumnsRoofClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Roof")
     End Sub
 
     Public Sub mnuPopupColumnsSignalClick() Implements IVTMDIMain.mnuPopupColumnsSignalClick
-        NotJoined("mnuPopupColumnsSignalClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Signal")
     End Sub
 
     Public Sub mnuPopupColumnsPatternClick() Implements IVTMDIMain.mnuPopupColumnsPatternClick
-        NotJoined("mnuPopupColumnsPatternClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Pattern")
     End Sub
 
     Public Sub mnuPopupColumnsPatternNameClick() Implements IVTMDIMain.mnuPopupColumnsPatternNameClick
-        NotJoined("mnuPopupColumnsPatternNameClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("PatternName")
     End Sub
 
     Public Sub mnuPopupColumnsCompClick() Implements IVTMDIMain.mnuPopupColumnsCompClick
-        NotJoined("mnuPopupColumnsCompClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Comp")
     End Sub
 
     Public Sub mnuPopupColumnsSetupClick() Implements IVTMDIMain.mnuPopupColumnsSetupClick
-        NotJoined("mnuPopupColumnsSetupClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Setup")
     End Sub
 
     Public Sub mnuPopupColumnsStrategyNameClick() Implements IVTMDIMain.mnuPopupColumnsStrategyNameClick
-        NotJoined("mnuPopupColumnsStrategyNameClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("StrategyName")
     End Sub
 
     Public Sub mnuPopupColumnsAdvClick() Implements IVTMDIMain.mnuPopupColumnsAdvClick
-        NotJoined("mnuPopupColumnsAdvClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Adv")
     End Sub
 
     Public Sub mnuPopupColumnsBarsClick() Implements IVTMDIMain.mnuPopupColumnsBarsClick
-        NotJoined("mnuPopupColumnsBarsClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Bars")
     End Sub
 
     Public Sub mnuPopupColumnsBTNTClick() Implements IVTMDIMain.mnuPopupColumnsBTNTClick
-        NotJoined("mnuPopupColumnsBTNTClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BTNT")
     End Sub
 
     Public Sub mnuPopupColumnsBTNLClick() Implements IVTMDIMain.mnuPopupColumnsBTNLClick
-        NotJoined("mnuPopupColumnsBTNLClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BTNL")
     End Sub
 
     Public Sub mnuPopupColumnsBTNSClick() Implements IVTMDIMain.mnuPopupColumnsBTNSClick
-        NotJoined("mnuPopupColumnsBTNSClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BTNS")
     End Sub
 
     Public Sub mnuPopupColumnsBTHRClick() Implements IVTMDIMain.mnuPopupColumnsBTHRClick
-        NotJoined("mnuPopupColumnsBTHRClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BTHR")
     End Sub
 
     Public Sub mnuPopupColumnsBTAPRClick() Implements IVTMDIMain.mnuPopupColumnsBTAPRClick
-        NotJoined("mnuPopupColumnsBTAPRClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BTAPR")
     End Sub
 
     Public Sub mnuPopupColumnsBTProfClick() Implements IVTMDIMain.mnuPopupColumnsBTProfClick
-        NotJoined("mnuPopupColumnsBTProfClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BTProf")
     End Sub
 
     Public Sub mnuPopupColumnsFTNTClick() Implements IVTMDIMain.mnuPopupColumnsFTNTClick
-        NotJoined("mnuPopupColumnsFTNTClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("FTNT")
     End Sub
 
     Public Sub mnuPopupColumnsFTNLClick() Implements IVTMDIMain.mnuPopupColumnsFTNLClick
-        NotJoined("mnuPopupColumnsFTNLClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("FTNL")
     End Sub
 
     Public Sub mnuPopupColumnsFTNSClick() Implements IVTMDIMain.mnuPopupColumnsFTNSClick
-        NotJoined("mnuPopupColumnsFTNSClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("FTNS")
     End Sub
 
     Public Sub mnuPopupColumnsFTHRClick() Implements IVTMDIMain.mnuPopupColumnsFTHRClick
-        NotJoined("mnuPopupColumnsFTHRClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("FTHR")
     End Sub
 
     Public Sub mnuPopupColumnsFTAPRClick() Implements IVTMDIMain.mnuPopupColumnsFTAPRClick
-        NotJoined("mnuPopupColumnsFTAPRClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("FTAPR")
     End Sub
 
     Public Sub mnuPopupColumnsFTProfClick() Implements IVTMDIMain.mnuPopupColumnsFTProfClick
-        NotJoined("mnuPopupColumnsFTProfClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("FTProf")
     End Sub
 
     Public Sub mnuPopupColumnsCloseClick() Implements IVTMDIMain.mnuPopupColumnsCloseClick
-        NotJoined("mnuPopupColumnsCloseClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Close")
     End Sub
 
     Public Sub mnuPopupColumnsHighClick() Implements IVTMDIMain.mnuPopupColumnsHighClick
-        NotJoined("mnuPopupColumnsHighClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("High")
     End Sub
 
     Public Sub mnuPopupColumnsLowClick() Implements IVTMDIMain.mnuPopupColumnsLowClick
-        NotJoined("mnuPopupColumnsLowClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Low")
     End Sub
 
     Public Sub mnuPopupColumnsOpenClick() Implements IVTMDIMain.mnuPopupColumnsOpenClick
-        NotJoined("mnuPopupColumnsOpenClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Open")
     End Sub
 
     Public Sub mnuPopupColumnsVolumeClick() Implements IVTMDIMain.mnuPopupColumnsVolumeClick
-        NotJoined("mnuPopupColumnsVolumeClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Volume")
     End Sub
 
     Public Sub mnuPopupColumnsATRClick() Implements IVTMDIMain.mnuPopupColumnsATRClick
-        NotJoined("mnuPopupColumnsATRClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("ATR")
     End Sub
 
     Public Sub mnuPopupColumnsExchangeClick() Implements IVTMDIMain.mnuPopupColumnsExchangeClick
-        NotJoined("mnuPopupColumnsExchangeClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Exchange")
     End Sub
 
     Public Sub mnuPopupColumnsNameClick() Implements IVTMDIMain.mnuPopupColumnsNameClick
-        NotJoined("mnuPopupColumnsNameClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Name")
     End Sub
 
     Public Sub mnuPopupColumnsAskClick() Implements IVTMDIMain.mnuPopupColumnsAskClick
-        NotJoined("mnuPopupColumnsAskClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Ask")
     End Sub
 
     Public Sub mnuPopupColumnsBidClick() Implements IVTMDIMain.mnuPopupColumnsBidClick
-        NotJoined("mnuPopupColumnsBidClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Bid")
     End Sub
 
     Public Sub mnuPopupColumnsLastPriceClick() Implements IVTMDIMain.mnuPopupColumnsLastPriceClick
-        NotJoined("mnuPopupColumnsLastPriceClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LastPrice")
     End Sub
 
     Public Sub mnuPopupColumnsNetClick() Implements IVTMDIMain.mnuPopupColumnsNetClick
-        NotJoined("mnuPopupColumnsNetClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("Net")
     End Sub
 
     Public Sub mnuPopupColumnsNetPctClick() Implements IVTMDIMain.mnuPopupColumnsNetPctClick
-        NotJoined("mnuPopupColumnsNetPctClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("NetPct")
     End Sub
 
     Public Sub mnuPopupColumns52HighClick() Implements IVTMDIMain.mnuPopupColumns52HighClick
-        NotJoined("mnuPopupColumns52HighClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("52High")
     End Sub
 
     Public Sub mnuPopupColumns52LowClick() Implements IVTMDIMain.mnuPopupColumns52LowClick
-        NotJoined("mnuPopupColumns52LowClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("52Low")
     End Sub
 
     Public Sub mnuPopupColumnsAskSizeClick() Implements IVTMDIMain.mnuPopupColumnsAskSizeClick
-        NotJoined("mnuPopupColumnsAskSizeClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("AskSize")
     End Sub
 
     Public Sub mnuPopupColumnsBidSizeClick() Implements IVTMDIMain.mnuPopupColumnsBidSizeClick
-        NotJoined("mnuPopupColumnsBidSizeClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("BidSize")
     End Sub
 
     Public Sub mnuPopupColumnsPrevCloseClick() Implements IVTMDIMain.mnuPopupColumnsPrevCloseClick
-        NotJoined("mnuPopupColumnsPrevCloseClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("PrevClose")
     End Sub
 
     Public Sub mnuPopupColumnsSTSClick() Implements IVTMDIMain.mnuPopupColumnsSTSClick
-        NotJoined("mnuPopupColumnsSTSClick", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STS")
     End Sub
 
     Public Sub mnuPopupColumnsRemoveClick() Implements IVTMDIMain.mnuPopupColumnsRemoveClick
-        NotJoined("mnuPopupColumnsRemoveClick", "039 VTCore80 CChart (list columns)")
+        If ActiveFocusList() IsNot Nothing Then ActiveFocusList().RemoveColumn()
     End Sub
 
     Public Sub mnuPopupColumnsLTime1Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime1Click
-        NotJoined("mnuPopupColumnsLTime1Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsLTime2Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime2Click
-        NotJoined("mnuPopupColumnsLTime2Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsLTime3Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime3Click
-        NotJoined("mnuPopupColumnsLTime3Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsLTime4Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime4Click
-        NotJoined("mnuPopupColumnsLTime4Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsLTime5Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime5Click
-        NotJoined("mnuPopupColumnsLTime5Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsLTime6Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime6Click
-        NotJoined("mnuPopupColumnsLTime6Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsLTime7Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsLTime7Click
-        NotJoined("mnuPopupColumnsLTime7Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("LTime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime1Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime1Click
-        NotJoined("mnuPopupColumnsSTime1Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime2Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime2Click
-        NotJoined("mnuPopupColumnsSTime2Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime3Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime3Click
-        NotJoined("mnuPopupColumnsSTime3Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime4Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime4Click
-        NotJoined("mnuPopupColumnsSTime4Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime5Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime5Click
-        NotJoined("mnuPopupColumnsSTime5Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime6Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime6Click
-        NotJoined("mnuPopupColumnsSTime6Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsSTime7Click(ByVal sCaption As String) Implements IVTMDIMain.mnuPopupColumnsSTime7Click
-        NotJoined("mnuPopupColumnsSTime7Click", "039 VTCore80 CChart (list columns)")
+        AddFocusListColumn("STime:" & sCaption)
     End Sub
 
     Public Sub mnuPopupColumnsEditWidthClick() Implements IVTMDIMain.mnuPopupColumnsEditWidthClick
-        NotJoined("mnuPopupColumnsEditWidthClick", "039 VTCore80 CChart (list columns)")
+        If ActiveFocusList() IsNot Nothing Then ActiveFocusList().EditColumnWidth()
     End Sub
 
 #End Region

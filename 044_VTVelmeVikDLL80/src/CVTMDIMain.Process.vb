@@ -85,6 +85,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Friend Sub FocusListChanged()
         If moUI IsNot Nothing Then moUI.Refresh()
+        RefreshFocusLists()
     End Sub
 
     Friend Sub CloseCharts()

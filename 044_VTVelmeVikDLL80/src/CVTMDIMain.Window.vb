@@ -115,7 +115,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Public Sub HandleCreated(ByVal nWindowID As Short, ByVal hWnd As Integer) Implements IVTMDIMain.HandleCreated
         Dim oWindow As Control = Control.FromHandle(New IntPtr(hWnd))
-        If oWindow Is Nothing OrElse FindProgIdType("VTCore80.CChart") Is Nothing Then Exit Sub
+        If oWindow Is Nothing OrElse FindProgIdType("VTCore80.CChart") Is Nothing OrElse IsListWindow(nWindowID) Then Exit Sub
         DropChartView(nWindowID)
 
         Dim oView As New CChartView With {.Window = oWindow, .Picture = New CGDIPlus, .Chart = CreateObject("VTCore80.CChart")}

@@ -1,0 +1,137 @@
+Imports System.Windows.Forms
+Imports VTBase80
+
+''' <summary>
+''' The focus list (View > List), through the running program: the open profile's symbols with
+''' the columns its columns menu adds and removes, the symbol's chart plotted from its menu, and
+''' its groups (added, pasted into, renamed, their places kept, reset and restored, removed).
+''' </summary>
+Partial Public Class ProgramTests
+
+    ''' <summary>
+    ''' A profile with the symbols (each with nBars daily bars from close 100 up), shown in View > List.
+    ''' </summary>
+    Private Function ShowFocusList(ByVal sProfile As String, ByVal nBars As Integer, ByVal ParamArray asSymbols() As String) As DataGridView
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
+        For Each sSymbol As String In asSymbols
+            WriteDailyBars(sSymbol, nBars)
+            P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Next
+        P.UI(Sub() P.Core.mnuViewListClick())
+        Return ListGrid()
+    End Function
+
+    Private Function ListGrid() As DataGridView
+        Return P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_2").Controls.OfType(Of DataGridView).Single())
+    End Function
+
+    ''' <summary>
+    ''' The list's rows as text, "cell|cell|...".
+    ''' </summary>
+    Private Function ListRows(ByVal oGrid As DataGridView) As String()
+        Return P.UI(Function() oGrid.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Join("|", r.Cells.Cast(Of DataGridViewCell).Select(Function(c) Convert.ToString(c.Value, Globalization.CultureInfo.InvariantCulture)))).ToArray())
+    End Function
+
+    ''' <summary>
+    ''' A right click on the list (on a column's header for nRow -1) opens the window's menu for it,
+    ''' which is closed again.
+    ''' </summary>
+    Private Sub RightClickList(ByVal oGrid As DataGridView, ByVal nColumn As Integer, ByVal nRow As Integer)
+        P.UI(Sub()
+                 Dim oCell As Drawing.Rectangle = oGrid.GetCellDisplayRectangle(nColumn, nRow, False)
+                 GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oGrid, New Object() {New MouseEventArgs(MouseButtons.Right, 1, oCell.X + 3, oCell.Y + 3, 0)})
+                 Dim oMenu As ContextMenuStrip = Member(Of ContextMenuStrip)(oGrid.FindForm(), If(nRow < 0, "mnuPopupColumns", "mnuPopupFL"))
+                 Assert.True(oMenu.Visible)
+                 oMenu.Close()
+             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The columns menu adds Close and Net (the last daily bar's close and change); a right click on
+    ''' Close's header and Remove take it off. The profile keeps the list's columns.
+    ''' </summary>
+    <Fact>
+    Public Sub ViewListShowsTheProfilesSymbolsAndTheColumnsAddedAndRemoved()
+        Dim oGrid As DataGridView = ShowFocusList("FocusColumns", 30, "FLB", "FLA")
+        Try
+            Assert.Equal(New String() {"FLA", "FLB"}, ListRows(oGrid))
+            P.UI(Sub() P.Core.mnuPopupColumnsCloseClick())
+            P.UI(Sub() P.Core.mnuPopupColumnsNetClick())
+            Assert.Equal(New String() {"FLA|129|1", "FLB|129|1"}, ListRows(oGrid))
+            RightClickList(oGrid, 1, -1)
+            P.UI(Sub() P.Core.mnuPopupColumnsRemoveClick())
+            Assert.Equal(New String() {"FLA|1", "FLB|1"}, ListRows(oGrid))
+
+            P.UI(Sub() P.Core.mnuViewListClick())
+            Assert.False(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuViewList").Checked))
+            P.UI(Sub() P.Core.mnuViewListClick())
+            oGrid = ListGrid()
+            Assert.Equal("Net", P.UI(Function() oGrid.Columns(1).HeaderText))
+        Finally
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Plot on the focus list menu of a symbol's row charts it in the chart window; Plot Floating
+    ''' charts it in a window of its own.
+    ''' </summary>
+    <Fact>
+    Public Sub FocusListPlotOpensTheSymbolsChart()
+        Dim oGrid As DataGridView = ShowFocusList("FocusPlot", 20, "FPA", "FPB")
+        Try
+            RightClickList(oGrid, 0, 1)
+            P.UI(Sub() P.Core.mnuPopupFLPlotClick())
+            Assert.Contains("Charted FPB", LogText())
+            Assert.True(P.UI(Function() Application.OpenForms.Cast(Of Form).Any(Function(o) o.Name = "frmDirectX_1")))
+            P.UI(Sub() P.Core.mnuPopupFLPlotFloatingClick())
+            Assert.Equal("FPB", P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.GetType().Name = "frmChartFloating").Text))
+        Finally
+            CloseCharts()
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Groups: two added (the second placed after the first), symbols pasted into a group named for
+    ''' them, one renamed; Reset places them by name, Restore back where Backup kept them; a group
+    ''' removed leaves its symbols in no group.
+    ''' </summary>
+    <Fact>
+    Public Sub FocusListGroupsAreAddedRenamedAndTheirPlacesKept()
+        Dim oGrid As DataGridView = ShowFocusList("FocusGroups", 5, "FGA")
+        Try
+            For Each sGroup As String In {"Tech", "Banks"}
+                WithDialog(Sub() P.Core.mnuPopupAddGroupClick(), "Form",
+                           Function(oDialog)
+                               oDialog.Controls.OfType(Of TextBox).Single().Text = sGroup
+                               oDialog.AcceptButton.PerformClick()
+                               Return True
+                           End Function)
+            Next
+            P.UI(Sub() Clipboard.SetText("FGB, FGC"))
+            P.UI(Sub() P.Core.mnuPopupFLPasteSymbolsClick(IVTMDIMain.enuPasteSymbolsAction.PasteSymbolsAutoGroup))
+            Assert.Equal(New String() {"FGA", "Tech", "Banks", "Group 1", "FGB", "FGC"}, ListRows(oGrid))
+
+            RightClickList(oGrid, 0, 1)
+            WithDialog(Sub() P.Core.mnuPopupRenameGroupClick(), "Form",
+                       Function(oDialog)
+                           oDialog.Controls.OfType(Of TextBox).Single().Text = "Energy"
+                           oDialog.AcceptButton.PerformClick()
+                           Return True
+                       End Function)
+            P.UI(Sub() P.Core.mnuEditBackupGroupsLocationClick())
+            P.UI(Sub() P.Core.mnuEditResetGroupsLocationClick())
+            Assert.Equal(New String() {"FGA", "Banks", "Energy", "Group 1", "FGB", "FGC"}, ListRows(oGrid))
+            P.UI(Sub() P.Core.mnuEditRestoreGroupsLocationClick())
+            Assert.Equal(New String() {"FGA", "Energy", "Banks", "Group 1", "FGB", "FGC"}, ListRows(oGrid))
+
+            RightClickList(oGrid, 0, 3)
+            P.UI(Sub() P.Core.mnuRemoveGroupOrSymbolClick())
+            Assert.Equal(New String() {"FGA", "FGB", "FGC", "Energy", "Banks"}, ListRows(oGrid))
+        Finally
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
+End Class
