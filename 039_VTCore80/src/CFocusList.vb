@@ -277,7 +277,7 @@ Public Class CFocusList
         If goVote Is Nothing Then Return False
         For i As Integer = 0 To goVote.NumPeriods - 1
             Dim oPeriod As CPeriod = goVote.Period(i)
-            If CPeriod.GetDescription(oPeriod.Periodicity, oPeriod.Compression, CPeriod.enuCPeriodDescription.enuRegular) = sCaption Then
+            If CPeriod.GetDescription(oPeriod.Periodicity, oPeriod.Compression, CPeriod.enuCPeriodDescription.enuNiceCase) = sCaption Then
                 nPeriodicity = oPeriod.Periodicity
                 nCompression = oPeriod.Compression
                 Return True

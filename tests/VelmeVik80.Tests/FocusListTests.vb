@@ -62,11 +62,33 @@ Partial Public Class ProgramTests
             P.UI(Sub() P.Core.mnuPopupColumnsRemoveClick())
             Assert.Equal(New String() {"FLA|1", "FLB|1"}, ListRows(oGrid))
 
+            ' The profile's weekly time frame and an analysis' signal of FLA there (SignalStats, as
+            ' 020 writes it): Timeframes lists the time frame, and its column shows the signal.
+            P.UI(Sub()
+                     VTUtility80.modUtilityMain.goProfileIni.SaveData("Timeframes", "NumTimeframes", 1)
+                     VTUtility80.modUtilityMain.goProfileIni.SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Weekly))
+                     VTVelmeVikDLL80.CVTMDIMain.LoadProfileTimeframes()
+                     Dim oQuery As DAO.QueryDef = VTUtility80.modUtilityMain.goProfile.Get_SignalStatQuery("", enuPeriodicity.Weekly, 1)
+                     oQuery.Parameters("parSYMBOL").Value = "FLA"
+                     oQuery.Parameters("parSIG").Value = 2
+                     oQuery.Parameters("parSIGRUNDATE").Value = Now
+                     oQuery.Execute()
+                 End Sub)
+            Dim sCaption As String = P.UI(Function()
+                                              Dim oTimeframes As ToolStripMenuItem = Member(Of ToolStripMenuItem)(oGrid.FindForm(), "mnuPopupColumnsTimeframes")
+                                              oTimeframes.ShowDropDown()
+                                              oTimeframes.HideDropDown()
+                                              Assert.False(Member(Of ToolStripMenuItem)(oGrid.FindForm(), "mnuPopupColumnsSTime2").Available)
+                                              Return Member(Of ToolStripMenuItem)(oGrid.FindForm(), "mnuPopupColumnsSTime1").Text
+                                          End Function)
+            P.UI(Sub() P.Core.mnuPopupColumnsSTime1Click(sCaption))
+            Assert.Equal(New String() {"FLA|1|2", "FLB|1|"}, ListRows(oGrid))
+
             P.UI(Sub() P.Core.mnuViewListClick())
             Assert.False(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuViewList").Checked))
             P.UI(Sub() P.Core.mnuViewListClick())
             oGrid = ListGrid()
-            Assert.Equal("Net", P.UI(Function() oGrid.Columns(1).HeaderText))
+            Assert.Equal(New String() {"Symbol", "Net", "Weekly"}, P.UI(Function() oGrid.Columns.Cast(Of DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray()))
         Finally
             P.UI(Sub() P.Core.mnuViewListClick())
         End Try
