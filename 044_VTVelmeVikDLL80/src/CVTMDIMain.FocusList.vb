@@ -29,44 +29,51 @@ Partial Public Class CVTMDIMain
     ''' Opens the list window (its list on the open profile), or closes it when it is open.
     ''' </summary>
     Private Sub ToggleFocusList(ByVal nWindowID As Short, ByVal sTitle As String)
-        Dim oList As Object = Nothing
-        If moFocusLists.TryGetValue(nWindowID, oList) Then
-            CloseFocusList(nWindowID)
-        Else
-            oList = CoreObject("CFocusList", "ToggleFocusList")
-            If oList Is Nothing Then Exit Sub
-            Dim oWindow As IWindowInfo = moUI.CreateDirectXForm(nWindowID, sTitle)
-            moFocusListWindows(nWindowID) = oWindow
-            oList.Initialize(CType(oWindow, Control), nWindowID - LIST_WINDOW_ID + 1)
-            Dim oSink As New CFocusListSink With {.Core = Me, .WindowID = nWindowID}
-            For Each sEvent As String In {"MenuRequested", "SymbolOpened"}
-                Dim oEvent As Reflection.EventInfo = oList.GetType().GetEvent(sEvent)
-                oEvent.AddEventHandler(oList, [Delegate].CreateDelegate(oEvent.EventHandlerType, oSink, sEvent))
-            Next
-            moFocusLists(nWindowID) = oList
-            mnActiveList = nWindowID
+        If moFocusLists.ContainsKey(nWindowID) Then
+            Dim oOpen As IWindowInfo = moFocusListWindows(nWindowID)
+            ListWindowClosed(nWindowID)
+            moUI.CloseForm(oOpen)
+            Exit Sub
         End If
-        moUI.mnuViewListChecked = moFocusLists.ContainsKey(LIST_WINDOW_ID)
-        moUI.mnuViewList2Checked = moFocusLists.ContainsKey(LIST2_WINDOW_ID)
+        Dim oList As Object = CoreObject("CFocusList", "ToggleFocusList")
+        If oList Is Nothing Then Exit Sub
+        Dim oWindow As IWindowInfo = moUI.CreateDirectXForm(nWindowID, sTitle)
+        oList.Initialize(CType(oWindow, Control), nWindowID - LIST_WINDOW_ID + 1)
+        Dim oSink As New CFocusListSink With {.Core = Me, .WindowID = nWindowID}
+        For Each sEvent As String In {"MenuRequested", "SymbolOpened"}
+            Dim oEvent As Reflection.EventInfo = oList.GetType().GetEvent(sEvent)
+            oEvent.AddEventHandler(oList, [Delegate].CreateDelegate(oEvent.EventHandlerType, oSink, sEvent))
+        Next
+        AddHandler CType(oWindow, Form).FormClosed, Sub() ListWindowClosed(nWindowID)
+        moFocusListWindows(nWindowID) = oWindow
+        moFocusLists(nWindowID) = oList
+        mnActiveList = nWindowID
+        UpdateListMenus()
     End Sub
 
-    Private Sub CloseFocusList(ByVal nWindowID As Short)
-        moFocusLists(nWindowID).Terminate()
+    ''' <summary>
+    ''' The list of a window closed (by the menu or the user) is let go.
+    ''' </summary>
+    Private Sub ListWindowClosed(ByVal nWindowID As Short)
+        Dim oList As Object = Nothing
+        If Not moFocusLists.TryGetValue(nWindowID, oList) Then Exit Sub
         moFocusLists.Remove(nWindowID)
-        If Not CType(moFocusListWindows(nWindowID), Form).IsDisposed Then moUI.CloseForm(moFocusListWindows(nWindowID))
         moFocusListWindows.Remove(nWindowID)
+        oList.Terminate()
+        UpdateListMenus()
+    End Sub
+
+    Private Sub UpdateListMenus()
+        moUI.mnuViewListChecked = moFocusLists.ContainsKey(LIST_WINDOW_ID)
+        moUI.mnuViewList2Checked = moFocusLists.ContainsKey(LIST2_WINDOW_ID)
     End Sub
 
     ''' <summary>
     ''' The lists show the open profile anew (its symbols, groups, results or data changed).
     ''' </summary>
     Friend Sub RefreshFocusLists()
-        For Each nWindowID As Short In New List(Of Short)(moFocusLists.Keys)
-            If CType(moFocusListWindows(nWindowID), Form).IsDisposed Then
-                CloseFocusList(nWindowID)
-            Else
-                moFocusLists(nWindowID).Refresh()
-            End If
+        For Each oList As Object In moFocusLists.Values
+            oList.Refresh()
         Next
     End Sub
 
