@@ -121,7 +121,7 @@ Public Class CFocusList
     End Sub
 
     Private Shared Function ColumnCaption(ByVal sKey As String) As String
-        If sKey.StartsWith(TIMEFRAME_COLUMN) OrElse sKey.StartsWith(CLOCK_COLUMN) Then Return sKey.Substring(TIMEFRAME_COLUMN.Length)
+        If sKey.StartsWith(TIMEFRAME_COLUMN) OrElse sKey.StartsWith(CLOCK_COLUMN) Then Return sKey.Substring(sKey.IndexOf(":"c) + 1)
         Return TL(sKey)
     End Function
 

@@ -114,9 +114,10 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The symbols (with their groups' changes) are in the profile: every list shows them.
+    ''' The symbols go into the profile (those it lacks, as US stocks) and into the group; every
+    ''' list shows them. The number of symbols taken.
     ''' </summary>
-    Private Function FocusListSymbolsChanged(ByVal oList As Object, ByVal asSymbols As IEnumerable(Of String), ByVal sGroup As String) As Integer
+    Private Function FocusListSymbolsChanged(ByVal asSymbols As IEnumerable(Of String), ByVal sGroup As String) As Integer
         Dim nAdded As Integer
         For Each sSymbol As String In asSymbols
             sSymbol = sSymbol.Trim().ToUpperInvariant()
@@ -165,7 +166,7 @@ Partial Public Class CVTMDIMain
         Dim oList As Object = ActiveFocusList()
         If oList Is Nothing OrElse msProfilePath.Length = 0 Then Exit Sub
         Dim sSymbols As String = InputBox(TL("Symbols to add (separated by commas or spaces):"), TL("Add Symbol"), "")
-        FocusListSymbolsChanged(oList, sSymbols.Split(New Char() {","c, " "c, ";"c}, StringSplitOptions.RemoveEmptyEntries), CStr(oList.SelectedGroup))
+        FocusListSymbolsChanged(sSymbols.Split(New Char() {","c, " "c, ";"c}, StringSplitOptions.RemoveEmptyEntries), CStr(oList.SelectedGroup))
     End Sub
 
     ''' <summary>
@@ -185,7 +186,7 @@ Partial Public Class CVTMDIMain
                 sGroup = CStr(GroupsCall("NewGroupName"))
                 GroupsCall("AddGroup", sGroup)
         End Select
-        Log("Pasted {0} symbols into the focus list", FocusListSymbolsChanged(oList, asSymbols, sGroup))
+        Log("Pasted {0} symbols into the focus list", FocusListSymbolsChanged(asSymbols, sGroup))
     End Sub
 
     Private Sub AddFocusListGroup()
