@@ -60,6 +60,9 @@ Partial Public Class CChart
 
     Private Sub IOTGraph_Terminate() Implements IOTGraph.Terminate
         If moPicture Is Nothing Then Exit Sub
+        ' The template (shared by the charts) no longer reaches this one.
+        If moHookedTemplate IsNot Nothing Then RemoveHandler moHookedTemplate.Refreshed, AddressOf Template_Refreshed
+        moHookedTemplate = Nothing
 
         For Each oPlot As IOTSystemPlotEx In New List(Of IOTSystemPlotEx)(mcolPlots)
             oPlot.Terminate(False)
@@ -114,10 +117,19 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' A click on the chart: the graph under it is selected (the first that takes it); a right
-    ''' click keeps the selection for the context menu.
+    ''' click keeps the selection for the context menu. A click on the vote line (the signals under
+    ''' the bars) goes to the world (the strategies) on the bar under it.
     ''' </summary>
     Private Function IOTGraph_MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseDown
         mbWasRightClicked = (nButton = enuMouseButtons.enuRightButton)
+        Dim fLeft, fTop, fRight, fBottom, fTBO, fValue As Single
+        GetAreaCoordinates(enuChartArea.enuChartAreaSignals, fLeft, fTop, fRight, fBottom)
+        If mbSignalsVisible AndAlso moAnalyze IsNot Nothing AndAlso goWorld IsNot Nothing AndAlso fX >= fLeft AndAlso fX <= fRight AndAlso fY >= fTop AndAlso fY <= fBottom Then
+            ConvertCoordinates(enuChartArea.enuChartAreaSignals, False, fX, fY, fTBO, fValue)
+            Dim nRec As Integer = moDP.FindRecordByTBO(CInt(Math.Round(fTBO)))
+            If nRec >= 0 Then goWorld.ClickVote(nButton, nShift, nRec, moDP, moAnalyze, mnPeriodicity, mnCompression)
+            Return True
+        End If
         Return IOTGraphManager_MouseDown(nButton, nShift, fX, fY)
     End Function
 
@@ -360,13 +372,14 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' A plot of an indicator, system or stop (oChild, a plottable) on the chart. Indicators that
-    ''' overlay prices go in the price area; the others get a pane of their own.
+    ''' overlay prices, the patterns and the strategies' trades (drawn on the bars) go in the price
+    ''' area; the others get a pane of their own.
     ''' </summary>
     Private Function IOTGraphManager_CreateSystemPlot(ByVal oDP As IOTDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sCaption As String, ByVal sName As String, ByVal nPlotType As enuPlotType, ByVal sProgId As String, ByVal oChild As Object) As IOTSystemPlotEx Implements IOTGraphManager.CreateSystemPlot
         Dim oPlot As New CSystemPlot
         Dim nArea As enuPCDChartZone
 
-        If IsPriceOverlay(oChild) Then
+        If nPlotType = enuPlotType.enuPlotTypePatterns OrElse IsPriceOverlay(oChild) OrElse TypeOf oChild Is CStrategyBlockBase Then
             nArea = enuPCDChartZone.enuChartZonePricePlot
         Else
             nArea = IOTPicture_GetPlotArea(sCaption, nPlotType)
@@ -397,6 +410,21 @@ Partial Public Class CChart
             FixFullPlotSize(mfTotalUsableHeight)
         End If
         SetDirty("DeleteSystemPlot")
+    End Sub
+
+    ''' <summary>
+    ''' The strategies' plot (oVote, the strategy manager) draws the trades of the chart's symbol
+    ''' that its analysis voted in the chart's time frame: each order by the strategy that made it,
+    ''' with its stops and trade plans, over the prices.
+    ''' </summary>
+    Friend Sub PlotStrategies(ByVal oVote As CStrategyBlockBase, ByVal oPlot As CSystemPlotExBase)
+        If moAnalyze Is Nothing OrElse moDP Is Nothing OrElse moDP.NumRec = 0 Then Exit Sub
+        Dim oSignals As CVotingSignalsBase = moAnalyze.SignalsPC("", mnPeriodicity, mnCompression)
+        If oSignals Is Nothing Then Exit Sub
+        Dim tSettings As TypeAnalyzeSettings
+        With moAnalyze
+            oVote.Plot("", .Symbol, moDP, mnPeriodicity, mnCompression, 0, moDP.NumRec, Nothing, goVote.GetResult(.Symbol, .Country, .Exchange, .SymbolType), oSignals, oPlot, goProfileIni, tSettings)
+        End With
     End Sub
 
     Private ReadOnly Property IOTGraphManager_SelectedGraph() As IOTGraph Implements IOTGraphManager.SelectedGraph
@@ -619,13 +647,16 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' The real-time data (020 CRTData) of the chart's symbol: its other time frames, name and
-    ''' statistics.
+    ''' statistics. The chart listens to the symbol's analysis (its vote line) while it shows it.
     ''' </summary>
     Public Property RTData() As VTProcess80.CRTData
         Get
             Return moRTData
         End Get
         Set(ByVal Value As VTProcess80.CRTData)
+            If moAnalyze IsNot Nothing Then VTProcess80.modMain.goAnalyzeServer.FreeReference(moAnalyze, Me)
+            moAnalyze = Nothing
+            If Value IsNot Nothing Then moAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference(Value.Symbol, Value.Country, Value.Exchange, Value.SymbolType, Me)
             moRTData = Value
             SetDirty("RTData")
         End Set

@@ -60,9 +60,10 @@ Partial Public Class CChart
         End If
 
         If bPlots Or nUpdate = CChartTemplate.enuTemplateUpdate.enuAllPlots Then
-            ' The template's plots that are on replace the chart's.
+            ' The template's plots that are on replace those made from it; the patterns that the
+            ' patterns feature plots on the chart stay.
             For Each oPlot As IOTSystemPlotEx In New List(Of IOTSystemPlotEx)(mcolPlots)
-                IOTGraphManager_DeleteSystemPlot(oPlot)
+                If oPlot.PlotType <> enuPlotType.enuPlotTypePatterns Then IOTGraphManager_DeleteSystemPlot(oPlot)
             Next
             For i As Integer = 0 To moTemplate.NumPlots - 1
                 Dim oTemplatePlot As CTemplatePlot = moTemplate.Plot(i)
@@ -74,6 +75,8 @@ Partial Public Class CChart
                 oPlot.LineStyle = oTemplatePlot.LineStyle
                 oPlot.LineWidth = oTemplatePlot.LineWidth
             Next
+            ' A template that plots stops shows the strategies' trades (their stops and plans).
+            If moTemplate.ShowStops AndAlso goVote IsNot Nothing Then IOTGraphManager_CreateSystemPlot(moDP, mnPeriodicity, mnCompression, TL("Strategies"), "", enuPlotType.TradeSystemPlot, "", goVote)
         End If
 
         SetDirty("ApplyTemplate")
