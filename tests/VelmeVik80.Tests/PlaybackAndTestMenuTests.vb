@@ -80,13 +80,13 @@ Partial Public Class ProgramTests
                                                                                            End Function)
             P.UI(Sub() P.Core.mnuPopupPlaybackPlayClick())
             Threading.Thread.Sleep(600)
+            P.UI(Sub() P.Core.mnuPopupPlaybackPauseClick())
             Assert.True(PlayedDate(oWindow) > dPaused)
             WithDialog(Sub() P.Core.mnuPopupPlaybackBookmarksClick(), "frmDateBookmarks", Function(oDialog)
                                                                                                Member(Of ListBox)(oDialog, "lstDates").SelectedIndex = 0
                                                                                                Member(Of Button)(oDialog, "cmdGoTo").PerformClick()
                                                                                                Return True
                                                                                            End Function)
-            P.UI(Sub() P.Core.mnuPopupPlaybackPauseClick())
             Assert.Equal(dPaused, PlayedDate(oWindow))
 
             ' Lab mode: a new session at the played bar, in the simulator's lab account.
