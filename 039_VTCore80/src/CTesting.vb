@@ -194,19 +194,22 @@ Public Class CTesting
     ''' </summary>
     Public ReadOnly Property GetGraphManager() As IOTGraphManager Implements IOTTesting.GetGraphManager
         Get
-            If moChart Is Nothing Then
-                moSurface = New Panel With {.Size = New Size(400, 300)}
-                moPicture = New CGDIPlus
-                moPicture.Initialize(moSurface)
-                moChart = New CChart
-                CType(moPicture, IOTGraphManager).AddGraph(moChart, enuPCDChartZone.enuChartZoneNone)
-                Dim oTemplates As New CChartTemplateMgr
-                moChart.Template = oTemplates.GetTemplateEx(oTemplates.GetDefaultTemplate(), True)
-                ShowData(GetDP)
-            End If
+            CreateChart()
             Return moChart
         End Get
     End Property
+
+    Private Sub CreateChart()
+        If moChart IsNot Nothing Then Exit Sub
+        moSurface = New Panel With {.Size = New Size(400, 300)}
+        moPicture = New CGDIPlus
+        moPicture.Initialize(moSurface)
+        moChart = New CChart
+        CType(moPicture, IOTGraphManager).AddGraph(moChart, enuPCDChartZone.enuChartZoneNone)
+        Dim oTemplates As New CChartTemplateMgr
+        moChart.Template = oTemplates.GetTemplateEx(oTemplates.GetDefaultTemplate(), True)
+        ShowData(GetDP)
+    End Sub
 
     ''' <summary>
     ''' A plot of the indicator or measurement sPlotName (its class's full name) on oDP, made by
@@ -269,7 +272,7 @@ Public Class CTesting
         Dim asTests() As String = If(Tests.Length = 0, masAllTests, Tests.Split(","c))
         Dim bTesting As Boolean = Testing
         Testing = True
-        Dim oGraphs As IOTGraphManager = GetGraphManager
+        CreateChart()
         For Each sTest As String In asTests
             Dim asTest() As String = sTest.Split(":"c)
             Dim sNativeInfo As String = String.Empty
