@@ -62,6 +62,7 @@ Partial Public Class CVTMDIMain
         ' the same licence.
         VTVotingEngine80.CVotingEngineLib.Initialize(msAppPath, "VelmeVik.Log", New SortedList)
         StartProcessLibrary()
+        StartEasySetups()
         If Not TypeOf goBrokerManager Is CNoBrokerage Then InitializeBrokerage()
 
         ' Profiles live in the PROFILES folder of the program's folder.
