@@ -119,7 +119,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
-        NotJoined("mnuEditTransformClick", "039 VTCore80 frmEditTransform")
+        EditTransform()
     End Sub
 
     Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
@@ -645,7 +645,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupEditTransformMultiplierClick() Implements IVTMDIMain.mnuPopupEditTransformMultiplierClick
-        NotJoined("mnuPopupEditTransformMultiplierClick", "039 VTCore80 CTransformMultiplier")
+        EditTransformMultiplier()
     End Sub
 
     Public Sub mnuPopupPlaybackBookmarksClick() Implements IVTMDIMain.mnuPopupPlaybackBookmarksClick
