@@ -6,6 +6,8 @@
 Partial Public Class CVTMDIMain
 
     Private Sub StartEasySetups()
+        ' The setups' editor and the analysis's setup column find the profile's timeframes through it.
+        goGlobals.Utility = New CUtility
         If FindProgIdType("VTCore80.CEasySetupManager") Is Nothing Then
             Log("[Info] The chart core (VTCore80) is not installed; there are no easy setups.")
             Exit Sub

@@ -20,7 +20,6 @@ Partial Public Class ProgramTests
 #Enable Warning BC40000
         P.UI(Sub()
                  P.Core.mnuFileNewClick(P.ProfilePath("Setups"))
-                 Watch.AddSymbol("STP", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
                  For Each sItem As String In {"NumTimeframes=1", "Periodicity_0=" & CInt(enuPeriodicity.Daily), "Compression_0=1", "Voting_0=True"}
                      VTUtility80.goProfileIni.SaveData("Timeframes", sItem.Split("="c)(0), sItem.Split("="c)(1))
                  Next
@@ -32,6 +31,7 @@ Partial Public Class ProgramTests
                      afClose(i) = 50 + i : afOpen(i) = afClose(i) : afHigh(i) = afClose(i) + 1 : afLow(i) = afClose(i) - 1 : afVolume(i) = 1000
                  Next
                  VTUtility80.goGlobals.goLoadSave.SaveData("STP", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "STP", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, 30, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOI, 0)
+                 Watch.AddSymbol("STP", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
              End Sub)
         Try
             WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditSetups").PerformClick(), "frmEasySetups",
@@ -69,7 +69,7 @@ Partial Public Class ProgramTests
                                                VTUtility80.goGlobals.SetupColumnPresent = False
                                            End Try
                                        End Function)
-            Assert.Equal("11:Rising:0/D1/1/1/9", sData)
+            Assert.True(sData = "11:Rising:0/D1/1/1/9", sData & vbCrLf & LogText())
         Finally
             File.Delete(Path.Combine(P.AppDir, "EasySetups.xml"))
             If Directory.Exists(Path.Combine(P.AppDir, "VBA", "Setups")) Then Directory.Delete(Path.Combine(P.AppDir, "VBA", "Setups"), True)
