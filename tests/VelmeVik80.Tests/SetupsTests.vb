@@ -15,6 +15,9 @@ Partial Public Class ProgramTests
     <Fact>
     Public Sub EditSetupsDefinesASetupThatIsReadBackAndColoursTheAnalysis()
         Dim oManager As IEasySetupManager = VTUtility80.modUtilityMain.goEasySetupManager
+        Dim bNoIDE As Boolean = VTVBA80.goIDE Is Nothing
+        Dim sVBA As String = Path.Combine(P.AppDir, "VBA")
+        Dim asVBA() As String = If(Directory.Exists(sVBA), Directory.GetFiles(sVBA, "*", SearchOption.AllDirectories), New String() {})
 #Disable Warning BC40000
         Assert.Same(oManager, P.UI(Function() CType(P.Core.GetgoGlobals, VTUtility80.CGlobals).EasySetupsManagerVB6))
 #Enable Warning BC40000
@@ -24,6 +27,7 @@ Partial Public Class ProgramTests
                      VTUtility80.goProfileIni.SaveData("Timeframes", sItem.Split("="c)(0), sItem.Split("="c)(1))
                  Next
                  VTVelmeVikDLL80.CVTMDIMain.LoadProfileTimeframes()
+                 VTUtility80.goOTProcessCallback.UpdateAllStrategyTables()
                  Dim oTP As INSTradePeriodPC = VTUtility80.goTradePeriodMgr.GetReference("STP", "US", "NYSE", enuPeriodicity.Daily, 1)
                  Dim adDate(29) As Date, afOpen(29), afHigh(29), afLow(29), afClose(29), afVolume(29), afOI(29) As Single
                  For i As Integer = 0 To 29
@@ -71,9 +75,17 @@ Partial Public Class ProgramTests
                                        End Function)
             Assert.True(sData = "11:Rising:0/D1/1/1/9", sData & vbCrLf & LogText())
         Finally
+            ' The setups, their scripts and builds, and the script IDE the setups made go again.
             File.Delete(Path.Combine(P.AppDir, "EasySetups.xml"))
-            If Directory.Exists(Path.Combine(P.AppDir, "VBA", "Setups")) Then Directory.Delete(Path.Combine(P.AppDir, "VBA", "Setups"), True)
-            P.UI(Sub() oManager.Load(P.AppDir))
+            P.UI(Sub()
+                     oManager.Load(P.AppDir)
+                     If bNoIDE AndAlso VTVBA80.goIDE IsNot Nothing Then VTVBA80.goIDE.Dispose()
+                 End Sub)
+            If Directory.Exists(sVBA) Then
+                For Each sFile As String In Directory.GetFiles(sVBA, "*", SearchOption.AllDirectories).Except(asVBA)
+                    File.Delete(sFile)
+                Next
+            End If
         End Try
     End Sub
 
