@@ -57,6 +57,8 @@ Public Module modOTError
     End Sub
 
     Public Sub LogException(ByVal ex As Exception, ByVal bShowMessage As Boolean)
+        ' An invoked handler's exception is told by its own cause.
+        If TypeOf ex Is Reflection.TargetInvocationException AndAlso ex.InnerException IsNot Nothing Then ex = ex.InnerException
         LogError(ex, Err.Number, ex.Message, ex.StackTrace, bShowMessage)
     End Sub
 
