@@ -230,10 +230,10 @@ Partial Public Class frmDirectX
 
     Private Property mnuPopupChartBookCopyLayoutEnabled As Boolean Implements IVTMDIMainUIPopup.mnuPopupChartBookCopyLayoutEnabled
         Get
-            Return mnuPopupChartBookRename.Enabled
+            Return mnuPopupChartBookCopyLayout.Enabled
         End Get
         Set(ByVal Value As Boolean)
-            mnuPopupChartBookRename.Enabled = Value
+            mnuPopupChartBookCopyLayout.Enabled = Value
         End Set
     End Property
 
