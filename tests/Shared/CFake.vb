@@ -1,12 +1,15 @@
+Imports System.Runtime.Remoting
 Imports System.Runtime.Remoting.Messaging
 Imports System.Runtime.Remoting.Proxies
 
-''' Stands in for an interface a broker client is handed by the program (OT utility, process status,
-''' a symbol's information, window): it records each call with its arguments and answers the value
-''' set for that member, or what its handler returns (a handler may fill ByRef arguments), else the
-''' default of the member's type.
+''' Stands in for an interface that a part is handed by the program (OT utility, process status,
+''' signal watch, data manager, a symbol's information, window): it records each call with its
+''' arguments and answers the value set for that member, or what its handler returns (a handler may
+''' fill ByRef arguments), else the default of the member's type. It also passes as any other
+''' interface the part casts it to.
 Public Class CFake(Of T)
     Inherits RealProxy
+    Implements IRemotingTypeInfo
 
     Public ReadOnly Calls As New List(Of String)
     Public ReadOnly Answers As New Dictionary(Of String, Object)
@@ -38,6 +41,12 @@ Public Class CFake(Of T)
             oResult = Activator.CreateInstance(oMethod.ReturnType)
         End If
         Return New ReturnMessage(oResult, aoArgs, aoArgs.Length, oCall.LogicalCallContext, oCall)
+    End Function
+
+    Public Property TypeName As String Implements IRemotingTypeInfo.TypeName
+
+    Public Function CanCastTo(ByVal oType As Type, ByVal oObject As Object) As Boolean Implements IRemotingTypeInfo.CanCastTo
+        Return oType.IsInterface OrElse oType.IsAssignableFrom(GetType(T))
     End Function
 
 End Class

@@ -154,10 +154,10 @@ Public Class LabGameTests
             Next
         End With
         oSymbol.Answers("get_Symbol") = "IBM"
-        oOTUtility.Answers("GetSymbolInfo") = New Func(Of Object(), Object)(Function(aoArgs)
-                                                                                 aoArgs(2) = oSymbol.Instance
-                                                                                 Return True
-                                                                             End Function)
+        oOTUtility.Handlers("GetSymbolInfo") = Function(aoArgs)
+                                                   aoArgs(2) = oSymbol.Instance
+                                                   Return True
+                                               End Function
         oGame.ShowEndResults("IBM", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
         Assert.Contains(oClient.Calls, Function(s) s.StartsWith("CloseEntirePosition(Game Mode,IBM,"))
         Dim oResults As Form = Application.OpenForms.OfType(Of VTBrokerageUI80.frmGameEnd)().Single()
