@@ -119,7 +119,11 @@ namespace C1.Win.C1TrueDBGrid
         private void ApplyColumnSettings()
         {
             foreach (DataGridViewColumn oColumn in View.Columns)
+            {
                 oColumn.SortMode = mbAllowSort ? DataGridViewColumnSortMode.Automatic : DataGridViewColumnSortMode.NotSortable;
+                if (ColumnLocks.TryGetValue(oColumn.DataPropertyName ?? "", out bool bLocked)) oColumn.ReadOnly = bLocked;
+                if (ColumnShown.TryGetValue(oColumn.DataPropertyName ?? "", out bool bShown)) oColumn.Visible = bShown;
+            }
             if (mbExtendRightColumn && View.Columns.Count > 0)
                 View.Columns[View.Columns.Count - 1].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
         }
@@ -149,6 +153,11 @@ namespace C1.Win.C1TrueDBGrid
 
         /// <summary>The columns whose cells the OwnerDrawCell handlers draw.</summary>
         internal readonly HashSet<string> OwnerDrawColumns = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+        /// <summary>
+        /// A column's Locked and Visible by name, as the real grid keeps them in its layout: set before
+        /// the grid is bound, or kept when it is bound again (holdFields).
+        /// </summary>
+        internal readonly Dictionary<string, bool> ColumnLocks = new Dictionary<string, bool>(StringComparer.OrdinalIgnoreCase), ColumnShown = new Dictionary<string, bool>(StringComparer.OrdinalIgnoreCase);
         /// <summary>Images the cells may show, by index.</summary>
         public List<Image> Images { get; } = new List<Image>();
         /// <summary>Grouping is not offered here; the caption is kept for the callers.</summary>
@@ -436,8 +445,8 @@ namespace C1.Win.C1TrueDBGrid
         private string Key => moColumn == null ? msName : (string.IsNullOrEmpty(moColumn.DataPropertyName) ? moColumn.HeaderText : moColumn.DataPropertyName);
         public string Name => moColumn.HeaderText;
         public int Width { get { return moColumn.Width; } set { moColumn.Width = Math.Max(value, moColumn.MinimumWidth); } }
-        public bool Locked { get { return moColumn.ReadOnly; } set { moColumn.ReadOnly = value; } }
-        public bool Visible { get { return moColumn.Visible; } set { moColumn.Visible = value; } }
+        public bool Locked { get { return moColumn == null ? moGrid.ColumnLocks.TryGetValue(msName, out bool b) && b : moColumn.ReadOnly; } set { moGrid.ColumnLocks[Key] = value; if (moColumn != null) moColumn.ReadOnly = value; } }
+        public bool Visible { get { return moColumn == null ? !moGrid.ColumnShown.TryGetValue(msName, out bool b) || b : moColumn.Visible; } set { moGrid.ColumnShown[Key] = value; if (moColumn != null) moColumn.Visible = value; } }
         public GridStyle Style => new GridStyle(moColumn.DefaultCellStyle);
         public GridStyle HeadingStyle => new GridStyle(moColumn.HeaderCell.Style);
         public C1DataColumn DataColumn => new C1DataColumn(moGrid, moColumn);
