@@ -274,8 +274,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' MoneyZone (035/029) goes on the chart under its licence (037 CSecurity.AuthorizedMoneyZone);
-    ''' the chart that shows it is 039's.
+    ''' MoneyZone (035/029) goes on the active chart under its licence (037 CSecurity.AuthorizedMoneyZone).
     ''' </summary>
     Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
         If Security Is Nothing OrElse Not Security.AuthorizedMoneyZone() Then
@@ -283,7 +282,7 @@ Partial Public Class CVTMDIMain
             MsgBox(TL("MoneyZone is not licensed on this computer."), MsgBoxStyle.Information, TL("MoneyZone"))
             Exit Sub
         End If
-        NotJoined("mnuToolsMoneyZoneClick", "039 VTCore80 (the chart that shows MoneyZone)")
+        ShowMoneyZone()
     End Sub
 
     ''' <summary>
