@@ -1,5 +1,3 @@
-Imports System.Xml
-
 ''' <summary>
 ''' The easy setups (goEasySetupManager): named setups whose columns colour a square of the focus
 ''' list for a symbol. Each column looks at one of the profile's timeframes (its index in them, or
