@@ -19,22 +19,7 @@ Partial Public Class ProgramTests
                  P.Core.mnuFileNewClick(P.ProfilePath("Probes"))
              End Sub)
         Try
-            Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
-            WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
-                       Function(oDialog)
-                           Member(Of TextBox)(oDialog, "txtBars").Text = "300"
-                           Member(Of Button)(oDialog, "cmdOK").PerformClick()
-                           Return True
-                       End Function)
-            P.UI(Sub()
-                     Member(Of DataTable)(oTimeframes, "mdtData").Rows(0)("Strategies") = True
-                     Member(Of Button)(oTimeframes, "cmdOK").PerformClick()
-                 End Sub)
-            Dim oVote As VTVotingEngine80.CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager)
-            Dim dEnd As Date = Now.AddSeconds(10)
-            Do Until P.UI(Function() oVote.NumPeriods > 0) OrElse Now > dEnd
-                Threading.Thread.Sleep(100)
-            Loop
+            Dim oVote As VTVotingEngine80.CStrategyManager = AddDailyTimeframeForStrategies()
 
             ' The symbol charted as the symbol box does (the chart takes its analysis), then the
             ' strategy enabled.
@@ -49,7 +34,7 @@ Partial Public Class ProgramTests
                            Member(Of Button)(oList, "cmdOK").PerformClick()
                            Return True
                        End Function)
-            dEnd = Now.AddSeconds(30)
+            Dim dEnd As Date = Now.AddSeconds(30)
             Do Until P.UI(Function() oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1) IsNot Nothing) OrElse Now > dEnd
                 Threading.Thread.Sleep(100)
             Loop

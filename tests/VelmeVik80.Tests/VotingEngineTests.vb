@@ -94,15 +94,9 @@ Partial Public Class ProgramTests
         Assert.Contains("Strategies edited: 1 enabled, signals to run True", LogText())
     End Sub
 
-    ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
-    ''' the profile's strategy manager on OK. A strategy then enabled in Edit > Strategies analyses
-    ''' the symbol in use (as a chart holds it) again: its vote stands in the strategy's focus list.
-    <Fact>
-    Public Sub EditTimeframesAndStrategiesAnalyseTheSymbolInUseAgain()
-        P.UI(Sub()
-                 NewStrategy("Rotation")
-                 P.Core.mnuFileNewClick(P.ProfilePath("Timeframes"))
-             End Sub)
+    ''' Edit > Timeframes adds a daily time frame of 300 bars that the strategies analyse; the
+    ''' strategy manager, once it has taken it.
+    Private Function AddDailyTimeframeForStrategies() As CStrategyManager
         Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
         WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
                    Function(oDialog)
@@ -114,12 +108,25 @@ Partial Public Class ProgramTests
                  Member(Of DataTable)(oTimeframes, "mdtData").Rows(0)("Strategies") = True
                  Member(Of Button)(oTimeframes, "cmdOK").PerformClick()
              End Sub)
-
         Dim oVote As CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, CStrategyManager)
         Dim dEnd As Date = Now.AddSeconds(10)
         Do Until P.UI(Function() oVote.NumPeriods > 0) OrElse Now > dEnd
             Threading.Thread.Sleep(100)
         Loop
+        Return oVote
+    End Function
+
+    ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
+    ''' the profile's strategy manager on OK. A strategy then enabled in Edit > Strategies analyses
+    ''' the symbol in use (as a chart holds it) again: its vote stands in the strategy's focus list.
+    <Fact>
+    Public Sub EditTimeframesAndStrategiesAnalyseTheSymbolInUseAgain()
+        P.UI(Sub()
+                 NewStrategy("Rotation")
+                 P.Core.mnuFileNewClick(P.ProfilePath("Timeframes"))
+             End Sub)
+        Dim oVote As CStrategyManager = AddDailyTimeframeForStrategies()
+        Dim dEnd As Date
         Assert.Equal(1, oVote.NumPeriods)
         Assert.Equal(enuPeriodicity.enuPeriodDaily, oVote.Period(0).Periodicity)
         Assert.True(oVote.Period(0).AnalyzeStrategies)
