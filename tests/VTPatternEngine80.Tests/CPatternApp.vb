@@ -11,7 +11,7 @@ Imports VTPatternEngine80
 Public Class CPatternApp
     Public ReadOnly AppDir As String
     Public ReadOnly ProfilePath As String
-    Public ReadOnly Process As New CRecorder(Of IOTProcessStatus)
+    Public ReadOnly Process As New CFake(Of IOTProcessStatus)
 
     Public Sub New()
         AppDir = IO.Path.Combine(IO.Path.GetTempPath(), "VTPatternEngine80.Tests", Guid.NewGuid.ToString("N"))

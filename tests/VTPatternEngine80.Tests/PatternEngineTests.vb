@@ -118,14 +118,17 @@ Public Class PatternEngineTests
         Dim oApp As New CPatternApp
         Dim oDP As CTestSeries = CPatternApp.GapSeries()
         Dim oMgr As CPatternManager = oApp.NewManager()
-        Dim oPlot As New CRecorder(Of IOTSystemPlotEx)
-        Dim oPicture As New CRecorder(Of IOTPicture)
+        Dim oPlot As New CFake(Of IOTSystemPlotEx)
+        Dim oPicture As New CFake(Of IOTPicture)
         Dim oGraph As IOTGraph = Nothing
+        oPlot.Handlers("AddGraph") = Function(aoArgs)
+                                         oGraph = CType(aoArgs(0), IOTGraph)
+                                         Return Nothing
+                                     End Function
 
         oMgr.AnalyzePatterns("Test", oDP, New CSeriesIndicators, New CPatternInfo)
         oMgr.PlotPatterns("Test", oDP, New CSeriesIndicators, oPlot.Instance, enuPatternPower.enuPatternPower1, Date.MinValue, Date.MinValue, "", "")
         Assert.Equal(New String() {"AddGraph(VTPatternEngine80.CPatternPlotManager," & enuPCDChartZone.enuChartZonePricePlot.ToString() & ")"}, oPlot.Calls.ToArray())
-        oGraph = CType(oPlot.Args(0)(0), IOTGraph)
 
         oGraph.Initialize(oPicture.Instance, Nothing, oDP)
         oGraph.Draw(0, 0, 400, 200, 0, 39)
