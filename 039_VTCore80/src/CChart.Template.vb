@@ -144,23 +144,10 @@ Partial Public Class CChart
     ''' </summary>
     Private Function CreatePlottablesMenu(ByVal sCaption As String, ByVal sKey As String, ByVal oBaseType As Type) As CMenuItem
         Dim oMenu As New CMenuItem
-        Dim colNames As New SortedList(Of String, String)(StringComparer.OrdinalIgnoreCase)
+        Dim colNames As SortedList = frmChartOptions.FindPlottables(oBaseType)
         oMenu.Initialize(sCaption, sKey, False)
-        For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
-            Dim aoTypes() As Type
-            Try
-                aoTypes = oAssembly.GetTypes()
-            Catch ex As Reflection.ReflectionTypeLoadException
-                aoTypes = ex.Types.Where(Function(o) o IsNot Nothing).ToArray()
-            End Try
-            For Each oType As Type In aoTypes
-                If oType.IsClass AndAlso Not oType.IsAbstract AndAlso oType.IsPublic AndAlso oBaseType.IsAssignableFrom(oType) AndAlso oType.GetConstructor(Type.EmptyTypes) IsNot Nothing Then
-                    colNames(oType.Name.TrimStart("C"c)) = oType.FullName
-                End If
-            Next
-        Next
-        For Each oPair As KeyValuePair(Of String, String) In colNames
-            oMenu.AddItem(oPair.Key, sKey & "|" & oPair.Value, False)
+        For Each oPair As DictionaryEntry In colNames
+            oMenu.AddItem(CStr(oPair.Key), sKey & "|" & CStr(oPair.Value), False)
         Next
         oMenu.Enabled = colNames.Count > 0
         Return oMenu

@@ -448,18 +448,7 @@ Public Class CTesting
     ''' alone can't give.
     ''' </summary>
     Private Shared Function PlottableNames(ByVal oBaseType As Type) As List(Of String)
-        Dim colNames As New SortedSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
-            Dim aoTypes() As Type
-            Try
-                aoTypes = oAssembly.GetTypes()
-            Catch ex As Reflection.ReflectionTypeLoadException
-                aoTypes = ex.Types.Where(Function(o) o IsNot Nothing).ToArray()
-            End Try
-            For Each oType As Type In aoTypes
-                If oType.IsClass AndAlso Not oType.IsAbstract AndAlso oType.IsPublic AndAlso oBaseType.IsAssignableFrom(oType) AndAlso oType.GetConstructor(Type.EmptyTypes) IsNot Nothing AndAlso Not TakesSymbol(oType.FullName) Then colNames.Add(oType.FullName)
-            Next
-        Next
+        Dim colNames As New SortedSet(Of String)(frmChartOptions.FindPlottables(oBaseType).Values.Cast(Of String).Where(Function(sName) Not TakesSymbol(sName)), StringComparer.OrdinalIgnoreCase)
         Return colNames.ToList()
     End Function
 

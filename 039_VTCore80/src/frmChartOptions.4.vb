@@ -231,7 +231,7 @@ Partial Friend Class frmChartOptions
     ''' <summary>
     ''' The plottables of a kind found in the program's parts, by name (their ProgIDs).
     ''' </summary>
-    Private Shared Function FindPlottables(ByVal oBaseType As Type) As SortedList
+    Friend Shared Function FindPlottables(ByVal oBaseType As Type) As SortedList
         Dim colPlottables As New SortedList(StringComparer.OrdinalIgnoreCase)
         For Each oAssembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
             Dim aoTypes() As Type
