@@ -6,8 +6,9 @@ Imports VTBase80
 ''' <summary>
 ''' Creates the plug-ins the loader registered (indicators, stops, systems, measurements, strategy
 ''' blocks): from the file and type name the loader found them under, or from their ProgID alone,
-''' whose file the loader's lists give. A ProgID no file holds (a script's) is created as any class
-''' of the program with that ProgID.
+''' whose file the loader's lists give. A script's ProgID (VBAIndicator.Name...) is made by the
+''' script IDE's class of its kind on the script's file; any other as the program's class of that
+''' ProgID.
 ''' </summary>
 Public Module CVotingEngineLib
 
@@ -29,6 +30,9 @@ Public Module CVotingEngineLib
         If Len(sPath) > 0 AndAlso IsAssemblyFile(sPath) Then
             Return CType(Activator.CreateInstanceFrom(sPath, sName).Unwrap, CPlottableBase)
         End If
+        If sName.StartsWith(VBAINDICATORID) Then Return New VTVBA80.CVBAIndicator(sPath)
+        If sName.StartsWith(VBASTOPID) Then Return New VTVBA80.CVBAStop(sPath)
+        If sName.StartsWith(VBASYSTEMID) Then Return New VTVBA80.CVBASystem(sPath)
         Return CType(CreateObject(sName), CPlottableBase)
     End Function
 

@@ -47,8 +47,8 @@ Public Class ScriptIDETests
     End Function
 
     ''' A script is saved in its folder and built; a compiler error is listed with the script's own
-    ''' line, and once mended the script builds; an unchanged script is not built again (its build
-    ''' is found through the stats file).
+    ''' line, and once mended and saved in the IDE the script builds; an unchanged script is not built
+    ''' again (its build is found through the stats file).
     <Fact>
     Public Sub ScriptSavedBuiltAndErrorsListedByLine()
         Dim sErrors As String = Nothing
@@ -63,13 +63,18 @@ Public Class ScriptIDETests
         Assert.Contains("FileName: Spread.txt; Line: 3;", moIDE.mfrmIDE.BuildMessages)
         Assert.False(moIDE.GlobalCompiled)
 
-        SaveIndicator("Spread", "#Indicator", "Dim fGap As Single = High - Low", "Return fGap * 2")
-        Assert.True(BuildGlobal(sErrors))
-        Assert.Equal("", sErrors)
+        ' Mended in the IDE (with the Pro licence) and saved there: the script is written and built.
+        moIDE.ShowIDE(True)
+        moIDE.mfrmIDE.OpenScript(sPath)
+        moIDE.mfrmIDE.GetEditor.Text = String.Join(vbCrLf, "#Indicator", "Dim fGap As Single = High - Low", "Return fGap * 2")
+        moIDE.mfrmIDE.cmdSave.PerformClick()
+        moIDE.HideIDE()
+        Assert.EndsWith("Return fGap * 2", File.ReadAllText(sPath))
         Assert.True(moIDE.GlobalCompiled)
 
         Dim asBuilds() As String = Directory.GetFiles(Path.Combine(msAppPath, "VBA", "Temp"), "*.dll")
         Assert.True(BuildGlobal(sErrors))
+        Assert.Equal("", sErrors)
         Assert.Equal(asBuilds, Directory.GetFiles(Path.Combine(msAppPath, "VBA", "Temp"), "*.dll"))
     End Sub
 

@@ -32,6 +32,24 @@ Partial Public Class ProgramTests
         Assert.Contains("VTMeasure80.CMeasureVelocity", VTVotingEngine80.modSDK.gcolAllMeasurements.Values.Cast(Of String).ToList)
     End Sub
 
+    ''' The shipped indicator script (AppPath\VBA\Indicators\Range.txt), built by the script IDE at the
+    ''' start, is made by the voting engine under its ProgID and computes High - Low on a data pack.
+    <Fact>
+    Public Sub VotingEngineRunsTheScriptIndicatorUnderItsProgID()
+        Dim oDP As New PatternSeries.CSeriesDP
+        For Each fClose As Single In {10, 12, 11}
+            oDP.AddClose(fClose, 1)
+        Next
+        Dim afLong() As Single = P.UI(Function()
+                                          Dim afData() As Single = Nothing
+                                          Dim oScript As Object = VTVotingEngine80.CVotingEngineLib.CreatePlottableObject(Path.Combine(P.AppDir, "VBA", "Indicators", "Range.txt"), "VBAIndicator.Range")
+                                          Assert.True(oScript.GetEntryFilterData(oDP, New VTIndi80.CIndicatorLib, afData, Nothing, False))
+                                          oScript.Dispose()
+                                          Return afData
+                                      End Function)
+        Assert.Equal(New Single() {2, 4, 3}, afLong)
+    End Sub
+
     ''' The script IDE, made anew (as at the program's start), builds the user's scripts: one that does
     ''' not compile is listed in the IDE with its file and line, and without the Pro licence the IDE
     ''' cannot save or build.
