@@ -92,7 +92,9 @@ End Class
 
 ''' <summary>
 ''' Floor trader pivots from the previous bar: pivot P = (high + low + close) / 3, first resistance
-''' 2P - low (long) and first support 2P - high (short).
+''' R1 = 2P - low (long) and the line of the Level (short; FloorPivot(nLevel) of the scripts): 0 the
+''' pivot, 1 R1, 2 S1 = 2P - high, 3 R2 = P + (high - low), 4 S2 = P - (high - low),
+''' 5 R3 = high + 2 (P - low), 6 S3 = low - 2 (high - P).
 ''' </summary>
 Public Class CFloorPivot
     Inherits CLibIndicator
@@ -102,7 +104,7 @@ Public Class CFloorPivot
     End Sub
 
     Protected Sub New(ByVal sName As String)
-        MyBase.New(sName, New String() {}, New Single() {})
+        MyBase.New(sName, {"Level"}, {2F})
     End Sub
 
     Protected Overrides Function Compute(ByVal oDP As CNSDPBase, ByVal oLib As CIndicatorLibBase, ByVal nNum As Integer, ByRef afLong() As Single, ByRef afShort() As Single) As Boolean
@@ -121,7 +123,7 @@ Public Class CFloorPivot
             Next
             Dim fPivot As Single = (fHigh + fLow + afClose(nPrev)) / 3
             afLong(i) = 2 * fPivot - fLow
-            afShort(i) = 2 * fPivot - fHigh
+            afShort(i) = {fPivot, afLong(i), 2 * fPivot - fHigh, fPivot + fHigh - fLow, fPivot - fHigh + fLow, fHigh + 2 * (fPivot - fLow), fLow - 2 * (fHigh - fPivot)}(P(0))
         Next
         Return True
     End Function

@@ -6,9 +6,9 @@ Public Class CalculationTests
 
     <Fact>
     Public Sub MedianMovAvgSmoothsTheOpenCloseMedian()
-        ' Medians of open and close: 11, 13, 12, 14, 16; their 3-bar average from bar 2: 12, 13, 14.
+        ' Medians of open and close (not high and low): 11, 13, 12, 14, 16; their 3-bar average from bar 2: 12, 13, 14.
         Dim oDP As COTDPBase = MakeDP({#1/2/2024#, #1/3/2024#, #1/4/2024#, #1/5/2024#, #1/8/2024#},
-                                      {10, 12, 11, 13, 15}, {13, 15, 14, 16, 18}, {9, 11, 10, 12, 14}, {12, 14, 13, 15, 17})
+                                      {10, 12, 11, 13, 15}, {20, 20, 20, 20, 20}, {9, 11, 10, 12, 14}, {12, 14, 13, 15, 17})
         Dim oCalc As New CCalc_DPMedian
         oCalc.ParameterValue(0) = 3
         oCalc.Calculate(oDP, 0)

@@ -106,6 +106,20 @@ Public Class LanguageTests
         End Try
     End Sub
 
+    ''' FloorPivot(level) gives that level of the bar before's floor pivots: after high 12, low 10 and
+    ''' close 11, pivot 11, S1 = 22 - 12 = 10, R2 = 11 + (12 - 10) = 13; level 6 is sent as 0.
+    <Fact>
+    Public Sub FloorPivotGivesTheLevelAskedFor()
+        _modMain._PushObjects(enumVBAScriptType.enuIndicator, ThreeSessions(enuPeriodicity.enuPeriodDaily))
+        Try
+            Assert.Equal(13.0F, _modIndicators.FloorPivot(3)(1))
+            Assert.Equal(10.0F, _modIndicators.FloorPivot(2)(1))
+            Assert.Equal(11.0F, _modIndicators.FloorPivot(6)(1))
+        Finally
+            _modMain._PopObjects()
+        End Try
+    End Sub
+
     ''' Another symbol's closes line up with the current symbol's bars by date (a missing day
     ''' carries the last close on, a day before its first stays 0); an unknown symbol gives zeros.
     ''' InList is -1 on every bar for a member of the list and 0 otherwise.

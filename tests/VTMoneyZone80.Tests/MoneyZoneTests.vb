@@ -26,6 +26,8 @@ Public Class MoneyZoneTests
         Assert.Equal(New Single() {11, 11, 11, 13, 13, 15}, Compute("VTMoneyZone80.CDevelopingValueLine", New Single() {1, TICKS, 1, 1}, ThreeSessions(), afShort))
         Assert.Equal(New Single() {12, 12, 12, 13, 15, 16}, Compute("VTMoneyZone80.CDevelopingMoneyZone", New Single() {1, TICKS, 1, 1}, ThreeSessions(), afShort))
         Assert.Equal(New Single() {10, 11, 11, 13, 13, 14}, afShort)
+        ' The volume the session so far traded at the close's tick: 100 of bar 0's 300 at 11, then 300.
+        Assert.Equal(New Single() {100, 300, 20, 100, 100, 10}, Compute("VTMoneyZone80.CDevelopingVolumeAtPrice", New Single() {1, TICKS, 1, 1}, ThreeSessions(), afShort))
         ' The volume the session before traded at the close's tick.
         Assert.Equal(New Single() {0, 0, 0, 20, 20, 100}, Compute("VTMoneyZone80.CVolumeAtPrice", New Single() {1, TICKS, 20, 1, 2}, ThreeSessions(), afShort))
         ' End-of-day data: each bar is a period, and the lookback counts bars.

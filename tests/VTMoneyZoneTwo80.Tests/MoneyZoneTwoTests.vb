@@ -13,6 +13,9 @@ Public Class MoneyZoneTwoTests
         Assert.Equal(New Single() {0, 0, 0, 12, 12, 12}, afUpper)
         Assert.Equal(New Single() {0, 0, 0, 11, 11, 11}, afLower)
 
+        ' VL2: the Friday session's value line.
+        Assert.Equal(New Single() {0, 0, 0, 11, 11, 11}, Compute("VTMoneyZoneTwo80.CValueLine", New Single() {1, TICKS, 20, 1, enuMoneyZoneBoundaries.enuWeekly, 1}, ThreeSessions(), afLower))
+
         ' DVL2 computes what the first library's developing value line does.
         Assert.Equal(New Single() {11, 11, 11, 13, 13, 15}, Compute("VTMoneyZoneTwo80.CDevelopingValueLine", New Single() {1, TICKS, 1, 1}, ThreeSessions(), afLower))
     End Sub
