@@ -105,4 +105,23 @@ Public Class CalculationTests
         AssertSeries({0, 0, 0, 0, 0, 0, 0.5, 0.5}, oCalc.ArraySingleData(3))
     End Sub
 
+    <Fact>
+    Public Sub TrendLinesJoinSuccessivePivotsUntilACloseBreaksThem()
+        ' With 2 bars each side: peaks 5 (bar 2) and 6 (bar 7), known at bar 9, slope 0.2, broken at
+        ' bar 12 (close 8 above 5 + 0.2 x 10 = 7); valleys 0.5 (bar 4) and 0.8 (bar 10), known at bar 12.
+        Dim afHigh() As Single = {1, 2, 5, 2, 1, 2, 3, 6, 3, 2, 1, 2, 8}
+        Dim afLow() As Single = {0, 1, 4, 1, 0.5, 1, 2, 5, 2, 1, 0.8, 1, 7}
+        Dim oCalc As New CCalc_DPTrendLines
+        oCalc.ParameterValue(0) = 2
+        oCalc.Calculate(MakeDP(Enumerable.Range(0, 13).Select(Function(i) #1/1/2024#.AddDays(i)).ToArray, afLow, afHigh, afLow, afHigh), 0)
+        Assert.Equal(0, oCalc.TrendLineDataByRecord(True, 8).nValid)
+        Dim tUpper As tTrendLine = oCalc.TrendLineDataByRecord(True, 9)
+        Assert.Equal({2, 7, 12}, {tUpper.nStart, tUpper.nStop, tUpper.nBroken})
+        Assert.Equal(0.2, tUpper.fSlope, 4)
+        Assert.Equal(0, oCalc.TrendLineDataByRecord(False, 11).nValid)
+        Dim tLower As tTrendLine = oCalc.TrendLineDataByRecord(False, 12)
+        Assert.Equal({4, 10, -1}, {tLower.nStart, tLower.nStop, tLower.nBroken})
+        Assert.Equal(0.05, tLower.fSlope, 4)
+    End Sub
+
 End Class
