@@ -6,9 +6,9 @@ Public Class CalculationTests
 
     <Fact>
     Public Sub MedianMovAvgSmoothsTheOpenCloseMedian()
-        ' Medians of open and close: 11, 13, 12, 14, 16; their 3-bar average from bar 2: 12, 13, 14.
+        ' Medians of open and close (not high and low): 11, 13, 12, 14, 16; their 3-bar average from bar 2: 12, 13, 14.
         Dim oDP As COTDPBase = MakeDP({#1/2/2024#, #1/3/2024#, #1/4/2024#, #1/5/2024#, #1/8/2024#},
-                                      {10, 12, 11, 13, 15}, {13, 15, 14, 16, 18}, {9, 11, 10, 12, 14}, {12, 14, 13, 15, 17})
+                                      {10, 12, 11, 13, 15}, {20, 20, 20, 20, 20}, {9, 11, 10, 12, 14}, {12, 14, 13, 15, 17})
         Dim oCalc As New CCalc_DPMedian
         oCalc.ParameterValue(0) = 3
         oCalc.Calculate(oDP, 0)
@@ -103,6 +103,25 @@ Public Class CalculationTests
         AssertSeries({0, 0, 0, 0, 5, 5, 5, 5}, oCalc.ArraySingleData(1))
         Assert.Equal({0, 0, 0, 0, 0, 0, 0, 1}, oCalc.ArrayIntegerData(2))
         AssertSeries({0, 0, 0, 0, 0, 0, 0.5, 0.5}, oCalc.ArraySingleData(3))
+    End Sub
+
+    <Fact>
+    Public Sub TrendLinesJoinSuccessivePivotsUntilACloseBreaksThem()
+        ' With 2 bars each side: peaks 5 (bar 2) and 6 (bar 7), known at bar 9, slope 0.2, broken at
+        ' bar 12 (close 8 above 5 + 0.2 x 10 = 7); valleys 0.5 (bar 4) and 0.8 (bar 10), known at bar 12.
+        Dim afHigh() As Single = {1, 2, 5, 2, 1, 2, 3, 6, 3, 2, 1, 2, 8}
+        Dim afLow() As Single = {0, 1, 4, 1, 0.5, 1, 2, 5, 2, 1, 0.8, 1, 7}
+        Dim oCalc As New CCalc_DPTrendLines
+        oCalc.ParameterValue(0) = 2
+        oCalc.Calculate(MakeDP(Enumerable.Range(0, 13).Select(Function(i) #1/1/2024#.AddDays(i)).ToArray, afLow, afHigh, afLow, afHigh), 0)
+        Assert.Equal(0, oCalc.TrendLineDataByRecord(True, 8).nValid)
+        Dim tUpper As tTrendLine = oCalc.TrendLineDataByRecord(True, 9)
+        Assert.Equal({2, 7, 12}, {tUpper.nStart, tUpper.nStop, tUpper.nBroken})
+        Assert.Equal(0.2, tUpper.fSlope, 4)
+        Assert.Equal(0, oCalc.TrendLineDataByRecord(False, 11).nValid)
+        Dim tLower As tTrendLine = oCalc.TrendLineDataByRecord(False, 12)
+        Assert.Equal({4, 10, -1}, {tLower.nStart, tLower.nStop, tLower.nBroken})
+        Assert.Equal(0.05, tLower.fSlope, 4)
     End Sub
 
 End Class
