@@ -62,18 +62,21 @@ Partial Public Class CMBClient
     End Function
 
     ''' <summary>
-    ''' Logs the session off the desktop and lets its objects go; the manager window closes.
+    ''' Lets the desktop's objects go and logs the session off; the manager window closes.
     ''' </summary>
     Private Sub TerminateMBObjects()
-        If moMBOrderClient IsNot Nothing Then moMBOrderClient.Disconnect()
+        ' Let go before the logoff: Disconnect has told the listeners already, and the session's
+        ' close events, queued now, would land after a following Connect's logon and undo it.
+        Dim oMBOrderClient As TordeRex.MiroliaOrderClient = moMBOrderClient
+        moMBOrderClient = Nothing
+        moMBQuotesClient = Nothing
+        moMBCommManager = Nothing
+        If oMBOrderClient IsNot Nothing Then oMBOrderClient.Disconnect()
         If moMIROLIAManager IsNot Nothing Then
             RemoveHandler moMIROLIAManager.OnSavePrefs, AddressOf moMIROLIAManager_OnSavePrefs
             moMIROLIAManager.Dispose()
             moMIROLIAManager = Nothing
         End If
-        moMBOrderClient = Nothing
-        moMBQuotesClient = Nothing
-        moMBCommManager = Nothing
     End Sub
 
 End Class

@@ -69,6 +69,12 @@ Public Class MBClientTests
         Dim oClosed As IPosition = oClient.HistPositionCollection.SubPositionsByAccount("A1")(0)
         Assert.Equal(52.0, oClosed.ExitPrice)
         Assert.Equal(2, oClosed.NumTransactions)
+
+        ' Disconnected right after a fill, the client connects again.
+        Assert.True(oClient.PlaceOrder(CDesktopWorld.Order("A1", IOrder.enuOrderAction.Buy, IOrder.enuOrderType.Market, 10), sNumber))
+        Assert.True(CDesktopWorld.Pump(Function() oWorld.Events.Lines.Contains("Executed " & sNumber)))
+        oClient.Disconnect()
+        Assert.True(oClient.Connect("trader", "pa55", "My MB", "", 0, 0, 5, 0, "", "", sError), sError)
         oClient.Disconnect()
     End Sub
 
