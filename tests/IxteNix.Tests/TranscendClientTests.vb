@@ -11,7 +11,10 @@ Public Class TranscendClientTests
             Dim sError As String = ""
             Dim sDatabase As String = oHarness.Folder & "\Brokerage\Transcend\Database\NIRVMULTI.txt"
 
-            Assert.True(oHarness.Connect("trader", "secret", sError), sError)
+            ' The first gateway of the list doesn't answer: the client asks the next one.
+            File.WriteAllText(oHarness.Folder & "\web.ini", String.Join(vbCrLf, "[FIXServer]", "ServerAddress=127.0.0.1", "Port=" & ClosedPort(), "GatewayAddress_0=127.0.0.1",
+                                                                       "GatewayPort_0=" & ClosedPort(), "GatewayAddress_1=127.0.0.1", "GatewayPort_1=" & oHarness.Server.GatewayPort))
+            Assert.True(oHarness.Connect("trader", "secret", sError, 5), sError)
             With oHarness.Client
                 Assert.True(.Connected)
                 Assert.Equal({"ACC1", "ACC2"}, .AccountCollection.Accounts.Select(Function(o) o.AccountName).OrderBy(Function(s) s))
