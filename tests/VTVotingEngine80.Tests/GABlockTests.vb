@@ -135,8 +135,8 @@ Public Class GABlockTests
 
     ''' The GA block's own training, as its rerun pass runs it behind its licence check: on the
     ''' samples a data pass stored (long trades pay only when the first gene is high), the block's
-    ''' GA typed from its genes is run, its rules saved to the strategy file, and the block loads
-    ''' them back, all profitable.
+    ''' GA typed from its genes is run with its minimum-profit constraint on, its rules saved to the
+    ''' strategy file, and the block loads them back, each meeting that minimum.
     <Fact>
     Public Sub GABlockTrainsItsGAAndLoadsTheRulesBack()
         Using oFolder As New CEngineFolder(False)
@@ -162,6 +162,7 @@ Public Class GABlockTests
             oGA.SaveDataToTable(afData, asInfo, afLong, afShort, New Integer(NUM_SAMPLES - 1) {})
             oGA.RunFor = CGeneticAlgorithm.enuRunFor.rfLong
             oGA.PopulationSize = 40 : oGA.NoOfRules = 10 : oGA.Iterations = 5 : oGA.Discretization = 4
+            oGA.ConstraintMinProfitEnabled = True : oGA.ConstraintMinProfit = 2
 
             GetType(CBlockGASignals).GetMethod("SetGeneTypes", oFlags).Invoke(oBlock, Nothing)
             Using oRun As New frmGARun(oGA)
@@ -173,7 +174,7 @@ Public Class GABlockTests
             Dim atRules() As CChromosome = CType(GetType(CBlockGASignals).GetField("matLongRules", oFlags).GetValue(oBlock), CChromosome())
             Assert.True(atRules.Length > 0)
             Assert.Equal(oGA.CountRules(True), atRules.Length)
-            Assert.All(atRules, Sub(oRule) Assert.True(oRule.Profit > 0))
+            Assert.All(atRules, Sub(oRule) Assert.True(oRule.Profit >= 2))
             Assert.DoesNotContain("ERROR", oFolder.LogText())
         End Using
     End Sub
