@@ -81,6 +81,12 @@ Public Class WebTests
                 Assert.False(oWeb.CheckRegCodes(New String() {"R-1"}, 1234, 77, abValid))
                 Assert.Equal(Date.MinValue, oWeb.LoginUser("Dalriza", "trader", "RT", "VelmeVik", "8.0", "1", "Linux", "PC1", "ss", "hs", "cs", ""))
             End Using
+
+            ' No address at all (web.ini without it): the same, so that a profile still opens.
+            P.SetServiceUrl("")
+            Using oWeb As New VTWeb80.CWebComm
+                Assert.Null(oWeb.GetOmniDataCorrections(Date.MinValue, Date.MinValue))
+            End Using
         Finally
             P.SetServiceUrl(P.Service.Url)
         End Try

@@ -29,7 +29,9 @@ Namespace OTWebService
         
         Public Sub New()
             MyBase.New
-            Me.Url = VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & WEB_INI, INI_SECTION, INI_ITEM_URL, "")
+            ' Without the setting (no web.ini) the client has no address: its calls fail and are logged.
+            Dim sUrl As String = VCheck.CIni.LoadStringFromIni(VTUtility80.modAppUtils.AppPath & WEB_INI, INI_SECTION, INI_ITEM_URL, "")
+            If sUrl.Length > 0 Then Me.Url = sUrl
         End Sub
         
         <System.Web.Services.Protocols.SoapDocumentMethodAttribute("http://tempuri.org/CheckRegCodes", RequestNamespace:="http://tempuri.org/", ResponseNamespace:="http://tempuri.org/", Use:=System.Web.Services.Description.SoapBindingUse.Literal, ParameterStyle:=System.Web.Services.Protocols.SoapParameterStyle.Wrapped)>  _
