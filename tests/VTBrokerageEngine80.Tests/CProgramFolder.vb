@@ -118,16 +118,17 @@ Public Class CProgramFolder
         Return asResult.ToArray()
     End Function
 
-    ''' Elite accounts: the send-trades flag of a broker's account is kept, also across managers.
+    ''' Elite accounts: the send-trades flag of a broker's account, set through the OT utility (its
+    ''' Elite account manager), is kept, also for the next start's OT utility.
     Public Function SendTradesToElite() As String()
-        Dim oManager As New CEliteAccountManager
+        Dim oUtility As IOTUtility = New COTUtility(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0)
         Dim asResult As New List(Of String)
 
-        asResult.Add(oManager("MB Trading", "Acct1").ToString())
-        oManager("MB Trading", "Acct1") = True
-        Dim oOther As New CEliteAccountManager
-        asResult.Add(oOther("MB Trading", "ACCT1").ToString())
-        asResult.Add(oOther("Interactive Brokers", "Acct1").ToString())
+        asResult.Add(oUtility.GetSendTradesToElite("MB Trading", "Acct1").ToString())
+        oUtility.SetSendTradesToElite("MB Trading", "Acct1", True)
+        Dim oOther As IOTUtility = New COTUtility(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0)
+        asResult.Add(oOther.GetSendTradesToElite("MB Trading", "ACCT1").ToString())
+        asResult.Add(oOther.GetSendTradesToElite("Interactive Brokers", "Acct1").ToString())
         Return asResult.ToArray()
     End Function
 
