@@ -7,8 +7,15 @@ Imports System.IO
 ''' </summary>
 Partial Public Class ProgramTests
 
+    ''' <summary>
+    ''' The program's log, read while the program goes on writing it: a reader that shares no
+    ''' writing makes the program's next Log line fail (a sharing violation), e.g. in the handler of
+    ''' a data feed event.
+    ''' </summary>
     Private Function LogText() As String
-        Return File.ReadAllText(Path.Combine(P.AppDir, "VelmeVik.Log"))
+        Using oReader As New StreamReader(New FileStream(Path.Combine(P.AppDir, "VelmeVik.Log"), FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
+            Return oReader.ReadToEnd()
+        End Using
     End Function
 
     <Fact>

@@ -35,7 +35,7 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub ProgramStartsWithLogMenusCoreAndChannel()
-        Assert.Contains("VelmeVik started", IO.File.ReadAllText(IO.Path.Combine(P.AppDir, "VelmeVik.Log")))
+        Assert.Contains("VelmeVik started", LogText())
         Assert.True(P.UI(Function() P.Main.Visible))
         Dim asMenus As List(Of String) = P.UI(Function() P.Field(Of MenuStrip)("MainMenu1").Items.Cast(Of ToolStripItem).Select(Function(o) o.Text).ToList())
         Assert.Equal(New String() {"&File", "&Edit", "&View", "&Tools", "&Window", "&Help"}, asMenus.Take(6).ToArray())
@@ -185,10 +185,10 @@ Public Class ProgramTests
                                                  oAsk.DialogResult = DialogResult.Yes
                                              End Sub))
         Dim dEnd As Date = Now.AddSeconds(30)
-        Do Until IO.File.ReadAllText(IO.Path.Combine(P.AppDir, "VelmeVik.Log")).Contains("--- Exit ---") OrElse Now > dEnd
+        Do Until LogText().Contains("--- Exit ---") OrElse Now > dEnd
             Threading.Thread.Sleep(100)
         Loop
-        Assert.Contains("--- Exit ---", IO.File.ReadAllText(IO.Path.Combine(P.AppDir, "VelmeVik.Log")))
+        Assert.Contains("--- Exit ---", LogText())
         Assert.False(Ini.LoadData("Options", "ConfirmClose", True))
     End Sub
 
