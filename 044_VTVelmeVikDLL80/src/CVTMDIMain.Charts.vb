@@ -51,7 +51,7 @@ Partial Public Class CVTMDIMain
         Dim oData As VTProcess80.CRTData = VTProcess80.modMain.goDataServer.GetReference(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), CType(oView.Chart, IOTDataNotify))
         oData.AddPCToLoad(CProfile.GetPeriod(nPeriodicity, nCompression))
         oData.LoadData("", 0)
-        If VTProcess80.modMain.goDataServer.RTManager IsNot Nothing Then goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.AddRTData, oData, nPeriodicity, nCompression, Date.MinValue, Date.MinValue, 0, enuSymbolTestPriority.enuPriorityBulk, 0, False, False)
+        If VTProcess80.modMain.goDataServer.RTManager IsNot Nothing Then oData.StartRT(True)
         moChartData(nWindowID) = oData
         oView.Chart.RTData = oData
         CType(oView.Chart, IOTGraph).DataObject = oData.DP(nPeriodicity, nCompression)
