@@ -1,0 +1,52 @@
+Imports System.IO
+Imports System.Drawing
+Imports System.Windows.Forms
+
+Partial Public Class ProgramTests
+
+    ''' <summary>
+    ''' With the data feed connected (Tools > Connect, its stand-in here), a symbol with no bars in
+    ''' its files is charted: the chart asks the feed for the missing bars and draws its history
+    ''' (three weekdays of a rise from 100 to 105).
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOfASymbolWithoutBarsTakesTheFeedsHistory()
+        Dim sDir As String = Path.Combine(P.AppDir, "ChartHistory")
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Directory.CreateDirectory(sDir)
+        Dim sQuotes As String = "", dDay As Date = Today
+        For i As Integer = 1 To 3
+            Do
+                dDay = dDay.AddDays(-1)
+            Loop While dDay.DayOfWeek = DayOfWeek.Saturday OrElse dDay.DayOfWeek = DayOfWeek.Sunday
+            sQuotes = String.Format("{0:yyyy-MM-dd} 10:00:00,RTH,T,100,10{1}{0:yyyy-MM-dd} 15:00:00,RTH,T,105,10{1}", dDay, vbLf) & sQuotes
+        Next
+        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), sQuotes)
+        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), Now, 50)
+            oServer.Start(0)
+            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
+            File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
+            Try
+                P.UI(Sub() P.Core.mnuToolsInitializeDatafeedClick())
+                Dim dEnd As Date = Now.AddSeconds(15)
+                Do Until LogText().Contains("Data feed connected")
+                    If Now > dEnd Then Throw New TimeoutException("The data feed did not connect: " & LogText())
+                    Threading.Thread.Sleep(50)
+                Loop
+                Dim oWindow As Form = ChartSymbol("ChartHistory", "RTH", 0)
+                Dim nBars As Integer
+                dEnd = Now.AddSeconds(20)
+                Do
+                    Threading.Thread.Sleep(500)
+                    nBars = CountColor(ChartImage(oWindow), UP_COLOR, New Rectangle(0, 60, 264, 115))
+                Loop Until nBars > 20 OrElse Now > dEnd
+                CloseCharts()
+                Assert.True(nBars > 20, "The feed's bars were not drawn: " & nBars)
+            Finally
+                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
+                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            End Try
+        End Using
+    End Sub
+
+End Class
