@@ -167,7 +167,8 @@ namespace CrystalDecisions.CrystalReports.Engine
         /// <summary>
         /// Prints pages startPageN to endPageN (0 and 0: all) nCopies times on the default printer.
         /// A machine without a printer prints to a file instead, as a print-to-file port would:
-        /// &lt;temp&gt;/Crystal Reports/&lt;title&gt;.txt, pages separated by form feeds.
+        /// &lt;temp&gt;/Crystal Reports/&lt;title&gt;.txt, pages separated by form feeds; a job of
+        /// the same title goes after the ones already printed (nothing printed is lost).
         /// </summary>
         public void PrintToPrinter(int nCopies, bool collated, int startPageN, int endPageN)
         {
@@ -205,7 +206,8 @@ namespace CrystalDecisions.CrystalReports.Engine
             string sFolder = Path.Combine(Path.GetTempPath(), "Crystal Reports");
             Directory.CreateDirectory(sFolder);
             string sName = new string(Title.Select(c => Path.GetInvalidFileNameChars().Contains(c) ? '_' : c).ToArray());
-            File.WriteAllText(Path.Combine(sFolder, sName + ".txt"), string.Join("\f", oJob.Select(p => string.Join(Environment.NewLine, p) + Environment.NewLine)));
+            string sFile = Path.Combine(sFolder, sName + ".txt");
+            File.AppendAllText(sFile, (File.Exists(sFile) ? "\f" : "") + string.Join("\f", oJob.Select(p => string.Join(Environment.NewLine, p) + Environment.NewLine)));
         }
 
         public virtual void Dispose()

@@ -16,7 +16,9 @@ Partial Public Class ProgramTests
     Public Sub PrintReportsPrintsTheAccountsOfTheDefaultBroker()
         Dim oPaper As IBrokerClient = VTUtility80.modUtilityMain.goBrokerManager.DefaultBroker
         Dim sFile As String = PrintedReport("Account Summary Report")
+        Dim sScheduleD As String = PrintedReport("Schedule D Report")
         File.Delete(sFile)
+        File.Delete(sScheduleD)
         Assert.True(P.UI(Function() oPaper.AddAccount("Reports", "R-1", 25000, Nothing, 1, False, "")))
 
         P.UI(Sub() P.Core.mnuPrintReportsClick())
@@ -26,6 +28,10 @@ Partial Public Class ProgramTests
         Assert.Contains("BROKER: " & oPaper.Name, asLines)
         Assert.Contains(asLines, Function(s) s.StartsWith("Reports ") AndAlso s.Contains(25000.0.ToString("N2")))
         Assert.Contains(asLines, Function(s) s.StartsWith("Sum of "))
+        ' Each account's Schedule D is printed for the short and the long term.
+        asLines = File.ReadAllLines(sScheduleD)
+        Assert.Contains("SCHEDULED_TYPE: Short", asLines)
+        Assert.Contains("SCHEDULED_TYPE: Long", asLines)
     End Sub
 
     ''' <summary>
