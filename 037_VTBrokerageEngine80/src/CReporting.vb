@@ -88,6 +88,10 @@ Public Class CReporting
         Return True
     End Function
 
+    ''' <summary>
+    ''' The account's fills from dBeginDate to the end of dEndDate: the transactions of its open and
+    ''' closed positions.
+    ''' </summary>
     Public Function GenerateTransactionReport(ByVal sAccountName As String, ByVal dBeginDate As Date, ByVal dEndDate As Date, ByVal bPrint As Boolean) As Boolean
         Dim dsData As New DataSet
         Dim oAccount As IAccount
@@ -96,8 +100,13 @@ Public Class CReporting
         oAccount = moClient.AccountCollection.Account(sAccountName)
         If oAccount Is Nothing Then Return False
         moBrokerage.GetTransactionDataSchema(dsData)
-        For Each tTrans As IAccount.TypeAccountTransaction In oAccount.Transactions
-            If tTrans.dTransDate >= dBeginDate AndAlso tTrans.dTransDate <= dEndDate Then AddRow(dsData, tTrans)
+        For Each oPosition As IPosition In moClient.OpenPositionCollection.SubPositionsByAccount(sAccountName).Concat(moClient.HistPositionCollection.SubPositionsByAccount(sAccountName))
+            If oPosition.Transactions Is Nothing Then Continue For
+            For Each tTrans As IPosition.TypePositionTransaction In oPosition.Transactions
+                If tTrans.dTransDate >= dBeginDate AndAlso tTrans.dTransDate.Date <= dEndDate Then
+                    dsData.Tables(0).Rows.Add(sAccountName, tTrans.sOrderNumber, tTrans.dTransDate, oPosition.Symbol, tTrans.nOrderAction.ToString(), tTrans.fQuantity, tTrans.dPrice, tTrans.dCommission, tTrans.dFees, tTrans.dAmount)
+                End If
+            Next
         Next
         moBrokerage.GenerateTransactionSummary(dsData, sAccountName, dBeginDate, dEndDate, bPrint)
         Return True
@@ -121,7 +130,7 @@ Public Class CReporting
     End Function
 
     Private Function ClosedPositions(ByVal sAccountName As String, ByVal dBeginDate As Date, ByVal dEndDate As Date) As List(Of IPosition)
-        Return moClient.HistPositionCollection.SubPositionsByAccount(sAccountName).FindAll(Function(oPosition) oPosition.ExitDate >= dBeginDate AndAlso oPosition.ExitDate <= dEndDate)
+        Return moClient.HistPositionCollection.SubPositionsByAccount(sAccountName).FindAll(Function(oPosition) oPosition.ExitDate >= dBeginDate AndAlso oPosition.ExitDate.Date <= dEndDate)
     End Function
 
     ''' <summary>

@@ -12,14 +12,32 @@ Partial Public Class ProgramTests
         Return Path.Combine(Path.GetTempPath(), "Crystal Reports", sTitle & ".txt")
     End Function
 
+    ''' <summary>
+    ''' The account summary, the Schedule D of both terms, and the account's trades of today
+    ''' (100 RPT bought and sold at market, at its last close 25) among its transactions.
+    ''' </summary>
     <Fact>
     Public Sub PrintReportsPrintsTheAccountsOfTheDefaultBroker()
         Dim oPaper As IBrokerClient = VTUtility80.modUtilityMain.goBrokerManager.DefaultBroker
         Dim sFile As String = PrintedReport("Account Summary Report")
         Dim sScheduleD As String = PrintedReport("Schedule D Report")
-        File.Delete(sFile)
-        File.Delete(sScheduleD)
+        Dim sTrades As String = PrintedReport("Transaction Summary Report")
+        For Each sReport As String In {sFile, sScheduleD, sTrades}
+            File.Delete(sReport)
+        Next
+        Dim sBars As String = Path.Combine(P.AppDir, "Data", "US", "NYSE", "RPT_1_2_1.csv")
+        Directory.CreateDirectory(Path.GetDirectoryName(sBars))
+        File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Reports")))
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
+        Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("RPT", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
         Assert.True(P.UI(Function() oPaper.AddAccount("Reports", "R-1", 25000, Nothing, 1, False, "")))
+        For Each nAction As IOrder.enuOrderAction In {IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell}
+            Dim tOrder As New IBrokerClient.TypePlaceOrderDetails With {.sAccountName = "Reports", .sSymbol = "RPT", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1, .nOrderAction = nAction, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC, .fQuantity = 100}
+            Dim sError As String = ""
+            Assert.True(P.UI(Function() oPaper.PlaceOrder(tOrder, sError)), sError)
+            WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Reports").Any() = (nAction = IOrder.enuOrderAction.enuBuy))
+        Next
 
         P.UI(Sub() P.Core.mnuPrintReportsClick())
 
@@ -32,6 +50,9 @@ Partial Public Class ProgramTests
         asLines = File.ReadAllLines(sScheduleD)
         Assert.Contains("SCHEDULED_TYPE: Short", asLines)
         Assert.Contains("SCHEDULED_TYPE: Long", asLines)
+        asLines = File.ReadAllLines(sTrades)
+        Assert.Equal(2, asLines.Count(Function(s) s.Contains(" RPT ") AndAlso s.Contains(25.0.ToString("N2"))))
+        Assert.Contains("Sum of Amount: " & 0.0.ToString("N2"), asLines)
     End Sub
 
     ''' <summary>
