@@ -83,6 +83,59 @@ Public Class ChartOptionsTests
         frm.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' The tabs' own handlers: a colour button gives its colour, an indicator is duplicated and all
+    ''' are turned off, a bad cycles value gives its message when left, and a colour chart rule is
+    ''' added (its criteria typed, its colour picked); each goes into the template at once.
+    ''' </summary>
+    <Fact>
+    Public Sub ItsButtonsAndBoxesApplyAtOnce()
+        Dim oTemplate As CChartTemplate = Template("Handlers test")
+        oTemplate.AddPlot("VTIndi80.CExpMovAvg", enuPlotType.enuPlotTypeIndicator)
+        Dim frm As New frmChartOptions
+        Dim nCyclesAfterBad As Integer
+        Dim oDriver As New CDialogDriver(
+            Sub()
+                frm.tabsMain.SelectedTab = frm.tabColors
+                frm.lblColorGrid.BackColor = Color.Red
+                frm.cmdColorGrid.PerformClick()
+            End Sub,
+            Sub()
+                frm.tabsMain.SelectedTab = frm.tabIndicators
+                frm.cmdDuplicateIndicator.PerformClick()
+                frm.cmdAllIndicatorsOff.PerformClick()
+                frm.tabsMain.SelectedTab = frm.tabTargets
+                frm.txtCycles.Text = "x"
+                frm.txtCycles.Focus()
+                frm.txtATRPeriods.Focus()
+            End Sub,
+            Sub()
+                nCyclesAfterBad = oTemplate.Cycles
+                frm.txtCycles.Text = "12"
+                frm.txtATRPeriods.Focus()
+                frm.tabsMain.SelectedTab = frm.tabColorCharts
+                frm.cmdPaneAddRule.PerformClick()
+            End Sub,
+            Sub()
+                ' The criteria box (the rule's colour dialog follows it).
+                Dim oBox As Form = Application.OpenForms.Cast(Of Form).Last()
+                oBox.Controls.OfType(Of TextBox).Single().Text = "Close > Open"
+                oBox.Controls.OfType(Of Button).First().PerformClick()
+            End Sub,
+            Sub() frm.cmdClose.PerformClick())
+        oDriver.Answer = "OK"
+        oDriver.Run(frm, Sub() frm.EditTemplate(oTemplate, Nothing))
+
+        Assert.Equal(ColorTranslator.ToOle(Color.Red), oTemplate.Color("Grid"))
+        Assert.Equal(2, oTemplate.NumPlots)
+        Assert.False(oTemplate.Plot(0).Enabled OrElse oTemplate.Plot(1).Enabled)
+        Assert.Equal(3, nCyclesAfterBad)
+        Assert.Equal(12, oTemplate.Cycles)
+        Assert.Contains("Please enter a valid value for the cycles", oDriver.Messages(1))
+        Assert.Equal("Close > Open", oTemplate.ColorChart(0).Area(0).Rule(0))
+        frm.Dispose()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         moSettings.Dispose()
     End Sub
