@@ -11,7 +11,7 @@ Imports VTUtility80
 ''' </summary>
 <ComClass(CDataServer.ClassId, CDataServer.InterfaceId)> _
 Public Class CDataServer
-    Implements IRTManagerEvents
+    Implements IRTManagerEvents, IDataServer
 
     Public Const ClassId As String = "12011E19-6D4C-4445-834B-A9A896CA27F3"
     Public Const InterfaceId As String = "D028D424-CAEB-4948-BEF1-A3EFDF8A216C"
@@ -362,6 +362,24 @@ Public Class CDataServer
         End SyncLock
         oData.RequestMissingData(True)
     End Sub
+
+#End Region
+
+#Region " IDataServer "
+
+    ''' <summary>
+    ''' Tools > Options' user interaction optimizations, as the options dialog gives them.
+    ''' </summary>
+    Public Property UIDetectorFeatureEnabled() As Boolean Implements IDataServer.UIDetectorFeatureEnabled
+
+    ''' <summary>
+    ''' The period of a periodicity and compression.
+    ''' </summary>
+    Default Public ReadOnly Property Period(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As IPeriod Implements IDataServer.Period
+        Get
+            Return CProfile.GetPeriod(nPeriodicity, nCompression)
+        End Get
+    End Property
 
 #End Region
 

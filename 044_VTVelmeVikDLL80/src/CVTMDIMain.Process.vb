@@ -17,6 +17,7 @@ Partial Public Class CVTMDIMain
         goTradePeriodMgr = New VTProcess80.CTradePeriodMgr
         goGlobals.goLoadSave = New VTProcess80.CLSDalriza(IO.Path.Combine(msAppPath, DATA_FOLDER))
         goOTProcessCallback = New CProcessCallback(Me)
+        goIDataServer = VTProcess80.modMain.goDataServer
 
         moProcessGlobals = New VTProcess80.CProcessGlobals
         moProcessGlobals.goOmniScans = moOmniScans

@@ -65,6 +65,7 @@ Partial Public Class CVTMDIMain
         VTVotingEngine80.CVotingEngineLib.Initialize(msAppPath, "VelmeVik.Log", New SortedList)
         StartProcessLibrary()
         StartEasySetups()
+        StartSeasonalityModule()
         If Not TypeOf goBrokerManager Is CNoBrokerage Then InitializeBrokerage()
 
         ' Profiles live in the PROFILES folder of the program's folder.
