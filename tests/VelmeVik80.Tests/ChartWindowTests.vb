@@ -206,7 +206,9 @@ Partial Public Class ProgramTests
         Dim sDir As String = Path.Combine(P.AppDir, "ChartFeed")
         Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
         Directory.CreateDirectory(sDir)
-        Dim dStart As Date = Now
+        ' Midday of today's session, whatever the clock says: a trade after the close would count
+        ' for the next trade day.
+        Dim dStart As Date = Today.AddHours(12)
         ' Yesterday's trade (the feed's history), then one at 150 after the start.
         File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,RTC,T,118,100{2}{1:yyyy-MM-dd HH:mm:ss},RTC,T,150,100{2}", dStart.AddDays(-1), dStart.AddSeconds(1), vbLf))
         ' The trade comes 4 s after the chart takes interest in the symbol.
