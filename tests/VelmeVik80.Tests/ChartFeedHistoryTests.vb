@@ -23,19 +23,11 @@ Partial Public Class ProgramTests
         Next
         File.WriteAllText(Path.Combine(sDir, "quotes.csv"), sQuotes)
         Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), Now, 50)
-            oServer.Start(0)
-            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
-            File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
             Try
-                P.UI(Sub() P.Core.mnuToolsInitializeDatafeedClick())
-                Dim dEnd As Date = Now.AddSeconds(15)
-                Do Until LogText().Contains("Data feed connected")
-                    If Now > dEnd Then Throw New TimeoutException("The data feed did not connect: " & LogText())
-                    Threading.Thread.Sleep(50)
-                Loop
+                ConnectDataFeed(sDir, oServer)
                 Dim oWindow As Form = ChartSymbol("ChartHistory", "RTH", 0)
                 Dim nBars As Integer
-                dEnd = Now.AddSeconds(20)
+                Dim dEnd As Date = Now.AddSeconds(20)
                 Do
                     Threading.Thread.Sleep(500)
                     nBars = CountColor(ChartImage(oWindow), UP_COLOR, New Rectangle(0, 60, 264, 115))

@@ -206,29 +206,24 @@ Partial Public Class ProgramTests
         Dim sDir As String = Path.Combine(P.AppDir, "ChartFeed")
         Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
         Directory.CreateDirectory(sDir)
-        ' Midday of today's session, whatever the clock says: a trade after the close would count
-        ' for the next trade day.
+        ' Midday of the last weekday's session, whatever the clock says: a trade after the close
+        ' would count for the next trade day.
         Dim dStart As Date = Today.AddHours(12)
+        Do While dStart.DayOfWeek = DayOfWeek.Saturday OrElse dStart.DayOfWeek = DayOfWeek.Sunday
+            dStart = dStart.AddDays(-1)
+        Loop
         ' Yesterday's trade (the feed's history), then one at 150 after the start.
         File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,RTC,T,118,100{2}{1:yyyy-MM-dd HH:mm:ss},RTC,T,150,100{2}", dStart.AddDays(-1), dStart.AddSeconds(1), vbLf))
         ' The trade comes 4 s after the chart takes interest in the symbol.
         Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, 4000)
-            oServer.Start(0)
-            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
-            File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
             Try
-                P.UI(Sub() P.Core.mnuToolsInitializeDatafeedClick())
-                Dim dEnd As Date = Now.AddSeconds(15)
-                Do Until LogText().Contains("Data feed connected")
-                    If Now > dEnd Then Throw New TimeoutException("The data feed did not connect: " & LogText())
-                    Threading.Thread.Sleep(50)
-                Loop
+                ConnectDataFeed(sDir, oServer)
                 Dim oWindow As Form = ChartSymbol("ChartFeed", "RTC", 20)
                 ' The bars before the last one: at the top of the price area, until the last one reaches 150.
                 Dim oBefore As New Rectangle(0, 60, 250, 115)
                 Dim nTop As Integer = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
                 Dim nAfter As Integer
-                dEnd = Now.AddSeconds(20)
+                Dim dEnd As Date = Now.AddSeconds(20)
                 Do
                     Threading.Thread.Sleep(500)
                     nAfter = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)

@@ -18,6 +18,22 @@ Partial Public Class ProgramTests
         End Using
     End Function
 
+    ''' <summary>
+    ''' Tools > Connect to the feed's stand-in, started here, which DALRIZA.INI in sDir (the data
+    ''' folder while the test runs) names; waits until the program says it is connected.
+    ''' </summary>
+    Private Sub ConnectDataFeed(ByVal sDir As String, ByVal oServer As NanexxServers.FeedServer)
+        oServer.Start(0)
+        Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
+        File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
+        P.UI(Sub() P.Core.mnuToolsInitializeDatafeedClick())
+        Dim dEnd As Date = Now.AddSeconds(15)
+        Do Until LogText().Contains("Data feed connected")
+            If Now > dEnd Then Throw New TimeoutException("The data feed did not connect: " & LogText())
+            Threading.Thread.Sleep(50)
+        Loop
+    End Sub
+
     <Fact>
     Public Sub ToolsConnectsTheDataFeedAndDisconnects()
         Dim sDir As String = Path.Combine(P.AppDir, "Feed")
@@ -25,16 +41,8 @@ Partial Public Class ProgramTests
         Directory.CreateDirectory(sDir)
         File.WriteAllText(Path.Combine(sDir, "quotes.csv"), "2025-11-04 09:30:10,IBM,T,100,100" & vbLf)
         Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), Date.MinValue, 50)
-            oServer.Start(0)
-            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sDir)
-            File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), String.Format("[DalrizaRT]{0}SS1=127.0.0.1:{1}{0}HS1=127.0.0.1:{1}{0}", vbCrLf, oServer.Port))
             Try
-                P.UI(Sub() P.Core.mnuToolsInitializeDatafeedClick())
-                Dim dEnd As Date = Now.AddSeconds(15)
-                Do Until LogText().Contains("Data feed connected")
-                    If Now > dEnd Then Throw New TimeoutException("The data feed did not connect: " & LogText())
-                    Threading.Thread.Sleep(50)
-                Loop
+                ConnectDataFeed(sDir, oServer)
                 Assert.Contains("Connecting to the data feed (Nanex)", LogText())
                 Assert.Contains("Data feed logon: enuSuccess", LogText())
 
