@@ -340,6 +340,15 @@ Partial Public Class CPaperClient
 
     End Sub
 
+    ''' <summary>
+    ''' The broker window's New account: a paper account with the client's own commissions and
+    ''' margin (as its self-test opens one).
+    ''' </summary>
+    Private Sub moNSManager_OnNewAccount(ByVal sAccountName As String, ByVal dCash As Double) Handles moNSManager.OnNewAccount
+        Dim sError As String = String.Empty
+        If Not AddAccount(sAccountName, sAccountName, dCash, InitializeCommissions(), 0.5, False, sError) Then moNSManager.ShowError(sError)
+    End Sub
+
     Private Sub moNSManager_OnOpenPosition(ByVal sAccountName As String, ByVal bHistorical As Boolean) Handles moNSManager.OnOpenPosition
         Dim sNativeInfo As String = String.Empty
         Dim oDlgNewPosition As VTBrokerageUI80.frmNewPosition
@@ -378,6 +387,7 @@ Partial Public Class CPaperClient
                         If oDP.NumRec > 0 Then
                             Call moDataManager.GetLastBarInfo(oDP, True, nBar, dNow, dPrice)
                             oNewPosition.LastPrice = dPrice
+                            oNewPosition.CurrentPL = (dPrice - oNewPosition.EntryPrice) * oNewPosition.AggregateQuantity * Factor(oNewPosition)
                             oNewPosition.ExitDate = dNow
                             ' The entry date cannot be later than the last loaded bar.
                             If oNewPosition.EntryDate > dNow Then

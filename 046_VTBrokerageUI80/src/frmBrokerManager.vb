@@ -10,6 +10,7 @@ Public Class frmBrokerManager
     Implements IAccountEventsNotify, IOrderEventsNotify, IPositionEventsNotify
 
     Public Event OnAccountChanged(ByVal sAccountName As String)
+    Public Event OnNewAccount(ByVal sAccountName As String, ByVal dCash As Double)
     Public Event OnPlaceOrder(ByVal sAccountName As String)
     Public Event OnEditOrder(ByVal sOrderNumber As String)
     Public Event OnCancelOrder(ByVal sOrderNumber As String)
@@ -31,6 +32,7 @@ Public Class frmBrokerManager
     Private tabOrders As New TabPage(TL("Orders"))
     Private tabPositions As New TabPage(TL("Positions"))
     Private WithEvents cboAccount As New ComboBox
+    Private WithEvents cmdNewAccount As New Button
     Private lvwAccount As New ListView
     Private WithEvents lvwTransactions As New ListView
     Private WithEvents lvwOpenOrders As New ListView
@@ -72,6 +74,7 @@ Public Class frmBrokerManager
         cboAccount.SetBounds(10, 10, 200, 22)
         MakeList(lvwAccount, 10, 40, 730, 120, TL("Item"), TL("Value"))
         MakeList(lvwTransactions, 10, 170, 730, 240, TL("Date"), TL("Type"), TL("Amount"), TL("Memo"))
+        MakeButton(tabAccounts, cmdNewAccount, TL("New..."), 220, 8)
         tabAccounts.Controls.AddRange(New Control() {cboAccount, lvwAccount, lvwTransactions})
 
         MakeList(lvwOpenOrders, 10, 10, 730, 180, TL("Order"), TL("Account"), TL("Symbol"), TL("Action"), TL("Type"), TL("Quantity"), TL("Limit"), TL("Stop"), TL("Status"))
@@ -106,7 +109,7 @@ Public Class frmBrokerManager
         Dim oParent As Control = Control.FromHandle(New IntPtr(nParentHandle))
 
         mbAllowTrading = bAllowTrading
-        For Each oButton As Button In New Button() {cmdPlaceOrder, cmdEditOrder, cmdCancelOrder, cmdDeleteOrder, cmdCancelAllOrders, cmdOpenPosition, cmdAddHistPosition, cmdClosePosition, cmdRemovePosition, cmdCloseAllPositions, cmdCloseAccountPositions}
+        For Each oButton As Button In New Button() {cmdNewAccount, cmdPlaceOrder, cmdEditOrder, cmdCancelOrder, cmdDeleteOrder, cmdCancelAllOrders, cmdOpenPosition, cmdAddHistPosition, cmdClosePosition, cmdRemovePosition, cmdCloseAllPositions, cmdCloseAccountPositions}
             oButton.Enabled = bAllowTrading
         Next
         lvwHistOrders.Visible = bShowHistory
@@ -279,6 +282,18 @@ Public Class frmBrokerManager
     Private Sub cboAccount_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboAccount.SelectedIndexChanged
         ShowAccount()
         If cboAccount.SelectedItem IsNot Nothing AndAlso Not mbRefreshingAccounts Then RaiseEvent OnAccountChanged(CStr(cboAccount.SelectedItem))
+    End Sub
+
+    ''' <summary>
+    ''' A new account of the client: its name and starting cash (the client refuses an empty name).
+    ''' </summary>
+    Private Sub cmdNewAccount_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdNewAccount.Click
+        Dim frmNew As New Form
+        Dim txtName As TextBox = AddField(frmNew, 0, TL("Account name:"), New TextBox With {.Name = "txtName"})
+        Dim txtCash As TextBox = AddField(frmNew, 1, TL("Starting cash:"), New TextBox With {.Name = "txtCash"})
+
+        MakeDialog(frmNew, TL("New Account"), 2)
+        If frmNew.ShowDialog(Me) = DialogResult.OK Then RaiseEvent OnNewAccount(txtName.Text.Trim(), NumberOf(txtCash, 0))
     End Sub
 
     Private Sub lvwTransactions_DoubleClick(ByVal sender As Object, ByVal e As EventArgs) Handles lvwTransactions.DoubleClick

@@ -59,11 +59,11 @@ Public Class frmNewPosition
         txtCountry.Text = oPosition.Country
         txtExchange.Text = oPosition.Exchange
         cboSymbolType.SelectedItem = oPosition.SymbolType
-        If cboSymbolType.SelectedIndex < 0 Then cboSymbolType.SelectedItem = enuSymbolType.enuSymbolTypeStock
+        If cboSymbolType.SelectedIndex < 0 OrElse oPosition.SymbolType = enuSymbolType.Unknown Then cboSymbolType.SelectedItem = enuSymbolType.enuSymbolTypeStock
         txtQuantity.Text = oPosition.AggregateQuantity.ToString()
-        dtpEntryDate.Value = If(oPosition.EntryDate < dtpEntryDate.MinDate, Now, oPosition.EntryDate)
+        dtpEntryDate.Value = If(oPosition.EntryDate <= CDBUtils.CleanDate(Date.MinValue), Today, oPosition.EntryDate)
         txtEntryPrice.Text = oPosition.EntryPrice.ToString()
-        dtpExitDate.Value = If(oPosition.ExitDate < dtpExitDate.MinDate, Now, oPosition.ExitDate)
+        dtpExitDate.Value = If(oPosition.ExitDate <= CDBUtils.CleanDate(Date.MinValue), Today, oPosition.ExitDate)
         txtExitPrice.Text = oPosition.ExitPrice.ToString()
         txtMemo.Text = oPosition.Memo
         txtAccount.Enabled = Not bEdit

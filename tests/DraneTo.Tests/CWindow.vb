@@ -16,12 +16,9 @@ Public Class CWindow
         Return oLabel.Parent.Controls(oLabel.Parent.Controls.IndexOf(oLabel) + 1)
     End Function
 
-    ''' The open window of that type.
+    ''' The open window of that type (the one opened last: a dialog over its window).
     Public Shared Function Open(Of TForm As Form)() As TForm
-        For Each oForm As Form In Application.OpenForms
-            If TypeOf oForm Is TForm AndAlso oForm.Visible Then Return CType(oForm, TForm)
-        Next
-        Return Nothing
+        Return Application.OpenForms.OfType(Of TForm).LastOrDefault(Function(oForm) oForm.Visible)
     End Function
 
     ''' The next time a TForm dialog shows, fill it and press its OK button.

@@ -56,6 +56,33 @@ Public Class PaperTradingTests
         oClient.Dispose()
     End Sub
 
+    ''' The broker window's New...: an account without a name is refused with the client's reason;
+    ''' one named opens with its cash and the paper client's margin, and is read back when the
+    ''' client connects again.
+    <Fact>
+    Public Sub NewAccountFromTheBrokerWindow()
+        Dim oClient As IBrokerClient = New CPaperWorld().Client
+        Dim oWindow As VTBrokerageUI80.frmBrokerManager
+
+        oClient.Connect("", "", "", "", 0, 0, 0, 0, "", "", "")
+        oClient.ShowAccountInfo()
+        oWindow = CWindow.Open(Of VTBrokerageUI80.frmBrokerManager)()
+        For Each sName As String In {"", "PaperA"}
+            CWindow.WhenShown(Of Form)(Sub(oDialog)
+                                           CWindow.FieldAfter(oDialog, "Account name:").Text = sName
+                                           CWindow.FieldAfter(oDialog, "Starting cash:").Text = "100000"
+                                       End Sub)
+            Assert.Equal(If(sName = "", {"An account needs a name."}, {}), CWindow.MessagesOf(Sub() CWindow.Find(Of Button)(oWindow, "New...").PerformClick()))
+        Next
+        Assert.Equal({"PaperA"}, oClient.AccountCollection.Accounts.Select(Function(o) o.AccountName).ToArray())
+        Assert.Equal(0.5, oClient.AccountCollection.Account("PaperA").Margin)
+
+        oClient.Disconnect()
+        oClient.Connect("", "", "", "", 0, 0, 0, 0, "", "", "")
+        Assert.Equal(100000.0, oClient.AccountCollection.Account("PaperA").CurrentCash)
+        oClient.Dispose()
+    End Sub
+
     ''' A market buy fills at the last price and moves cash, equity and buying power (margin 50%);
     ''' a sell stop below the market waits for a bar that reaches it and closes the position with
     ''' its profit realized. Orders the paper broker refuses say why.

@@ -20,13 +20,7 @@ Partial Public Class ProgramTests
     <Fact>
     Public Sub BrokerageWindowTradesAPaperAccountAndTheChartsMenuClosesItsPosition()
         Dim oPaper As IBrokerClient = Broker("Paper")
-        Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", "XYZ_1_2_1.csv")
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sBars))
-        IO.File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Orders")))
-        ' The main time frame, which orders take: daily bars.
-        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
-        Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("XYZ", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        NewProfileTrading("Orders", "XYZ")
         P.UI(Function() oPaper.AddAccount("Orders", "Orders", 10000, Nothing, 1, True, ""))
         P.UI(Sub() P.Core.mnuViewBrokerageClick())
         Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(f) f.GetType().Name = "frmBrokerManager" AndAlso f.Visible))
@@ -84,6 +78,69 @@ Partial Public Class ProgramTests
             Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Orders"))
             Assert.Equal(10000.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' View > Brokerage > New... makes two paper accounts; Open... on the Positions tab, given no
+    ''' symbol type, opens a stock on the entry day chosen, valued at once at PPR's last close (25),
+    ''' which a market order sells with its profit realized.
+    ''' </summary>
+    <Fact>
+    Public Sub BrokerageWindowMakesAccountsAndAHandOpenedPositionIsValuedAndSold()
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        NewProfileTrading("Paper", "PPR")
+        P.UI(Sub() P.Core.mnuViewBrokerageClick())
+        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(f) f.GetType().Name = "frmBrokerManager" AndAlso f.Visible))
+        For Each oNew In {New With {.Name = "PaperA", .Cash = 100000.0}, New With {.Name = "PaperB", .Cash = 50000.0}}
+            WithDialog(Sub() Member(Of Button)(oWindow, "cmdNewAccount").PerformClick(), "Form",
+                       Function(oDialog)
+                           oDialog.Controls("txtName").Text = oNew.Name
+                           oDialog.Controls("txtCash").Text = oNew.Cash.ToString()
+                           oDialog.DialogResult = DialogResult.OK
+                           Return True
+                       End Function)
+            Assert.Equal(oNew.Cash, oPaper.AccountCollection.Account(oNew.Name).CurrentCash)
+        Next
+        Assert.Contains("PaperB", P.UI(Function() Member(Of ComboBox)(oWindow, "cboAccount").Items.Cast(Of String).ToList()))
+
+        P.UI(Sub() P.Core.mnuViewPositionsClick())
+        P.UI(Sub() Member(Of ComboBox)(oWindow, "cboAccount").SelectedItem = "PaperA")
+        Dim dShown As Date = WithDialog(Sub() Member(Of Button)(oWindow, "cmdOpenPosition").PerformClick(), "frmNewPosition",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "PPR"
+                       Member(Of TextBox)(oDialog, "txtCountry").Text = "US"
+                       Member(Of TextBox)(oDialog, "txtExchange").Text = "NYSE"
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                       Member(Of TextBox)(oDialog, "txtEntryPrice").Text = "20"
+                       Dim dDefault As Date = Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value
+                       Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value = Today.AddDays(-2)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return dDefault
+                   End Function)
+        Assert.Equal(Today, dShown)
+        Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("PaperA").SingleOrDefault())
+        Assert.Equal(enuSymbolType.enuSymbolTypeStock, oPosition.SymbolType)
+        Assert.Equal(Today.AddDays(-2), oPosition.EntryDate)
+        Assert.Equal({25.0, 500.0, 500.0}, {oPosition.LastPrice, oPosition.CurrentPL, oPaper.AccountCollection.Account("PaperA").UnrealizedPL})
+
+        Dim tSell As New IBrokerClient.TypePlaceOrderDetails With {.sAccountName = "PaperA", .sSymbol = "PPR", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuSell, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC, .fQuantity = 100}
+        Dim sError As String = ""
+        Assert.True(P.UI(Function() oPaper.PlaceOrder(tSell, sError)), sError)
+        Assert.Equal(500.0, WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("PaperA").SingleOrDefault()).RealizedPL)
+        Assert.Equal(100500.0, oPaper.AccountCollection.Account("PaperA").CurrentCash)
+    End Sub
+
+    ''' <summary>
+    ''' A new profile of sSymbol (NYSE), which the program's data store holds as daily bars of the
+    ''' last two days closing at 25; the main time frame, which orders take, is daily.
+    ''' </summary>
+    Private Sub NewProfileTrading(ByVal sProfile As String, ByVal sSymbol As String)
+        Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", sSymbol & "_1_2_1.csv")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sBars))
+        IO.File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
+        Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
     End Sub
 
     ''' <summary>

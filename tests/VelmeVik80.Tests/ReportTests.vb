@@ -25,12 +25,7 @@ Partial Public Class ProgramTests
         For Each sReport As String In {sFile, sScheduleD, sTrades}
             File.Delete(sReport)
         Next
-        Dim sBars As String = Path.Combine(P.AppDir, "Data", "US", "NYSE", "RPT_1_2_1.csv")
-        Directory.CreateDirectory(Path.GetDirectoryName(sBars))
-        File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Reports")))
-        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
-        Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("RPT", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        NewProfileTrading("Reports", "RPT")
         Assert.True(P.UI(Function() oPaper.AddAccount("Reports", "R-1", 25000, Nothing, 1, False, "")))
         For Each nAction As IOrder.enuOrderAction In {IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell}
             Dim tOrder As New IBrokerClient.TypePlaceOrderDetails With {.sAccountName = "Reports", .sSymbol = "RPT", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1, .nOrderAction = nAction, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC, .fQuantity = 100}
