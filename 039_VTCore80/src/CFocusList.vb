@@ -7,11 +7,13 @@
 ''' profile's settings (section Focus List, Columns1 or Columns2). A column shows the symbol's
 ''' daily bars (prices, ATR, 52-week range), its signal statistics of the latest analysis (table
 ''' SignalStats: the whole record's at the main time frame, or at the time frame the column
-''' names), or the symbol's own field of that name in the focus list.
+''' names), the last quote of its real-time data (bid, ask and their sizes, which follow the
+''' feed's quotes), or the symbol's own field of that name in the focus list.
 ''' A right click asks the core for the list's menu (MenuRequested): on a column's header the
 ''' columns menu, elsewhere the focus list menu; a double click plots the symbol (SymbolOpened).
 ''' </summary>
 Public Class CFocusList
+    Implements IOTDataNotify
 
     Private Const FOCUS_LIST_TABLE As String = "FocusList"
     Private Const GROUPS_TABLE As String = "FocusListGroups"
@@ -25,6 +27,7 @@ Public Class CFocusList
     ''' </summary>
     Public Const TIMEFRAME_COLUMN As String = "STime:"
     Public Const CLOCK_COLUMN As String = "LTime:"
+    Private Shared ReadOnly QUOTE_COLUMNS() As String = {"Bid", "Ask", "BidSize", "AskSize"}
 
     Public Event MenuRequested(ByVal bColumns As Boolean)
     Public Event SymbolOpened()
@@ -54,7 +57,7 @@ Public Class CFocusList
     ''' </summary>
     Public Sub Terminate()
         For Each oData As VTProcess80.CRTData In moData.Values
-            VTProcess80.modMain.goDataServer.FreeReference(oData, Nothing)
+            VTProcess80.modMain.goDataServer.FreeReference(oData, Me)
         Next
         moData.Clear()
     End Sub
@@ -238,6 +241,7 @@ Public Class CFocusList
         Dim oStats As Dictionary(Of String, Object) = Nothing
         MainPeriod(nPeriodicity, nCompression)
 
+        If QUOTE_COLUMNS.Contains(sKey) Then Return QuoteValue(sKey, Data(oSymbol))
         Select Case sKey
             Case "Exchange"
                 Return oSymbol("ExchangeName")
@@ -287,6 +291,16 @@ Public Class CFocusList
     End Function
 
     ''' <summary>
+    ''' The field of the symbol's last quote that the column names (its enuField name); nothing
+    ''' while the feed gave no quote.
+    ''' </summary>
+    Private Shared Function QuoteValue(ByVal sKey As String, ByVal oData As IOTRTData) As Object
+        Dim fValue As Double = oData.GetRTFieldDouble(CType([Enum].Parse(GetType(enuField), sKey), enuField))
+        If fValue = 0 Then Return Nothing
+        Return fValue
+    End Function
+
+    ''' <summary>
     ''' A value of the symbol's daily bars: the last bar's prices, its change on the bar before, the
     ''' range of the last 52 weeks, the average true range of the last 14 bars. Nothing without bars.
     ''' </summary>
@@ -332,12 +346,33 @@ Public Class CFocusList
     Private Function Data(ByVal oSymbol As Dictionary(Of String, Object)) As VTProcess80.CRTData
         Dim oData As VTProcess80.CRTData = Nothing
         If moData.TryGetValue(CStr(oSymbol("Symbol")), oData) Then Return oData
-        oData = VTProcess80.modMain.goDataServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType))
+        oData = VTProcess80.modMain.goDataServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType), Me)
         oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
         oData.LoadData("", 0)
         moData(CStr(oSymbol("Symbol"))) = oData
         Return oData
     End Function
+
+    ''' <summary>
+    ''' A tick of a symbol's data: its row's quote columns show the quote.
+    ''' </summary>
+    Private Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+        For Each oRow As DataGridViewRow In moGrid.Rows
+            If Not String.Equals(CType(oRow.Tag, String())(0), oRTData.Symbol, StringComparison.OrdinalIgnoreCase) Then Continue For
+            For Each oColumn As DataGridViewColumn In moGrid.Columns
+                If QUOTE_COLUMNS.Contains(oColumn.Name) Then oRow.Cells(oColumn.Index).Value = QuoteValue(oColumn.Name, oRTData)
+            Next
+        Next
+    End Sub
+
+    Private ReadOnly Property NotifyName As String = "Focus list" Implements IOTDataNotify.Name
+    Private ReadOnly Property IsChart As Boolean = False Implements IOTDataNotify.IsChart
+
+    Private Sub NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
+    End Sub
+
+    Private Sub NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+    End Sub
 
     ''' <summary>
     ''' Load All Data: the daily data of every symbol of the list.
