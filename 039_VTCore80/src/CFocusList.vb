@@ -8,7 +8,8 @@
 ''' daily bars (prices, ATR, 52-week range), its signal statistics of the latest analysis (table
 ''' SignalStats: the whole record's at the main time frame, or at the time frame the column
 ''' names), the last quote of its real-time data (bid, ask and their sizes, which follow the
-''' feed's quotes), or the symbol's own field of that name in the focus list.
+''' feed's quotes), the setup its analysis found (while a list shows the Setup column, the
+''' analysis computes the setups), or the symbol's own field of that name in the focus list.
 ''' A right click asks the core for the list's menu (MenuRequested): on a column's header the
 ''' columns menu, elsewhere the focus list menu; a double click plots the symbol (SymbolOpened).
 ''' </summary>
@@ -39,6 +40,14 @@ Public Class CFocusList
     ''' The daily data of the symbols shown, by symbol, as the data server gave it.
     ''' </summary>
     Private ReadOnly moData As New Dictionary(Of String, VTProcess80.CRTData)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>
+    ''' The analysis of the symbols shown, by symbol: the list's reference keeps its results.
+    ''' </summary>
+    Private ReadOnly moAnalysis As New Dictionary(Of String, VTProcess80.CAnalyze)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>
+    ''' The lists that show the Setup column.
+    ''' </summary>
+    Private Shared ReadOnly moSetupLists As New HashSet(Of CFocusList)
 
     ''' <summary>
     ''' The list fills the window; nList (1 or 2) says whose columns it shows.
@@ -60,6 +69,19 @@ Public Class CFocusList
             VTProcess80.modMain.goDataServer.FreeReference(oData, Me)
         Next
         moData.Clear()
+        For Each oAnalysis As VTProcess80.CAnalyze In moAnalysis.Values
+            VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+        Next
+        moAnalysis.Clear()
+        SetupColumnShown(False)
+    End Sub
+
+    ''' <summary>
+    ''' The analysis computes the setups (goGlobals.SetupColumnPresent) while a list shows them.
+    ''' </summary>
+    Private Sub SetupColumnShown(ByVal bShown As Boolean)
+        If bShown Then moSetupLists.Add(Me) Else moSetupLists.Remove(Me)
+        goGlobals.SetupColumnPresent = moSetupLists.Count > 0
     End Sub
 
 #Region "Rows and columns"
@@ -78,6 +100,7 @@ Public Class CFocusList
             Dim nColumn As Integer = moGrid.Columns.Add(oColumn.Key, ColumnCaption(oColumn.Key))
             moGrid.Columns(nColumn).Width = oColumn.Value
         Next
+        SetupColumnShown(moGrid.Columns.Contains("Setup"))
 
         Dim colSymbols As List(Of Dictionary(Of String, Object)) = Symbols()
         Dim colStats As Dictionary(Of String, Dictionary(Of String, Object)) = SignalStats()
@@ -245,6 +268,8 @@ Public Class CFocusList
         Select Case sKey
             Case "Exchange"
                 Return oSymbol("ExchangeName")
+            Case "Setup"
+                Return SetupName(Analysis(oSymbol).SetupData("", nPeriodicity, nCompression))
             Case "Open", "High", "Low", "Close", "Volume", "LastPrice", "PrevClose", "Net", "NetPct", "52High", "52Low", "ATR"
                 Return PriceValue(sKey, Data(oSymbol).DP(enuPeriodicity.Daily, 1))
             Case "Signal", "Adv", "Bars", "StrategyName", "Pattern", "PatternName", "BTNT", "BTNL", "BTNS", "BTHR", "BTAPR", "BTProf", "FTNT", "FTNL", "FTNS", "FTHR", "FTAPR", "FTProf"
@@ -288,6 +313,17 @@ Public Class CFocusList
             End If
         Next
         Return False
+    End Function
+
+    ''' <summary>
+    ''' The name of the setup of the symbol's setup data ("sort:setup:cell:cell...", each cell
+    ''' "ordinal/timeframe/day only/rule/colour index", a column's cells of each time frame joined
+    ''' by "|") when the rule of one of its cells holds; nothing else.
+    ''' </summary>
+    Private Shared Function SetupName(ByVal sSetupData As String) As String
+        Dim asParts() As String = If(sSetupData, "").Split(":"c)
+        If asParts.Skip(2).SelectMany(Function(s) s.Split("|"c)).Any(Function(s) s.Split("/"c).Length = 5 AndAlso s.Split("/"c)(3).Length > 0) Then Return asParts(1)
+        Return Nothing
     End Function
 
     ''' <summary>
@@ -351,6 +387,17 @@ Public Class CFocusList
         oData.LoadData("", 0)
         moData(CStr(oSymbol("Symbol"))) = oData
         Return oData
+    End Function
+
+    ''' <summary>
+    ''' The symbol's analysis (the analysis server's, shared with the analysis that runs).
+    ''' </summary>
+    Private Function Analysis(ByVal oSymbol As Dictionary(Of String, Object)) As VTProcess80.CAnalyze
+        Dim oAnalysis As VTProcess80.CAnalyze = Nothing
+        If moAnalysis.TryGetValue(CStr(oSymbol("Symbol")), oAnalysis) Then Return oAnalysis
+        oAnalysis = VTProcess80.modMain.goAnalyzeServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType), Nothing)
+        moAnalysis(CStr(oSymbol("Symbol"))) = oAnalysis
+        Return oAnalysis
     End Function
 
     ''' <summary>
