@@ -7,11 +7,14 @@
 ''' profile's settings (section Focus List, Columns1 or Columns2). A column shows the symbol's
 ''' daily bars (prices, ATR, 52-week range), its signal statistics of the latest analysis (table
 ''' SignalStats: the whole record's at the main time frame, or at the time frame the column
-''' names), or the symbol's own field of that name in the focus list.
+''' names), the last quote of its real-time data (bid, ask and their sizes, which follow the
+''' feed's quotes), the setup its analysis found (while a list shows the Setup column, the
+''' analysis computes the setups), or the symbol's own field of that name in the focus list.
 ''' A right click asks the core for the list's menu (MenuRequested): on a column's header the
 ''' columns menu, elsewhere the focus list menu; a double click plots the symbol (SymbolOpened).
 ''' </summary>
 Public Class CFocusList
+    Implements IOTDataNotify
 
     Private Const FOCUS_LIST_TABLE As String = "FocusList"
     Private Const GROUPS_TABLE As String = "FocusListGroups"
@@ -25,6 +28,7 @@ Public Class CFocusList
     ''' </summary>
     Public Const TIMEFRAME_COLUMN As String = "STime:"
     Public Const CLOCK_COLUMN As String = "LTime:"
+    Private Shared ReadOnly QUOTE_COLUMNS() As String = {"Bid", "Ask", "BidSize", "AskSize"}
 
     Public Event MenuRequested(ByVal bColumns As Boolean)
     Public Event SymbolOpened()
@@ -36,6 +40,14 @@ Public Class CFocusList
     ''' The daily data of the symbols shown, by symbol, as the data server gave it.
     ''' </summary>
     Private ReadOnly moData As New Dictionary(Of String, VTProcess80.CRTData)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>
+    ''' The analysis of the symbols shown, by symbol: the list's reference keeps its results.
+    ''' </summary>
+    Private ReadOnly moAnalysis As New Dictionary(Of String, VTProcess80.CAnalyze)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>
+    ''' The lists that show the Setup column.
+    ''' </summary>
+    Private Shared ReadOnly moSetupLists As New HashSet(Of CFocusList)
 
     ''' <summary>
     ''' The list fills the window; nList (1 or 2) says whose columns it shows.
@@ -54,9 +66,22 @@ Public Class CFocusList
     ''' </summary>
     Public Sub Terminate()
         For Each oData As VTProcess80.CRTData In moData.Values
-            VTProcess80.modMain.goDataServer.FreeReference(oData, Nothing)
+            VTProcess80.modMain.goDataServer.FreeReference(oData, Me)
         Next
         moData.Clear()
+        For Each oAnalysis As VTProcess80.CAnalyze In moAnalysis.Values
+            VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalysis, Nothing)
+        Next
+        moAnalysis.Clear()
+        SetupColumnShown(False)
+    End Sub
+
+    ''' <summary>
+    ''' The analysis computes the setups (goGlobals.SetupColumnPresent) while a list shows them.
+    ''' </summary>
+    Private Sub SetupColumnShown(ByVal bShown As Boolean)
+        If bShown Then moSetupLists.Add(Me) Else moSetupLists.Remove(Me)
+        goGlobals.SetupColumnPresent = moSetupLists.Count > 0
     End Sub
 
 #Region "Rows and columns"
@@ -75,6 +100,7 @@ Public Class CFocusList
             Dim nColumn As Integer = moGrid.Columns.Add(oColumn.Key, ColumnCaption(oColumn.Key))
             moGrid.Columns(nColumn).Width = oColumn.Value
         Next
+        SetupColumnShown(moGrid.Columns.Contains("Setup"))
 
         Dim colSymbols As List(Of Dictionary(Of String, Object)) = Symbols()
         Dim colStats As Dictionary(Of String, Dictionary(Of String, Object)) = SignalStats()
@@ -238,9 +264,12 @@ Public Class CFocusList
         Dim oStats As Dictionary(Of String, Object) = Nothing
         MainPeriod(nPeriodicity, nCompression)
 
+        If QUOTE_COLUMNS.Contains(sKey) Then Return QuoteValue(sKey, Data(oSymbol))
         Select Case sKey
             Case "Exchange"
                 Return oSymbol("ExchangeName")
+            Case "Setup"
+                Return SetupName(Analysis(oSymbol).SetupData("", nPeriodicity, nCompression))
             Case "Open", "High", "Low", "Close", "Volume", "LastPrice", "PrevClose", "Net", "NetPct", "52High", "52Low", "ATR"
                 Return PriceValue(sKey, Data(oSymbol).DP(enuPeriodicity.Daily, 1))
             Case "Signal", "Adv", "Bars", "StrategyName", "Pattern", "PatternName", "BTNT", "BTNL", "BTNS", "BTHR", "BTAPR", "BTProf", "FTNT", "FTNL", "FTNS", "FTHR", "FTAPR", "FTProf"
@@ -284,6 +313,27 @@ Public Class CFocusList
             End If
         Next
         Return False
+    End Function
+
+    ''' <summary>
+    ''' The name of the setup of the symbol's setup data ("sort:setup:cell:cell...", each cell
+    ''' "ordinal/timeframe/day only/rule/colour index", a column's cells of each time frame joined
+    ''' by "|") when the rule of one of its cells holds; nothing else.
+    ''' </summary>
+    Private Shared Function SetupName(ByVal sSetupData As String) As String
+        Dim asParts() As String = If(sSetupData, "").Split(":"c)
+        If asParts.Skip(2).SelectMany(Function(s) s.Split("|"c)).Any(Function(s) s.Split("/"c).Length = 5 AndAlso s.Split("/"c)(3).Length > 0) Then Return asParts(1)
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' The field of the symbol's last quote that the column names (its enuField name); nothing
+    ''' while the feed gave no quote.
+    ''' </summary>
+    Private Shared Function QuoteValue(ByVal sKey As String, ByVal oData As IOTRTData) As Object
+        Dim fValue As Double = oData.GetRTFieldDouble(CType([Enum].Parse(GetType(enuField), sKey), enuField))
+        If fValue = 0 Then Return Nothing
+        Return fValue
     End Function
 
     ''' <summary>
@@ -332,12 +382,44 @@ Public Class CFocusList
     Private Function Data(ByVal oSymbol As Dictionary(Of String, Object)) As VTProcess80.CRTData
         Dim oData As VTProcess80.CRTData = Nothing
         If moData.TryGetValue(CStr(oSymbol("Symbol")), oData) Then Return oData
-        oData = VTProcess80.modMain.goDataServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType))
+        oData = VTProcess80.modMain.goDataServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType), Me)
         oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
         oData.LoadData("", 0)
         moData(CStr(oSymbol("Symbol"))) = oData
         Return oData
     End Function
+
+    ''' <summary>
+    ''' The symbol's analysis (the analysis server's, shared with the analysis that runs).
+    ''' </summary>
+    Private Function Analysis(ByVal oSymbol As Dictionary(Of String, Object)) As VTProcess80.CAnalyze
+        Dim oAnalysis As VTProcess80.CAnalyze = Nothing
+        If moAnalysis.TryGetValue(CStr(oSymbol("Symbol")), oAnalysis) Then Return oAnalysis
+        oAnalysis = VTProcess80.modMain.goAnalyzeServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType), Nothing)
+        moAnalysis(CStr(oSymbol("Symbol"))) = oAnalysis
+        Return oAnalysis
+    End Function
+
+    ''' <summary>
+    ''' A tick of a symbol's data: its row's quote columns show the quote.
+    ''' </summary>
+    Private Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+        For Each oRow As DataGridViewRow In moGrid.Rows
+            If Not String.Equals(CType(oRow.Tag, String())(0), oRTData.Symbol, StringComparison.OrdinalIgnoreCase) Then Continue For
+            For Each oColumn As DataGridViewColumn In moGrid.Columns
+                If QUOTE_COLUMNS.Contains(oColumn.Name) Then oRow.Cells(oColumn.Index).Value = QuoteValue(oColumn.Name, oRTData)
+            Next
+        Next
+    End Sub
+
+    Private ReadOnly Property NotifyName As String = "Focus list" Implements IOTDataNotify.Name
+    Private ReadOnly Property IsChart As Boolean = False Implements IOTDataNotify.IsChart
+
+    Private Sub NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
+    End Sub
+
+    Private Sub NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+    End Sub
 
     ''' <summary>
     ''' Load All Data: the daily data of every symbol of the list.
