@@ -63,6 +63,8 @@ ehExit:
 
 		msUser = sUser
 		msPassword = sPassWord
+		' OmniData is the current feed once the data settings name its account.
+		SetOmniDataCurrentFeedFlag(Len(sUser) > 0)
 
 		gsRootPath = msDataPath
 		InitializeGlobals(True, bMaintenance, False)

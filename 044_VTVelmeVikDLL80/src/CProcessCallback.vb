@@ -361,7 +361,13 @@ Public Class CProcessCallback
         Return CType(goProfileIni.LoadData("Patterns", "Power", CInt(enuPatternPower.enuPatternPower3)), enuPatternPower)
     End Function
 
+    ''' <summary>
+    ''' The data source the data settings chose: OmniData once they name its account (the batch
+    ''' download's current feed) and its stocks are installed; else the program's own store.
+    ''' </summary>
     Public Function GetDefaultDataSource() As String Implements IOTProcessCallback.GetDefaultDataSource
+        If goGlobals.goOmniDataBatchDownload IsNot Nothing AndAlso goGlobals.goOmniDataBatchDownload.IsOmniDataCurrentFeed AndAlso
+           goGlobals.goLSNSData.IsInstalled(enuSymbolType.enuSymbolTypeStock, False) Then Return "OmniData"
         Return VTProcess80.modMain.NATIVEDATASOURCE
     End Function
 

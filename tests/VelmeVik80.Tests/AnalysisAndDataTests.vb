@@ -27,30 +27,11 @@ Partial Public Class ProgramTests
         Directory.CreateDirectory(Path.Combine(sServer, "US", "Stocks"))
         File.WriteAllText(Path.Combine(sServer, "accounts.txt"), "demo,secret" & vbCrLf)
         File.WriteAllText(Path.Combine(sServer, "US", "Stocks", "Q20240102.txt"), "AAA,NYSE,10,11,9,10.5,1000" & vbCrLf & "BBB,NYSE,5,6,4,5.5,300" & vbCrLf)
-        ' The stocks database with its OmniScan tables: the folder and list of all stocks, AAA and BBB.
-        Dim sDatabase As String = Path.Combine(sRoot, "US", "Stocks.osd")
-        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(sDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
-        For Each sSQL As String In {
-            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [OmniDataClass] TEXT(10), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG, [PE] DOUBLE)",
-            "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
-            "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
-            "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
-            "CREATE TABLE [FundamentalCriteria] ([Abbreviation] TEXT(20), [Name] TEXT(80), [Description] TEXT(255))",
-            "CREATE TABLE [CriteriaLibrary] ([Name] TEXT(80), [Script] MEMO)",
-            "CREATE TABLE [ScanSortValues] ([ListId] LONG, [Symbol] TEXT(20), [Value] DOUBLE)",
-            "CREATE TABLE [Version] ([Number] TEXT(20))",
-            "INSERT INTO [Version] VALUES ('2.0')",
-            "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')",
+        ' The stocks database with its list of all stocks, AAA and BBB.
+        CreateOmniDataStocks(Path.Combine(sRoot, "US", "Stocks.osd"),
             "INSERT INTO [Lists] ([ListID],[FolderID],[FolderLookupID],[ParentListID],[ListName],[Description],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased],[BasedOn],[TotalCount],[Periodicity],[Compression],[SQLText],[Script]) VALUES (5, 1, 0, 5, 'All Stocks', 'All Stocks', False, True, False, True, True, True, 'F', 0, 2, 1, '[Type] = 1', '')",
             "INSERT INTO [Symbols] ([Symbol],[Name],[Country],[Exchange],[Type],[Status],[PE]) VALUES ('AAA', 'Aaa Corp', 'US', 'NYSE', 1, 'A', 10)",
-            "INSERT INTO [Symbols] ([Symbol],[Name],[Country],[Exchange],[Type],[Status],[PE]) VALUES ('BBB', 'Bbb Inc', 'US', 'NYSE', 1, 'A', 40)"}
-            oDB.Execute(sSQL)
-        Next
-        oDB.Close()
-        Dim oSettings As New VCheck.CIni(sDatabase, "Settings")
-        oSettings.SaveData("OmniScan", "Version", "2.0")
-        oSettings.SaveData("Database", "Version", "2.0")
-        oSettings.Dispose()
+            "INSERT INTO [Symbols] ([Symbol],[Name],[Country],[Exchange],[Type],[Status],[PE]) VALUES ('BBB', 'Bbb Inc', 'US', 'NYSE', 1, 'A', 40)")
         File.WriteAllText(Path.Combine(sDir, "DALRIZA.INI"), "[OmniData]" & vbCrLf & "Path=" & sRoot & vbCrLf)
         Dim oServer As New OmniDataServer.Server(sServer)
         oServer.Start(0, 0)
@@ -61,12 +42,21 @@ Partial Public Class ProgramTests
         Return oServer
     End Function
 
+    ''' <summary>
+    ''' The stand-in stopped and the data settings back to the program folder's (no account).
+    ''' </summary>
+    Private Sub StopOmniData(ByVal oServer As OmniDataServer.Server, ByVal sOldDataDirs As String)
+        Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+        P.UI(Sub() Watch.SetDataService("OmniData", "", "", True, False, False, 0))
+        oServer.Stop()
+    End Sub
+
     <Fact>
     Public Sub RunAutoModeCollectsTheDataAndAnalysesTheFocusList()
         Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
         Dim oServer As OmniDataServer.Server = StartOmniData(Path.Combine(P.AppDir, "AutoMode"))
         Try
-            ' A profile analysing daily bars, with AAA and sixty days of its bars in the program's store.
+            ' A profile analysing daily bars, with AAA, and sixty days of AAA's quotes at the data service.
             Dim sProfile As String = P.ProfilePath("Auto")
             P.UI(Sub()
                      P.Core.mnuFileNewClick(sProfile)
@@ -75,12 +65,10 @@ Partial Public Class ProgramTests
                          VTUtility80.goProfileIni.SaveData("Timeframes", sItem.Split("="c)(0), sItem.Split("="c)(1))
                      Next
                      Dim oTP As INSTradePeriodPC = VTUtility80.goTradePeriodMgr.GetReference("AAA", "US", "NYSE", enuPeriodicity.Daily, 1)
-                     Dim adDate(59) As Date, afOpen(59), afHigh(59), afLow(59), afClose(59), afVolume(59), afOI(59) As Single
                      For i As Integer = 0 To 59
-                         adDate(i) = oTP.DateBarsAfter(Now, i - 59)
-                         afClose(i) = 100 + i : afOpen(i) = afClose(i) - 0.5! : afHigh(i) = afClose(i) + 1 : afLow(i) = afClose(i) - 1 : afVolume(i) = 1000
+                         File.WriteAllText(Path.Combine(P.AppDir, "AutoMode", "Server", "US", "Stocks", oTP.DateBarsAfter(Now, i - 59).ToString("\QyyyyMMdd") & ".txt"),
+                                           String.Format("AAA,NYSE,{0}.5,{1},{2},{1},1000", 99 + i, 101 + i, 99 + i) & vbCrLf)
                      Next
-                     VTUtility80.goGlobals.goLoadSave.SaveData("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "AAA", "", enuProfileMode.enuRT, enuPeriodicity.Daily, 1, False, 60, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOI, 0)
                  End Sub)
 
             ' Collect data, update the options data and analyse; the funds' history, not installed, is
@@ -106,10 +94,10 @@ Partial Public Class ProgramTests
             Assert.Equal({enuPeriodicity.Daily}, anPeriodicity)
             Assert.True(abAnalysis(0))
 
-            ' The day downloaded is in the OmniData files the process library reads.
+            ' The days downloaded are in the OmniData files the process library reads.
             Dim adBars() As Date = Nothing, af1() As Single = Nothing, af2() As Single = Nothing, af3() As Single = Nothing, afLoaded() As Single = Nothing, af5() As Single = Nothing, af6() As Single = Nothing, dUpdated As Date
-            Assert.Equal(1, P.UI(Function() VTUtility80.goOTProcessCallback.GetLoadSave("OmniData", "").LoadData("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 0, Now, enuPeriodicity.Daily, 1, adBars, af1, af2, af3, afLoaded, af5, af6, dUpdated)))
-            Assert.Equal(10.5!, afLoaded(0))
+            Assert.Equal(61, P.UI(Function() VTUtility80.goOTProcessCallback.GetLoadSave("OmniData", "").LoadData("AAA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuEOD, 0, Now, enuPeriodicity.Daily, 1, adBars, af1, af2, af3, afLoaded, af5, af6, dUpdated)))
+            Assert.Equal({10.5!, 160}, {afLoaded(0), afLoaded(60)})
             ' The vote of all strategies on AAA is stored in the profile's focus list of that strategy.
             Assert.True(P.UI(Function()
                                  Dim rs As DAO.Recordset = VTUtility80.goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol] FROM [FocusList_All Strategies_2_1]")
@@ -118,8 +106,7 @@ Partial Public Class ProgramTests
                                  Return bFound
                              End Function), LogText())
         Finally
-            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
-            oServer.Stop()
+            StopOmniData(oServer, sOldDataDirs)
         End Try
     End Sub
 
@@ -153,8 +140,44 @@ Partial Public Class ProgramTests
             Assert.False(P.UI(Function() Watch.InList("Low PE", "BBB", "", "", CType(-1, enuSymbolType))))
             P.UI(Sub() SymbolListsWindow().FindForm().Close())
         Finally
-            Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
-            oServer.Stop()
+            StopOmniData(oServer, sOldDataDirs)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' File > Import Data from the data service's stand-in (two trade days' quotes of OMD, a
+    ''' symbol only OmniData holds), then OMD charted: its bars are OmniData's, and nothing errs.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOfAnImportedSymbolShowsItsOmniDataBars()
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Dim nLogStart As Integer = LogText().Length
+        Dim sDir As String = Path.Combine(P.AppDir, "Import")
+        Dim oServer As OmniDataServer.Server = StartOmniData(sDir)
+        Try
+            Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(Path.Combine(sDir, "OmniData", "US", "Stocks.osd"))
+            oDB.Execute("INSERT INTO [Symbols] ([Symbol],[Name],[Country],[Exchange],[Type],[Status]) VALUES ('OMD', 'Omd Corp', 'US', 'NYSE', 1, 'A')")
+            oDB.Close()
+            Dim oTP As INSTradePeriodPC = P.UI(Function() VTUtility80.goTradePeriodMgr.GetReference("OMD", "US", "NYSE", enuPeriodicity.Daily, 1))
+            For Each sClose As String In {"10.5", "11.25"}
+                Dim dDay As Date = P.UI(Function() oTP.DateBarsAfter(Now, If(sClose = "10.5", -2, -1)))
+                File.WriteAllText(Path.Combine(sDir, "Server", "US", "Stocks", dDay.ToString("\QyyyyMMdd") & ".txt"), "OMD,NYSE,10,12,9," & sClose & ",1000" & vbCrLf)
+            Next
+            P.UI(Sub() P.Core.mnuFileImportDataClick())
+
+            ChartSymbol("Import", "OMD", 0)
+            Dim oData As Object = P.UI(Function() Member(Of Dictionary(Of Short, VTProcess80.CRTData))(P.Core, "moChartData").Values.Single())
+            Dim afCloses() As Single = P.UI(Function()
+                                                Dim oDP As IOTDP = oData.DP(enuPeriodicity.Daily, 1)
+                                                Return Enumerable.Range(0, oDP.NumRec).Select(Function(i) oDP.Close(i)).ToArray()
+                                            End Function)
+            CloseCharts()
+            Assert.Equal("OmniData", CStr(oData.DataSource))
+            Assert.Equal({10.5!, 11.25!}, afCloses)
+            ' No error but the web service's, which the program tests don't start.
+            Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
+        Finally
+            StopOmniData(oServer, sOldDataDirs)
         End Try
     End Sub
 

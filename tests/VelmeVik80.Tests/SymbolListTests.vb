@@ -70,12 +70,21 @@ Partial Public Class ProgramTests
     Private Sub InstallOmniData()
         Dim sDatabase As String = Path.Combine(P.AppDir, "OmniData", "US", "Stocks.osd")
         If File.Exists(sDatabase) Then Exit Sub
+        CreateOmniDataStocks(sDatabase,
+            "INSERT INTO [Symbols] ([Symbol],[Country],[Exchange],[Type],[Status]) VALUES ('TTA', 'US', 'NYSE', 1, 'A')",
+            "INSERT INTO [Symbols] ([Symbol],[Country],[Exchange],[Type],[Status]) VALUES ('TTB', 'US', 'NYSE', 1, 'A')")
+    End Sub
+
+    ''' <summary>
+    ''' OmniData's US stocks database as its install leaves it (README): the Symbols table, the
+    ''' OmniScan tables with the Fundamentals folder and the Summary folder's list of all analyzed
+    ''' symbols (list 1), and the versions; then the rows given.
+    ''' </summary>
+    Private Shared Sub CreateOmniDataStocks(ByVal sDatabase As String, ByVal ParamArray asRows() As String)
         Directory.CreateDirectory(Path.GetDirectoryName(sDatabase))
         Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.CreateDatabase(sDatabase, ";LANGID=0x0409;CP=1252;COUNTRY=0")
         For Each sSQL As String In New String() {
-            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [OmniDataClass] TEXT(10), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG)",
-            "INSERT INTO [Symbols] ([Symbol],[Country],[Exchange],[Type],[Status]) VALUES ('TTA', 'US', 'NYSE', 1, 'A')",
-            "INSERT INTO [Symbols] ([Symbol],[Country],[Exchange],[Type],[Status]) VALUES ('TTB', 'US', 'NYSE', 1, 'A')",
+            "CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Name] TEXT(80), [Country] TEXT(10), [Exchange] TEXT(20), [Type] SHORT, [Status] TEXT(1), [Classification] TEXT(10), [OmniDataClass] TEXT(10), [MGSECT] LONG, [MG_IG2] LONG, [MG_IG3] LONG, [PE] DOUBLE)",
             "CREATE TABLE [Folders] ([FolderID] LONG, [FolderName] TEXT(100), [ParentFolderID] LONG, [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [Description] TEXT(255))",
             "CREATE TABLE [Lists] ([ListID] LONG, [FolderID] LONG, [FolderLookupID] LONG, [ParentListID] LONG, [ListName] TEXT(100), [Description] TEXT(255), [IsEditable] BIT, [IsViewable] BIT, [IsDeletable] BIT, [IsAnalyzed] BIT, [IsAlwaysAnalyzed] BIT, [IsQueryBased] BIT, [BasedOn] TEXT(1), [TotalCount] LONG, [Periodicity] LONG, [Compression] LONG, [LastEdited] DATETIME, [LastCalculated] DATETIME, [SQLText] MEMO, [Script] MEMO, [Template] TEXT(255))",
             "CREATE TABLE [IndustryGroups] ([GroupId] LONG, [GroupName] TEXT(100))",
@@ -84,12 +93,15 @@ Partial Public Class ProgramTests
             "CREATE TABLE [ScanSortValues] ([ListId] LONG, [Symbol] TEXT(20), [Value] DOUBLE)",
             "CREATE TABLE [Version] ([Number] TEXT(20))",
             "INSERT INTO [Version] VALUES ('2.0')",
-            "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')"}
+            "INSERT INTO [Folders] VALUES (1, 'Fundamentals', 0, False, True, False, 'Fundamentals')",
+            "INSERT INTO [Folders] VALUES (2, 'Summary', 0, False, False, False, 'Summary')",
+            "INSERT INTO [Lists] ([ListID],[FolderID],[FolderLookupID],[ParentListID],[ListName],[Description],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased],[BasedOn],[TotalCount],[Periodicity],[Compression],[SQLText],[Script]) VALUES (1, 2, 0, 1, 'All Analyzed', 'All Analyzed', False, False, False, True, True, True, 'U', 0, 2, 1, '', '')"}.Concat(asRows)
             oDB.Execute(sSQL)
         Next
         oDB.Close()
         Dim oSettings As New VCheck.CIni(sDatabase, "Settings")
         oSettings.SaveData("OmniScan", "Version", "2.0")
+        oSettings.SaveData("Database", "Version", "2.0")
         oSettings.Dispose()
     End Sub
 
