@@ -52,6 +52,14 @@ Public Class CDataServer
     End Function
 
     ''' <summary>
+    ''' Whether the data's source holds a daily bar of its symbol.
+    ''' </summary>
+    Private Shared Function SourceHoldsBars(ByVal oData As CRTData) As Boolean
+        Dim adDate() As Date = Nothing, afValues() As Single = Nothing, dUpdated As Date
+        Return goOTProcessCallback.GetLoadSave(oData.DataSource, "").LoadData(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType, "", enuProfileMode.enuEOD, 1, Now, enuPeriodicity.Daily, 1, adDate, afValues, afValues, afValues, afValues, afValues, afValues, dUpdated) > 0
+    End Function
+
+    ''' <summary>
     ''' A reference the caller keeps (and frees with FreeReferenceEx).
     ''' </summary>
     Public Function KeepGetReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As CRTData
@@ -77,6 +85,8 @@ Public Class CDataServer
                 oData.AllSessions = mbAllSessions
                 If goOTProcessCallback IsNot Nothing Then
                     oData.SetDataSourceDirect(goOTProcessCallback.GetDefaultDataSource(), "")
+                    ' A symbol whose bars the default source doesn't hold keeps the program's own store.
+                    If oData.DataSource <> modMain.NATIVEDATASOURCE AndAlso Not SourceHoldsBars(oData) Then oData.SetDataSourceDirect(modMain.NATIVEDATASOURCE, "")
                 End If
                 mcolData.Add(sKey, oData)
             End If

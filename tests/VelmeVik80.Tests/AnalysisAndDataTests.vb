@@ -146,10 +146,11 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' File > Import Data from the data service's stand-in (two trade days' quotes of OMD, a
-    ''' symbol only OmniData holds), then OMD charted: its bars are OmniData's, and nothing errs.
+    ''' symbol only OmniData holds), then OMD and OWN charted: each from the store that holds its
+    ''' bars, and nothing errs.
     ''' </summary>
     <Fact>
-    Public Sub ChartOfAnImportedSymbolShowsItsOmniDataBars()
+    Public Sub ChartsOfImportedAndOwnSymbolsShowTheBarsOfTheStoreThatHoldsThem()
         Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
         Dim nLogStart As Integer = LogText().Length
         Dim sDir As String = Path.Combine(P.AppDir, "Import")
@@ -165,15 +166,19 @@ Partial Public Class ProgramTests
             Next
             P.UI(Sub() P.Core.mnuFileImportDataClick())
 
-            ChartSymbol("Import", "OMD", 0)
-            Dim oData As Object = P.UI(Function() Member(Of Dictionary(Of Short, VTProcess80.CRTData))(P.Core, "moChartData").Values.Single())
-            Dim afCloses() As Single = P.UI(Function()
-                                                Dim oDP As IOTDP = oData.DP(enuPeriodicity.Daily, 1)
-                                                Return Enumerable.Range(0, oDP.NumRec).Select(Function(i) oDP.Close(i)).ToArray()
-                                            End Function)
-            CloseCharts()
-            Assert.Equal("OmniData", CStr(oData.DataSource))
-            Assert.Equal({10.5!, 11.25!}, afCloses)
+            ' OMD's bars are OmniData's; those of OWN, which only the program's store holds, its own.
+            Dim aoCharts As New List(Of Object())
+            For Each oSymbol In {New With {.sSymbol = "OMD", .nBars = 0}, New With {.sSymbol = "OWN", .nBars = 3}}
+                ChartSymbol("Import" & oSymbol.sSymbol, oSymbol.sSymbol, oSymbol.nBars)
+                aoCharts.Add(P.UI(Function()
+                                      Dim oData As VTProcess80.CRTData = Member(Of Dictionary(Of Short, VTProcess80.CRTData))(P.Core, "moChartData").Values.Single()
+                                      Dim oDP As IOTDP = oData.DP(enuPeriodicity.Daily, 1)
+                                      Return New Object() {oData.DataSource, Enumerable.Range(0, oDP.NumRec).Select(Function(i) oDP.Close(i)).ToArray()}
+                                  End Function))
+                CloseCharts()
+            Next
+            Assert.Equal(New Object() {"OmniData", New Single() {10.5, 11.25}}, aoCharts(0))
+            Assert.Equal(New Object() {"Dalriza", New Single() {100, 101, 102}}, aoCharts(1))
             ' No error but the web service's, which the program tests don't start.
             Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
         Finally
