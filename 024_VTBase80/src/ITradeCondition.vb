@@ -97,11 +97,12 @@ Imports System.IO
         Condition = enuVirtual
         enuConditionType_ORDER = enuOrder
         Action = enuOrder
-        ' The kinds of steps: a loss stop, and the entry, re-entry and exit conditions of a plan.
+        ' A loss stop, and the names the strategy block gives the kinds it walks: its stop and
+        ' virtual conditions (that draw their stops) and its order conditions.
         enuConditionType_STOP = 4
-        clEntryCondition = 5
-        clReEntryCondition = 6
-        clExitCondition = 7
+        clEntryCondition = enuConditionType_STOP
+        clReEntryCondition = enuVirtual
+        clExitCondition = enuOrder
     End Enum
 
     ''' <summary>

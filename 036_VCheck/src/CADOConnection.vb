@@ -300,6 +300,8 @@ Namespace Global.VTUtility80
                     asTypes = {"DATE", "DATETIME"}
                 Case System.Data.OleDb.OleDbType.Boolean
                     asTypes = {"BIT", "YESNO", "BOOLEAN"}
+                Case System.Data.OleDb.OleDbType.Binary, System.Data.OleDb.OleDbType.LongVarBinary
+                    asTypes = {"IMAGE", "LONGBINARY", "OLEOBJECT", "BINARY", "BLOB"}
                 Case Else
                     Return False
             End Select

@@ -947,7 +947,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
         moPicture.DrawBuffer(mlFibonacciBuffer)
         moPicture.DrawBuffer(mlTradeScopeBuffer)
         moPicture.DrawBuffer(mlInformationLinkBuffer)
-        goBrokerManager.DrawBuffers(msChartID)
+        DrawBrokerBuffers()
     End Sub
 
 #End Region

@@ -234,6 +234,8 @@ Partial Public Class CChart
     Private mnCompression As Short = 1
     Private mnMultiTimeframe As Integer
     Private msChartID As String = Guid.NewGuid().ToString()
+    ' The plot the brokerage draws the trade plans of the chart's symbol into.
+    Private moTradePlanPlot As CSystemPlot
     Private msRecentDate As Date
     Private mdRightDate As Date
     Private mlNumRec As Integer = 150

@@ -612,6 +612,7 @@ Partial Public Class CChart
             For Each oPlot As IOTSystemPlotEx In mcolPlots
                 PlotPlotObject(oPlot)
             Next
+            DrawTradePlans()
             mbDirtyGraphs = False
         End If
         For Each oPlot As IOTSystemPlotEx In mcolPlots
@@ -622,6 +623,28 @@ Partial Public Class CChart
                 oGraph.Draw(.fOriginX, .fOriginY, .fWidth, .fHeight, -1, -1)
             Next
         End With
+    End Sub
+
+    ''' <summary>
+    ''' The trade plans applied to the positions in the chart's symbol: the brokerage's trade plan
+    ''' manager draws them into the chart's plan plot (over the prices), which is drawn with the
+    ''' manager's buffers.
+    ''' </summary>
+    Private Sub DrawTradePlans()
+        If moDP Is Nothing OrElse goBrokerManager Is Nothing Then Exit Sub
+        If moTradePlanPlot Is Nothing Then
+            moTradePlanPlot = New CSystemPlot
+            moTradePlanPlot.Initialize(Me, moDP, mnPeriodicity, mnCompression, TL("Trade Plans"), enuPlotType.eTracePlot, enuPCDChartZone.enuChartZonePricePlot)
+        End If
+        moTradePlanPlot.DP = moDP
+        moTradePlanPlot.Terminate(True)
+        goBrokerManager.DrawIntoBuffers(moDP, moTradePlanPlot, msChartID)
+    End Sub
+
+    ''' <summary>The brokerage's buffers (its trade plans) over the chart's.</summary>
+    Private Sub DrawBrokerBuffers()
+        goBrokerManager.DrawBuffers(msChartID)
+        If moTradePlanPlot IsNot Nothing Then moTradePlanPlot.DrawBuffers()
     End Sub
 
     ''' <summary>

@@ -68,6 +68,9 @@ Partial Public Class CChart
             oPlot.Terminate(False)
         Next
         mcolPlots.Clear()
+        If moTradePlanPlot IsNot Nothing Then moTradePlanPlot.Terminate(False)
+        moTradePlanPlot = Nothing
+        If goBrokerManager IsNot Nothing Then goBrokerManager.DestroyPlot(msChartID)
         For Each oGraph As IOTGraph In New List(Of IOTGraph)(mcolGraphs)
             oGraph.Terminate()
         Next

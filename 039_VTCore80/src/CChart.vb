@@ -396,7 +396,7 @@ ERROR_HANDLER:
 		Call moPicture.DrawBuffer(mlGraphBuffer)
 		
 		' Draw broker data if there is any
-		Call goBrokerManager.DrawBuffers(msChartID)
+		Call DrawBrokerBuffers()
 		
 		Call moPicture.Refresh()
 		

@@ -69,6 +69,9 @@ Partial Public Class CVTMDIMain
         moDPMgr = TryCast(CreateInstalled(DPMGR_PROGID), IOTDPMgr)
         moBrokerEvents = New CBrokerageEvents(Me)
         goBrokerManager.Initialize(Me, moDPMgr, moBrokerEvents, moBrokerEvents, moBrokerEvents, moBrokerEvents, moBrokerEvents, moBrokerEvents, nCustNum)
+        ' The strategies' trade plan blocks work with the brokerage's global trade plan manager.
+        VTVotingEngine80.modMain.goTradePlanManager = goBrokerManager.GlobalTradePlanManager
+        VTVotingEngine80.modMain.goFulcrumManager = goBrokerManager.GlobalTradePlanManager.FulcrumManager
         Log("Brokerage started; default broker {0}", msBroker)
     End Sub
 

@@ -2,11 +2,10 @@ Imports System.IO
 
 ''' <summary>
 ''' The trade plan manager of a broker client (and the program's global one): it owns the
-''' client's trade plans, their templates, the fulcrums, the chart objects that draw plans and the
-''' folder of the plans' compiled scripts. The trade plans, templates and their editors are the
-''' trade plan engine's own classes, which this version does not hold: no plan or template can be
-''' made, so a client's plan list stays empty, lookups find nothing, closing all plans has
-''' nothing to close and whatever would make or edit a plan answers that it is not available.
+''' client's trade plans (a plan applied to an account's position in a symbol), the templates
+''' (kept in AppPath\Brokerage\Templates, one NAME.tpl file each in the template's binary form), the
+''' loaded stops the plans' stop conditions are made of, the fulcrums, the chart objects that draw
+''' plans and the folder of the plans' compiled scripts.
 ''' </summary>
 Public Class CTradePlanManager
     Implements ITradePlanManager, INSAnalyzeNotify
@@ -14,6 +13,8 @@ Public Class CTradePlanManager
     Friend Shared ReadOnly NOT_AVAILABLE As String = TL("Trade plans are not available in this version.")
 
     Private Const VBA_FOLDER As String = "\Brokerage\TradePlans\"
+    Private Const TEMPLATE_FOLDER As String = "\Brokerage\Templates\"
+    Private Const TEMPLATE_EXTENSION As String = ".tpl"
 
     Private moBrokerClient As IBrokerClient
     Private moDataManager As IDataManager
@@ -23,6 +24,14 @@ Public Class CTradePlanManager
     Private moThreadSynch As frmThreadSynch
     Private moBrokerageDB As dao.Database
     Private moFulcrumManager As IFulcrumManager
+
+    ' The loaded stops by name (what a stop condition is made of), the templates of AppPath by name
+    ' (one set for all the managers), the plans applied to positions and the charts the plans are
+    ' drawn on (by chart ID).
+    Private mcolStops As New SortedList(StringComparer.OrdinalIgnoreCase)
+    Private Shared ReadOnly mcolTemplates As New SortedList(Of String, ITradePlanTemplate)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly mcolPlans As New List(Of CAppliedPlan)
+    Private ReadOnly mcolCharts As New Dictionary(Of String, CTradePlanGraph)
 
     ''' <summary>
     ''' A client's manager gets the client, its data and analysis managers and the trade server
@@ -38,6 +47,8 @@ Public Class CTradePlanManager
         moBrokerageDB = oBrokerageDB
         moFulcrumManager = New CFulcrumManager
         modTradePlanEngine.RegisterManager(Me)
+        UpdateSDKCollections()
+        CacheTemplates()
     End Sub
 
     Private Sub Dispose() Implements IDisposable.Dispose
@@ -80,39 +91,96 @@ Public Class CTradePlanManager
     End Sub
 
     ''' <summary>
-    ''' The scripts a plan may call (strategies, stops, indicators) are read when a plan is
-    ''' made; with no plans there is nothing to refresh.
+    ''' The stops a plan's stop condition may use: those of the program's stops library
+    ''' (AppPath\Dlls\VTStops80.dll) and of the plug-ins (AppPath\Plugins), by name.
     ''' </summary>
     Private Sub UpdateSDKCollections() Implements ITradePlanManager.UpdateSDKCollections
+        Dim colStops As New SortedList(StringComparer.OrdinalIgnoreCase)
+        Dim colFiles As New List(Of String) From {VTUtility80.modAppUtils.AppPath & "\Dlls\VTStops80.dll"}
+        If Directory.Exists(VTUtility80.modAppUtils.AppPath & "\Plugins") Then colFiles.AddRange(Directory.GetFiles(VTUtility80.modAppUtils.AppPath & "\Plugins", "*.dll"))
+        For Each sFile As String In colFiles
+            If Not File.Exists(sFile) Then Continue For
+            Dim atTypes() As Type
+            Try
+                atTypes = Reflection.Assembly.LoadFrom(sFile).GetTypes
+            Catch ex As Reflection.ReflectionTypeLoadException
+                atTypes = ex.Types
+            Catch ex As BadImageFormatException
+                Continue For
+            End Try
+            For Each tType As Type In atTypes
+                If tType Is Nothing OrElse tType.IsAbstract OrElse Not tType.IsSubclassOf(GetType(CStopBase)) OrElse tType.GetConstructor(Type.EmptyTypes) Is Nothing Then Continue For
+                Dim oStop As CStopBase = CType(Activator.CreateInstance(tType), CStopBase)
+                If Not colStops.Contains(oStop.Name) Then colStops.Add(oStop.Name, oStop)
+            Next
+        Next
+        mcolStops = colStops
     End Sub
 
+    ''' <summary>The loaded stops by name.</summary>
+    Friend ReadOnly Property Stops() As SortedList
+        Get
+            Return mcolStops
+        End Get
+    End Property
+
+    ''' <summary>The template a strategy block starts with: the first by name (none when there is none).</summary>
     Private ReadOnly Property DefaultTemplate() As String Implements ITradePlanManager.DefaultTemplate
         Get
-            Return ""
+            Return If(mcolTemplates.Count > 0, mcolTemplates.Keys(0), "")
         End Get
     End Property
+
+    ''' <summary>A plan was applied or taken off: the charts and the trade throttle show the plans again.</summary>
+    Private Sub PlansChanged()
+        If moOTUtility IsNot Nothing Then moOTUtility.RefreshCharts()
+        RefreshTradeThrottle()
+    End Sub
+
+    ''' <summary>The plans drawn on the chart sChartID (Nothing before the chart drew any).</summary>
     Private ReadOnly Property GraphObject(ByVal sChartID As String) As CGraphBase Implements ITradePlanManager.GraphObject
         Get
-            Return Nothing
+            Dim oGraph As CTradePlanGraph = Nothing
+            If sChartID IsNot Nothing Then mcolCharts.TryGetValue(sChartID, oGraph)
+            Return oGraph
         End Get
     End Property
+
+    ''' <summary>The plans applied to the symbol's positions (in any account when sAccountName is Nothing).</summary>
+    Friend Function AppliedPlans(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As List(Of CAppliedPlan)
+        Return mcolPlans.FindAll(Function(oApplied) oApplied.IsFor(sAccountName, sSymbol, sCountry, sExchange, nSymbolType))
+    End Function
+
+    ''' <summary>Every plan applied, account by account.</summary>
+    Friend ReadOnly Property Plans() As List(Of CAppliedPlan)
+        Get
+            Return mcolPlans
+        End Get
+    End Property
+
     Private Function HasActiveTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Boolean Implements ITradePlanManager.HasActiveTradePlan
-        Return False
+        Return AppliedPlans(Nothing, sSymbol, sCountry, sExchange, nSymbolType).Count > 0
     End Function
     Private Function NumActiveTradeplans(ByVal sAccountName As String) As Integer Implements ITradePlanManager.NumActiveTradeplans
-        Return 0
+        Return mcolPlans.FindAll(Function(oApplied) oApplied.AccountName = sAccountName).Count
     End Function
     Private Function ActiveTradeplanSymbols(ByVal sAccountName As String, ByRef asSymbols() As String, ByRef asCountries() As String, ByRef asExchanges() As String, ByRef anSymbolTypes() As enuSymbolType) As Integer Implements ITradePlanManager.ActiveTradeplanSymbols
-        Return 0
+        Dim colApplied As List(Of CAppliedPlan) = mcolPlans.FindAll(Function(oApplied) oApplied.AccountName = sAccountName)
+        asSymbols = colApplied.ConvertAll(Function(o) o.Symbol).ToArray
+        asCountries = colApplied.ConvertAll(Function(o) o.Country).ToArray
+        asExchanges = colApplied.ConvertAll(Function(o) o.Exchange).ToArray
+        anSymbolTypes = colApplied.ConvertAll(Function(o) o.SymbolType).ToArray
+        Return colApplied.Count
     End Function
     Private Function ActiveTradePlan(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As ITradePlan Implements ITradePlanManager.ActiveTradePlan
-        Return Nothing
+        Dim colApplied As List(Of CAppliedPlan) = AppliedPlans(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
+        Return If(colApplied.Count > 0, colApplied(0).Plan, Nothing)
     End Function
     Private Function ActiveTradePlanClone(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As ITradePlan Implements ITradePlanManager.ActiveTradePlanClone
-        Return Nothing
+        Return CloneTradePlan(ActiveTradePlan(sAccountName, sSymbol, sCountry, sExchange, nSymbolType))
     End Function
     Private Function TradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As ITradePlan Implements ITradePlanManager.TradePlan
-        Return Nothing
+        Return ActiveTradePlan(Nothing, sSymbol, sCountry, sExchange, nSymbolType)
     End Function
     Private Function TradePlanState(ByVal oDP As CNSDPBase, ByVal fAdjuster As Single) As ITradePlan.TypeTradePlanState Implements ITradePlanManager.TradePlanState
         Return New ITradePlan.TypeTradePlanState
@@ -129,27 +197,111 @@ Public Class CTradePlanManager
         sError = NOT_AVAILABLE
         Return False
     End Function
+    ''' <summary>
+    ''' A plan from the template sTemplate for fQuantity of sSymbol in the account, trading in
+    ''' nOrderAction's direction: the orders of its first step that go at once (market orders,
+    ''' at the open or close) are placed through the client, and the plan is applied to the
+    ''' position they open.
+    ''' </summary>
     Private Function CreateTradePlanAutoEx(ByVal sProfile As String, ByVal sTemplate As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sAccountName As String, ByVal nOrderAction As IOrder.enuOrderAction, ByVal fQuantity As Single, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlanAutoEx
-        sError = NOT_AVAILABLE
-        Return False
+        Dim oTemplate As ITradePlanTemplate = TradePlanTemplate(sTemplate)
+        Dim oSymbol As INSSymbol = Nothing
+        Dim nError As ITradePlan.enuValidationError
+
+        If oTemplate Is Nothing Then
+            sError = TL("There is no trade plan template '%1'.", sTemplate)
+            Return False
+        End If
+        If moBrokerClient Is Nothing OrElse moOTUtility Is Nothing OrElse Not moOTUtility.GetSymbolInfo(sSymbol, sCountry, oSymbol) OrElse oSymbol Is Nothing Then
+            sError = TL("The symbol '%1' can't be traded here.", sSymbol)
+            Return False
+        End If
+        If fQuantity <= 0 Then
+            sError = TL("The quantity must be above 0.")
+            Return False
+        End If
+        If Not oTemplate.Validate(moBrokerClient.OrderSupport, nError, sError) Then Return False
+
+        Dim bLong As Boolean = (nOrderAction = IOrder.enuOrderAction.enuBuy OrElse nOrderAction = IOrder.enuOrderAction.enuCover)
+        Dim oPlan As CTradePlan = CType(CloneTradePlan(If(bLong, oTemplate.LongPlan, oTemplate.ShortPlan)), CTradePlan)
+        oPlan.SetPlanDirection(nOrderAction)
+        oPlan.InitialQuantity = fQuantity
+        oPlan.SymbolType = oSymbol.SymbolType
+        oPlan.Started = True
+        Dim oApplied As New CAppliedPlan(sAccountName, oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, oPlan)
+        mcolPlans.Add(oApplied)
+        For Each oCondition As ITradeCondition In oPlan.Steps(0).Conditions
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuOrder Then Continue For
+            For Each oOrder As ITradePlanOrder In oCondition.Orders
+                If Not PlaceOrder(oApplied, oOrder, sError) Then
+                    mcolPlans.Remove(oApplied)
+                    Return False
+                End If
+            Next
+        Next
+        PlansChanged()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' An order of an applied plan placed through the client for its share of the plan's
+    ''' quantity (an order at the open or close goes as a market order here).
+    ''' </summary>
+    Private Function PlaceOrder(ByVal oApplied As CAppliedPlan, ByVal oOrder As ITradePlanOrder, ByRef sError As String) As Boolean
+        Dim tOrder As New IBrokerClient.TypePlaceOrderDetails
+        Dim sToken As String = ""
+
+        tOrder.sAccountName = oApplied.AccountName
+        tOrder.sSymbol = oApplied.Symbol
+        tOrder.nSymbolType = oApplied.SymbolType
+        tOrder.nPeriodicity = enuPeriodicity.enuPeriodDaily
+        tOrder.nCompression = 1
+        tOrder.nOrderAction = oOrder.OrderAction
+        tOrder.nOrderType = oOrder.OrderType
+        If oOrder.OrderType = IOrder.enuOrderType.MARKET_ON_OPEN OrElse oOrder.OrderType = IOrder.enuOrderType.MARKET_ON_CLOSE Then tOrder.nOrderType = IOrder.enuOrderType.enuMarket
+        tOrder.nOrderTIF = If(oOrder.OrderTIF = IOrder.enuTimeInForce.enuNone, IOrder.enuTimeInForce.itfGoodTillCancel, oOrder.OrderTIF)
+        tOrder.sOrderRoute = If(oOrder.OrderRoute.Length > 0, oOrder.OrderRoute, COrderUtils.DefaultRoute)
+        tOrder.fQuantity = oApplied.Plan.InitialQuantity * oOrder.QuantityPercent / 100
+        If COrderUtils.IsStopOrder(tOrder.nOrderType) Then tOrder.dStopPrice = oOrder.StopOffset
+        If COrderUtils.IsLimitOrder(tOrder.nOrderType) Then tOrder.dLimitPrice = oOrder.LimitOffset
+        If Not moBrokerClient.PlaceOrder(tOrder, sToken) Then
+            sError = sToken
+            Return False
+        End If
+        oOrder.Quantity = tOrder.fQuantity
+        oOrder.OrderToken = sToken
+        oOrder.OrderSubmitted = True
+        oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderSubmitted
+        oOrder.DateSubmitted = Now
+        Return True
     End Function
     Private Function EditTradePlan(ByVal oDP As CNSDPBase, ByVal dCurrentPrice As Double, ByVal bAddStop As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTradePlan
         sError = NOT_AVAILABLE
         Return False
     End Function
     Private Function TradePlanFromBinary(ByVal oBin As IO.BinaryReader) As ITradePlan Implements ITradePlanManager.TradePlanFromBinary
-        Return Nothing
+        Dim oPlan As New CTradePlan
+        oPlan.FromBinary(oBin, mcolStops, moOTUtility)
+        Return oPlan
     End Function
+    ''' <summary>
+    ''' A plan a strategy file of an earlier version holds; its plans are in the binary form
+    ''' this version writes.
+    ''' </summary>
     Private Function TradePlanFromPriorBinary(ByVal oBin As IO.BinaryReader, ByVal sVersionFrom As String) As ITradePlan Implements ITradePlanManager.TradePlanFromPriorBinary
-        Return Nothing
+        Return TradePlanFromBinary(oBin)
     End Function
     Private Function CloneTradePlan(ByVal oTradePlan As ITradePlan) As ITradePlan Implements ITradePlanManager.CloneTradePlan
-        Return Nothing
+        If oTradePlan Is Nothing Then Return Nothing
+        Return CType(oTradePlan, CTradePlan).Clone(mcolStops, moOTUtility)
     End Function
     Private Function CloneTemplate(ByVal oTemplate As ITradePlanTemplate) As ITradePlanTemplate Implements ITradePlanManager.CloneTemplate
-        Return Nothing
+        If oTemplate Is Nothing Then Return Nothing
+        Return oTemplate.Clone(mcolStops, moOTUtility)
     End Function
     Private Sub RemovePlansByAccount(ByVal sAccountName As String) Implements ITradePlanManager.RemovePlansByAccount
+        mcolPlans.RemoveAll(Function(oApplied) oApplied.AccountName = sAccountName)
+        PlansChanged()
     End Sub
     Private Sub ClearCompletedPlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements ITradePlanManager.ClearCompletedPlan
     End Sub
@@ -161,10 +313,14 @@ Public Class CTradePlanManager
         Return 0
     End Function
     ''' <summary>
-    ''' With no plan applied to the symbol there is nothing to take off: the broker clients go on
-    ''' closing its position.
+    ''' The plans applied to the symbol's positions are taken off (before the broker client
+    ''' closes the position), and no longer drawn.
     ''' </summary>
     Private Function UnapplyTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements ITradePlanManager.UnapplyTradePlan
+        For Each oApplied As CAppliedPlan In AppliedPlans(Nothing, sSymbol, sCountry, sExchange, nSymbolType)
+            mcolPlans.Remove(oApplied)
+        Next
+        PlansChanged()
         Return True
     End Function
     Private Function CloseAllTradePlans(ByRef sError As String) As Boolean Implements ITradePlanManager.CloseAllTradePlans
@@ -178,7 +334,7 @@ Public Class CTradePlanManager
         Return False
     End Function
     Private Function EmptyTemplate() As ITradePlanTemplate Implements ITradePlanManager.EmptyTemplate
-        Return Nothing
+        Return New CTradePlanTemplate
     End Function
     Private Function CreateTemplate(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTemplate
         sError = NOT_AVAILABLE
@@ -194,25 +350,68 @@ Public Class CTradePlanManager
     Private Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal sStrategyName As String, ByVal bFulcrum As Boolean, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal bBlockReadOnly As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
         Return False
     End Function
+    ''' <summary>
+    ''' A valid template is kept in the templates folder (NAME.tpl, in its binary form) and
+    ''' offered from now on; one of the same name is replaced.
+    ''' </summary>
     Private Function SaveTemplate(ByVal oTemplate As ITradePlanTemplate, ByRef sError As String) As Boolean Implements ITradePlanManager.SaveTemplate
-        sError = NOT_AVAILABLE
-        Return False
+        Dim nError As ITradePlan.enuValidationError
+        If Not oTemplate.ValidateForStrategies(nError, sError) Then Return False
+        If oTemplate.TemplateName.IndexOfAny(Path.GetInvalidFileNameChars) >= 0 Then
+            sError = TL("A template's name can't hold any of the characters %1.", "\ / : * ? "" < > |")
+            Return False
+        End If
+        Directory.CreateDirectory(TemplatesFolder)
+        File.WriteAllBytes(TemplatesFolder & oTemplate.TemplateName & TEMPLATE_EXTENSION, modTradePlanEngine.BinaryOf(AddressOf oTemplate.ToBinary))
+        UpdateTemplateInCache(oTemplate.TemplateName, oTemplate)
+        Return True
     End Function
-    Private Sub CacheTemplates() Implements ITradePlanManager.CacheTemplates
+
+    ''' <summary>The template of that name is no longer kept nor offered.</summary>
+    Friend Sub DeleteTemplate(ByVal sTemplateName As String)
+        File.Delete(TemplatesFolder & sTemplateName & TEMPLATE_EXTENSION)
+        UpdateTemplateInCache(sTemplateName, Nothing)
     End Sub
+    ''' <summary>The templates of the templates folder are read again.</summary>
+    Private Sub CacheTemplates() Implements ITradePlanManager.CacheTemplates
+        mcolTemplates.Clear()
+        If Not Directory.Exists(TemplatesFolder) Then Exit Sub
+        For Each sFile As String In Directory.GetFiles(TemplatesFolder, "*" & TEMPLATE_EXTENSION)
+            Try
+                Using oReader As New BinaryReader(File.OpenRead(sFile))
+                    Dim oTemplate As ITradePlanTemplate = TemplateFromBinary(oReader)
+                    mcolTemplates(oTemplate.TemplateName) = oTemplate
+                End Using
+            Catch ex As EndOfStreamException
+                Log(TL("The trade plan template '%1' can't be read.", sFile))
+            End Try
+        Next
+    End Sub
+
+    Friend Shared ReadOnly Property TemplatesFolder() As String
+        Get
+            Return VTUtility80.modAppUtils.AppPath & TEMPLATE_FOLDER
+        End Get
+    End Property
+
     Private Sub UpdateTemplateInCache(ByVal sTemplateName As String, ByVal oTemplate As ITradePlanTemplate) Implements ITradePlanManager.UpdateTemplateInCache
+        If oTemplate Is Nothing Then
+            mcolTemplates.Remove(sTemplateName)
+        Else
+            mcolTemplates(sTemplateName) = CloneTemplate(oTemplate)
+        End If
     End Sub
     Private Function TemplateNames() As List(Of String) Implements ITradePlanManager.TemplateNames
-        Return New List(Of String)
+        Return New List(Of String)(mcolTemplates.Keys)
     End Function
     Private Function TemplateNames(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) As List(Of String) Implements ITradePlanManager.TemplateNames
-        Return New List(Of String)
+        Return Templates(nTarget).ConvertAll(Function(oTemplate) oTemplate.TemplateName)
     End Function
     Private Function Templates() As List(Of ITradePlanTemplate) Implements ITradePlanManager.Templates
-        Return New List(Of ITradePlanTemplate)
+        Return New List(Of ITradePlanTemplate)(mcolTemplates.Values).ConvertAll(AddressOf CloneTemplate)
     End Function
     Private Function Templates(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) As List(Of ITradePlanTemplate) Implements ITradePlanManager.Templates
-        Return New List(Of ITradePlanTemplate)
+        Return Templates().FindAll(Function(oTemplate) oTemplate.Target = nTarget)
     End Function
     Private Sub AdjustOrder(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nOrder As Integer, ByVal dLevel As Double, ByVal bStopPrice As Boolean) Implements ITradePlanManager.AdjustOrder
     End Sub
@@ -233,21 +432,51 @@ Public Class CTradePlanManager
     Private Sub ShowStopDetails(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nStopIndex As Integer) Implements ITradePlanManager.ShowStopDetails
         MsgBox(NOT_AVAILABLE, MsgBoxStyle.Information)
     End Sub
+    ''' <summary>A copy of the template of that name (Nothing when there is none).</summary>
     Private Function TradePlanTemplate(ByVal sTemplateName As String) As ITradePlanTemplate Implements ITradePlanManager.TradePlanTemplate
-        Return Nothing
+        If sTemplateName Is Nothing OrElse Not mcolTemplates.ContainsKey(sTemplateName) Then Return Nothing
+        Return CloneTemplate(mcolTemplates(sTemplateName))
     End Function
     Private Function TemplateFromBinary(ByVal oBin As IO.BinaryReader) As ITradePlanTemplate Implements ITradePlanManager.TemplateFromBinary
-        Return Nothing
+        Dim oTemplate As New CTradePlanTemplate
+        oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 1, "", mcolStops, moOTUtility, oBin)
+        Return oTemplate
     End Function
     Private Function ManageTemplates(ByVal bModal As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.ManageTemplates
         sError = NOT_AVAILABLE
         Return False
     End Function
+    ''' <summary>
+    ''' The chart sChartID draws oDP's symbol: the plans applied to its positions are drawn into
+    ''' the chart's plan plot oPlot.
+    ''' </summary>
     Private Sub DrawIntoBuffers(ByVal oDP As CNSDPBase, ByVal oPlot As CSystemPlotBase, ByVal sChartID As String) Implements ITradePlanManager.DrawIntoBuffers
+        Dim oGraph As CTradePlanGraph = Nothing
+        If oDP Is Nothing OrElse sChartID Is Nothing Then Exit Sub
+        If Not mcolCharts.TryGetValue(sChartID, oGraph) Then
+            oGraph = New CTradePlanGraph
+            mcolCharts.Add(sChartID, oGraph)
+        End If
+        oGraph.DP = oDP
+        oGraph.Plot = oPlot
+        oGraph.Draw(AppliedPlans(Nothing, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType))
     End Sub
+    ''' <summary>
+    ''' Before the chart shows its buffers: when the symbol's plans changed since they were drawn
+    ''' (applied, taken off, an order filled, a step on), its plan plot is cleared and they are
+    ''' drawn again.
+    ''' </summary>
     Private Sub DrawBuffers(ByVal sChartID As String) Implements ITradePlanManager.DrawBuffers
+        Dim oGraph As CTradePlanGraph = Nothing
+        If sChartID Is Nothing OrElse Not mcolCharts.TryGetValue(sChartID, oGraph) OrElse oGraph.DP Is Nothing Then Exit Sub
+        Dim colPlans As List(Of CAppliedPlan) = AppliedPlans(Nothing, oGraph.DP.Symbol, oGraph.DP.Country, oGraph.DP.Exchange, oGraph.DP.SymbolType)
+        If Not oGraph.Changed(colPlans) Then Exit Sub
+        If TypeOf oGraph.Plot Is IOTSystemPlotEx Then CType(oGraph.Plot, IOTSystemPlotEx).Terminate(True)
+        oGraph.Draw(colPlans)
     End Sub
+    ''' <summary>The chart closed: its plans are no longer drawn.</summary>
     Private Sub DestroyPlot(ByVal sChartID As String) Implements ITradePlanManager.DestroyPlot
+        If sChartID IsNot Nothing Then mcolCharts.Remove(sChartID)
     End Sub
     Private Sub ProcessTradePlans(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements ITradePlanManager.ProcessTradePlans
     End Sub
@@ -310,10 +539,45 @@ Public Class CTradePlanManager
     Private Function TradeIDs() As List(Of Long) Implements ITradePlanManager.TradeIDs
         Return New List(Of Long)
     End Function
+    ''' <summary>
+    ''' A pair plan trades its first leg's orders and, in each condition, the opposite orders on
+    ''' the second leg (made again from the first leg's, for the pair's ratio to scale).
+    ''' </summary>
     Private Sub CreateSpreadPlan(ByVal oTradePlan As ITradePlan, ByVal bTemplateStyle As Boolean) Implements ITradePlanManager.CreateSpreadPlan
+        If oTradePlan Is Nothing Then Exit Sub
+        For Each oStep As ITradeStep In oTradePlan.Steps
+            For Each oCondition As ITradeCondition In oStep.Conditions
+                oCondition.Orders.RemoveAll(Function(oOrder) oOrder.OrderClass = IOrder.enuOrderClass.enuSpreadB)
+                For Each oOrder As ITradePlanOrder In oCondition.Orders.ToArray
+                    oOrder.OrderClass = IOrder.enuOrderClass.enuSpreadA
+                    Dim oLeg2 As ITradePlanOrder = oOrder.Clone
+                    oLeg2.OrderClass = IOrder.enuOrderClass.enuSpreadB
+                    oLeg2.LegID = oOrder.LegID + 1
+                    oLeg2.OrderAction = OppositeAction(oOrder.OrderAction)
+                    oCondition.Orders.Add(oLeg2)
+                Next
+            Next
+        Next
     End Sub
+
+    Private Shared Function OppositeAction(ByVal nAction As IOrder.enuOrderAction) As IOrder.enuOrderAction
+        Select Case nAction
+            Case IOrder.enuOrderAction.enuBuy : Return IOrder.enuOrderAction.enuSellShort
+            Case IOrder.enuOrderAction.enuSellShort : Return IOrder.enuOrderAction.enuBuy
+            Case IOrder.enuOrderAction.enuSell : Return IOrder.enuOrderAction.enuCover
+            Case IOrder.enuOrderAction.enuCover : Return IOrder.enuOrderAction.enuSell
+        End Select
+        Return nAction
+    End Function
+
+    ''' <summary>
+    ''' The template's plan for the side, for fInitialQuantity (this version searches no option
+    ''' space: the plan's orders name their contracts).
+    ''' </summary>
     Private Function FindOptionPlan(ByVal oTemplate As ITradePlanTemplate, ByVal oDP As COTDPBase, ByVal nRec As Integer, ByVal bLong As Boolean, ByVal fInitialQuantity As Single) As ITradePlan Implements ITradePlanManager.FindOptionPlan
-        Return Nothing
+        Dim oPlan As ITradePlan = CloneTradePlan(If(bLong, oTemplate.LongPlan, oTemplate.ShortPlan))
+        If oPlan IsNot Nothing Then oPlan.InitialQuantity = fInitialQuantity
+        Return oPlan
     End Function
 
 #Region " INSAnalyzeNotify "

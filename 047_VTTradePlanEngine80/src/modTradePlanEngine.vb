@@ -37,4 +37,33 @@ Public Module modTradePlanEngine
         Next
     End Sub
 
+    ''' <summary>The bytes oWrite writes (a plan part's binary form).</summary>
+    Friend Function BinaryOf(ByVal oWrite As Action(Of IO.BinaryWriter)) As Byte()
+        Using oStream As New IO.MemoryStream
+            oWrite(New IO.BinaryWriter(oStream))
+            Return oStream.ToArray
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Compares two plan parts by their binary forms: 0 when they are the same, otherwise the
+    ''' order of the first byte (or length) that differs.
+    ''' </summary>
+    Friend Function CompareBinary(ByVal oWrite1 As Action(Of IO.BinaryWriter), ByVal oWrite2 As Action(Of IO.BinaryWriter)) As Integer
+        Dim anBytes1() As Byte = BinaryOf(oWrite1), anBytes2() As Byte = BinaryOf(oWrite2)
+        For nByte As Integer = 0 To Math.Min(anBytes1.Length, anBytes2.Length) - 1
+            If anBytes1(nByte) <> anBytes2(nByte) Then Return anBytes1(nByte).CompareTo(anBytes2(nByte))
+        Next
+        Return anBytes1.Length.CompareTo(anBytes2.Length)
+    End Function
+
+    ''' <summary>A plan part made again from its binary form (a deep copy).</summary>
+    Friend Function CopyOf(Of T As New)(ByVal oWrite As Action(Of IO.BinaryWriter), ByVal oRead As Action(Of T, IO.BinaryReader)) As T
+        Dim oCopy As New T
+        Using oStream As New IO.MemoryStream(BinaryOf(oWrite))
+            oRead(oCopy, New IO.BinaryReader(oStream))
+        End Using
+        Return oCopy
+    End Function
+
 End Module

@@ -78,6 +78,11 @@ Public Class CEngineFolder
     End Function
 
     Public Function NewStrategy(ByVal sName As String, ByVal sSystem As String, ByVal ParamArray asStops() As String) As String
+        Return NewStrategy(sName, sSystem, New CBlockStops, asStops)
+    End Function
+
+    ''' <summary>As NewStrategy, with another block (oOrders) in the stops block's place.</summary>
+    Public Function NewStrategy(ByVal sName As String, ByVal sSystem As String, ByVal oOrders As CStrategyBlockBase, ByVal ParamArray asStops() As String) As String
         Directory.CreateDirectory(Path.Combine(AppPath, "Strategies"))
         Dim sPath As String = AppPath & "\Strategies\" & sName & ".ots"
         VCheck.modGlobals.goDBEngine.CreateDatabase(sPath, ";LANGID=0x0409;CP=1252;COUNTRY=0").Close()
@@ -85,7 +90,6 @@ Public Class CEngineFolder
         Dim oTree As New CVotingTree
         Dim oSystems As New CBlockClassicOTVoting
         oSystems.UniqueID = "Systems"
-        Dim oOrders As New CBlockStops
         oOrders.UniqueID = "Orders"
         oTree.AddBlock(oSystems, Nothing)
         oTree.AddBlock(oOrders, New String() {"Systems"})

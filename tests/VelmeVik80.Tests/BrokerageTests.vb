@@ -28,13 +28,7 @@ Partial Public Class ProgramTests
         P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
         Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("XYZ", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
         P.UI(Function() oPaper.AddAccount("Orders", "Orders", 10000, Nothing, 1, True, ""))
-        P.UI(Sub() P.Core.mnuViewBrokerageClick())
-        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(f) f.GetType().Name = "frmBrokerManager" AndAlso f.Visible))
-        P.UI(Sub()
-                 Dim oOrders As TabPage = Member(Of TabPage)(oWindow, "tabOrders")
-                 CType(oOrders.Parent, TabControl).SelectedTab = oOrders
-                 Member(Of ComboBox)(oWindow, "cboAccount").SelectedItem = "Orders"
-             End Sub)
+        Dim oWindow As Form = BrokerageWindow("tabOrders", "Orders")
 
         ' Place...: a limit buy of 100 XYZ at 20 waits, acknowledged, in the account.
         WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
@@ -85,6 +79,18 @@ Partial Public Class ProgramTests
             Assert.Equal(10000.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
         Next
     End Sub
+
+    ''' <summary>View > Brokerage, on its tab sTab for the account sAccount.</summary>
+    Private Function BrokerageWindow(ByVal sTab As String, ByVal sAccount As String) As Form
+        P.UI(Sub() P.Core.mnuViewBrokerageClick())
+        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(f) f.GetType().Name = "frmBrokerManager" AndAlso f.Visible))
+        P.UI(Sub()
+                 Dim oTab As TabPage = Member(Of TabPage)(oWindow, sTab)
+                 CType(oTab.Parent, TabControl).SelectedTab = oTab
+                 Member(Of ComboBox)(oWindow, "cboAccount").SelectedItem = sAccount
+             End Sub)
+        Return oWindow
+    End Function
 
     ''' <summary>
     ''' Polls the program's objects (on its window thread) until fnValue gives something.

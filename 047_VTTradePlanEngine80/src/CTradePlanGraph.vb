@@ -1,0 +1,78 @@
+''' <summary>
+''' The trade plans drawn on one chart: into the chart's plan plot, the record each plan was
+''' applied on (a marker), the levels of its stops from there on and the prices of its orders.
+''' What was drawn is kept, so the plans are drawn again when they changed.
+''' </summary>
+Friend Class CTradePlanGraph
+    Inherits CGraphBase
+
+    Private Const STOP_COLOR As Integer = &HFF        ' red (OLE colour)
+    Private Const ORDER_COLOR As Integer = &HFF0000   ' blue
+    Private Const MARKER_COLOR As Integer = &HFFFF    ' yellow
+
+    Friend DP As CNSDPBase
+    Friend Plot As CSystemPlotBase
+    Private msDrawn As String
+
+    Public Overrides ReadOnly Property DataObject() As CNSDPBase
+        Get
+            Return DP
+        End Get
+    End Property
+
+    ''' <summary>The plans' lines are not dragged in this version: the chart keeps its mouse events.</summary>
+    Public Overrides Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
+        Return False
+    End Function
+    Public Overrides Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
+        Return False
+    End Function
+    Public Overrides Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
+        Return False
+    End Function
+
+    ''' <summary>What the plans are now (which, on which step, which orders filled).</summary>
+    Private Shared Function State(ByVal colPlans As List(Of CAppliedPlan)) As String
+        Return String.Join("|", colPlans.ConvertAll(Function(oApplied) oApplied.AccountName & ":" & oApplied.Plan.CurrentStep & ":" &
+            String.Join(",", oApplied.Plan.AllOrders.ConvertAll(Function(oOrder) CStr(oOrder.OrderFilled)))))
+    End Function
+
+    ''' <summary>True when the plans changed since they were drawn.</summary>
+    Friend Function Changed(ByVal colPlans As List(Of CAppliedPlan)) As Boolean
+        Return State(colPlans) <> msDrawn
+    End Function
+
+    ''' <summary>Each plan from its current step on, from the record it was applied on.</summary>
+    Friend Sub Draw(ByVal colPlans As List(Of CAppliedPlan))
+        msDrawn = State(colPlans)
+        If DP Is Nothing OrElse Plot Is Nothing OrElse DP.NumRec = 0 Then Exit Sub
+        Dim nLastRec As Integer = DP.NumRec - 1
+        For Each oApplied As CAppliedPlan In colPlans
+            Dim nEntryRec As Integer = DP.FindRecordByDate(oApplied.DateApplied)
+            If nEntryRec < 0 OrElse nEntryRec > nLastRec Then nEntryRec = nLastRec
+            Plot.PlotPriceVerticalMarker(nEntryRec, DP.High(nEntryRec), DP.Low(nEntryRec), MARKER_COLOR, enuLineStyle.enuLineStyleSolid, 1)
+            For nStep As Integer = oApplied.Plan.CurrentStep To oApplied.Plan.Steps.Count - 1
+                For Each oCondition As ITradeCondition In oApplied.Plan.Steps(nStep).Conditions
+                    DrawStop(oApplied.Plan, oCondition, nEntryRec, nLastRec)
+                    For Each oOrder As ITradePlanOrder In oCondition.Orders
+                        For Each dPrice As Double In {oOrder.StopOffset, oOrder.LimitOffset}
+                            If dPrice > 0 AndAlso oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.ActualValue Then Plot.PlotPriceLine(nEntryRec, CSng(dPrice), nLastRec, CSng(dPrice), ORDER_COLOR, enuLineStyle.enuLineStyleDash, 1)
+                        Next
+                    Next
+                Next
+            Next
+        Next
+    End Sub
+
+    ''' <summary>A stop's level for an entry at the entry record's close, up to its exit or the last record.</summary>
+    Private Sub DrawStop(ByVal oPlan As CTradePlan, ByVal oCondition As ITradeCondition, ByVal nEntryRec As Integer, ByVal nLastRec As Integer)
+        If oCondition.Stop Is Nothing Then Exit Sub
+        Dim nExitRec As Integer = nLastRec, nExitCode As Integer
+        Dim dLevel, dNextLevel As Double
+        Dim bActive, bDirection As Boolean
+        Dim fThreshold As Single
+        oCondition.TestStop(DP, Nothing, oPlan.LongSide, nEntryRec, DP.Close(nEntryRec), Nothing, Nothing, Nothing, nExitRec, dLevel, dNextLevel, bActive, fThreshold, nExitCode, bDirection)
+        If dNextLevel > 0 Then Plot.PlotPriceLine(nEntryRec, CSng(dNextLevel), nExitRec, CSng(dNextLevel), STOP_COLOR, enuLineStyle.enuLineStyleSolid, 1)
+    End Sub
+
+End Class

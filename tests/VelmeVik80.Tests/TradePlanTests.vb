@@ -1,0 +1,77 @@
+Imports System.Windows.Forms
+Imports VTBase80
+
+''' <summary>
+''' The trade plans (047 trade plan engine) of the paper client, through the running program.
+''' </summary>
+Partial Public Class ProgramTests
+
+    ''' <summary>The paper client's trade plans with the template "Stop" (buy, then a 2 % stop) kept.</summary>
+    Private Function PaperPlans() As ITradePlanManager
+        Dim oPlans As ITradePlanManager = Broker("Paper").TradePlanManager
+        Assert.True(P.UI(Function() oPlans.SaveTemplate(TradePlanTemplates.StopTemplate(oPlans, "Stop"), "")))
+        Return oPlans
+    End Function
+
+    ''' <summary>
+    ''' A plan of the template "Stop" buys 100 TPA (last close 104) for a paper account: the fill
+    ''' opens the position the client's plans find the plan on; the brokerage window's Close... (its
+    ''' dialog) takes the plan off as it sells the position.
+    ''' </summary>
+    <Fact>
+    Public Sub TradePlanOnAPaperPositionIsFoundAndTakenOffWhenThePositionCloses()
+        WriteDailyBars("TPA", 5)
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("TradePlans")))
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
+        P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("TPA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        P.UI(Function() oPaper.AddAccount("Plans", "Plans", 100000, Nothing, 1, False, ""))
+        Dim oPlans As ITradePlanManager = PaperPlans()
+        Dim sError As String = ""
+        Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Stop", "TPA", "US", "Plans", IOrder.enuOrderAction.enuBuy, 100, sError)), sError)
+        Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Plans").FirstOrDefault())
+        Assert.Equal({100.0, 104.0}, {CDbl(oPosition.CloseableQuantity), oPosition.EntryPrice})
+        Dim oPlan As ITradePlan = P.UI(Function() oPlans.ActiveTradePlan("Plans", "TPA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Assert.Equal({True, 100.0F, 2}, {oPlan.LongSide, oPlan.InitialQuantity, oPlan.Steps.Count})
+
+        Dim oWindow As Form = BrokerageWindow("tabPositions", "Plans")
+        P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenPositions").Items.Cast(Of ListViewItem).Single(Function(o) CType(o.Tag, IPosition).Symbol = "TPA").Selected = True)
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdClosePosition").PerformClick(), "frmClosePosition",
+                   Function(oDialog)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        WaitFor(Function() Not oPaper.OpenPositionCollection.SubPositionsByAccount("Plans").Any())
+        Assert.Null(P.UI(Function() oPlans.ActiveTradePlan("Plans", "TPA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        P.UI(Sub() oWindow.Close())
+    End Sub
+
+    ''' <summary>
+    ''' A plan applied to a paper position in the charted symbol TPC (40 bars up to a close of 139) is
+    ''' drawn on its chart: a marker on the last bar and its stop 2 % under the entry; taken off, it
+    ''' is no longer drawn.
+    ''' </summary>
+    <Fact>
+    Public Sub TradePlanIsDrawnOnItsSymbolsChart()
+        Dim oWindow As Form = ChartSymbol("TradePlanChart", "TPC", 40)
+        Dim oChart As Object = P.UI(Function() Member(Of Object)(Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).Single(Function(o) Member(Of Control)(o, "Window") Is oWindow), "Chart"))
+        P.UI(Function() Broker("Paper").AddAccount("PlanChart", "PlanChart", 100000, Nothing, 1, False, ""))
+        Dim oPlans As ITradePlanManager = PaperPlans()
+        Dim fnLines As Func(Of List(Of Drawing.PointF())) = Function() P.UI(Function() New List(Of Drawing.PointF())(Member(Of List(Of Drawing.PointF()))(Member(Of Object)(oChart, "moTradePlanPlot"), "mcolLines")))
+        Try
+            Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Stop", "TPC", "US", "PlanChart", IOrder.enuOrderAction.enuBuy, 100, "")))
+            ChartImage(oWindow)
+            Dim colLines As List(Of Drawing.PointF()) = fnLines()
+            Assert.Equal(2, colLines.Count)
+            Assert.Equal(139 * 0.98F, colLines(1)(0).Y, 3)
+            Assert.Equal(colLines(1)(0).Y, colLines(1)(1).Y)
+        Finally
+            P.UI(Function() oPlans.UnapplyTradePlan("TPC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, ""))
+        End Try
+        ChartImage(oWindow)
+        Assert.Empty(fnLines())
+        CloseCharts()
+        P.UI(Function() Broker("Paper").DeleteAccount("PlanChart", ""))
+    End Sub
+
+End Class
