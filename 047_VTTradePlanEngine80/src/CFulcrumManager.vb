@@ -65,8 +65,10 @@ Public Class CFulcrumManager
         Return True
     End Function
 
+    ''' <summary>View > Fulcrum Manager: the list of the fulcrums.</summary>
     Private Sub ShowFulcrumList() Implements IFulcrumManager.ShowFulcrumList
-        MsgBox(CTradePlanManager.NOT_AVAILABLE, MsgBoxStyle.Information)
+        Dim oList As New frmFulcrums(mcolFulcrums)
+        oList.Show()
     End Sub
 
     Private Sub CloseEditSession(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IFulcrumManager.CloseEditSession

@@ -32,6 +32,9 @@ Public Class CTradePlanManager
     Private Shared ReadOnly mcolTemplates As New SortedList(Of String, ITradePlanTemplate)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly mcolPlans As New List(Of CAppliedPlan)
     Private ReadOnly mcolCharts As New Dictionary(Of String, CTradePlanGraph)
+    ' The trade throttle and quick trade windows while they are open.
+    Private mfrmThrottle As frmTradeThrottle
+    Private mfrmQuickTrade As frmQuickTrade
 
     ''' <summary>
     ''' A client's manager gets the client, its data and analysis managers and the trade server
@@ -248,32 +251,65 @@ Public Class CTradePlanManager
     ''' quantity (an order at the open or close goes as a market order here).
     ''' </summary>
     Private Function PlaceOrder(ByVal oApplied As CAppliedPlan, ByVal oOrder As ITradePlanOrder, ByRef sError As String) As Boolean
-        Dim tOrder As New IBrokerClient.TypePlaceOrderDetails
+        Dim nType As IOrder.enuOrderType = oOrder.OrderType
+        Dim fQuantity As Single = oApplied.Plan.InitialQuantity * oOrder.QuantityPercent / 100
         Dim sToken As String = ""
 
-        tOrder.sAccountName = oApplied.AccountName
-        tOrder.sSymbol = oApplied.Symbol
-        tOrder.nSymbolType = oApplied.SymbolType
-        tOrder.nPeriodicity = enuPeriodicity.enuPeriodDaily
-        tOrder.nCompression = 1
-        tOrder.nOrderAction = oOrder.OrderAction
-        tOrder.nOrderType = oOrder.OrderType
-        If oOrder.OrderType = IOrder.enuOrderType.MARKET_ON_OPEN OrElse oOrder.OrderType = IOrder.enuOrderType.MARKET_ON_CLOSE Then tOrder.nOrderType = IOrder.enuOrderType.enuMarket
-        tOrder.nOrderTIF = If(oOrder.OrderTIF = IOrder.enuTimeInForce.enuNone, IOrder.enuTimeInForce.itfGoodTillCancel, oOrder.OrderTIF)
-        tOrder.sOrderRoute = If(oOrder.OrderRoute.Length > 0, oOrder.OrderRoute, COrderUtils.DefaultRoute)
-        tOrder.fQuantity = oApplied.Plan.InitialQuantity * oOrder.QuantityPercent / 100
-        If COrderUtils.IsStopOrder(tOrder.nOrderType) Then tOrder.dStopPrice = oOrder.StopOffset
-        If COrderUtils.IsLimitOrder(tOrder.nOrderType) Then tOrder.dLimitPrice = oOrder.LimitOffset
-        If Not moBrokerClient.PlaceOrder(tOrder, sToken) Then
+        If nType = IOrder.enuOrderType.MARKET_ON_OPEN OrElse nType = IOrder.enuOrderType.MARKET_ON_CLOSE Then nType = IOrder.enuOrderType.enuMarket
+        If Not PlaceOrder(oApplied.AccountName, oApplied.Symbol, oApplied.SymbolType, oOrder.OrderAction, nType, oOrder.OrderTIF, oOrder.OrderRoute, fQuantity, oOrder.StopOffset, oOrder.LimitOffset, sToken) Then
             sError = sToken
             Return False
         End If
-        oOrder.Quantity = tOrder.fQuantity
+        oOrder.Quantity = fQuantity
         oOrder.OrderToken = sToken
         oOrder.OrderSubmitted = True
         oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderSubmitted
         oOrder.DateSubmitted = Now
         Return True
+    End Function
+
+    ''' <summary>
+    ''' An order placed through the client on daily bars (stop and limit prices as its type takes
+    ''' them; no time in force or route: until cancelled, the default route). sToken is the
+    ''' order's token, or why it was refused.
+    ''' </summary>
+    Friend Function PlaceOrder(ByVal sAccountName As String, ByVal sSymbol As String, ByVal nSymbolType As enuSymbolType, ByVal nAction As IOrder.enuOrderAction, ByVal nType As IOrder.enuOrderType, ByVal nTIF As IOrder.enuTimeInForce, ByVal sRoute As String, ByVal fQuantity As Single, ByVal dStopPrice As Double, ByVal dLimitPrice As Double, ByRef sToken As String) As Boolean
+        Dim tOrder As New IBrokerClient.TypePlaceOrderDetails
+
+        If moBrokerClient Is Nothing Then
+            sToken = TL("No broker is connected.")
+            Return False
+        End If
+        tOrder.sAccountName = sAccountName
+        tOrder.sSymbol = sSymbol
+        tOrder.nSymbolType = nSymbolType
+        tOrder.nPeriodicity = enuPeriodicity.enuPeriodDaily
+        tOrder.nCompression = 1
+        tOrder.nOrderAction = nAction
+        tOrder.nOrderType = nType
+        tOrder.nOrderTIF = If(nTIF = IOrder.enuTimeInForce.enuNone, IOrder.enuTimeInForce.itfGoodTillCancel, nTIF)
+        tOrder.sOrderRoute = If(String.IsNullOrEmpty(sRoute), COrderUtils.DefaultRoute, sRoute)
+        tOrder.fQuantity = fQuantity
+        If COrderUtils.IsStopOrder(nType) Then tOrder.dStopPrice = dStopPrice
+        If COrderUtils.IsLimitOrder(nType) Then tOrder.dLimitPrice = dLimitPrice
+        Return moBrokerClient.PlaceOrder(tOrder, sToken)
+    End Function
+
+    ''' <summary>The plan's position is closed through the client, and the plan taken off.</summary>
+    Friend Function ClosePlan(ByVal oApplied As CAppliedPlan, ByRef sError As String) As Boolean
+        If moBrokerClient Is Nothing OrElse Not moBrokerClient.CloseEntirePosition(oApplied.AccountName, oApplied.Symbol, oApplied.Country, oApplied.Exchange, oApplied.SymbolType, True, sError) Then Return False
+        mcolPlans.Remove(oApplied)
+        PlansChanged()
+        Return True
+    End Function
+
+    ''' <summary>Each of the plans closes its position (all are tried); False when one could not.</summary>
+    Private Function ClosePlans(ByVal colPlans As List(Of CAppliedPlan), ByRef sError As String) As Boolean
+        Dim bAll As Boolean = True
+        For Each oApplied As CAppliedPlan In colPlans
+            If Not ClosePlan(oApplied, sError) Then bAll = False
+        Next
+        Return bAll
     End Function
     Private Function EditTradePlan(ByVal oDP As CNSDPBase, ByVal dCurrentPrice As Double, ByVal bAddStop As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTradePlan
         sError = NOT_AVAILABLE
@@ -324,31 +360,55 @@ Public Class CTradePlanManager
         Return True
     End Function
     Private Function CloseAllTradePlans(ByRef sError As String) As Boolean Implements ITradePlanManager.CloseAllTradePlans
-        Return True
+        Return ClosePlans(New List(Of CAppliedPlan)(mcolPlans), sError)
     End Function
     Private Function CloseAllTradePlansInAccount(ByVal sAccount As String, ByRef sError As String) As Boolean Implements ITradePlanManager.CloseAllTradePlansInAccount
-        Return True
+        Return ClosePlans(mcolPlans.FindAll(Function(oApplied) oApplied.AccountName = sAccount), sError)
     End Function
     Private Function CloseTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal bUI As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.CloseTradePlan
-        sError = TL("There is no trade plan for %1 to close.", sSymbol)
-        Return False
+        Dim colPlans As List(Of CAppliedPlan) = AppliedPlans(Nothing, sSymbol, sCountry, sExchange, nSymbolType)
+        If colPlans.Count = 0 Then
+            sError = TL("There is no trade plan for %1 to close.", sSymbol)
+            Return False
+        End If
+        Return ClosePlans(colPlans, sError)
     End Function
     Private Function EmptyTemplate() As ITradePlanTemplate Implements ITradePlanManager.EmptyTemplate
         Return New CTradePlanTemplate
     End Function
+    ''' <summary>A new template for nTarget, made in the editor and kept.</summary>
     Private Function CreateTemplate(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTemplate
-        sError = NOT_AVAILABLE
-        Return False
+        Dim oTemplate As ITradePlanTemplate = New CTradePlanTemplate With {.Target = nTarget}
+        Return EditTemplate(oTemplate, False) AndAlso SaveTemplate(oTemplate, sError)
     End Function
+    ''' <summary>The template sTemplate edited and kept (under its new name, when renamed).</summary>
     Private Function EditTemplate(ByVal sTemplate As String, ByVal bFulcrum As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTemplate
-        sError = NOT_AVAILABLE
-        Return False
+        Dim oTemplate As ITradePlanTemplate = TradePlanTemplate(sTemplate)
+        If oTemplate Is Nothing Then
+            sError = TL("There is no trade plan template '%1'.", sTemplate)
+            Return False
+        End If
+        If Not EditTemplate(oTemplate, bFulcrum) OrElse Not SaveTemplate(oTemplate, sError) Then Return False
+        If Not String.Equals(oTemplate.TemplateName, sTemplate, StringComparison.OrdinalIgnoreCase) Then DeleteTemplate(sTemplate)
+        Return True
     End Function
+    ''' <summary>The template editor on oTemplate: True when its edit was kept (OK).</summary>
     Private Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByVal bFulcrum As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
-        Return False
+        Using oEditor As New frmTemplateEditor(Me, oTemplate, False, ITradePlan.enuEntryType.clEnterBoth)
+            Return oEditor.ShowDialog() = DialogResult.OK
+        End Using
     End Function
+    ''' <summary>
+    ''' The strategy block's template (the default template's when it has none) in the editor,
+    ''' with the sides the block enters; a read-only block's is only shown.
+    ''' </summary>
     Private Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, ByVal sStrategyName As String, ByVal bFulcrum As Boolean, ByVal delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, ByVal bBlockReadOnly As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
-        Return False
+        If oTemplate Is Nothing Then oTemplate = New CTradePlanTemplate
+        Using oEditor As New frmTemplateEditor(Me, oTemplate, True, nEntryType)
+            If oEditor.ShowDialog() <> DialogResult.OK OrElse bBlockReadOnly Then Return False
+            nEntryType = oEditor.EntryType
+            Return True
+        End Using
     End Function
     ''' <summary>
     ''' A valid template is kept in the templates folder (NAME.tpl, in its binary form) and
@@ -442,9 +502,16 @@ Public Class CTradePlanManager
         oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 1, "", mcolStops, moOTUtility, oBin)
         Return oTemplate
     End Function
+    ''' <summary>Edit > Trade Plans: the templates' window (a dialog with bModal).</summary>
     Private Function ManageTemplates(ByVal bModal As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.ManageTemplates
-        sError = NOT_AVAILABLE
-        Return False
+        Dim oWindow As New frmTemplates(Me)
+        If bModal Then
+            oWindow.ShowDialog()
+            oWindow.Dispose()
+        Else
+            oWindow.Show()
+        End If
+        Return True
     End Function
     ''' <summary>
     ''' The chart sChartID draws oDP's symbol: the plans applied to its positions are drawn into
@@ -505,21 +572,45 @@ Public Class CTradePlanManager
     Private Function ShowOptionFinder(ByVal oDP As CNSDPBase, ByVal oGraph As IOTGraph) As Boolean Implements ITradePlanManager.ShowOptionFinder
         Return False
     End Function
+    ''' <summary>View > Trade Throttle: the window of the plans applied (one, brought up again).</summary>
     Private Sub ShowTradeThrottle() Implements ITradePlanManager.ShowTradeThrottle
-        MsgBox(NOT_AVAILABLE, MsgBoxStyle.Information)
+        If mfrmThrottle Is Nothing OrElse mfrmThrottle.IsDisposed Then mfrmThrottle = New frmTradeThrottle(Me)
+        mfrmThrottle.Show()
+        mfrmThrottle.BringToFront()
     End Sub
+    ''' <summary>View > Quick Trade on oDP's symbol (the active chart's), with the client's accounts.</summary>
     Private Sub ShowQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.ShowQuickTrade
-        MsgBox(NOT_AVAILABLE, MsgBoxStyle.Information)
+        If mfrmQuickTrade Is Nothing OrElse mfrmQuickTrade.IsDisposed Then mfrmQuickTrade = New frmQuickTrade(Me, AccountNames())
+        mfrmQuickTrade.ShowSymbol(oDP)
+        mfrmQuickTrade.Show()
+        mfrmQuickTrade.BringToFront()
     End Sub
+    ''' <summary>A chart clicked: the open quick trade window trades its symbol.</summary>
     Private Sub UpdateQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.UpdateQuickTrade
+        If mfrmQuickTrade IsNot Nothing AndAlso Not mfrmQuickTrade.IsDisposed Then mfrmQuickTrade.ShowSymbol(oDP)
     End Sub
     Private Sub CloseTradeThrottle(ByVal bWarn As Boolean) Implements ITradePlanManager.CloseTradeThrottle
+        If mfrmThrottle IsNot Nothing Then mfrmThrottle.Dispose()
+        mfrmThrottle = Nothing
     End Sub
+    ''' <summary>The open trade throttle lists the plans again.</summary>
     Private Sub RefreshTradeThrottle() Implements ITradePlanManager.RefreshTradeThrottle
+        If mfrmThrottle IsNot Nothing AndAlso Not mfrmThrottle.IsDisposed Then mfrmThrottle.ShowPlans()
     End Sub
     Private Sub DisplayBasketUI(ByVal sGroup As String, ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByRef asName() As String) Implements ITradePlanManager.DisplayBasketUI
         MsgBox(NOT_AVAILABLE, MsgBoxStyle.Information)
     End Sub
+
+    ''' <summary>The names of the client's accounts (none for the program's global manager).</summary>
+    Private Function AccountNames() As List(Of String)
+        Dim colNames As New List(Of String)
+        If moBrokerClient IsNot Nothing Then
+            For Each oAccount As IAccount In moBrokerClient.AccountCollection.Accounts
+                colNames.Add(oAccount.AccountName)
+            Next
+        End If
+        Return colNames
+    End Function
     ''' <summary>
     ''' The client closes its positions in the basket's symbols, in every account (their open
     ''' orders are cancelled first).

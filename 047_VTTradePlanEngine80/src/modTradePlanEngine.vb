@@ -66,4 +66,28 @@ Public Module modTradePlanEngine
         Return oCopy
     End Function
 
+    ''' <summary>
+    ''' A control of a trade plan window, with its text, at (nLeft, nTop) and nWidth wide (lists
+    ''' nHeight high).
+    ''' </summary>
+    Friend Function Place(Of T As Control)(ByVal oParent As Control, ByVal oControl As T, ByVal sText As String, ByVal nLeft As Integer, ByVal nTop As Integer, ByVal nWidth As Integer, Optional ByVal nHeight As Integer = 24) As T
+        oControl.Text = sText
+        oControl.SetBounds(nLeft, nTop, nWidth, nHeight)
+        oParent.Controls.Add(oControl)
+        Return oControl
+    End Function
+
+    ''' <summary>
+    ''' Fields one under the other from (nLeft, nTop), each after its label (nLabelWidth wide),
+    ''' nWidth wide; an account list gets the names colAccounts, the first chosen.
+    ''' </summary>
+    Friend Sub PlaceFields(ByVal oParent As Control, ByVal asLabels() As String, ByVal aoFields() As Control, ByVal nLeft As Integer, ByVal nTop As Integer, ByVal nLabelWidth As Integer, ByVal nWidth As Integer, ByVal cboAccount As ComboBox, ByVal colAccounts As IEnumerable(Of String))
+        For nField As Integer = 0 To aoFields.Length - 1
+            Place(oParent, New Label, asLabels(nField), nLeft, nTop + 4 + nField * 32, nLabelWidth)
+            Place(oParent, aoFields(nField), "", nLeft + nLabelWidth + 5, nTop + nField * 32, nWidth)
+        Next
+        cboAccount.Items.AddRange(colAccounts.ToArray)
+        If cboAccount.Items.Count > 0 Then cboAccount.SelectedIndex = 0
+    End Sub
+
 End Module
