@@ -597,8 +597,10 @@ Public Class CTradePlanManager
     Private Sub RefreshTradeThrottle() Implements ITradePlanManager.RefreshTradeThrottle
         If mfrmThrottle IsNot Nothing AndAlso Not mfrmThrottle.IsDisposed Then mfrmThrottle.ShowPlans()
     End Sub
+    ''' <summary>The list's Trade Basket on its symbols, with the client's accounts.</summary>
     Private Sub DisplayBasketUI(ByVal sGroup As String, ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType, ByRef asName() As String) Implements ITradePlanManager.DisplayBasketUI
-        MsgBox(NOT_AVAILABLE, MsgBoxStyle.Information)
+        Dim oBasket As New frmBasket(Me, sGroup, asSymbol, asCountry, anSymbolType, asName, AccountNames())
+        oBasket.Show()
     End Sub
 
     ''' <summary>The names of the client's accounts (none for the program's global manager).</summary>

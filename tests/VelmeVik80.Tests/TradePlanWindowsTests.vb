@@ -4,7 +4,8 @@ Imports VTBase80
 ''' <summary>
 ''' The trade plan windows (047) through the running program: Edit > Trade Plans and its template
 ''' editor, View > Quick Trade, and, behind their licence check (the stand-in refuses it, so the
-''' menus stay hidden and the tests call them), View > Trade Throttle and View > Fulcrum Manager.
+''' menus stay hidden and the tests call them), View > Trade Throttle, View > Fulcrum Manager and
+''' the list's Trade Basket.
 ''' </summary>
 Partial Public Class ProgramTests
 
@@ -133,6 +134,30 @@ Partial Public Class ProgramTests
         Dim oList As Form = OpenWindow("frmFulcrums")
         Assert.Equal(0, P.UI(Function() oList.Controls.OfType(Of ListView).Single().Items.Count))
         P.UI(Sub() oList.Close())
+    End Sub
+
+    ''' <summary>The list's Trade Basket on a profile of BKA and BKB buys 10 of each for a paper account.</summary>
+    <Fact>
+    Public Sub TradeBasketBuysTheListsSymbols()
+        WriteDailyBars("BKA", 5)
+        WriteDailyBars("BKB", 5)
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Basket")))
+        For Each sSymbol As String In {"BKA", "BKB"}
+            P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Next
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        P.UI(Function() oPaper.AddAccount("Basket", "Basket", 100000, Nothing, 1, False, ""))
+        P.UI(Sub() P.Core.mnuPopupTradeBasketClick())
+        Dim oBasket As Form = OpenWindow("frmBasket")
+        P.UI(Sub()
+                 Member(Of ComboBox)(oBasket, "cboAccount").SelectedItem = "Basket"
+                 Member(Of TextBox)(oBasket, "txtQuantity").Text = "10"
+                 Member(Of Button)(oBasket, "cmdPlace").PerformClick()
+             End Sub)
+        WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Basket").Count = 2)
+        Assert.Equal({"BKA 10", "BKB 10"}, P.UI(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Basket").Select(Function(o) o.Symbol & " " & o.CloseableQuantity).OrderBy(Function(s) s).ToArray()))
+        P.UI(Sub() oBasket.Close())
+        P.UI(Function() oPaper.DeleteAccount("Basket", ""))
     End Sub
 
 End Class
