@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The trade plans drawn on one chart: into the chart's plan plot, the record each plan was
-''' applied on (a marker), the levels of its stops from there on and the prices of its orders.
+''' applied on (a marker), the levels of its stops from there on (named) and the prices of its
+''' orders.
 ''' What was drawn is kept, so the plans are drawn again when they changed.
 ''' </summary>
 Friend Class CTradePlanGraph
@@ -56,7 +57,7 @@ Friend Class CTradePlanGraph
                     DrawStop(oApplied.Plan, oCondition, nEntryRec, nLastRec)
                     For Each oOrder As ITradePlanOrder In oCondition.Orders
                         For Each dPrice As Double In {oOrder.StopOffset, oOrder.LimitOffset}
-                            If dPrice > 0 AndAlso oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.ActualValue Then Plot.PlotPriceLine(nEntryRec, CSng(dPrice), nLastRec, CSng(dPrice), ORDER_COLOR, enuLineStyle.enuLineStyleDash, 1)
+                            If dPrice > 0 AndAlso oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.ActualValue Then Plot.PlotPriceLine(Math.Max(0, Math.Min(nEntryRec, nLastRec - 1)), CSng(dPrice), nLastRec, CSng(dPrice), ORDER_COLOR, enuLineStyle.enuLineStyleDash, 1)
                         Next
                     Next
                 Next
@@ -72,7 +73,10 @@ Friend Class CTradePlanGraph
         Dim bActive, bDirection As Boolean
         Dim fThreshold As Single
         oCondition.TestStop(DP, Nothing, oPlan.LongSide, nEntryRec, DP.Close(nEntryRec), Nothing, Nothing, Nothing, nExitRec, dLevel, dNextLevel, bActive, fThreshold, nExitCode, bDirection)
-        If dNextLevel > 0 Then Plot.PlotPriceLine(nEntryRec, CSng(dNextLevel), nExitRec, CSng(dNextLevel), STOP_COLOR, enuLineStyle.enuLineStyleSolid, 1)
+        If dNextLevel <= 0 Then Exit Sub
+        ' At least a bar wide (a plan applied on the last bar), with the stop's short name.
+        Plot.PlotPriceLine(Math.Max(0, Math.Min(nEntryRec, nExitRec - 1)), CSng(dNextLevel), nExitRec, CSng(dNextLevel), STOP_COLOR, enuLineStyle.enuLineStyleSolid, 1)
+        If TypeOf Plot Is IOTSystemPlotEx Then CType(Plot, IOTSystemPlotEx).PlotPriceText(nEntryRec, CSng(dNextLevel), oCondition.Stop.ShortName)
     End Sub
 
 End Class

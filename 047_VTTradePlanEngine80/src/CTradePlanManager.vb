@@ -581,13 +581,16 @@ Public Class CTradePlanManager
     ''' <summary>View > Quick Trade on oDP's symbol (the active chart's), with the client's accounts.</summary>
     Private Sub ShowQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.ShowQuickTrade
         If mfrmQuickTrade Is Nothing OrElse mfrmQuickTrade.IsDisposed Then mfrmQuickTrade = New frmQuickTrade(Me, AccountNames())
-        mfrmQuickTrade.ShowSymbol(oDP)
+        UpdateQuickTrade(oDP)
         mfrmQuickTrade.Show()
         mfrmQuickTrade.BringToFront()
     End Sub
     ''' <summary>A chart clicked: the open quick trade window trades its symbol.</summary>
     Private Sub UpdateQuickTrade(ByVal oDP As CNSDPBase) Implements ITradePlanManager.UpdateQuickTrade
-        If mfrmQuickTrade IsNot Nothing AndAlso Not mfrmQuickTrade.IsDisposed Then mfrmQuickTrade.ShowSymbol(oDP)
+        Dim nBar As Integer, dDate As Date, dPrice As Double
+        If mfrmQuickTrade Is Nothing OrElse mfrmQuickTrade.IsDisposed Then Exit Sub
+        If oDP IsNot Nothing AndAlso moDataManager IsNot Nothing Then moDataManager.GetLastBarInfo(oDP, True, nBar, dDate, dPrice)
+        mfrmQuickTrade.ShowSymbol(oDP, dPrice)
     End Sub
     Private Sub CloseTradeThrottle(ByVal bWarn As Boolean) Implements ITradePlanManager.CloseTradeThrottle
         If mfrmThrottle IsNot Nothing Then mfrmThrottle.Dispose()

@@ -119,7 +119,7 @@ Public Class CTradePlanOrder
     ''' </summary>
     Public Function OrderSummary(ByVal bInTrade As Boolean, ByVal fInitialQuantity As Single, ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal bShortHand As Boolean) As String Implements ITradePlanOrder.OrderSummary
         Dim sQuantity As String = If(fInitialQuantity > 0, CStr(fInitialQuantity * QuantityPercent / 100), QuantityPercent & "%")
-        Dim sSummary As String = OrderAction.ToString & " " & sQuantity & " " & COrderUtils.OrderTypeToString(OrderType)
+        Dim sSummary As String = COrderUtils.OrderActionToString(OrderAction) & " " & sQuantity & " " & COrderUtils.OrderTypeToString(OrderType)
         If StopOffset <> 0 Then sSummary &= " " & Format(StopOffset, "0.00")
         If LimitOffset <> 0 Then sSummary &= " " & Format(LimitOffset, "0.00")
         If Not bShortHand AndAlso oDP IsNot Nothing Then sSummary &= " " & OrderSymbol(nRec, oDP)

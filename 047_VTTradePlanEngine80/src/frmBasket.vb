@@ -30,6 +30,7 @@ Friend Class frmBasket
         PlaceFields(Me, {TL("Account"), TL("Action"), TL("Quantity"), TL("Template")}, {cboAccount, cboAction, txtQuantity, cboTemplate}, 200, 10, 70, 135, cboAccount, colAccounts)
         cboAction.Items.AddRange({IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSellShort})
         cboAction.SelectedIndex = 0
+        ShowOrderNames(cboAction)
         cboTemplate.Items.Add("")
         cboTemplate.Items.AddRange(CType(oManager, ITradePlanManager).TemplateNames.ToArray)
         For Each oCombo As ComboBox In {cboAccount, cboAction, cboTemplate}

@@ -34,11 +34,11 @@ Friend Class frmQuickTrade
         Place(Me, lblStatus, "", 10, 175, 280, 36)
     End Sub
 
-    ''' <summary>The symbol of oDP (the active chart's) and its last close.</summary>
-    Friend Sub ShowSymbol(ByVal oDP As CNSDPBase)
+    ''' <summary>The symbol of oDP (the active chart's) and its last price.</summary>
+    Friend Sub ShowSymbol(ByVal oDP As CNSDPBase, ByVal dLastPrice As Double)
         moDP = oDP
         lblSymbol.Text = If(oDP Is Nothing, TL("No symbol"), oDP.Symbol)
-        lblPrice.Text = If(oDP Is Nothing OrElse oDP.NumRec = 0, "", Format(oDP.Close(oDP.NumRec - 1), "0.00"))
+        lblPrice.Text = If(dLastPrice > 0, Format(dLastPrice, "0.00"), "")
     End Sub
 
     Private Sub cmdBuy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdBuy.Click
@@ -54,7 +54,7 @@ Friend Class frmQuickTrade
         If moDP Is Nothing Then
             lblStatus.Text = TL("Chart a symbol to trade it.")
         ElseIf moManager.CreateTradePlanAutoEx("", cboTemplate.Text, moDP.Symbol, moDP.Country, cboAccount.Text, nAction, CSng(Val(txtQuantity.Text)), sError) Then
-            lblStatus.Text = TL("%1 %2 %3 placed with the plan '%4'.", nAction, txtQuantity.Text, moDP.Symbol, cboTemplate.Text)
+            lblStatus.Text = TL("%1 %2 %3 placed with the plan '%4'.", COrderUtils.OrderActionToString(nAction), txtQuantity.Text, moDP.Symbol, cboTemplate.Text)
         Else
             lblStatus.Text = sError
         End If

@@ -59,6 +59,8 @@ Friend Class frmTemplateEditor
         For Each oCombo As ComboBox In {cboKind, cboAction, cboOrderType, cboEntry}
             oCombo.DropDownStyle = ComboBoxStyle.DropDownList
         Next
+        ShowOrderNames(cboAction)
+        ShowOrderNames(cboOrderType)
         cboKind.SelectedIndex = 0
         cboAction.SelectedIndex = 0
         cboOrderType.SelectedIndex = 0

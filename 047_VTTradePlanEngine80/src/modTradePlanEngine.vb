@@ -77,6 +77,15 @@ Public Module modTradePlanEngine
         Return oControl
     End Function
 
+    ''' <summary>A list of order actions or types shows them by their names.</summary>
+    Friend Sub ShowOrderNames(ByVal cboOrders As ComboBox)
+        cboOrders.FormattingEnabled = True
+        AddHandler cboOrders.Format, Sub(oSender As Object, e As ListControlConvertEventArgs)
+                                         If TypeOf e.ListItem Is IOrder.enuOrderAction Then e.Value = COrderUtils.OrderActionToString(CType(e.ListItem, IOrder.enuOrderAction))
+                                         If TypeOf e.ListItem Is IOrder.enuOrderType Then e.Value = COrderUtils.OrderTypeToString(CType(e.ListItem, IOrder.enuOrderType))
+                                     End Sub
+    End Sub
+
     ''' <summary>
     ''' Fields one under the other from (nLeft, nTop), each after its label (nLabelWidth wide),
     ''' nWidth wide; an account list gets the names colAccounts, the first chosen.

@@ -82,6 +82,7 @@ Partial Public Class ProgramTests
     <Fact>
     Public Sub QuickTradeBuysTheChartedSymbolWithATemplatesPlan()
         ChartSymbol("QuickTrade", "QTC", 40)
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
         P.UI(Function() Broker("Paper").AddAccount("Quick", "Quick", 100000, Nothing, 1, False, ""))
         Dim oPlans As ITradePlanManager = PaperPlans()
         P.UI(Sub() P.Core.mnuViewQuickTradeClick())
@@ -95,6 +96,7 @@ Partial Public Class ProgramTests
         Dim oPosition As IPosition = WaitFor(Function() Broker("Paper").OpenPositionCollection.SubPositionsByAccount("Quick").FirstOrDefault())
         Assert.Equal({"QTC", "100", "139"}, {oPosition.Symbol, CStr(oPosition.CloseableQuantity), CStr(oPosition.EntryPrice)})
         Assert.NotNull(P.UI(Function() oPlans.ActiveTradePlan("Quick", "QTC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        Assert.Equal({"QTC", "139.00"}, P.UI(Function() {Member(Of Label)(oQuick, "lblSymbol").Text, Member(Of Label)(oQuick, "lblPrice").Text}))
         P.UI(Sub() oQuick.Close())
         CloseCharts()
         P.UI(Function() Broker("Paper").DeleteAccount("Quick", ""))
