@@ -108,7 +108,8 @@ Public Class CTradePlanManager
                 atTypes = Reflection.Assembly.LoadFrom(sFile).GetTypes
             Catch ex As Reflection.ReflectionTypeLoadException
                 atTypes = ex.Types
-            Catch ex As BadImageFormatException
+            Catch ex As Exception When TypeOf ex Is BadImageFormatException OrElse TypeOf ex Is IOException
+                Log(TL("The stops of '%1' can't be loaded: %2", sFile, ex.Message))
                 Continue For
             End Try
             For Each tType As Type In atTypes
