@@ -247,6 +247,8 @@ Partial Public Class CChart
     Private mfAdjustDateScale As Single
     Private mfAdjustPriceOffset As Single
     Private mfAdjustPriceScale As Single
+    ' The device Y where a drag on the price scale was last taken (NaN while none goes on).
+    Private mfScaleDragY As Single = Single.NaN
 
     ' Settings from the template
     Private moTemplate As CChartTemplate

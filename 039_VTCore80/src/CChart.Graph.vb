@@ -130,6 +130,11 @@ Partial Public Class CChart
             If nRec >= 0 Then goWorld.ClickVote(nButton, nShift, nRec, moDP, moAnalyze, mnPeriodicity, mnCompression)
             Return True
         End If
+        GetAreaCoordinates(enuChartArea.enuChartAreaPriceScale, fLeft, fTop, fRight, fBottom)
+        If nButton = enuMouseButtons.enuLeftButton AndAlso fX >= fLeft AndAlso fX <= fRight AndAlso fY >= fTop AndAlso fY <= fBottom Then
+            mfScaleDragY = fY
+            Return True
+        End If
         Return IOTGraphManager_MouseDown(nButton, nShift, fX, fY)
     End Function
 
@@ -139,6 +144,10 @@ Partial Public Class CChart
     Private Function IOTGraph_MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseMove
         Dim bRefresh As Boolean
         Dim bOK As Boolean
+        If Not Single.IsNaN(mfScaleDragY) AndAlso nButton = enuMouseButtons.enuLeftButton Then
+            DragPriceScale(nShift, fY)
+            Return True
+        End If
         mfCrosshairsX = fX
         mfCrosshairsY = fY
         If mbCrosshairs Then
@@ -149,8 +158,34 @@ Partial Public Class CChart
     End Function
 
     Private Function IOTGraph_MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseUp
+        If Not Single.IsNaN(mfScaleDragY) Then
+            DragPriceScale(nShift, fY)
+            mfScaleDragY = Single.NaN
+            Return True
+        End If
         Return IOTGraphManager_MouseUp(nButton, nShift, fX, fY)
     End Function
+
+    ''' <summary>
+    ''' A drag on the price scale: a vertical drag stretches the scale (down widens the price range
+    ''' by the dragged part of the area's height on each side, up narrows it); with Shift held it
+    ''' shifts the scale, so that the price under the mouse follows it. Reset View (AutoScale) takes
+    ''' both back.
+    ''' </summary>
+    Private Sub DragPriceScale(ByVal nShift As enuKeyMasks, ByVal fY As Single)
+        Dim fLeft, fTop, fRight, fBottom, fX, fFrom, fTo As Single
+        GetAreaCoordinates(enuChartArea.enuChartAreaPrice, fLeft, fTop, fRight, fBottom)
+        If fBottom <= fTop OrElse fY = mfScaleDragY Then Exit Sub
+        If (nShift And enuKeyMasks.enuShiftMask) <> 0 Then
+            ConvertCoordinates(enuChartArea.enuChartAreaPriceScale, False, fLeft, mfScaleDragY, fX, fFrom)
+            ConvertCoordinates(enuChartArea.enuChartAreaPriceScale, False, fLeft, fY, fX, fTo)
+            mfAdjustPriceOffset += fFrom - fTo
+        Else
+            mfAdjustPriceScale = Math.Max(-0.45F, mfAdjustPriceScale + (fY - mfScaleDragY) / (fBottom - fTop))
+        End If
+        mfScaleDragY = fY
+        SetDirty("DragPriceScale")
+    End Sub
 
     ''' <summary>
     ''' The wheel zooms: up shows fewer bars, down more (a tenth of them at a time, at least one).
@@ -672,6 +707,10 @@ Partial Public Class CChart
         End Get
         Set(ByVal Value As Boolean)
             mbLockAutoScale = Not Value
+            If Value Then
+                mfAdjustPriceScale = 0
+                mfAdjustPriceOffset = 0
+            End If
             SetDirty("AutoScale")
         End Set
     End Property

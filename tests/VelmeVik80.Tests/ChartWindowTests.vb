@@ -263,4 +263,53 @@ Partial Public Class ProgramTests
         Assert.True(CountColor(oImage, LINE_COLOR, oArea) > 40)
     End Sub
 
+    ''' <summary>
+    ''' The top and bottom prices of the chart's price scale, as last drawn.
+    ''' </summary>
+    Private Function PriceScaleRange(ByVal oWindow As Form) As Single()
+        ChartImage(oWindow)
+        Return P.UI(Function()
+                        Dim oChart As Object = Member(Of Object)(Member(Of Object)(P.Core, "moChartViews")(Member(Of Short)(oWindow, "mnWindowID")), "Chart")
+                        Dim tChart As Type = oChart.GetType()
+                        Dim oArea As Object = [Enum].Parse(tChart.GetNestedType("enuChartArea"), "enuChartAreaPriceScale")
+                        Dim aoArgs() As Object = {oArea, 0.0F, 0.0F, 0.0F, 0.0F}
+                        tChart.GetMethod("GetAreaCoordinates", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, aoArgs)
+                        Dim afPrices(1) As Single
+                        For i As Integer = 0 To 1
+                            Dim aoPoint() As Object = {oArea, False, 0.0F, aoArgs(2 + 2 * i), 0.0F, 0.0F}
+                            tChart.GetMethod("ConvertCoordinates", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, aoPoint)
+                            afPrices(i) = CSng(aoPoint(5))
+                        Next
+                        Return afPrices
+                    End Function)
+    End Function
+
+    ''' <summary>
+    ''' A drag down the price scale widens its range alike at the top and the bottom, a drag with
+    ''' Shift moves both prices with the mouse, and View > Reset View takes the scale back each time.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartPriceScaleIsStretchedAndShiftedByADrag()
+        Dim oWindow As Form = ChartSymbol("ChartScale", "SCL", 40)
+        Dim afBefore() As Single = PriceScaleRange(oWindow)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 283, 100, 0))
+        WindowEvent(oWindow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 283, 110, 0))
+        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 283, 120, 0))
+        Dim afStretched() As Single = PriceScaleRange(oWindow)
+        P.UI(Sub() P.Core.mnuViewResetClick())
+        Dim afReset() As Single = PriceScaleRange(oWindow)
+        ' The window hands the core the keys held with the mouse (Shift is 1).
+        Dim nWindowID As Short = Member(Of Short)(oWindow, "mnWindowID")
+        P.UI(Sub() P.Core.FormMouseDown(nWindowID, 1, 1, 283, 100))
+        P.UI(Sub() P.Core.FormMouseUp(nWindowID, 1, 1, 283, 120))
+        Dim afShifted() As Single = PriceScaleRange(oWindow)
+        CloseCharts()
+        Assert.True(afStretched(0) - afBefore(0) > 1)
+        Assert.Equal(CDbl(afStretched(0) - afBefore(0)), afBefore(1) - afStretched(1), 0.05)
+        Assert.Equal(afBefore, afReset)
+        ' 20 pixels of a scale of about 45 points over 100 pixels: both prices go up alike.
+        Assert.True(afShifted(0) - afBefore(0) > 4)
+        Assert.Equal(CDbl(afShifted(0) - afBefore(0)), afShifted(1) - afBefore(1), 0.05)
+    End Sub
+
 End Class
