@@ -202,7 +202,8 @@ Public Class frmIDE
     Private Sub ShowMessage(ByVal txtBox As System.Windows.Forms.TextBox, ByVal sMessage As String, ByVal bAppend As Boolean)
         RunOnUI(Sub()
                     If bAppend Then
-                        txtBox.AppendText(sMessage)
+                        ' A build that failed before it had a message hands Nothing: no text.
+                        txtBox.AppendText(If(sMessage, ""))
                     Else
                         txtBox.Text = sMessage
                     End If

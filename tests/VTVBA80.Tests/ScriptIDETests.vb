@@ -118,7 +118,7 @@ Public Class ScriptIDETests
     End Sub
 
     ''' A script with a syntax error is stopped by the IDE's parser, which lists it by line; nothing
-    ''' is built and nothing throws.
+    ''' is built and nothing throws (the log has no error).
     <Fact>
     Public Sub SyntaxErrorGivesTheIDEsError()
         Dim sErrors As String = Nothing
@@ -127,6 +127,7 @@ Public Class ScriptIDETests
         Assert.Contains("FileName: Broken.txt; Line: 2; ')' expected.", sErrors)
         Assert.Equal(2, CIDE.GetFailedFileVBAErrorMsg(sErrors).Single.nLine)
         Assert.Contains("')' expected.", moIDE.mfrmIDE.BuildMessages)
+        Assert.DoesNotContain("ERROR", File.ReadAllText(Path.Combine(msAppPath, "VelmeVik.Log")))
         Assert.Empty(Directory.GetFiles(Path.Combine(msAppPath, "VBA", "Temp"), "*.dll"))
     End Sub
 
