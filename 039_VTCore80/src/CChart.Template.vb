@@ -140,11 +140,18 @@ Partial Public Class CChart
 
     ''' <summary>
     ''' A menu of the plottables of a kind found in the program's parts (the classes that inherit
-    ''' oBaseType), keyed sKey plus the class name.
+    ''' oBaseType) and, for indicators, the voting engine's script indicators, keyed sKey plus
+    ''' the class name (ProgID).
     ''' </summary>
     Private Function CreatePlottablesMenu(ByVal sCaption As String, ByVal sKey As String, ByVal oBaseType As Type) As CMenuItem
         Dim oMenu As New CMenuItem
         Dim colNames As SortedList = frmChartOptions.FindPlottables(oBaseType)
+        ' The script indicators are the voting engine's (VBAIndicator.Name), not compiled classes.
+        If oBaseType Is GetType(CIndicatorBase) AndAlso VTVotingEngine80.modSDK.gcolAllIndicators IsNot Nothing Then
+            For Each oPair As DictionaryEntry In VTVotingEngine80.modSDK.gcolAllIndicators
+                If CStr(oPair.Value).StartsWith(VTVBA80.CIDE.VBAINDICATORID) Then colNames(oPair.Key) = oPair.Value
+            Next
+        End If
         oMenu.Initialize(sCaption, sKey, False)
         For Each oPair As DictionaryEntry In colNames
             oMenu.AddItem(CStr(oPair.Key), sKey & "|" & CStr(oPair.Value), False)

@@ -864,10 +864,11 @@ Public Class CTemplatePlot
     Public Property LineWidth() As Short = 1
 
     ''' <summary>
-    ''' The plottable of a ProgID (the program's own class of that name).
+    ''' The plottable of a ProgID, made by the voting engine (a script's class or the program's own
+    ''' class of that name).
     ''' </summary>
     Public Shared Function CreatePlottable(ByVal sProgID As String) As CPlottableBase
-        Return CType(CreateObject(sProgID), CPlottableBase)
+        Return VTVotingEngine80.CVotingEngineLib.CreatePlottableObject(sProgID)
     End Function
 
     ''' <summary>

@@ -108,4 +108,38 @@ Public Class AnalysisTests
         End Using
     End Sub
 
+    ''' A script system (AppPath\VBA\Systems\Rising.txt: long when the close rises, else short),
+    ''' built by the script IDE and listed by the loader (behind the Pro check, called here), votes
+    ''' in a strategy's systems block. On the wave the close is highest on bar 13, so bar 14 votes
+    ''' short and the trade opens on bar 15; it is lowest on bar 38, so the long trade opens on 40.
+    <Fact>
+    Public Sub ScriptSystemVotesInTheSystemsBlock()
+        Using oFolder As New CEngineFolder(False)
+            Dim oIDE As New VTVBA80.CIDE
+            Try
+                Dim sErrors As String = Nothing
+                VTVBA80.CIDE.SaveScript(enumVBAScriptType.enuSystems, "", "Rising", "#System" & vbCrLf & "If Close > Close[1] Then Return 1 Else Return 2", True)
+                Assert.True(oIDE.Compile(enuVBACompileProject.enuGlobalAndOmniPilot, "", False, False, False, False, Nothing, sErrors), sErrors)
+                CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+                modSDK.AddVBAScript(enumVBAScriptType.ciVBASystemScript, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
+                Dim sProfile As String = oFolder.NewProfile("Test")
+                oFolder.NewStrategy("Scripted", "Rising")
+                Dim oManager As New CStrategyManager
+                oManager.AddPeriod(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+                oManager.EnableStrategy("Scripted")
+                oManager.LoadStrategies(sProfile, enuProfileMode.enuEOD, Nothing, False)
+
+                Dim oDP As CDP = CEngineFolder.NewDP("ABC", 100, AddressOf Wave)
+                Dim tSettings As TypeAnalyzeSettings = Settings(oDP)
+                Dim oSignals As CVotingSignalsBase = Nothing
+                oManager.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, Nothing, Nothing, oSignals)
+                Dim colOrders As List(Of Tuple(Of Integer, Boolean, Integer)) = Orders(oSignals.GetSignals("Scripted"))
+                Assert.True(colOrders.Count > 2, oFolder.LogText())
+                Assert.Equal({Tuple.Create(15, False), Tuple.Create(40, True)}, colOrders.Skip(1).Take(2).Select(Function(o) Tuple.Create(o.Item1, o.Item2)))
+            Finally
+                oIDE.Dispose()
+            End Try
+        End Using
+    End Sub
+
 End Class

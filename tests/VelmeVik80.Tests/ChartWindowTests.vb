@@ -174,6 +174,33 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' The script indicator the voting engine's loader lists (the shipped Range.txt, High - Low; the
+    ''' listing is behind the Pro check, so it is called here) is on Add Indicator and goes on the
+    ''' chart: its line is drawn through 2 on every bar.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartMenuOffersTheScriptIndicatorAndDrawsItsValue()
+        ListScripts(enumVBAScriptType.ciVBAIndicatorScript, "Indicator")
+        Dim oWindow As Form = ChartSymbol("ChartScript", "SCR", 40)
+        Dim oChart As Object = P.UI(Function() Member(Of Object)(Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).Single(Function(o) Member(Of Control)(o, "Window") Is oWindow), "Chart"))
+        Try
+            ClickChartMenu(oWindow, "mnuAddIndicator|VBAIndicator.Range")
+            P.UI(Sub() oWindow.Refresh())
+            Dim afValues() As Single = P.UI(Function()
+                                                Dim oPlot As IOTSystemPlotEx = Member(Of List(Of IOTSystemPlotEx))(oChart, "mcolPlots").Single(Function(o) o.ProgID = "VBAIndicator.Range")
+                                                Return Member(Of List(Of PointF()))(oPlot, "mcolLines").SelectMany(Function(a) a).Select(Function(o) o.Y).Distinct.ToArray
+                                            End Function)
+            Assert.Equal({2.0F}, afValues)
+        Finally
+            P.UI(Sub()
+                     oChart.Template.DeletePlot(oChart.Template.NumPlots - 1)
+                     oChart.Template.Save()
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The window's keys and wheel reach the chart (- shows more bars, the wheel up fewer), a larger
     ''' window draws a larger chart, and View > Reset View shows as many bars as a new chart.
     ''' </summary>

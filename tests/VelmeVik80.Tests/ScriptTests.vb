@@ -9,6 +9,18 @@ Imports VTBase80
 ''' </summary>
 Partial Public Class ProgramTests
 
+    ''' <summary>
+    ''' The voting engine's loader lists the scripts of a kind ("Indicator", "System") as
+    ''' VBA&lt;Kind&gt;.Name in its lists (modSDK.AddVBAScript, which the program calls behind the Pro
+    ''' licence check; the licence stand-in refuses it).
+    ''' </summary>
+    Private Sub ListScripts(ByVal nType As enumVBAScriptType, ByVal sKind As String)
+        Const FLAGS As Reflection.BindingFlags = Reflection.BindingFlags.Static Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic
+        Dim tSDK As Type = GetType(VTVotingEngine80.modSDK)
+        Dim aoLists() As Object = {nType, tSDK.GetField("gcolAll" & sKind & "s", FLAGS).GetValue(Nothing), tSDK.GetField("gcolAll" & sKind & "sPath", FLAGS).GetValue(Nothing), tSDK.GetField("gcolAll" & sKind & "Objects", FLAGS).GetValue(Nothing), "VBA" & sKind & "."}
+        P.UI(Sub() tSDK.GetMethod("AddVBAScript", FLAGS).Invoke(Nothing, aoLists))
+    End Sub
+
     ''' Woodies CCI, the money zones and the measurements came from the program's Plugins and Dlls
     ''' folders and compute on a data pack; without its licence MoneyZone 2 is not loaded.
     <Fact>
