@@ -9,7 +9,8 @@ Imports VTUtility80
 ''' "&lt;UniqueID&gt;_Systems" of the strategy file (Name, System, Enabled; System is the name the
 ''' plug-in loader registered the system under) over the data pack, adds each one's signals as a
 ''' track and votes the tracks into its vote line (its own voting settings, under the same
-''' UniqueID). The advisor cut-off is the score the advisor of its orders needs.
+''' UniqueID). The advisor cut-off is the score the advisor of its orders needs. Its systems are
+''' edited in its own dialog (frmBlockSystems).
 ''' </summary>
 Public Class CBlockClassicOTVoting
     Inherits CVotingBlockBase
@@ -77,6 +78,27 @@ Public Class CBlockClassicOTVoting
         mdtSystems.Rows.Add(sName, sSystem, bEnabled)
         mbDirty = True
     End Sub
+
+    Public Overrides Function EditSettings(ByVal sProfileName As String, ByVal sStrategyPath As String, ByVal delAddBlock As DelegateAddStrategyMakerBlock) As Boolean
+        Return EditSettingsEx(sProfileName, sStrategyPath, Nothing, delAddBlock)
+    End Function
+
+    ''' <summary>
+    ''' The block's systems dialog (frmBlockSystems) on a copy of its table, which the block takes
+    ''' back when OK changed it (True); the strategy then saves it.
+    ''' </summary>
+    Public Overrides Function EditSettingsEx(ByVal sProfileName As String, ByVal sPath As String, ByVal delAddParam As DelegateAddStrategyFinderParameter, ByVal delAddBlock As DelegateAddStrategyMakerBlock) As Boolean
+        Dim dtSystems As DataTable = If(mdtSystems, NewSystemsTable()).Copy()
+        dtSystems.AcceptChanges()
+        Using frm As New frmBlockSystems
+            frm.Initialize(dtSystems, mcolTimeframes, BlockReadOnly)
+            If frm.ShowDialog() <> DialogResult.OK OrElse dtSystems.GetChanges() Is Nothing Then Return False
+        End Using
+        dtSystems.AcceptChanges()
+        mdtSystems = dtSystems
+        mbDirty = True
+        Return True
+    End Function
 
     Private Shared Function NewSystemsTable() As DataTable
         Dim dt As New DataTable("Systems")

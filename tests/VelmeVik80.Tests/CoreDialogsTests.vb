@@ -46,41 +46,122 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' New in the To-Do list's strategies offers the templates of AppPath\Strategies\Template,
-    ''' refuses an empty name with its message, and makes the strategy of the name typed from the
-    ''' template chosen (enabled, then opened in its editor).
+    ''' New in the To-Do list's strategies offers the template the program ships (Classic: the MA
+    ''' Crossover system voted, then a stops block), refuses an empty name with its message and makes
+    ''' the strategy of the name typed, enabled, opening its blocks' dialogs: the voting block's
+    ''' offers the systems the loader found, and Dual MA is added there; edited again, MA Crossover
+    ''' is removed. The profile reopened runs the strategy on Dual MA alone: the analysis of two
+    ''' symbols gives its votes.
     ''' </summary>
     <Fact>
-    Public Sub ToDoListNewStrategyComesFromATemplate()
-        Dim sTemplates As String = Path.Combine(P.AppDir, "Strategies", "Template")
-        P.UI(Sub()
-                 NewStrategy("Tmpl")
-                 Directory.CreateDirectory(sTemplates)
-                 File.Move(Path.Combine(P.AppDir, "Strategies", "Tmpl.ots"), Path.Combine(sTemplates, "Tmpl.ots"))
-                 P.Core.mnuFileNewClick(P.ProfilePath("NewStrategy"))
-             End Sub)
+    Public Sub ToDoListNewStrategyFromTheShippedTemplateTakesTheSystemsChosen()
+        Dim sProfile As String = P.ProfilePath("NewStrategy")
+        P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
         Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
         Try
             Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
             Dim oNew As Form = WithDialog(Sub() Member(Of Button)(oSelector, "cmdNew").PerformClick(), "frmStrategyNew", Function(f) f)
-            Assert.Equal("Tmpl", P.UI(Function() Member(Of ComboBox)(oNew, "cmbStrategyBase").Text))
+            Assert.Equal("Classic", P.UI(Function() Member(Of ComboBox)(oNew, "cmbStrategyBase").Text))
             Assert.Equal("Enter a name for the new strategy.", WithMessage(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick()))
             P.UI(Sub() Member(Of TextBox)(oNew, "txtStrategyName").Text = "Made New")
-            WithDialog(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick(), "frmBlockStops",
-                       Function(f)
-                           Member(Of Button)(f, "cmdCancel").PerformClick()
-                           Return True
-                       End Function)
-            Assert.True(File.Exists(Path.Combine(P.AppDir, "Strategies", "Made New.ots")))
+            Dim asAdded()() As String = EditSystems(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick(),
+                                                    Sub(f)
+                                                        Member(Of ComboBox)(f, "cboSystem").SelectedItem = "Dual MA"
+                                                        Member(Of Button)(f, "cmdAdd").PerformClick()
+                                                    End Sub)
+            Assert.Contains("MA Crossover", asAdded(0))
+            Assert.Equal({"MA Crossover", "Dual MA"}, asAdded(1))
             Assert.True(P.UI(Function() CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager).IsStrategyEnabled("Made New")))
+
+            Dim oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid = Member(Of C1.Win.C1TrueDBGrid.C1TrueDBGrid)(oSelector, "tdbStrategies")
+            P.UI(Sub()
+                     oGrid.SelectedRows.Clear()
+                     oGrid.SelectedRows.Add(Enumerable.Range(0, oGrid.Splits(0).Rows.Count).Single(Function(n) CStr(oGrid(n, 1)) = "Made New"))
+                 End Sub)
+            Assert.Equal({"Dual MA"}, EditSystems(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick(),
+                                                  Sub(f)
+                                                      Dim grdSystems As DataGridView = Member(Of DataGridView)(f, "grdSystems")
+                                                      grdSystems.ClearSelection()
+                                                      grdSystems.Rows(0).Selected = True
+                                                      Member(Of Button)(f, "cmdRemove").PerformClick()
+                                                  End Sub)(1))
+            P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+            ' The profile's daily time frame for the strategies, and two symbols' daily bars that
+            ' rise to bar 150, fall to 102 and jump on the last bar: NSA to 200, where its 5-bar
+            ' average (122.8) crosses over its 20-bar one (115.45), NSB to 130, over the 20-bar
+            ' average (111.95) but not the 5-bar one over it (108.8).
+            For Each oJump As KeyValuePair(Of String, Single) In {New KeyValuePair(Of String, Single)("NSA", 200), New KeyValuePair(Of String, Single)("NSB", 130)}
+                WriteDailyBars(oJump.Key, 300, Function(i) If(i = 299, oJump.Value, If(i < 150, 100 + i, 400 - i)))
+            Next
+            P.UI(Sub()
+                     With VTUtility80.modUtilityMain.goProfileIni
+                         .SaveData("Timeframes", "NumTimeframes", 1)
+                         .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
+                         .SaveData("Timeframes", "Compression_0", 1)
+                         .SaveData("Timeframes", "Voting_0", True)
+                     End With
+                     For Each sSymbol As String In {"NSA", "NSB"}
+                         CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                     Next
+                 End Sub)
+
+            P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
+            Dim oBlock As VTVotingEngine80.CBlockClassicOTVoting = P.UI(Function() CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager).Strategy("Made New").GetClassicOTVotingBlock)
+            Assert.Equal({"Dual MA"}, Member(Of DataTable)(oBlock, "mdtSystems").Rows.Cast(Of DataRow).Select(Function(r) CStr(r("System"))))
+
+            ' The two symbols analysed: the strategy's orders are Dual MA's votes, long on bar 5,
+            ' short on bar 158 (its 5-bar average, 244, under the 20-bar one, 244.9; the close
+            ' went under the 20-bar average on bar 156, MA Crossover's vote), long on NSA's last
+            ' bar, none on NSB's.
+            Dim asOrders() As String = {"NSA", "NSB"}.Select(
+                Function(sSymbol)
+                    Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function()
+                                                                    Dim oReference As VTProcess80.CAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference(sSymbol, "US", "NYSE", enuSymbolType.Stock, Nothing)
+                                                                    VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", sSymbol, "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
+                                                                    Return oReference
+                                                                End Function)
+                    Dim dEnd As Date = Now.AddSeconds(30)
+                    Do Until P.UI(Function() oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1) IsNot Nothing) OrElse Now > dEnd
+                        Threading.Thread.Sleep(100)
+                    Loop
+                    Return P.UI(Function()
+                                    Dim aoOrders() As COrderStrategy = Nothing
+                                    oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1).GetOrders(enuPeriodicity.Daily, 1, aoOrders)
+                                    VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+                                    Return sSymbol & ":" & String.Join(",", aoOrders.Select(Function(o) If(o.bLong, "L", "S") & o.nSigEntryRec))
+                                End Function)
+                End Function).ToArray
+            Assert.Equal({"NSA:L5,S158,L299", "NSB:L5,S158"}, asOrders)
         Finally
             P.UI(Sub()
-                     oList.Close()
+                     If oList.Visible Then oList.Close()
                      CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager).DeleteStrategy("Made New")
                  End Sub)
-            Directory.Delete(sTemplates, True)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A strategy's blocks edited as their dialogs open (oOpen): the voting block's systems, which
+    ''' oEdit changes before OK, then the stops block's, cancelled. The systems the first dialog
+    ''' offered, and those it listed on OK.
+    ''' </summary>
+    Private Function EditSystems(ByVal oOpen As Action, ByVal oEdit As Action(Of Form)) As String()()
+        Dim asSystems()() As String = WithDialog(oOpen, "frmBlockSystems",
+                                                 Function(f)
+                                                     Dim asOffered() As String = Member(Of ComboBox)(f, "cboSystem").Items.Cast(Of String).ToArray
+                                                     oEdit(f)
+                                                     Dim dtSystems As DataTable = CType(Member(Of DataGridView)(f, "grdSystems").DataSource, DataTable)
+                                                     Member(Of Button)(f, "cmdOK").PerformClick()
+                                                     Return {asOffered, dtSystems.Select("", "", DataViewRowState.CurrentRows).Select(Function(r) CStr(r("System"))).ToArray}
+                                                 End Function)
+        WithDialog(Sub()
+                   End Sub, "frmBlockStops",
+                   Function(f)
+                       Member(Of Button)(f, "cmdCancel").PerformClick()
+                       Return True
+                   End Function)
+        Return asSystems
+    End Function
 
     ''' <summary>
     ''' The seasonality module the program made at its start shows a symbol's window; its Settings

@@ -44,8 +44,9 @@ Public Class ProgramFixture
         ' The launcher's part is loaded first, so that CreateObject finds CVTLaunch among the loaded parts.
         Dim tLauncher As Type = GetType(VTVelmeVikDLL80.CVTLaunch)
         IO.File.Copy(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VelmeVik80.exe"), IO.Path.Combine(AppDir, "VelmeVik80.exe"))
-        ' The plug-ins the voting engine loads at start, in the program's Dlls and Plugins folders.
-        For Each sFolder As String In {"Dlls", "Plugins"}
+        ' The plug-ins the voting engine loads at start, in the program's Dlls and Plugins folders,
+        ' and the strategy template.
+        For Each sFolder As String In {"Dlls", "Plugins", IO.Path.Combine("Strategies", "Template")}
             IO.Directory.CreateDirectory(IO.Path.Combine(AppDir, sFolder))
             For Each sFile As String In IO.Directory.GetFiles(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, sFolder))
                 IO.File.Copy(sFile, IO.Path.Combine(AppDir, sFolder, IO.Path.GetFileName(sFile)))

@@ -14,7 +14,8 @@ Partial Public Class ProgramTests
     ''' profile's strategy manager on OK and stays enabled in the profile. Strategy Voting opens the
     ''' manager's own settings (frmStrategyManager), which OK saves in the profile. Editing the
     ''' genetic-algorithm strategy stops at the ARM3 licence, which is refused here; editing the
-    ''' enabled one opens its stops block's dialog (frmBlockStops); Delete removes a strategy.
+    ''' enabled one opens its blocks' dialogs (frmBlockSystems, frmBlockStops); Delete removes a
+    ''' strategy.
     <Fact>
     Public Sub EditStrategiesEnablesAStrategyEditsTheVotingAndKeepsTheGABlockLicensed()
         Dim sProfile As String = P.ProfilePath("Voting")
@@ -51,13 +52,19 @@ Partial Public Class ProgramTests
                  oGrid.SelectedRows.Add(0)
              End Sub)
         Assert.Equal("You're not authorized to use ARM3.", WithMessage(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick()))
-        ' Editing the enabled strategy (listed first now) opens its stops block's dialog, on the
-        ' stops the plug-in loader found.
+        ' Editing the enabled strategy (listed first now) opens its voting block's systems dialog,
+        ' then its stops block's, on the stops the plug-in loader found.
         P.UI(Sub()
                  oGrid.SelectedRows.Clear()
                  oGrid.SelectedRows.Add(0)
              End Sub)
-        Dim asStops As List(Of String) = WithDialog(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick(), "frmBlockStops",
+        WithDialog(Sub() Member(Of Button)(oSelector, "cmdEdit").PerformClick(), "frmBlockSystems",
+                   Function(oDialog)
+                       Member(Of Button)(oDialog, "cmdCancel").PerformClick()
+                       Return True
+                   End Function)
+        Dim asStops As List(Of String) = WithDialog(Sub()
+                                                    End Sub, "frmBlockStops",
                                                     Function(oDialog)
                                                         Dim asNames = Member(Of DataGridView)(oDialog, "grdStops").Rows.Cast(Of DataGridViewRow).Where(Function(o) Not o.IsNewRow).Select(Function(o) CStr(o.Cells(0).Value)).ToList()
                                                         Member(Of Button)(oDialog, "cmdCancel").PerformClick()
