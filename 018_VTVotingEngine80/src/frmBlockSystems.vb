@@ -76,7 +76,7 @@ Friend Class frmBlockSystems
         If cboSystem.Items.Count > 0 Then cboSystem.SelectedIndex = 0
         If colTimeframes IsNot Nothing Then
             For Each oPeriod As VTUtility80.CPeriod In colTimeframes.Keys
-                asTimeframes.Add(oPeriod.DescriptionTL)
+                asTimeframes.Add(oPeriod.DescriptionNiceCaseTL)
             Next
         End If
         lblTimeframes.Text = TL("Time frames: %1", If(asTimeframes.Count = 0, TL("all"), String.Join(", ", asTimeframes)))
