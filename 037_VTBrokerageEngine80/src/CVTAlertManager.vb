@@ -447,11 +447,12 @@ Imports VTBrokerageUI80
                                          SQLFixup(tSymbolInfo.sSymbol), _
                                          SQLFixup(tSymbolInfo.sCountry), _
                                          SQLFixup(tSymbolInfo.sExchange), _
-                                         tSymbolInfo.nSymbolType)
+                                         CInt(tSymbolInfo.nSymbolType))
                         goGlobals.gdbProfile.Execute(sSQL)
                 End If
                 RaiseEvent WatchListChanged(mcolWatchList)
             End If
+            AddWatchListItem = True
        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                           "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sHandler, False)

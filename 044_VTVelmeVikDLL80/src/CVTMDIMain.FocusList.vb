@@ -237,8 +237,11 @@ Partial Public Class CVTMDIMain
         tSymbol.sCountry = CStr(oRow("Country"))
         tSymbol.sExchange = CStr(oRow("ExchangeName"))
         tSymbol.nSymbolType = CType(CInt(oRow("Type")), enuSymbolType)
-        ProgramAlertManager.AddWatchListItem(tSymbol)
-        Log("Symbol {0} added to the watch list", tSymbol.sSymbol)
+        If ProgramAlertManager.AddWatchListItem(tSymbol) Then
+            Log("Symbol {0} added to the watch list", tSymbol.sSymbol)
+        Else
+            Log("[Error] Symbol {0} could not be added to the watch list", tSymbol.sSymbol)
+        End If
     End Sub
 
     ''' <summary>

@@ -156,4 +156,21 @@ Partial Public Class ProgramTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Add to Watch List on the list's menu puts the symbol on the alert manager's watch list and
+    ''' in the profile's WatchList table (its type as a number); the log says it was added.
+    ''' </summary>
+    <Fact>
+    Public Sub FocusListAddsASymbolToTheWatchList()
+        Dim oGrid As DataGridView = ShowFocusList("FocusWatch", 5, "FWA")
+        Try
+            RightClickList(oGrid, 0, 0)
+            P.UI(Sub() P.Core.mnuPopupAddToWatchListClick())
+            Assert.Equal({"FWA", "1"}, P.UI(Function() ProfileRow("SELECT [Symbol], [Type] FROM [WatchList]")))
+            Assert.Contains("Symbol FWA added to the watch list", LogText())
+        Finally
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
 End Class
