@@ -31,6 +31,10 @@ Public Class CDrawTrendline
     Private mbSelected As Boolean
     Private mbDirty As Boolean
     Private moTag As Object
+    ' The alert (037's alert manager) set from this line; 0 while none is.
+    Private mnAlertID As Integer
+    ' A graph of one point (a text, a signal) is placed by one click and draws no line.
+    Protected mbOnePoint As Boolean
 
     Public Sub New()
         mnNextOrder += 1
@@ -87,7 +91,7 @@ Public Class CDrawTrendline
     ''' through both points.
     ''' </summary>
     Public Function PriceAt(ByVal fX As Single) As Single
-        If mnType = enuGraphType.enuGraphTypeSupport OrElse mfX2 = mfX1 Then Return mfY1
+        If LineKind() = enuGraphType.enuGraphTypeSupport OrElse mfX2 = mfX1 Then Return mfY1
         Return mfY1 + (mfY2 - mfY1) * (fX - mfX1) / (mfX2 - mfX1)
     End Function
 
@@ -108,12 +112,12 @@ Public Class CDrawTrendline
             If nStartRec >= 0 AndAlso nEndRec >= nStartRec Then
                 fFirst = nStartRec : fLast = nEndRec
             ElseIf moDP IsNot Nothing AndAlso moDP.NumRec > 0 Then
-                fFirst = 0 : fLast = moDP.NumRec - 1
+                fFirst = moDP.TBO(0) : fLast = moDP.TBO(moDP.NumRec - 1)
             End If
 
             Dim fFromX As Single = mfX1
             Dim fToX As Single = mfX2
-            Select Case mnType
+            Select Case LineKind()
                 Case enuGraphType.enuGraphTypeSupport, enuGraphType.enuGraphTypeLine
                     fFromX = fFirst : fToX = fLast
                 Case enuGraphType.enuGraphTypeRay
@@ -123,9 +127,11 @@ Public Class CDrawTrendline
             Dim bBuffered As Boolean = moPicture.BufferDrawing
             moPicture.BufferDrawing = True
             moPicture.EnableBuffer(mnBuffer, True, mnScale)
+            Dim nStyle As enuLineStyle = moPicture.LineStyle
             moPicture.LineStyle = mnLineStyle
-            moPicture.Line(0, fFromX, PriceAt(fFromX), fToX, PriceAt(fToX), If(mbSelected, SELECTEDCOLOR, mnColor))
-            DrawMarks()
+            If Not mbOnePoint Then moPicture.Line(0, fFromX, PriceAt(fFromX), fToX, PriceAt(fToX), If(mbSelected, SELECTEDCOLOR, mnColor))
+            DrawMarks(Math.Max(fLast, Math.Max(mfX1, mfX2)), If(mbSelected, SELECTEDCOLOR, mnColor))
+            moPicture.LineStyle = nStyle
             moPicture.EnableBuffer(mnBuffer, False, 0)
             moPicture.BufferDrawing = bBuffered
             moPicture.DrawBuffer(mnBuffer)
@@ -136,10 +142,44 @@ Public Class CDrawTrendline
     End Sub
 
     ''' <summary>
-    ''' What a kind of trend line draws besides the line, into the same buffer.
+    ''' The line an alert line is drawn as: a support/resistance line, a full line, a ray or a segment.
     ''' </summary>
-    Protected Overridable Sub DrawMarks()
+    Private Function LineKind() As enuGraphType
+        Select Case mnType
+            Case enuGraphType.GRAPHTYPE_ALERT_LINE
+                Return enuGraphType.enuGraphTypeSupport
+            Case enuGraphType.GRAPHTYPE_ALERT_TRENDLINE
+                Return enuGraphType.enuGraphTypeLine
+            Case enuGraphType.GRAPHTYPE_ALERT_RAY
+                Return enuGraphType.enuGraphTypeRay
+        End Select
+        Return mnType
+    End Function
+
+    ''' <summary>
+    ''' What a kind of trend line draws besides the line, into the same buffer, in its colour (the
+    ''' selection's while selected), up to the bar fLastX.
+    ''' </summary>
+    Protected Overridable Sub DrawMarks(ByVal fLastX As Single, ByVal nColor As Integer)
     End Sub
+
+    ''' <summary>
+    ''' True when the point (user units) is within a few pixels of the line (of the point of a
+    ''' one-point graph).
+    ''' </summary>
+    Protected Overridable Function HitTest(ByVal fX As Single, ByVal fY As Single) As Boolean
+        If moPicture Is Nothing OrElse mnPointsPlaced < 2 Then Return False
+        Dim fDevX, fDevY, fLineX, fLineY As Single
+        moPicture.PointUserToDev(fX, fY, fDevX, fDevY, False, mnScale)
+        If mbOnePoint Then
+            moPicture.PointUserToDev(mfX1, mfY1, fLineX, fLineY, False, mnScale)
+            Return Math.Abs(fDevX - fLineX) <= 8 AndAlso Math.Abs(fDevY - fLineY) <= 8
+        End If
+        Dim bBetween As Boolean = fX >= Math.Min(mfX1, mfX2) - 1 AndAlso fX <= Math.Max(mfX1, mfX2) + 1
+        If Not bBetween AndAlso Array.IndexOf(New enuGraphType() {enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport}, LineKind()) < 0 Then Return False
+        moPicture.PointUserToDev(fX, PriceAt(fX), fLineX, fLineY, False, mnScale)
+        Return Math.Abs(fDevY - fLineY) <= 4
+    End Function
 
     Private Sub Initialize(ByVal oPicture As IOTPicture, ByVal oGraphManager As IOTGraphManager, ByVal oDP As IOTDP) Implements IOTGraph.Initialize
         moPicture = oPicture
@@ -164,10 +204,12 @@ Public Class CDrawTrendline
     ''' the mouse until the button is let go.
     ''' </summary>
     Private Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.MouseDown
-        If mnPointsPlaced = 2 OrElse nButton <> enuMouseButtons.enuLeftButton Then Return False
+        ' A placed line takes the click that hits it (the chart selects it).
+        If mnPointsPlaced = 2 Then Return HitTest(fX, fY)
+        If nButton <> enuMouseButtons.enuLeftButton Then Return False
         mfX1 = fX : mfY1 = fY : mfX2 = fX : mfY2 = fY
-        mnPointsPlaced = 1
-        mbPlacing = True
+        mnPointsPlaced = If(mbOnePoint, 2, 1)
+        mbPlacing = Not mbOnePoint
         mbDirty = True
         Return True
     End Function
@@ -192,8 +234,13 @@ Public Class CDrawTrendline
         Return False
     End Function
 
+    ''' <summary>
+    ''' A double click on the line opens its properties.
+    ''' </summary>
     Private Function DblClick(ByVal fX As Single, ByVal fY As Single, ByVal Ori_X As Single, ByVal Ori_Y As Single, ByVal Width As Single, ByVal Height As Single) As Boolean Implements IOTGraph.DblClick
-        Return False
+        If Not HitTest(fX, fY) Then Return False
+        DoSettings(Nothing)
+        Return True
     End Function
 
     Private Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraph.KeyDown
@@ -207,8 +254,16 @@ Public Class CDrawTrendline
         Return mbSelected
     End Function
 
+    ''' <summary>
+    ''' The line's properties (frmGraphProperties): True when they were changed.
+    ''' </summary>
     Private Function DoSettings(ByVal oParent As Object) As Boolean Implements IOTGraph.DoSettings
-        Return False
+        Using frm As New frmGraphProperties
+            If Not frm.EditGraph(Me, TryCast(oParent, Windows.Forms.IWin32Window)) Then Return False
+        End Using
+        mbDirty = True
+        If moPicture IsNot Nothing Then moPicture.GraphChange(CType(Me, IOTGraph))
+        Return True
     End Function
 
     Private Sub Refresh() Implements IOTGraph.Refresh
@@ -228,6 +283,10 @@ Public Class CDrawTrendline
                 Return mnType
             Case enuGraphProp.enuGraphPoints
                 Return New Single() {mfX1, mfY1, mfX2, mfY2}
+            Case enuTrendlineProp.enuLinePropAlert
+                Return mnAlertID
+            Case enuTrendlineProp.enuLinePropAlertEnabled
+                Return mnAlertID > 0
         End Select
         Return Nothing
     End Function
@@ -239,6 +298,8 @@ Public Class CDrawTrendline
             Case enuGraphProp.enuGraphPoints
                 Dim afPoints() As Single = CType(oValue, Single())
                 SetPoints(afPoints(0), afPoints(1), afPoints(2), afPoints(3))
+            Case enuTrendlineProp.enuLinePropAlert
+                mnAlertID = CInt(oValue)
         End Select
     End Sub
 
@@ -290,7 +351,8 @@ Public Class CDrawTrendline
     End Property
 
     ''' <summary>
-    ''' The line as the chart saves it: version, kind, the four coordinates, colour and style.
+    ''' The line as the chart saves it: version, kind, the four coordinates, colour, style, its
+    ''' alert and what its kind keeps besides (WriteMore).
     ''' </summary>
     Public Function GetSettings() As Object Implements IOTGraph.GetSettings
         Using oStream As New MemoryStream, oWriter As New BinaryWriter(oStream)
@@ -299,6 +361,8 @@ Public Class CDrawTrendline
             oWriter.Write(mfX1) : oWriter.Write(mfY1) : oWriter.Write(mfX2) : oWriter.Write(mfY2)
             oWriter.Write(mnColor)
             oWriter.Write(CInt(mnLineStyle))
+            oWriter.Write(mnAlertID)
+            WriteMore(oWriter)
             oWriter.Flush()
             Return oStream.ToArray()
         End Using
@@ -313,7 +377,17 @@ Public Class CDrawTrendline
             SetPoints(fX1, fY1, fX2, fY2)
             mnColor = oReader.ReadInt32()
             mnLineStyle = CType(oReader.ReadInt32(), enuLineStyle)
+            ' Lines kept before they had an alert end here.
+            If oReader.BaseStream.Position = oReader.BaseStream.Length Then Exit Sub
+            mnAlertID = oReader.ReadInt32()
+            ReadMore(oReader)
         End Using
+    End Sub
+
+    Protected Overridable Sub WriteMore(ByVal oWriter As BinaryWriter)
+    End Sub
+
+    Protected Overridable Sub ReadMore(ByVal oReader As BinaryReader)
     End Sub
 
     Private ReadOnly Property IsEmpty() As Boolean Implements IOTGraph.IsEmpty
@@ -330,7 +404,7 @@ Public Class CDrawTrendline
         moTag = oValue
     End Sub
 
-    Private ReadOnly Property Name() As String Implements IOTGraph.Name
+    Protected Overridable ReadOnly Property Name() As String Implements IOTGraph.Name
         Get
             Return TL("Trendline")
         End Get

@@ -100,4 +100,10 @@ Friend Module modGUIDs
     Friend Const CDrawVLineClassID As String = "602E8950-BE62-42F7-B6DF-742E67E8E79D"
     Friend Const CDrawVLineInterfaceID As String = "568B3F6A-F581-4414-BD3A-8ACAB261248F"
 
+    Friend Const CDrawFibonacciClassId As String = "88816EE0-FC94-40B5-8A4F-475CB1FCE5B7"
+    Friend Const CDrawFibonacciInterfaceId As String = "707BF6AD-B259-4B01-BBD3-716B99D14D92"
+
+    Friend Const CDrawTextClassId As String = "1A6230BA-7377-47A9-8048-3269DF45FDB5"
+    Friend Const CDrawTextInterfaceId As String = "51379480-2801-45BF-92C5-FBF2A6F7EBE3"
+
 End Module

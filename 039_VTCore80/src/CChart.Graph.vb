@@ -459,8 +459,10 @@ Partial Public Class CChart
     End Function
 
     Private Function IOTGraphManager_DoubleClick(ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.DoubleClick
+        Dim fUserX, fUserY As Single
         For Each oGraph As IOTGraph In New List(Of IOTGraph)(mcolGraphs)
-            If oGraph.DblClick(fX, fY, 0, 0, 0, 0) Then Return True
+            IOTPicture_PointDevToUser(fX, fY, fUserX, fUserY, False, oGraph.GraphScale)
+            If oGraph.DblClick(fUserX, fUserY, 0, 0, 0, 0) Then Return True
         Next
         Return False
     End Function

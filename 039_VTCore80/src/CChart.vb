@@ -789,6 +789,7 @@ ERROR_HANDLER:
 		Set(ByVal Value As VTBase80.enuLineStyle)
 			
 			mnLineStyle = Value
+			If moPicture IsNot Nothing Then moPicture.LineStyle = Value
 			
 		End Set
 	End Property

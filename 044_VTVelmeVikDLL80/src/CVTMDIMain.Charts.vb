@@ -87,7 +87,7 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The graphs kept for the chart's symbol go on its chart again: for each its type, the length
-    ''' of its settings and the settings. Trend lines are the graphs the chart draws (003).
+    ''' of its settings and the settings. The graphs the chart draws are those of 003 (NewChartGraph).
     ''' </summary>
     Private Sub LoadChartGraphs(ByVal oView As CChartView)
         Dim sGraphs As String = goProfileIni.LoadData(INI_SECT_CHART_GRAPHS, CStr(oView.Chart.Name), "")
@@ -96,17 +96,37 @@ Partial Public Class CVTMDIMain
             Do While oReader.BaseStream.Position < oReader.BaseStream.Length
                 Dim nType As enuGraphType = CType(oReader.ReadInt32(), enuGraphType)
                 Dim abSettings() As Byte = oReader.ReadBytes(oReader.ReadInt32())
-                Select Case nType
-                    Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport
-                        Dim oLine As New VTGraphs80.CDrawTrendline
-                        CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
-                        CType(oLine, IOTGraph).SetSettings(abSettings)
-                    Case Else
-                        Log("[Info] A graph of type {0} kept for {1} is not one the chart draws", nType, oView.Chart.Name)
-                End Select
+                Dim oLine As VTGraphs80.CDrawTrendline = NewChartGraph(nType)
+                If oLine Is Nothing Then
+                    Log("[Info] A graph of type {0} kept for {1} is not one the chart draws", nType, oView.Chart.Name)
+                Else
+                    CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+                    CType(oLine, IOTGraph).SetSettings(abSettings)
+                End If
             Loop
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The drawing of 003 that draws a graph of the type: trend lines (alert lines too), Fibonacci
+    ''' retracements, the rule of eighths, texts and signals; Nothing for another type.
+    ''' </summary>
+    Private Shared Function NewChartGraph(ByVal nType As enuGraphType) As VTGraphs80.CDrawTrendline
+        Select Case nType
+            Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport,
+                 enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_SEGMENT, enuGraphType.GRAPHTYPE_ALERT_RAY
+                Return New VTGraphs80.CDrawTrendline
+            Case enuGraphType.enuGraphTypeFibonacciRetracement
+                Return New VTGraphs80.CDrawFibonacci
+            Case enuGraphType.enuGraphTypeEights, enuGraphType.GRAPHTYPE_ALERT_EIGHTS
+                Return New VTGraphs80.CDrawEights
+            Case enuGraphType.enuGraphTypeText
+                Return New VTGraphs80.CDrawText
+            Case enuGraphType.enuGraphTypeSignal
+                Return New VTGraphs80.CDrawSignal
+        End Select
+        Return Nothing
+    End Function
 
     ''' <summary>
     ''' The render timer: a chart window whose chart has something new (a trade, new bars, a graph
@@ -146,9 +166,10 @@ Partial Public Class CVTMDIMain
     End Class
 
     ''' <summary>
-    ''' A command of the chart menu: a trend line to draw (placed by the next drag on the chart),
-    ''' an indicator, system or measurement added to the chart's template, a template applied, the
-    ''' selected graph or all graphs deleted, the data reloaded.
+    ''' A command of the chart menu: a trend line, Fibonacci retracement, rule of eighths (placed by
+    ''' the next drag on the chart), text or signal (placed by the next click) to draw, the selected
+    ''' graph's properties, an indicator, system or measurement added to the chart's template, a
+    ''' template applied, the selected graph or all graphs deleted, the data reloaded.
     ''' </summary>
     Private Sub ChartMenuCommand(ByVal nWindowID As Short, ByVal sKey As String)
         Dim oView As CChartView = Nothing
@@ -161,6 +182,16 @@ Partial Public Class CVTMDIMain
                 Dim oLine As New VTGraphs80.CDrawTrendline
                 oLine.LineType = CType(Array.IndexOf(New String() {"mnuLine", "mnuSegment", "mnuRay", "mnuSupport"}, asKey(0)) + enuGraphType.enuGraphTypeLine, enuGraphType)
                 oGraphs.AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuFibonacciRetracement", "mnuEights"
+                oGraphs.AddGraph(NewChartGraph(If(asKey(0) = "mnuEights", enuGraphType.enuGraphTypeEights, enuGraphType.enuGraphTypeFibonacciRetracement)), enuPCDChartZone.enuChartZonePrices)
+            Case "mnuTextLabel"
+                Dim sText As String = InputBox(TL("Text:"), TL("Add Text"), "")
+                If sText.Length > 0 Then oGraphs.AddGraph(New VTGraphs80.CDrawText With {.Text = sText}, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuLongSignal", "mnuShortSignal", "mnuReinforcingLongSignal", "mnuReinforcingShortSignal"
+                Dim anSignals() As enuSignals = {enuSignals.enuSignalsLong, enuSignals.enuSignalsShort, enuSignals.enuSignalsReinforcingLong, enuSignals.enuSignalsReinforcingShort}
+                oGraphs.AddGraph(New VTGraphs80.CDrawSignal With {.Signal = anSignals(Array.IndexOf(New String() {"mnuLongSignal", "mnuShortSignal", "mnuReinforcingLongSignal", "mnuReinforcingShortSignal"}, asKey(0)))}, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuGraphProperties"
+                If oGraphs.SelectedGraph IsNot Nothing Then oGraphs.SelectedGraph.DoSettings(oView.Window)
             Case "mnuAddIndicator", "mnuAddSystem", "mnuAddMeasurement"
                 Dim oTemplate As Object = oView.Chart.Template
                 oTemplate.AddPlot(asKey(1), If(asKey(0) = "mnuAddIndicator", enuPlotType.enuPlotTypeIndicator, If(asKey(0) = "mnuAddSystem", enuPlotType.enuPlotTypeSystem, enuPlotType.enuPlotTypeMeasurement)))

@@ -10,6 +10,8 @@ Partial Public Class CVTMDIMain
 
     Private ReadOnly moWindows As New Dictionary(Of Short, IWindowInfo)
     Private mbChartsHidden As Boolean
+    ' Where the mouse went down last on a chart window (a double click's place).
+    Private mfMouseDownX, mfMouseDownY As Single
 
     ''' <summary>
     ''' The chart windows that are open, by window id.
@@ -195,13 +197,21 @@ Partial Public Class CVTMDIMain
         oView.Window.Invalidate()
     End Sub
 
+    ''' <summary>
+    ''' A double click on a chart window goes to its chart at the place of its last click (a graph
+    ''' hit there opens its properties).
+    ''' </summary>
     Public Sub FormDblClick(ByVal nWindowID As Short) Implements IVTMDIMain.FormDblClick
+        Dim oView As CChartView = Nothing
+        If moChartViews.TryGetValue(nWindowID, oView) AndAlso CType(oView.Chart, IOTGraph).DblClick(mfMouseDownX, mfMouseDownY, 0, 0, 0, 0) Then oView.Window.Invalidate()
     End Sub
 
     ''' <summary>
     ''' The mouse and keys of a chart window go to its chart, which is drawn again when it took them.
     ''' </summary>
     Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
+        mfMouseDownX = fX
+        mfMouseDownY = fY
         Dim oView As CChartView = Nothing
         If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseDown(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
         If nButton = enuMouseButtons.enuRightButton AndAlso Not ShowPlaybackMenu(nWindowID) Then ShowChartMenu(nWindowID, fX, fY)

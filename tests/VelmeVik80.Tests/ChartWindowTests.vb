@@ -123,22 +123,52 @@ Partial Public Class ProgramTests
     ''' <summary>
     ''' A right click on the chart opens its menu; the item of the key is clicked and the menu closed.
     ''' </summary>
-    Private Sub ClickChartMenu(ByVal oWindow As Form, ByVal sKey As String)
-        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
-        P.UI(Sub()
-                 Dim oMenu As Object = Member(Of Object)(P.Core, "moChartMenu")
-                 Dim oItem As ToolStripMenuItem = CType(CallByName(oMenu, "Menu", CallType.Get, sKey), ToolStripMenuItem)
-                 GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oItem, New Object() {EventArgs.Empty})
-                 CType(CallByName(oMenu, "Strip", CallType.Get), ContextMenuStrip).Close()
-             End Sub)
+    Private Sub ClickChartMenu(ByVal oWindow As Form, ByVal sKey As String, Optional ByVal nX As Integer = 150, Optional ByVal nY As Integer = 100)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, nX, nY, 0))
+        P.UI(Sub() ChartMenuItemClick(sKey))
+    End Sub
+
+    ''' <summary>
+    ''' The item of the key on the chart menu shown last is clicked and the menu closed (on the
+    ''' window thread; a dialog it opens is answered with WithDialog).
+    ''' </summary>
+    Private Sub ChartMenuItemClick(ByVal sKey As String)
+        Dim oMenu As Object = Member(Of Object)(P.Core, "moChartMenu")
+        Dim oItem As ToolStripMenuItem = CType(CallByName(oMenu, "Menu", CallType.Get, sKey), ToolStripMenuItem)
+        CType(CallByName(oMenu, "Strip", CallType.Get), ContextMenuStrip).Close()
+        GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oItem, New Object() {EventArgs.Empty})
     End Sub
 
     ''' <summary>
     ''' The chart window's own mouse or key event (OnMouseDown and the like), as the window gets it.
     ''' </summary>
     Private Sub WindowEvent(ByVal oWindow As Form, ByVal sMethod As String, ByVal oArgs As EventArgs)
-        P.UI(Sub() GetType(Control).GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {oArgs}))
+        P.UI(Sub() RaiseWindowEvent(oWindow, sMethod, oArgs))
     End Sub
+
+    Private Shared Sub RaiseWindowEvent(ByVal oWindow As Form, ByVal sMethod As String, ByVal oArgs As EventArgs)
+        GetType(Control).GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {oArgs})
+    End Sub
+
+    ''' <summary>
+    ''' A left drag on the chart from one point to another.
+    ''' </summary>
+    Private Sub DragOnChart(ByVal oWindow As Form, ByVal nX1 As Integer, ByVal nY1 As Integer, ByVal nX2 As Integer, ByVal nY2 As Integer)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, nX1, nY1, 0))
+        WindowEvent(oWindow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, (nX1 + nX2) \ 2, (nY1 + nY2) \ 2, 0))
+        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, nX2, nY2, 0))
+    End Sub
+
+    ''' <summary>
+    ''' The symbol charted again (its graphs come back from the profile), in the window's size.
+    ''' </summary>
+    Private Function ChartAgain(ByVal sSymbol As String) As Form
+        CloseCharts()
+        P.UI(Sub() P.Core.txtSymbolKeyPress(sSymbol))
+        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_1"))
+        P.UI(Sub() oWindow.ClientSize = New Size(300, 200))
+        Return oWindow
+    End Function
 
     Private Sub CloseCharts()
         P.UI(Sub() P.Core.mnuWindowCloseAllChartsClick())
@@ -248,19 +278,88 @@ Partial Public Class ProgramTests
         Dim oArea As New Rectangle(0, 60, 264, 115)
         Assert.Equal(0, CountColor(ChartImage(oWindow), LINE_COLOR, oArea))
         ClickChartMenu(oWindow, "mnuSegment")
-        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 150, 160, 0))
-        WindowEvent(oWindow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 200, 120, 0))
-        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 250, 80, 0))
+        DragOnChart(oWindow, 150, 160, 250, 80)
         ' The line just drawn is the selected graph.
         Assert.True(CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea) > 40)
-        CloseCharts()
 
-        P.UI(Sub() P.Core.txtSymbolKeyPress("TLN"))
-        oWindow = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_1"))
-        P.UI(Sub() oWindow.ClientSize = New Size(300, 200))
+        oWindow = ChartAgain("TLN")
         Dim oImage As Bitmap = ChartImage(oWindow)
         CloseCharts()
         Assert.True(CountColor(oImage, LINE_COLOR, oArea) > 40)
+    End Sub
+
+    ''' <summary>
+    ''' The rows of the area where the colour is on at least nPixels pixels.
+    ''' </summary>
+    Private Shared Function RowsWith(ByVal oImage As Bitmap, ByVal oColor As Color, ByVal oArea As Rectangle, ByVal nPixels As Integer) As Integer
+        Return Enumerable.Range(oArea.Top, oArea.Height).Count(Function(y) CountColor(oImage, oColor, New Rectangle(oArea.Left, y, oArea.Width, 1)) >= nPixels)
+    End Function
+
+    ''' <summary>
+    ''' The chart menu's Fibonacci retracement (a drag: its six levels across to the last bar), text
+    ''' (asked, then a click) and long signal (a click: the buy mark) are drawn by 003's drawings,
+    ''' kept in the profile and drawn again when the symbol is charted anew.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartKeepsAFibonacciRetracementATextAndASignalDrawnOnIt()
+        Dim oWindow As Form = ChartSymbol("ChartDrawings", "DRW", 40)
+        ' Drawn once, the chart places the mouse on its bars and prices.
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuFibonacciRetracement")
+        DragOnChart(oWindow, 40, 170, 120, 70)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 20, 70, 0))
+        WithDialog(Sub() ChartMenuItemClick("mnuTextLabel"), "Form",
+                   Function(oDialog)
+                       oDialog.Controls.OfType(Of TextBox).Single().Text = "Top here"
+                       oDialog.AcceptButton.PerformClick()
+                       Return True
+                   End Function)
+        DragOnChart(oWindow, 150, 150, 150, 150)
+        ClickChartMenu(oWindow, "mnuLongSignal", 20, 70)
+        DragOnChart(oWindow, 220, 150, 220, 150)
+
+        oWindow = ChartAgain("DRW")
+        Dim oImage As Bitmap = ChartImage(oWindow)
+        CloseCharts()
+        ' The levels (dotted) from the first point's bar on: six rows, none left of it.
+        Assert.Equal(6, RowsWith(oImage, LINE_COLOR, New Rectangle(205, 60, 55, 120), 15))
+        Assert.Equal(0, CountColor(oImage, LINE_COLOR, New Rectangle(0, 60, 30, 115)))
+        ' The text, smoothed: blue shades.
+        Assert.True(Enumerable.Range(150, 60).Sum(Function(x) Enumerable.Range(137, 13).Count(Function(y) oImage.GetPixel(x, y).B > oImage.GetPixel(x, y).G + 60)) > 20)
+        Assert.True(CountColor(oImage, Color.FromArgb(0, 192, 0), New Rectangle(214, 144, 13, 13)) > 10)
+    End Sub
+
+    ''' <summary>
+    ''' A double click on a trend line opens its properties (003 frmGraphProperties): a dotted style
+    ''' draws it with fewer pixels; the chart menu's Properties opens them for the selected line.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartGraphsPropertiesOpenOnADoubleClickAndFromTheMenu()
+        Dim oWindow As Form = ChartSymbol("ChartProperties", "PRP", 40)
+        Dim oArea As New Rectangle(0, 60, 264, 115)
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuSegment")
+        DragOnChart(oWindow, 150, 160, 250, 80)
+        Dim nSolid As Integer = CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 200, 120, 0))
+        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 200, 120, 0))
+        WithDialog(Sub() RaiseWindowEvent(oWindow, "OnDoubleClick", EventArgs.Empty), "frmGraphProperties",
+                   Function(oDialog)
+                       oDialog.Controls.OfType(Of ComboBox).Single().SelectedIndex = enuLineStyle.enuLineStyleDot
+                       oDialog.AcceptButton.PerformClick()
+                       Return True
+                   End Function)
+        Dim nDotted As Integer = CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea)
+        Assert.InRange(nDotted, 10, nSolid * 3 \ 4)
+
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 200, 120, 0))
+        Dim sStyle As String = WithDialog(Sub() ChartMenuItemClick("mnuGraphProperties"), "frmGraphProperties",
+                                          Function(oDialog)
+                                              oDialog.CancelButton.PerformClick()
+                                              Return oDialog.Controls.OfType(Of ComboBox).Single().Text
+                                          End Function)
+        CloseCharts()
+        Assert.Equal("Dot", sStyle)
     End Sub
 
 End Class
