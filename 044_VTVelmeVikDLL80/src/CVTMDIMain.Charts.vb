@@ -192,6 +192,23 @@ Partial Public Class CVTMDIMain
                 oGraphs.AddGraph(New VTGraphs80.CDrawSignal With {.Signal = anSignals(Array.IndexOf(New String() {"mnuLongSignal", "mnuShortSignal", "mnuReinforcingLongSignal", "mnuReinforcingShortSignal"}, asKey(0)))}, enuPCDChartZone.enuChartZonePrices)
             Case "mnuGraphProperties"
                 If oGraphs.SelectedGraph IsNot Nothing Then oGraphs.SelectedGraph.DoSettings(oView.Window)
+            Case "mnuAlert", "mnuSupportAlert", "mnuEightsAlert"
+                ' Its alert is set once it is placed (FormMouseUp).
+                Dim nType As enuGraphType = If(asKey(0) = "mnuAlert", enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, If(asKey(0) = "mnuSupportAlert", enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_EIGHTS))
+                Dim oLine As VTGraphs80.CDrawTrendline = NewChartGraph(nType)
+                oLine.LineType = nType
+                oGraphs.AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuAddAlert"
+                AddChartPriceAlert(nWindowID)
+            Case "mnuSetAsAlertLine"
+                Dim oGraph As IOTGraph = oGraphs.SelectedGraph
+                If oGraph Is Nothing Then Exit Select
+                If CBool(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlertEnabled)) Then
+                    ProgramAlertManager.RemoveAlert(CInt(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlert)))
+                    oGraph.SetProperties(enuTrendlineProp.enuLinePropAlert, 0)
+                Else
+                    SetChartLineAlert(nWindowID, oGraph)
+                End If
             Case "mnuAddIndicator", "mnuAddSystem", "mnuAddMeasurement"
                 Dim oTemplate As Object = oView.Chart.Template
                 oTemplate.AddPlot(asKey(1), If(asKey(0) = "mnuAddIndicator", enuPlotType.enuPlotTypeIndicator, If(asKey(0) = "mnuAddSystem", enuPlotType.enuPlotTypeSystem, enuPlotType.enuPlotTypeMeasurement)))
@@ -210,6 +227,56 @@ Partial Public Class CVTMDIMain
                 Log("[Info] Chart menu {0}: not joined", sKey)
         End Select
         oView.Window.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Add Alert: a price alert (037's alert manager) at the price where the chart was clicked,
+    ''' drawn as its alert line across the bars.
+    ''' </summary>
+    Private Sub AddChartPriceAlert(ByVal nWindowID As Short)
+        Dim oView As CChartView = moChartViews(nWindowID)
+        Dim oDP As IOTDP = CType(oView.Chart, IOTGraph).DataObject
+        If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
+        Dim oPicture As IOTPicture = CType(oView.Chart, IOTPicture)
+        Dim fTBO, fPrice As Single
+        oPicture.PointDevToUser(mfMouseDownX, mfMouseDownY, fTBO, fPrice, False, oPicture.GetScale(enuPCDChartZone.enuChartZonePrices))
+        Dim oLine As New VTGraphs80.CDrawTrendline With {.LineType = enuGraphType.GRAPHTYPE_ALERT_LINE}
+        oLine.SetPoints(oDP.TBO(0), fPrice, oDP.TBO(oDP.NumRec - 1), fPrice)
+        CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+        SetChartLineAlert(nWindowID, oLine)
+    End Sub
+
+    ''' <summary>
+    ''' The alert (037's alert manager) of an alert line on a chart: on the line through its points
+    ''' (a support/resistance line at its price), in eight bands for the rule of eighths; the line
+    ''' keeps its id.
+    ''' </summary>
+    Private Sub SetChartLineAlert(ByVal nWindowID As Short, ByVal oGraph As IOTGraph)
+        Dim oData As VTProcess80.CRTData = Nothing
+        If Not moChartData.TryGetValue(nWindowID, oData) Then Exit Sub
+        Dim oDP As IOTDP = CType(moChartViews(nWindowID).Chart, IOTGraph).DataObject
+        Dim afPoints() As Single = CType(oGraph.GetProperties(enuGraphProp.enuGraphPoints), Single())
+        If oGraph.Type = enuGraphType.GRAPHTYPE_ALERT_LINE Then afPoints(3) = afPoints(1)
+        Dim nBand As Short, bAbove As Boolean
+        Dim nAlertID As Integer = ProgramAlertManager.AddTrendlineAlert(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType, oDP.Periodicity, oDP.Compression, Now,
+                                                                         oDP.ConvertTBOToDate(CInt(afPoints(0)), oDP.Periodicity, oDP.Compression), afPoints(1),
+                                                                         oDP.ConvertTBOToDate(CInt(afPoints(2)), oDP.Periodicity, oDP.Compression), afPoints(3),
+                                                                         CShort(If(oGraph.Type = enuGraphType.GRAPHTYPE_ALERT_EIGHTS, 8, 0)), nBand, bAbove)
+        If nAlertID = 0 Then Exit Sub
+        oGraph.SetProperties(enuTrendlineProp.enuLinePropAlert, nAlertID)
+        Log("Alert {0} of {1} set at {2}", nAlertID, oData.Symbol, afPoints(3))
+    End Sub
+
+    ''' <summary>
+    ''' An alert line just placed on the chart (Draw ... with Alert) gets its alert.
+    ''' </summary>
+    Private Sub SetPlacedLineAlert(ByVal nWindowID As Short)
+        Dim oGraph As IOTGraph = CType(moChartViews(nWindowID).Chart, IOTGraphManager).SelectedGraph
+        If oGraph Is Nothing OrElse oGraph.IsEmpty Then Exit Sub
+        Select Case oGraph.Type
+            Case enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_EIGHTS
+                If Not CBool(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlertEnabled)) Then SetChartLineAlert(nWindowID, oGraph)
+        End Select
     End Sub
 
     ''' <summary>

@@ -224,7 +224,9 @@ Partial Public Class CVTMDIMain
 
     Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
         Dim oView As CChartView = Nothing
-        If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseUp(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        If oView.Picture.MouseUp(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
+        SetPlacedLineAlert(nWindowID)
     End Sub
 
     Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel

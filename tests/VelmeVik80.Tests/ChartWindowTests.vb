@@ -362,4 +362,35 @@ Partial Public Class ProgramTests
         Assert.Equal("Dot", sStyle)
     End Sub
 
+    ''' <summary>
+    ''' Add Alert on the chart's menu sets a price alert (037's alert manager) at the price clicked,
+    ''' under the last close: it fires when the price falls to it, not above it. Draw Trendline
+    ''' with Alert sets the alert of the line once it is placed; Reset Alert Line on the line takes
+    ''' it off.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartMenuSetsPriceAndLineAlerts()
+        Dim oAlerts As VTBrokerageEngine80.CVTAlertManager = CType(VTUtility80.modUtilityMain.goBrokerManager.AlertManager, VTBrokerageEngine80.CVTAlertManager)
+        Dim oWindow As Form = ChartSymbol("ChartAlerts", "ALR", 40)
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuAddAlert", 230, 110)
+        Dim oAlert As VTBrokerageEngine80.CVTAlert = P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Single(Function(o) o.Symbol = "ALR"))
+        Assert.Equal(oAlert.TrendlinePrice1, oAlert.TrendlinePrice2)
+        Assert.InRange(oAlert.TrendlinePrice1, 105, 135)
+        Assert.False(oAlert.PriceAbove)
+        P.UI(Sub() oAlert.CheckAlert(oAlert.TrendlinePrice1 + 2, Today, oAlert.Mode))
+        Assert.False(oAlert.Fired)
+        P.UI(Sub() oAlert.CheckAlert(oAlert.TrendlinePrice1 - 2, Today, oAlert.Mode))
+        Assert.True(oAlert.Fired)
+
+        ClickChartMenu(oWindow, "mnuAlert")
+        DragOnChart(oWindow, 200, 160, 250, 140)
+        Assert.Equal(2, P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Count(Function(o) o.Symbol = "ALR")))
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 225, 150, 0))
+        Assert.Equal("Reset Alert Line", P.UI(Function() CType(CallByName(Member(Of Object)(P.Core, "moChartMenu"), "Menu", CallType.Get, "mnuSetAsAlertLine"), ToolStripMenuItem).Text))
+        P.UI(Sub() ChartMenuItemClick("mnuSetAsAlertLine"))
+        CloseCharts()
+        Assert.Equal({oAlert.AlertID}, P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Where(Function(o) o.Symbol = "ALR").Select(Function(o) o.AlertID).ToArray()))
+    End Sub
+
 End Class
