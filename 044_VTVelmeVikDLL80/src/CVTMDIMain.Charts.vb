@@ -167,9 +167,11 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' A command of the chart menu: a trend line, Fibonacci retracement, rule of eighths (placed by
-    ''' the next drag on the chart), text or signal (placed by the next click) to draw, the selected
-    ''' graph's properties, an indicator, system or measurement added to the chart's template, a
-    ''' template applied, the selected graph or all graphs deleted, the data reloaded.
+    ''' the next drag on the chart), text or signal (placed by the next click) to draw, alerts, the
+    ''' selected graph's properties, an indicator, system or measurement added to the chart's
+    ''' template, a template applied, saved as a new one or managed (the chart options over the
+    ''' templates), the colour charts, the panes, the chart printed, the selected graph or all
+    ''' graphs deleted, the data reloaded.
     ''' </summary>
     Private Sub ChartMenuCommand(ByVal nWindowID As Short, ByVal sKey As String)
         Dim oView As CChartView = Nothing
@@ -217,6 +219,25 @@ Partial Public Class CVTMDIMain
             Case "mnuTemplateApply"
                 Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
                 oView.Chart.Template = oTemplates.GetTemplateEx(asKey(1), False)
+            Case "mnuTemplateSaveAs"
+                Dim sName As String = InputBox(TL("Name of the new template:"), TL("Save Template As"), CStr(oView.Chart.Template.Name)).Trim()
+                If sName.Length = 0 Then Exit Select
+                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+                oView.Chart.Template = oTemplates.SaveTemplateAs(oView.Chart.Template, sName)
+                Log("Chart template {0} saved", sName)
+            Case "mnuTemplateManage"
+                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+                oTemplates.EditChartOptions(CStr(oView.Chart.Template.Name), oView.Window)
+            Case "mnuColorChart"
+                oView.Chart.EditColorCharts(oView.Window)
+            Case "mnuPaneInsert"
+                oView.Chart.InsertPane()
+            Case "mnuPaneRemove"
+                oView.Chart.RemovePane()
+            Case "mnuPaneSizeEqual"
+                oView.Chart.SizePanesEqual()
+            Case "mnuPrint"
+                PrintChart(oView)
             Case "mnuDeleteGraph"
                 CType(oView.Chart, IOTGraph).Delete(0, 0, 0, 0, 0, 0)
             Case "mnuDeleteAllAnnotations"
@@ -227,6 +248,28 @@ Partial Public Class CVTMDIMain
                 Log("[Info] Chart menu {0}: not joined", sKey)
         End Select
         oView.Window.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Print: the chart as the window shows it, on a page of the default printer; on a machine
+    ''' without a printer into a file as a print-to-file port would (the temp folder's Charts, an
+    ''' image named for the symbol).
+    ''' </summary>
+    Private Sub PrintChart(ByVal oView As CChartView)
+        Using oImage As Bitmap = ChartViewImage(oView)
+            If Printing.PrinterSettings.InstalledPrinters.Count > 0 Then
+                Using oDocument As New Printing.PrintDocument With {.DocumentName = CStr(oView.Chart.Name)}
+                    AddHandler oDocument.PrintPage, Sub(sender As Object, e As Printing.PrintPageEventArgs) e.Graphics.DrawImage(oImage, e.MarginBounds.Location)
+                    oDocument.Print()
+                End Using
+                Log("Chart {0} printed", oView.Chart.Name)
+            Else
+                Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Charts", CStr(oView.Chart.Name) & ".png")
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sFile))
+                oImage.Save(sFile, Imaging.ImageFormat.Png)
+                Log("Chart {0} printed to {1}", oView.Chart.Name, sFile)
+            End If
+        End Using
     End Sub
 
     ''' <summary>

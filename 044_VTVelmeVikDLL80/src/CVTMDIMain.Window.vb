@@ -148,12 +148,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub RenderChartView(ByVal oView As CChartView)
         If oView.Window.IsDisposed OrElse oView.Window.ClientSize.Width <= 0 OrElse oView.Window.ClientSize.Height <= 0 Then Exit Sub
-        Dim oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height)
-        Using oGraphics As Graphics = Graphics.FromImage(oImage)
-            oView.Picture.GraphicsObject = oGraphics
-            oView.Picture.Render()
-            oView.Picture.GraphicsObject = Nothing
-        End Using
+        Dim oImage As Bitmap = ChartViewImage(oView)
         ' The image goes on the window once its painting is over: Mono fills the window with its
         ' background after what is drawn while it paints.
         oView.Window.BeginInvoke(New MethodInvoker(Sub()
@@ -165,6 +160,19 @@ Partial Public Class CVTMDIMain
                                                        End Using
                                                    End Sub))
     End Sub
+
+    ''' <summary>
+    ''' The chart of a window rendered into an image of the window's size.
+    ''' </summary>
+    Private Shared Function ChartViewImage(ByVal oView As CChartView) As Bitmap
+        Dim oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height)
+        Using oGraphics As Graphics = Graphics.FromImage(oImage)
+            oView.Picture.GraphicsObject = oGraphics
+            oView.Picture.Render()
+            oView.Picture.GraphicsObject = Nothing
+        End Using
+        Return oImage
+    End Function
 
     ''' <summary>
     ''' Draws every chart window again (after their template changed).

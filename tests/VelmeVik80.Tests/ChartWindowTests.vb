@@ -151,6 +151,18 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' The input box that oOpen shows is answered with the text.
+    ''' </summary>
+    Private Sub AnswerInputBox(ByVal oOpen As Action, ByVal sText As String)
+        WithDialog(oOpen, "Form",
+                   Function(oDialog)
+                       oDialog.Controls.OfType(Of TextBox).Single().Text = sText
+                       oDialog.AcceptButton.PerformClick()
+                       Return True
+                   End Function)
+    End Sub
+
+    ''' <summary>
     ''' A left drag on the chart from one point to another.
     ''' </summary>
     Private Sub DragOnChart(ByVal oWindow As Form, ByVal nX1 As Integer, ByVal nY1 As Integer, ByVal nX2 As Integer, ByVal nY2 As Integer)
@@ -308,12 +320,7 @@ Partial Public Class ProgramTests
         ClickChartMenu(oWindow, "mnuFibonacciRetracement")
         DragOnChart(oWindow, 40, 170, 120, 70)
         WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 20, 70, 0))
-        WithDialog(Sub() ChartMenuItemClick("mnuTextLabel"), "Form",
-                   Function(oDialog)
-                       oDialog.Controls.OfType(Of TextBox).Single().Text = "Top here"
-                       oDialog.AcceptButton.PerformClick()
-                       Return True
-                   End Function)
+        AnswerInputBox(Sub() ChartMenuItemClick("mnuTextLabel"), "Top here")
         DragOnChart(oWindow, 150, 150, 150, 150)
         ClickChartMenu(oWindow, "mnuLongSignal", 20, 70)
         DragOnChart(oWindow, 220, 150, 220, 150)
@@ -391,6 +398,58 @@ Partial Public Class ProgramTests
         P.UI(Sub() ChartMenuItemClick("mnuSetAsAlertLine"))
         CloseCharts()
         Assert.Equal({oAlert.AlertID}, P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Where(Function(o) o.Symbol = "ALR").Select(Function(o) o.AlertID).ToArray()))
+    End Sub
+
+    ''' <summary>
+    ''' The chart menu's panes (one inserted and removed again: the frames of the panes), Print (on
+    ''' this machine without a printer, the chart's image in the temp folder's Charts), Add Color
+    ''' Chart (the chart options on Color Charts), Template Save As (a new template that takes an
+    ''' indicator in a pane of its own), Manage (the chart options over the templates, the new one
+    ''' among them) and the new template applied to a second chart.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartMenuPanesPrintColourChartAndTemplates()
+        Dim oWindow As Form = ChartSymbol("ChartPanes", "PNE", 40)
+        Dim fnFrames As Func(Of Integer) = Function() RowsWith(ChartImage(oWindow), Color.FromArgb(128, 128, 128), New Rectangle(0, 0, 264, 200), 200)
+        Dim nFrames As Integer = fnFrames()
+        ClickChartMenu(oWindow, "mnuPaneInsert")
+        Dim nPane As Integer = fnFrames()
+        Assert.True(nPane > nFrames)
+        ClickChartMenu(oWindow, "mnuPaneSizeEqual")
+        ClickChartMenu(oWindow, "mnuPaneRemove")
+        Assert.Equal(nFrames, fnFrames())
+
+        Dim sPrinted As String = Path.Combine(Path.GetTempPath(), "Charts", "PNE.png")
+        File.Delete(sPrinted)
+        ClickChartMenu(oWindow, "mnuPrint")
+        Using oPrinted As New Bitmap(sPrinted)
+            Assert.True(CountColor(oPrinted, UP_COLOR, New Rectangle(0, 60, 264, 115)) > 100)
+        End Using
+
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+        Assert.Equal("tabColorCharts", WithDialog(Sub() ChartMenuItemClick("mnuColorChart"), "frmChartOptions",
+                                                  Function(oDialog)
+                                                      oDialog.Close()
+                                                      Return Member(Of TabControl)(oDialog, "tabsMain").SelectedTab.Name
+                                                  End Function))
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+        AnswerInputBox(Sub() ChartMenuItemClick("mnuTemplateSaveAs"), "With BOP")
+        ClickChartMenu(oWindow, "mnuAddIndicator|VTIndi80.CBalanceOfPower")
+        Assert.Equal(nPane, fnFrames())
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+        Dim sTemplates As String = WithDialog(Sub() ChartMenuItemClick("mnuTemplateManage"), "frmChartOptions",
+                                              Function(oDialog)
+                                                  oDialog.Close()
+                                                  Return String.Join("|", CType(Member(Of Object)(oDialog, "cmbTemplates").Nodes, TreeNodeCollection)(0).Nodes.Cast(Of TreeNode).Select(Function(o) o.Text))
+                                              End Function)
+        Assert.Contains("With BOP", sTemplates)
+
+        oWindow = ChartAgain("PNE")
+        Assert.Equal(nFrames, fnFrames())
+        ClickChartMenu(oWindow, "mnuTemplateApply|With BOP")
+        Dim nApplied As Integer = fnFrames()
+        CloseCharts()
+        Assert.Equal(nPane, nApplied)
     End Sub
 
 End Class
