@@ -1,5 +1,6 @@
 ''' <summary>
-''' The chart window's chart book commands (039 CBook, kept in the program's settings): a new page,
+''' The chart window's chart book commands (039 CBook, kept in the program's settings; its menu
+''' opens on a right click on the chart's title row): a new page,
 ''' the chart's layout (its symbol, template and bars shown) added to the current page, the page
 ''' copied to a new one, renamed (asked), deleted, and printed: each layout charted in the chart
 ''' window in turn and put on a page of its own, in a print preview.
@@ -17,6 +18,26 @@ Partial Public Class CVTMDIMain
             If moBook IsNot Nothing Then moBook.Load()
         End If
         Return moBook
+    End Function
+
+    ''' <summary>
+    ''' A right click on a chart's title row, where the chart shows its layout (symbol, template),
+    ''' opens the chart book's menu of its window (Rename, Delete and Copy need a current page);
+    ''' False elsewhere.
+    ''' </summary>
+    Private Function ShowChartBookMenu(ByVal nWindowID As Short, ByVal fX As Single, ByVal fY As Single) As Boolean
+        Const CHART_AREA_TITLE As Integer = 8 ' 039 CChart.enuChartArea.enuChartAreaTitle
+        Dim oView As CChartView = Nothing
+        If Not moChartViews.TryGetValue(nWindowID, oView) OrElse Not CType(oView.Chart, IOTPicture).WithinArea(CHART_AREA_TITLE, fX, fY, True) Then Return False
+        Dim oBook As Object = ChartBook("PopupChartBookMenu")
+        If oBook Is Nothing Then Return False
+        Dim oPopup As IVTMDIMainUIPopup = CType(oView.Window, IVTMDIMainUIPopup)
+        Dim bPage As Boolean = oBook.CurrentPage IsNot Nothing
+        oPopup.mnuPopupChartBookRenameEnabled = bPage
+        oPopup.mnuPopupChartBookDeleteEnabled = bPage
+        oPopup.mnuPopupChartBookCopyLayoutEnabled = bPage
+        oPopup.PopupChartBookMenu()
+        Return True
     End Function
 
     ''' <summary>

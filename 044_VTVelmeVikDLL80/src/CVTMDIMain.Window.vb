@@ -222,7 +222,7 @@ Partial Public Class CVTMDIMain
         mfMouseDownY = fY
         Dim oView As CChartView = Nothing
         If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseDown(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
-        If nButton = enuMouseButtons.enuRightButton AndAlso Not ShowPlaybackMenu(nWindowID) Then ShowChartMenu(nWindowID, fX, fY)
+        If nButton = enuMouseButtons.enuRightButton AndAlso Not ShowPlaybackMenu(nWindowID) AndAlso Not ShowChartBookMenu(nWindowID, fX, fY) Then ShowChartMenu(nWindowID, fX, fY)
     End Sub
 
     Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove

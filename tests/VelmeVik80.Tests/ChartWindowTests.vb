@@ -452,4 +452,27 @@ Partial Public Class ProgramTests
         Assert.Equal(nPane, nApplied)
     End Sub
 
+    ''' <summary>
+    ''' A right click on the chart's title row opens the chart window's chart book menu; its New
+    ''' Page adds a page to the book, and Add Layout puts the chart's layout on it.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartBookMenuOpensOnTheChartsTitleAndMakesAPage()
+        Dim oWindow As Form = ChartSymbol("ChartBook", "BOK", 20)
+        ChartImage(oWindow)
+        Dim nPages As Integer = P.UI(Function() CType(Member(Of Object)(P.Core, "moBook")?.Pages.Count, Integer?).GetValueOrDefault())
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 100, 8, 0))
+        Assert.True(P.UI(Function() Member(Of ContextMenuStrip)(oWindow, "mnuPopupChartBook").Visible))
+        For Each sItem As String In {"mnuPopupChartBookNewPage", "mnuPopupChartBookAdd"}
+            P.UI(Sub()
+                     Member(Of ContextMenuStrip)(oWindow, "mnuPopupChartBook").Close()
+                     GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Member(Of ToolStripMenuItem)(oWindow, sItem), New Object() {EventArgs.Empty})
+                 End Sub)
+        Next
+        Dim oBook As Object = Member(Of Object)(P.Core, "moBook")
+        CloseCharts()
+        Assert.Equal(nPages + 1, CInt(oBook.Pages.Count))
+        Assert.StartsWith("BOK|", CStr(oBook.CurrentPage.Layouts(0)))
+    End Sub
+
 End Class
