@@ -165,12 +165,17 @@ Public Class CDrawTrendline
 
     ''' <summary>
     ''' True when the point (user units) is within a few pixels of the line (of the point of a
-    ''' one-point graph).
+    ''' one-point graph). A picture that does not convert to pixels (a bare CGDIPlus, not a chart)
+    ''' has no hits.
     ''' </summary>
     Protected Overridable Function HitTest(ByVal fX As Single, ByVal fY As Single) As Boolean
         If moPicture Is Nothing OrElse mnPointsPlaced < 2 Then Return False
         Dim fDevX, fDevY, fLineX, fLineY As Single
-        moPicture.PointUserToDev(fX, fY, fDevX, fDevY, False, mnScale)
+        Try
+            moPicture.PointUserToDev(fX, fY, fDevX, fDevY, False, mnScale)
+        Catch ex As NotImplementedException
+            Return False
+        End Try
         If mbOnePoint Then
             moPicture.PointUserToDev(mfX1, mfY1, fLineX, fLineY, False, mnScale)
             Return Math.Abs(fDevX - fLineX) <= 8 AndAlso Math.Abs(fDevY - fLineY) <= 8

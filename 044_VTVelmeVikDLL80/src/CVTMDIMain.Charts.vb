@@ -3,9 +3,11 @@
 ''' CRTData, loaded from the program's data files and moved by the data feed's trades), in the
 ''' main time frame (daily while none is set); the chart is the data's listener, and the render
 ''' timer draws a chart window again when its chart has something new. The chart's own menu (a right
-''' click) draws trend lines (003 VTGraphs80), adds indicators to its template and deletes graphs;
-''' the graphs drawn on a symbol's chart are kept in the profile (section ChartGraphs, by symbol)
-''' and come back with its chart. View > Reset View shows the last bars again.
+''' click) draws trend lines, Fibonacci retracements, the rule of eighths, texts and signals (003
+''' VTGraphs80), sets alerts (037's alert manager), adds indicators to its template, works its
+''' templates, panes and colour charts, prints the chart and deletes graphs; the graphs drawn on a
+''' symbol's chart are kept in the profile (section ChartGraphs, by symbol) and come back with its
+''' chart. View > Reset View shows the last bars again.
 ''' </summary>
 Partial Public Class CVTMDIMain
 
