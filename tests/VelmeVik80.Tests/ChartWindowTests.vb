@@ -129,12 +129,13 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' The item of the key on the chart menu shown last is clicked and the menu closed (on the
-    ''' window thread; a dialog it opens is answered with WithDialog).
+    ''' The item of the key on the chart menu shown last, enabled, is clicked and the menu closed
+    ''' (on the window thread; a dialog it opens is answered with WithDialog).
     ''' </summary>
     Private Sub ChartMenuItemClick(ByVal sKey As String)
         Dim oMenu As Object = Member(Of Object)(P.Core, "moChartMenu")
         Dim oItem As ToolStripMenuItem = CType(CallByName(oMenu, "Menu", CallType.Get, sKey), ToolStripMenuItem)
+        Assert.True(oItem.Enabled, sKey & " is disabled")
         CType(CallByName(oMenu, "Strip", CallType.Get), ContextMenuStrip).Close()
         GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oItem, New Object() {EventArgs.Empty})
     End Sub
