@@ -426,6 +426,7 @@ Partial Public Class ProgramTests
         Using oPrinted As New Bitmap(sPrinted)
             Assert.True(CountColor(oPrinted, UP_COLOR, New Rectangle(0, 60, 264, 115)) > 100)
         End Using
+        File.Delete(sPrinted)
 
         WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
         Assert.Equal("tabColorCharts", WithDialog(Sub() ChartMenuItemClick("mnuColorChart"), "frmChartOptions",
