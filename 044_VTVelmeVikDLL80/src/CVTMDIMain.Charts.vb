@@ -3,9 +3,11 @@
 ''' CRTData, loaded from the program's data files and moved by the data feed's trades), in the
 ''' main time frame (daily while none is set); the chart is the data's listener, and the render
 ''' timer draws a chart window again when its chart has something new. The chart's own menu (a right
-''' click) draws trend lines (003 VTGraphs80), adds indicators to its template and deletes graphs;
-''' the graphs drawn on a symbol's chart are kept in the profile (section ChartGraphs, by symbol)
-''' and come back with its chart. View > Reset View shows the last bars again.
+''' click) draws trend lines, Fibonacci retracements, the rule of eighths, texts and signals (003
+''' VTGraphs80), sets alerts (037's alert manager), adds indicators to its template, works its
+''' templates, panes and colour charts, prints the chart and deletes graphs; the graphs drawn on a
+''' symbol's chart are kept in the profile (section ChartGraphs, by symbol) and come back with its
+''' chart. View > Reset View shows the last bars again.
 ''' </summary>
 Partial Public Class CVTMDIMain
 
@@ -87,7 +89,7 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The graphs kept for the chart's symbol go on its chart again: for each its type, the length
-    ''' of its settings and the settings. Trend lines are the graphs the chart draws (003).
+    ''' of its settings and the settings. The graphs the chart draws are those of 003 (NewChartGraph).
     ''' </summary>
     Private Sub LoadChartGraphs(ByVal oView As CChartView)
         Dim sGraphs As String = goProfileIni.LoadData(INI_SECT_CHART_GRAPHS, CStr(oView.Chart.Name), "")
@@ -96,17 +98,37 @@ Partial Public Class CVTMDIMain
             Do While oReader.BaseStream.Position < oReader.BaseStream.Length
                 Dim nType As enuGraphType = CType(oReader.ReadInt32(), enuGraphType)
                 Dim abSettings() As Byte = oReader.ReadBytes(oReader.ReadInt32())
-                Select Case nType
-                    Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport
-                        Dim oLine As New VTGraphs80.CDrawTrendline
-                        CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
-                        CType(oLine, IOTGraph).SetSettings(abSettings)
-                    Case Else
-                        Log("[Info] A graph of type {0} kept for {1} is not one the chart draws", nType, oView.Chart.Name)
-                End Select
+                Dim oLine As VTGraphs80.CDrawTrendline = NewChartGraph(nType)
+                If oLine Is Nothing Then
+                    Log("[Info] A graph of type {0} kept for {1} is not one the chart draws", nType, oView.Chart.Name)
+                Else
+                    CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+                    CType(oLine, IOTGraph).SetSettings(abSettings)
+                End If
             Loop
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The drawing of 003 that draws a graph of the type: trend lines (alert lines too), Fibonacci
+    ''' retracements, the rule of eighths, texts and signals; Nothing for another type.
+    ''' </summary>
+    Private Shared Function NewChartGraph(ByVal nType As enuGraphType) As VTGraphs80.CDrawTrendline
+        Select Case nType
+            Case enuGraphType.enuGraphTypeLine, enuGraphType.enuGraphTypeSegment, enuGraphType.enuGraphTypeRay, enuGraphType.enuGraphTypeSupport,
+                 enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_SEGMENT, enuGraphType.GRAPHTYPE_ALERT_RAY
+                Return New VTGraphs80.CDrawTrendline
+            Case enuGraphType.enuGraphTypeFibonacciRetracement
+                Return New VTGraphs80.CDrawFibonacci
+            Case enuGraphType.enuGraphTypeEights, enuGraphType.GRAPHTYPE_ALERT_EIGHTS
+                Return New VTGraphs80.CDrawEights
+            Case enuGraphType.enuGraphTypeText
+                Return New VTGraphs80.CDrawText
+            Case enuGraphType.enuGraphTypeSignal
+                Return New VTGraphs80.CDrawSignal
+        End Select
+        Return Nothing
+    End Function
 
     ''' <summary>
     ''' The render timer: a chart window whose chart has something new (a trade, new bars, a graph
@@ -146,9 +168,12 @@ Partial Public Class CVTMDIMain
     End Class
 
     ''' <summary>
-    ''' A command of the chart menu: a trend line to draw (placed by the next drag on the chart),
-    ''' an indicator, system or measurement added to the chart's template, a template applied, the
-    ''' selected graph or all graphs deleted, the data reloaded.
+    ''' A command of the chart menu: a trend line, Fibonacci retracement, rule of eighths (placed by
+    ''' the next drag on the chart), text or signal (placed by the next click) to draw, alerts, the
+    ''' selected graph's properties, an indicator, system or measurement added to the chart's
+    ''' template, a template applied, saved as a new one or managed (the chart options over the
+    ''' templates), the colour charts, the panes, the chart printed, the selected graph or all
+    ''' graphs deleted, the data reloaded.
     ''' </summary>
     Private Sub ChartMenuCommand(ByVal nWindowID As Short, ByVal sKey As String)
         Dim oView As CChartView = Nothing
@@ -161,6 +186,33 @@ Partial Public Class CVTMDIMain
                 Dim oLine As New VTGraphs80.CDrawTrendline
                 oLine.LineType = CType(Array.IndexOf(New String() {"mnuLine", "mnuSegment", "mnuRay", "mnuSupport"}, asKey(0)) + enuGraphType.enuGraphTypeLine, enuGraphType)
                 oGraphs.AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuFibonacciRetracement", "mnuEights"
+                oGraphs.AddGraph(NewChartGraph(If(asKey(0) = "mnuEights", enuGraphType.enuGraphTypeEights, enuGraphType.enuGraphTypeFibonacciRetracement)), enuPCDChartZone.enuChartZonePrices)
+            Case "mnuTextLabel"
+                Dim sText As String = InputBox(TL("Text:"), TL("Add Text"), "")
+                If sText.Length > 0 Then oGraphs.AddGraph(New VTGraphs80.CDrawText With {.Text = sText}, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuLongSignal", "mnuShortSignal", "mnuReinforcingLongSignal", "mnuReinforcingShortSignal"
+                Dim anSignals() As enuSignals = {enuSignals.enuSignalsLong, enuSignals.enuSignalsShort, enuSignals.enuSignalsReinforcingLong, enuSignals.enuSignalsReinforcingShort}
+                oGraphs.AddGraph(New VTGraphs80.CDrawSignal With {.Signal = anSignals(Array.IndexOf(New String() {"mnuLongSignal", "mnuShortSignal", "mnuReinforcingLongSignal", "mnuReinforcingShortSignal"}, asKey(0)))}, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuGraphProperties"
+                If oGraphs.SelectedGraph IsNot Nothing Then oGraphs.SelectedGraph.DoSettings(oView.Window)
+            Case "mnuAlert", "mnuSupportAlert", "mnuEightsAlert"
+                ' Its alert is set once it is placed (FormMouseUp).
+                Dim nType As enuGraphType = If(asKey(0) = "mnuAlert", enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, If(asKey(0) = "mnuSupportAlert", enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_EIGHTS))
+                Dim oLine As VTGraphs80.CDrawTrendline = NewChartGraph(nType)
+                oLine.LineType = nType
+                oGraphs.AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+            Case "mnuAddAlert"
+                AddChartPriceAlert(nWindowID)
+            Case "mnuSetAsAlertLine"
+                Dim oGraph As IOTGraph = oGraphs.SelectedGraph
+                If oGraph Is Nothing Then Exit Select
+                If CBool(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlertEnabled)) Then
+                    ProgramAlertManager.RemoveAlert(CInt(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlert)))
+                    oGraph.SetProperties(enuTrendlineProp.enuLinePropAlert, 0)
+                Else
+                    SetChartLineAlert(nWindowID, oGraph)
+                End If
             Case "mnuAddIndicator", "mnuAddSystem", "mnuAddMeasurement"
                 Dim oTemplate As Object = oView.Chart.Template
                 oTemplate.AddPlot(asKey(1), If(asKey(0) = "mnuAddIndicator", enuPlotType.enuPlotTypeIndicator, If(asKey(0) = "mnuAddSystem", enuPlotType.enuPlotTypeSystem, enuPlotType.enuPlotTypeMeasurement)))
@@ -169,6 +221,25 @@ Partial Public Class CVTMDIMain
             Case "mnuTemplateApply"
                 Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
                 oView.Chart.Template = oTemplates.GetTemplateEx(asKey(1), False)
+            Case "mnuTemplateSaveAs"
+                Dim sName As String = InputBox(TL("Name of the new template:"), TL("Save Template As"), CStr(oView.Chart.Template.Name)).Trim()
+                If sName.Length = 0 Then Exit Select
+                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+                oView.Chart.Template = oTemplates.SaveTemplateAs(oView.Chart.Template, sName)
+                Log("Chart template {0} saved", sName)
+            Case "mnuTemplateManage"
+                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+                oTemplates.EditChartOptions(CStr(oView.Chart.Template.Name), oView.Window)
+            Case "mnuColorChart"
+                oView.Chart.EditColorCharts(oView.Window)
+            Case "mnuPaneInsert"
+                oView.Chart.InsertPane()
+            Case "mnuPaneRemove"
+                oView.Chart.RemovePane()
+            Case "mnuPaneSizeEqual"
+                oView.Chart.SizePanesEqual()
+            Case "mnuPrint"
+                PrintChart(oView)
             Case "mnuDeleteGraph"
                 CType(oView.Chart, IOTGraph).Delete(0, 0, 0, 0, 0, 0)
             Case "mnuDeleteAllAnnotations"
@@ -179,6 +250,78 @@ Partial Public Class CVTMDIMain
                 Log("[Info] Chart menu {0}: not joined", sKey)
         End Select
         oView.Window.Invalidate()
+    End Sub
+
+    ''' <summary>
+    ''' Print: the chart as the window shows it, on a page of the default printer; on a machine
+    ''' without a printer into a file as a print-to-file port would (the temp folder's Charts, an
+    ''' image named for the symbol).
+    ''' </summary>
+    Private Sub PrintChart(ByVal oView As CChartView)
+        Using oImage As Bitmap = ChartViewImage(oView)
+            If Printing.PrinterSettings.InstalledPrinters.Count > 0 Then
+                Using oDocument As New Printing.PrintDocument With {.DocumentName = CStr(oView.Chart.Name)}
+                    AddHandler oDocument.PrintPage, Sub(sender As Object, e As Printing.PrintPageEventArgs) e.Graphics.DrawImage(oImage, e.MarginBounds.Location)
+                    oDocument.Print()
+                End Using
+                Log("Chart {0} printed", oView.Chart.Name)
+            Else
+                Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Charts", CStr(oView.Chart.Name) & ".png")
+                IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sFile))
+                oImage.Save(sFile, Imaging.ImageFormat.Png)
+                Log("Chart {0} printed to {1}", oView.Chart.Name, sFile)
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Add Alert: a price alert (037's alert manager) at the price where the chart was clicked,
+    ''' drawn as its alert line across the bars.
+    ''' </summary>
+    Private Sub AddChartPriceAlert(ByVal nWindowID As Short)
+        Dim oView As CChartView = moChartViews(nWindowID)
+        Dim oDP As IOTDP = CType(oView.Chart, IOTGraph).DataObject
+        If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
+        Dim oPicture As IOTPicture = CType(oView.Chart, IOTPicture)
+        Dim fTBO, fPrice As Single
+        oPicture.PointDevToUser(mfMouseDownX, mfMouseDownY, fTBO, fPrice, False, oPicture.GetScale(enuPCDChartZone.enuChartZonePrices))
+        Dim oLine As New VTGraphs80.CDrawTrendline With {.LineType = enuGraphType.GRAPHTYPE_ALERT_LINE}
+        oLine.SetPoints(oDP.TBO(0), fPrice, oDP.TBO(oDP.NumRec - 1), fPrice)
+        CType(oView.Chart, IOTGraphManager).AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+        SetChartLineAlert(nWindowID, oLine)
+    End Sub
+
+    ''' <summary>
+    ''' The alert (037's alert manager) of an alert line on a chart: on the line through its points
+    ''' (a support/resistance line at its price), in eight bands for the rule of eighths; the line
+    ''' keeps its id.
+    ''' </summary>
+    Private Sub SetChartLineAlert(ByVal nWindowID As Short, ByVal oGraph As IOTGraph)
+        Dim oData As VTProcess80.CRTData = Nothing
+        If Not moChartData.TryGetValue(nWindowID, oData) Then Exit Sub
+        Dim oDP As IOTDP = CType(moChartViews(nWindowID).Chart, IOTGraph).DataObject
+        Dim afPoints() As Single = CType(oGraph.GetProperties(enuGraphProp.enuGraphPoints), Single())
+        If oGraph.Type = enuGraphType.GRAPHTYPE_ALERT_LINE Then afPoints(3) = afPoints(1)
+        Dim nBand As Short, bAbove As Boolean
+        Dim nAlertID As Integer = ProgramAlertManager.AddTrendlineAlert(oData.Symbol, oData.Country, oData.Exchange, oData.SymbolType, oDP.Periodicity, oDP.Compression, Now,
+                                                                         oDP.ConvertTBOToDate(CInt(afPoints(0)), oDP.Periodicity, oDP.Compression), afPoints(1),
+                                                                         oDP.ConvertTBOToDate(CInt(afPoints(2)), oDP.Periodicity, oDP.Compression), afPoints(3),
+                                                                         CShort(If(oGraph.Type = enuGraphType.GRAPHTYPE_ALERT_EIGHTS, 8, 0)), nBand, bAbove)
+        If nAlertID = 0 Then Exit Sub
+        oGraph.SetProperties(enuTrendlineProp.enuLinePropAlert, nAlertID)
+        Log("Alert {0} of {1} set at {2}", nAlertID, oData.Symbol, afPoints(3))
+    End Sub
+
+    ''' <summary>
+    ''' An alert line just placed on the chart (Draw ... with Alert) gets its alert.
+    ''' </summary>
+    Private Sub SetPlacedLineAlert(ByVal nWindowID As Short)
+        Dim oGraph As IOTGraph = CType(moChartViews(nWindowID).Chart, IOTGraphManager).SelectedGraph
+        If oGraph Is Nothing OrElse oGraph.IsEmpty Then Exit Sub
+        Select Case oGraph.Type
+            Case enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_EIGHTS
+                If Not CBool(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlertEnabled)) Then SetChartLineAlert(nWindowID, oGraph)
+        End Select
     End Sub
 
     ''' <summary>

@@ -10,6 +10,8 @@ Partial Public Class CVTMDIMain
 
     Private ReadOnly moWindows As New Dictionary(Of Short, IWindowInfo)
     Private mbChartsHidden As Boolean
+    ' Where the mouse went down last on a chart window (a double click's place).
+    Private mfMouseDownX, mfMouseDownY As Single
 
     ''' <summary>
     ''' The chart windows that are open, by window id.
@@ -146,12 +148,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub RenderChartView(ByVal oView As CChartView)
         If oView.Window.IsDisposed OrElse oView.Window.ClientSize.Width <= 0 OrElse oView.Window.ClientSize.Height <= 0 Then Exit Sub
-        Dim oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height)
-        Using oGraphics As Graphics = Graphics.FromImage(oImage)
-            oView.Picture.GraphicsObject = oGraphics
-            oView.Picture.Render()
-            oView.Picture.GraphicsObject = Nothing
-        End Using
+        Dim oImage As Bitmap = ChartViewImage(oView)
         ' The image goes on the window once its painting is over: Mono fills the window with its
         ' background after what is drawn while it paints.
         oView.Window.BeginInvoke(New MethodInvoker(Sub()
@@ -163,6 +160,19 @@ Partial Public Class CVTMDIMain
                                                        End Using
                                                    End Sub))
     End Sub
+
+    ''' <summary>
+    ''' The chart of a window rendered into an image of the window's size.
+    ''' </summary>
+    Private Shared Function ChartViewImage(ByVal oView As CChartView) As Bitmap
+        Dim oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height)
+        Using oGraphics As Graphics = Graphics.FromImage(oImage)
+            oView.Picture.GraphicsObject = oGraphics
+            oView.Picture.Render()
+            oView.Picture.GraphicsObject = Nothing
+        End Using
+        Return oImage
+    End Function
 
     ''' <summary>
     ''' Draws every chart window again (after their template changed).
@@ -195,16 +205,24 @@ Partial Public Class CVTMDIMain
         oView.Window.Invalidate()
     End Sub
 
+    ''' <summary>
+    ''' A double click on a chart window goes to its chart at the place of its last click (a graph
+    ''' hit there opens its properties).
+    ''' </summary>
     Public Sub FormDblClick(ByVal nWindowID As Short) Implements IVTMDIMain.FormDblClick
+        Dim oView As CChartView = Nothing
+        If moChartViews.TryGetValue(nWindowID, oView) AndAlso CType(oView.Chart, IOTGraph).DblClick(mfMouseDownX, mfMouseDownY, 0, 0, 0, 0) Then oView.Window.Invalidate()
     End Sub
 
     ''' <summary>
     ''' The mouse and keys of a chart window go to its chart, which is drawn again when it took them.
     ''' </summary>
     Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
+        mfMouseDownX = fX
+        mfMouseDownY = fY
         Dim oView As CChartView = Nothing
         If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseDown(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
-        If nButton = enuMouseButtons.enuRightButton AndAlso Not ShowPlaybackMenu(nWindowID) Then ShowChartMenu(nWindowID, fX, fY)
+        If nButton = enuMouseButtons.enuRightButton AndAlso Not ShowPlaybackMenu(nWindowID) AndAlso Not ShowChartBookMenu(nWindowID, fX, fY) Then ShowChartMenu(nWindowID, fX, fY)
     End Sub
 
     Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove
@@ -214,7 +232,9 @@ Partial Public Class CVTMDIMain
 
     Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
         Dim oView As CChartView = Nothing
-        If moChartViews.TryGetValue(nWindowID, oView) AndAlso oView.Picture.MouseUp(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
+        If Not moChartViews.TryGetValue(nWindowID, oView) Then Exit Sub
+        If oView.Picture.MouseUp(CType(nButton, enuMouseButtons), CType(nShift, enuKeyMasks), fX, fY) Then oView.Window.Invalidate()
+        SetPlacedLineAlert(nWindowID)
     End Sub
 
     Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel

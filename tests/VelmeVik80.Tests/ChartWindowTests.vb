@@ -123,22 +123,65 @@ Partial Public Class ProgramTests
     ''' <summary>
     ''' A right click on the chart opens its menu; the item of the key is clicked and the menu closed.
     ''' </summary>
-    Private Sub ClickChartMenu(ByVal oWindow As Form, ByVal sKey As String)
-        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
-        P.UI(Sub()
-                 Dim oMenu As Object = Member(Of Object)(P.Core, "moChartMenu")
-                 Dim oItem As ToolStripMenuItem = CType(CallByName(oMenu, "Menu", CallType.Get, sKey), ToolStripMenuItem)
-                 GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oItem, New Object() {EventArgs.Empty})
-                 CType(CallByName(oMenu, "Strip", CallType.Get), ContextMenuStrip).Close()
-             End Sub)
+    Private Sub ClickChartMenu(ByVal oWindow As Form, ByVal sKey As String, Optional ByVal nX As Integer = 150, Optional ByVal nY As Integer = 100)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, nX, nY, 0))
+        P.UI(Sub() ChartMenuItemClick(sKey))
+    End Sub
+
+    ''' <summary>
+    ''' The item of the key on the chart menu shown last, enabled, is clicked and the menu closed
+    ''' (on the window thread; a dialog it opens is answered with WithDialog).
+    ''' </summary>
+    Private Sub ChartMenuItemClick(ByVal sKey As String)
+        Dim oMenu As Object = Member(Of Object)(P.Core, "moChartMenu")
+        Dim oItem As ToolStripMenuItem = CType(CallByName(oMenu, "Menu", CallType.Get, sKey), ToolStripMenuItem)
+        Assert.True(oItem.Enabled, sKey & " is disabled")
+        CType(CallByName(oMenu, "Strip", CallType.Get), ContextMenuStrip).Close()
+        GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oItem, New Object() {EventArgs.Empty})
     End Sub
 
     ''' <summary>
     ''' The chart window's own mouse or key event (OnMouseDown and the like), as the window gets it.
     ''' </summary>
     Private Sub WindowEvent(ByVal oWindow As Form, ByVal sMethod As String, ByVal oArgs As EventArgs)
-        P.UI(Sub() GetType(Control).GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {oArgs}))
+        P.UI(Sub() RaiseWindowEvent(oWindow, sMethod, oArgs))
     End Sub
+
+    Private Shared Sub RaiseWindowEvent(ByVal oWindow As Form, ByVal sMethod As String, ByVal oArgs As EventArgs)
+        GetType(Control).GetMethod(sMethod, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oWindow, New Object() {oArgs})
+    End Sub
+
+    ''' <summary>
+    ''' The input box that oOpen shows is answered with the text.
+    ''' </summary>
+    Private Sub AnswerInputBox(ByVal oOpen As Action, ByVal sText As String)
+        WithDialog(oOpen, "Form",
+                   Function(oDialog)
+                       oDialog.Controls.OfType(Of TextBox).Single().Text = sText
+                       oDialog.AcceptButton.PerformClick()
+                       Return True
+                   End Function)
+    End Sub
+
+    ''' <summary>
+    ''' A left drag on the chart from one point to another.
+    ''' </summary>
+    Private Sub DragOnChart(ByVal oWindow As Form, ByVal nX1 As Integer, ByVal nY1 As Integer, ByVal nX2 As Integer, ByVal nY2 As Integer)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, nX1, nY1, 0))
+        WindowEvent(oWindow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, (nX1 + nX2) \ 2, (nY1 + nY2) \ 2, 0))
+        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, nX2, nY2, 0))
+    End Sub
+
+    ''' <summary>
+    ''' The symbol charted again (its graphs come back from the profile), in the window's size.
+    ''' </summary>
+    Private Function ChartAgain(ByVal sSymbol As String) As Form
+        CloseCharts()
+        P.UI(Sub() P.Core.txtSymbolKeyPress(sSymbol))
+        Dim oWindow As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_1"))
+        P.UI(Sub() oWindow.ClientSize = New Size(300, 200))
+        Return oWindow
+    End Function
 
     Private Sub CloseCharts()
         P.UI(Sub() P.Core.mnuWindowCloseAllChartsClick())
@@ -275,16 +318,11 @@ Partial Public Class ProgramTests
         Dim oArea As New Rectangle(0, 60, 264, 115)
         Assert.Equal(0, CountColor(ChartImage(oWindow), LINE_COLOR, oArea))
         ClickChartMenu(oWindow, "mnuSegment")
-        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 150, 160, 0))
-        WindowEvent(oWindow, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 200, 120, 0))
-        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 250, 80, 0))
+        DragOnChart(oWindow, 150, 160, 250, 80)
         ' The line just drawn is the selected graph.
         Assert.True(CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea) > 40)
-        CloseCharts()
 
-        P.UI(Sub() P.Core.txtSymbolKeyPress("TLN"))
-        oWindow = P.UI(Function() Application.OpenForms.Cast(Of Form).Single(Function(o) o.Name = "frmDirectX_1"))
-        P.UI(Sub() oWindow.ClientSize = New Size(300, 200))
+        oWindow = ChartAgain("TLN")
         Dim oImage As Bitmap = ChartImage(oWindow)
         CloseCharts()
         Assert.True(CountColor(oImage, LINE_COLOR, oArea) > 40)
@@ -337,6 +375,182 @@ Partial Public Class ProgramTests
         ' 20 pixels of a scale of about 45 points over 100 pixels: both prices go up alike.
         Assert.True(afShifted(0) - afBefore(0) > 4)
         Assert.Equal(CDbl(afShifted(0) - afBefore(0)), afShifted(1) - afBefore(1), 0.05)
+    End Sub
+
+    ''' <summary>
+    ''' The rows of the area where the colour is on at least nPixels pixels.
+    ''' </summary>
+    Private Shared Function RowsWith(ByVal oImage As Bitmap, ByVal oColor As Color, ByVal oArea As Rectangle, ByVal nPixels As Integer) As Integer
+        Return Enumerable.Range(oArea.Top, oArea.Height).Count(Function(y) CountColor(oImage, oColor, New Rectangle(oArea.Left, y, oArea.Width, 1)) >= nPixels)
+    End Function
+
+    ''' <summary>
+    ''' The chart menu's Fibonacci retracement (a drag: its six levels across to the last bar), text
+    ''' (asked, then a click) and long signal (a click: the buy mark) are drawn by 003's drawings,
+    ''' kept in the profile and drawn again when the symbol is charted anew.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartKeepsAFibonacciRetracementATextAndASignalDrawnOnIt()
+        Dim oWindow As Form = ChartSymbol("ChartDrawings", "DRW", 40)
+        ' Drawn once, the chart places the mouse on its bars and prices.
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuFibonacciRetracement")
+        DragOnChart(oWindow, 40, 170, 120, 70)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 20, 70, 0))
+        AnswerInputBox(Sub() ChartMenuItemClick("mnuTextLabel"), "Top here")
+        DragOnChart(oWindow, 150, 150, 150, 150)
+        ClickChartMenu(oWindow, "mnuLongSignal", 20, 70)
+        DragOnChart(oWindow, 220, 150, 220, 150)
+
+        oWindow = ChartAgain("DRW")
+        Dim oImage As Bitmap = ChartImage(oWindow)
+        CloseCharts()
+        ' The levels (dotted) from the first point's bar on: six rows, none left of it.
+        Assert.Equal(6, RowsWith(oImage, LINE_COLOR, New Rectangle(205, 60, 55, 120), 15))
+        Assert.Equal(0, CountColor(oImage, LINE_COLOR, New Rectangle(0, 60, 30, 115)))
+        ' The text, smoothed: blue shades.
+        Assert.True(Enumerable.Range(150, 60).Sum(Function(x) Enumerable.Range(137, 13).Count(Function(y) oImage.GetPixel(x, y).B > oImage.GetPixel(x, y).G + 60)) > 20)
+        Assert.True(CountColor(oImage, Color.FromArgb(0, 192, 0), New Rectangle(214, 144, 13, 13)) > 10)
+    End Sub
+
+    ''' <summary>
+    ''' A double click on a trend line opens its properties (003 frmGraphProperties): a dotted style
+    ''' draws it with fewer pixels; the chart menu's Properties opens them for the selected line.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartGraphsPropertiesOpenOnADoubleClickAndFromTheMenu()
+        Dim oWindow As Form = ChartSymbol("ChartProperties", "PRP", 40)
+        Dim oArea As New Rectangle(0, 60, 264, 115)
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuSegment")
+        DragOnChart(oWindow, 150, 160, 250, 80)
+        Dim nSolid As Integer = CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea)
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 200, 120, 0))
+        WindowEvent(oWindow, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, 200, 120, 0))
+        WithDialog(Sub() RaiseWindowEvent(oWindow, "OnDoubleClick", EventArgs.Empty), "frmGraphProperties",
+                   Function(oDialog)
+                       oDialog.Controls.OfType(Of ComboBox).Single().SelectedIndex = enuLineStyle.enuLineStyleDot
+                       oDialog.AcceptButton.PerformClick()
+                       Return True
+                   End Function)
+        Dim nDotted As Integer = CountColor(ChartImage(oWindow), SELECTED_COLOR, oArea)
+        Assert.InRange(nDotted, 10, nSolid * 3 \ 4)
+
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 200, 120, 0))
+        Dim sStyle As String = WithDialog(Sub() ChartMenuItemClick("mnuGraphProperties"), "frmGraphProperties",
+                                          Function(oDialog)
+                                              oDialog.CancelButton.PerformClick()
+                                              Return oDialog.Controls.OfType(Of ComboBox).Single().Text
+                                          End Function)
+        CloseCharts()
+        Assert.Equal("Dot", sStyle)
+    End Sub
+
+    ''' <summary>
+    ''' Add Alert on the chart's menu sets a price alert (037's alert manager) at the price clicked,
+    ''' under the last close: it fires when the price falls to it, not above it. Draw Trendline
+    ''' with Alert sets the alert of the line once it is placed; Reset Alert Line on the line takes
+    ''' it off.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartMenuSetsPriceAndLineAlerts()
+        Dim oAlerts As VTBrokerageEngine80.CVTAlertManager = CType(VTUtility80.modUtilityMain.goBrokerManager.AlertManager, VTBrokerageEngine80.CVTAlertManager)
+        Dim oWindow As Form = ChartSymbol("ChartAlerts", "ALR", 40)
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuAddAlert", 230, 110)
+        Dim oAlert As VTBrokerageEngine80.CVTAlert = P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Single(Function(o) o.Symbol = "ALR"))
+        Assert.Equal(oAlert.TrendlinePrice1, oAlert.TrendlinePrice2)
+        Assert.InRange(oAlert.TrendlinePrice1, 105, 135)
+        Assert.False(oAlert.PriceAbove)
+        P.UI(Sub() oAlert.CheckAlert(oAlert.TrendlinePrice1 + 2, Today, oAlert.Mode))
+        Assert.False(oAlert.Fired)
+        P.UI(Sub() oAlert.CheckAlert(oAlert.TrendlinePrice1 - 2, Today, oAlert.Mode))
+        Assert.True(oAlert.Fired)
+
+        ClickChartMenu(oWindow, "mnuAlert")
+        DragOnChart(oWindow, 200, 160, 250, 140)
+        Assert.Equal(2, P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Count(Function(o) o.Symbol = "ALR")))
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 225, 150, 0))
+        Assert.Equal("Reset Alert Line", P.UI(Function() CType(CallByName(Member(Of Object)(P.Core, "moChartMenu"), "Menu", CallType.Get, "mnuSetAsAlertLine"), ToolStripMenuItem).Text))
+        P.UI(Sub() ChartMenuItemClick("mnuSetAsAlertLine"))
+        CloseCharts()
+        Assert.Equal({oAlert.AlertID}, P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Where(Function(o) o.Symbol = "ALR").Select(Function(o) o.AlertID).ToArray()))
+    End Sub
+
+    ''' <summary>
+    ''' The chart menu's panes (one inserted and removed again: the frames of the panes), Print (on
+    ''' this machine without a printer, the chart's image in the temp folder's Charts), Add Color
+    ''' Chart (the chart options on Color Charts), Template Save As (a new template that takes an
+    ''' indicator in a pane of its own), Manage (the chart options over the templates, the new one
+    ''' among them) and the new template applied to a second chart.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartMenuPanesPrintColourChartAndTemplates()
+        Dim oWindow As Form = ChartSymbol("ChartPanes", "PNE", 40)
+        Dim fnFrames As Func(Of Integer) = Function() RowsWith(ChartImage(oWindow), Color.FromArgb(128, 128, 128), New Rectangle(0, 0, 264, 200), 200)
+        Dim nFrames As Integer = fnFrames()
+        ClickChartMenu(oWindow, "mnuPaneInsert")
+        Dim nPane As Integer = fnFrames()
+        Assert.True(nPane > nFrames)
+        ClickChartMenu(oWindow, "mnuPaneSizeEqual")
+        ClickChartMenu(oWindow, "mnuPaneRemove")
+        Assert.Equal(nFrames, fnFrames())
+
+        Dim sPrinted As String = Path.Combine(Path.GetTempPath(), "Charts", "PNE.png")
+        File.Delete(sPrinted)
+        ClickChartMenu(oWindow, "mnuPrint")
+        Using oPrinted As New Bitmap(sPrinted)
+            Assert.True(CountColor(oPrinted, UP_COLOR, New Rectangle(0, 60, 264, 115)) > 100)
+        End Using
+        File.Delete(sPrinted)
+
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+        Assert.Equal("tabColorCharts", WithDialog(Sub() ChartMenuItemClick("mnuColorChart"), "frmChartOptions",
+                                                  Function(oDialog)
+                                                      oDialog.Close()
+                                                      Return Member(Of TabControl)(oDialog, "tabsMain").SelectedTab.Name
+                                                  End Function))
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+        AnswerInputBox(Sub() ChartMenuItemClick("mnuTemplateSaveAs"), "With BOP")
+        ClickChartMenu(oWindow, "mnuAddIndicator|VTIndi80.CBalanceOfPower")
+        Assert.Equal(nPane, fnFrames())
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+        Dim sTemplates As String = WithDialog(Sub() ChartMenuItemClick("mnuTemplateManage"), "frmChartOptions",
+                                              Function(oDialog)
+                                                  oDialog.Close()
+                                                  Return String.Join("|", CType(Member(Of Object)(oDialog, "cmbTemplates").Nodes, TreeNodeCollection)(0).Nodes.Cast(Of TreeNode).Select(Function(o) o.Text))
+                                              End Function)
+        Assert.Contains("With BOP", sTemplates)
+
+        oWindow = ChartAgain("PNE")
+        Assert.Equal(nFrames, fnFrames())
+        ClickChartMenu(oWindow, "mnuTemplateApply|With BOP")
+        Dim nApplied As Integer = fnFrames()
+        CloseCharts()
+        Assert.Equal(nPane, nApplied)
+    End Sub
+
+    ''' <summary>
+    ''' A right click on the chart's title row opens the chart window's chart book menu; its New
+    ''' Page adds a page to the book, and Add Layout puts the chart's layout on it.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartBookMenuOpensOnTheChartsTitleAndMakesAPage()
+        Dim oWindow As Form = ChartSymbol("ChartBook", "BOK", 20)
+        ChartImage(oWindow)
+        Dim nPages As Integer = P.UI(Function() CType(Member(Of Object)(P.Core, "moBook")?.Pages.Count, Integer?).GetValueOrDefault())
+        WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 100, 8, 0))
+        Assert.True(P.UI(Function() Member(Of ContextMenuStrip)(oWindow, "mnuPopupChartBook").Visible))
+        For Each sItem As String In {"mnuPopupChartBookNewPage", "mnuPopupChartBookAdd"}
+            P.UI(Sub()
+                     Member(Of ContextMenuStrip)(oWindow, "mnuPopupChartBook").Close()
+                     GetType(ToolStripItem).GetMethod("OnClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(Member(Of ToolStripMenuItem)(oWindow, sItem), New Object() {EventArgs.Empty})
+                 End Sub)
+        Next
+        Dim oBook As Object = Member(Of Object)(P.Core, "moBook")
+        CloseCharts()
+        Assert.Equal(nPages + 1, CInt(oBook.Pages.Count))
+        Assert.StartsWith("BOK|", CStr(oBook.CurrentPage.Layouts(0)))
     End Sub
 
 End Class
