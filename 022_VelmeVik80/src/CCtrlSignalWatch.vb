@@ -10,9 +10,16 @@ Public Class CCtrlSignalWatch
     Inherits MarshalByRefObject
     Implements IOTSignalWatch
 
+    ''' <summary>
+    ''' The core's answer, or its exception as the core threw it (Mono's Invoke wraps it).
+    ''' </summary>
     Private Function OnWindow(Of T)(ByVal fnCall As Func(Of IOTSignalWatch, T)) As T
         Dim oMain As Control = Application.OpenForms.OfType(Of mdiMain)().First()
-        Return CType(oMain.Invoke(fnCall, CType(goConverted, IOTSignalWatch)), T)
+        Try
+            Return CType(oMain.Invoke(fnCall, CType(goConverted, IOTSignalWatch)), T)
+        Catch ex As Reflection.TargetInvocationException
+            Throw ex.InnerException
+        End Try
     End Function
 
     Private Sub OnWindow(ByVal oCall As Action(Of IOTSignalWatch))

@@ -23,6 +23,8 @@ Partial Public Class ProgramTests
         oWatch.RunAutoMode(1, {"Remote"}, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked)
         Assert.Contains("[Process] Analysis of 2 symbols done.", LogText())
         Assert.Equal(P.ProfilePath("Remote"), oWatch.ProfileName)
+        ' What the core refuses reaches the client as the core's exception.
+        Assert.Throws(Of NotSupportedException)(Sub() oWatch.SetDataSettings(IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuChecked))
     End Sub
 
 End Class
