@@ -801,6 +801,19 @@ Partial Friend Class frmChartOptions
         Return tdbPanes.Row
     End Function
 
+    ''' <summary>
+    ''' The rule buttons (edit, delete, move) work on a selected rule row, as the grid's popup does.
+    ''' </summary>
+    Private Sub moGridPanes_SelectionChanged() Handles moGridPanes.SelectionChanged
+        Dim nZone As enuPCDChartZone
+        Dim sArea As String = String.Empty
+        Dim nPriority As Integer
+        Dim bRule As Boolean = tdbPanes.SelectedRows.Count > 0 AndAlso RowRule(tdbPanes.SelectedRows(0), nZone, sArea, nPriority) AndAlso nPriority > 0
+        For Each cmdRule As Button In New Button() {cmdPaneEditRule, cmdPaneDeleteRule, cmdPaneMoveUpRule, cmdPaneMoveDownRule}
+            cmdRule.Enabled = bRule
+        Next
+    End Sub
+
     Private Sub cmdPaneAddRule_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdPaneAddRule.Click, muiAddColorChartRule.Click
         AddEditRule(SelectedPaneRow(), True, String.Empty)
     End Sub

@@ -1,0 +1,86 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+
+''' <summary>
+''' Edit > Chart Options through the running program: the settings of its tabs reach the dialog's
+''' buttons and the chart.
+''' </summary>
+Partial Public Class ProgramTests
+
+    ''' <summary>
+    ''' Edit > Chart Options, open (on the default template) until oWork has run on it; Close then
+    ''' applies and saves.
+    ''' </summary>
+    Private Sub WithChartOptions(ByVal oWork As Action(Of Form))
+        P.Main.BeginInvoke(New MethodInvoker(Sub() P.Core.mnuEditChartOptionsClick()))
+        Dim oDialog As Form = WaitForForm("frmChartOptions")
+        Try
+            oWork(oDialog)
+        Finally
+            P.UI(Sub() Member(Of Button)(oDialog, "cmdClose").PerformClick())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The dialog's tab that the user clicks (its buttons work only on the tab shown).
+    ''' </summary>
+    Private Sub ShowTab(ByVal oDialog As Form, ByVal sTab As String)
+        Dim oTab As TabPage = Member(Of TabPage)(oDialog, sTab)
+        CType(oTab.Parent, TabControl).SelectedTab = oTab
+    End Sub
+
+    Private Shared Function AllControls(ByVal oParent As Control) As IEnumerable(Of Control)
+        Return oParent.Controls.Cast(Of Control).SelectMany(Function(o) {o}.Concat(AllControls(o)))
+    End Function
+
+    Private Sub EnterColorRule(ByVal oDialog As Form, ByVal sButton As String, ByVal sRule As String)
+        Dim oButton As Button = Member(Of Button)(oDialog, sButton)
+        WithDialog(Sub() oButton.PerformClick(), "Form",
+                   Function(oBox)
+                       oBox.Controls.OfType(Of TextBox).Single().Text = sRule
+                       oBox.Controls.OfType(Of Button).First().PerformClick()
+                       Return True
+                   End Function)
+        WithDialog(Sub()
+                   End Sub, "DialogForm",
+                   Function(oColors)
+                       AllControls(oColors).OfType(Of Button).First(Function(o) o.Text = "OK").PerformClick()
+                       Return True
+                   End Function)
+    End Sub
+
+    ''' <summary>
+    ''' Color Charts tab: a rule selected enables its buttons, which move, edit and delete it.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsColorChartsTabColoursTheBarsByItsRules()
+        WithChartOptions(
+            Sub(oDialog)
+                P.UI(Sub() ShowTab(oDialog, "tabColorCharts"))
+                EnterColorRule(oDialog, "cmdPaneAddRule", "Close > Open")
+                EnterColorRule(oDialog, "cmdPaneAddRule", "Close > 120")
+                Dim oArea As VTCore80.CColorPaneArea = P.UI(Function() Member(Of VTCore80.CChartTemplate)(oDialog, "Template").ColorChart(0).Area(0))
+                Dim fnRules As Func(Of String) = Function() P.UI(Function() String.Join("|", Enumerable.Range(0, oArea.NumRules).Select(Function(i) oArea.Rule(i))))
+                Assert.Equal("Close > Open|Close > 120", fnRules())
+                Dim asButtons() As String = {"cmdPaneEditRule", "cmdPaneDeleteRule", "cmdPaneMoveUpRule", "cmdPaneMoveDownRule"}
+                Assert.False(P.UI(Function() asButtons.Any(Function(s) Member(Of Button)(oDialog, s).Enabled)))
+                ' The grid's rows: Price, Bars, the two rules.
+                P.UI(Sub() Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(3))
+                Assert.True(P.UI(Function() asButtons.All(Function(s) Member(Of Button)(oDialog, s).Enabled)))
+                P.UI(Sub() Member(Of Button)(oDialog, "cmdPaneMoveUpRule").PerformClick())
+                Assert.Equal("Close > 120|Close > Open", fnRules())
+                EnterColorRule(oDialog, "cmdPaneEditRule", "Close > 130")
+                Assert.Equal("Close > 130|Close > Open", fnRules())
+                P.UI(Sub() Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick())
+                Assert.Equal("Close > Open", fnRules())
+                ' The row before the deleted one (the area's title) is selected: no rule.
+                Assert.False(P.UI(Function() Member(Of Button)(oDialog, "cmdPaneDeleteRule").Enabled))
+                P.UI(Sub()
+                         Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(2)
+                         Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick()
+                     End Sub)
+                Assert.Equal("", fnRules())
+            End Sub)
+    End Sub
+
+End Class
