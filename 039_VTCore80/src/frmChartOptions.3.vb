@@ -664,7 +664,7 @@ Partial Friend Class frmChartOptions
 
     End Sub
 
-    Private Sub TradesCheckbox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkPlotVotedSignals.CheckedChanged
+    Private Sub TradesCheckbox_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkPlotVotedSignals.CheckedChanged, chkShowAllReinforcedSignals.CheckedChanged, chkShowEntryDelays.CheckedChanged, chkShowExitDelays.CheckedChanged, chkShowExitCodes.CheckedChanged, chkShowStops.CheckedChanged
         Const sPROC_NAME As String = "TradesCheckbox_CheckedChanged"
         'updates when clicked
         Dim sLastError As String = String.Empty

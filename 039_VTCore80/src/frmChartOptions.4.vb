@@ -652,6 +652,10 @@ Partial Friend Class frmChartOptions
         EditStop()
     End Sub
 
+    Private Sub moGridStops_SelectionChanged() Handles moGridStops.SelectionChanged
+        UpdateTradesTab()
+    End Sub
+
     Private Sub cmdEditFulcrum_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdEditFulcrum.Click
         EditFulcrum()
     End Sub

@@ -29,6 +29,39 @@ Partial Public Class ProgramTests
         CType(oTab.Parent, TabControl).SelectedTab = oTab
     End Sub
 
+    ''' <summary>
+    ''' Trades tab: ticking Plot Stops on Chart and picking a stop enables Edit at once, which opens
+    ''' the stop's line settings.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsTradesTabEditsAStopRightAfterShowStopsIsTicked()
+        WithChartOptions(
+            Sub(oDialog)
+                Dim cmdEditStop As Button = Member(Of Button)(oDialog, "cmdEditStop")
+                Dim chkShowStops As CheckBox = Member(Of CheckBox)(oDialog, "chkShowStops")
+                Assert.False(P.UI(Function() chkShowStops.Checked OrElse cmdEditStop.Enabled))
+                P.UI(Sub()
+                         ShowTab(oDialog, "tabTrades")
+                         chkShowStops.Checked = True
+                         Dim dtStops As DataTable = Member(Of DataTable)(oDialog, "mdtStops")
+                         Member(Of VTUtility80.CGrid)(oDialog, "moGridStops").SelectRow(dtStops.Rows.IndexOf(dtStops.Select("Stop LIKE '%FixedLoss'")(0)))
+                     End Sub)
+                Assert.True(P.UI(Function() cmdEditStop.Enabled))
+                Dim sTitle As String = WithDialog(Sub() cmdEditStop.PerformClick(), "frmPlottable",
+                                                  Function(oStop)
+                                                      oStop.Close()
+                                                      Return oStop.Text
+                                                  End Function)
+                Assert.Contains("Fixed", sTitle)
+                P.UI(Sub() chkShowStops.Checked = False)
+                Assert.False(P.UI(Function() cmdEditStop.Enabled))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A colour chart rule button of the dialog clicked: its criteria box takes sRule, then its colour
+    ''' dialog is answered OK (blue, the colour a new rule starts with).
+    ''' </summary>
     Private Shared Function AllControls(ByVal oParent As Control) As IEnumerable(Of Control)
         Return oParent.Controls.Cast(Of Control).SelectMany(Function(o) {o}.Concat(AllControls(o)))
     End Function
