@@ -12,6 +12,13 @@ Public Class CVBASetupRule
 
     Private ReadOnly moScript As CVBAScript
 
+    ''' <summary>The binding to the compiled rule (a colour chart rule runs it its own way).</summary>
+    Friend ReadOnly Property Script() As CVBAScript
+        Get
+            Return moScript
+        End Get
+    End Property
+
     ''' <summary>sName is the rule's function name (its file name without extension).</summary>
     Public Sub New(ByVal sName As String)
         msName = sName

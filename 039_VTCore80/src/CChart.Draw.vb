@@ -394,6 +394,7 @@ Partial Public Class CChart
         End If
 
         moPicture.EnableBuffer(mlBarBuffer, True, mlBarScale)
+        ApplyColorChart()
         Dim nLines As Integer
         For nRec As Integer = 0 To lNumRec - 1
             anNumLines(nRec) = nLines
@@ -416,7 +417,7 @@ Partial Public Class CChart
         Select Case mnChartType
             Case enuChartType.eCandleStick
                 moPicture.Line(enuBoxType.enuBoxLine, fX, afLow(nRec), fX, afHigh(nRec), CInt(IIf(bUp, mlColorBarEdgeUp, mlColorBarEdgeDown)))
-                moPicture.Line(enuBoxType.enuBoxSolidBox, fX - BAR_HALF_WIDTH, afOpen(nRec), fX + BAR_HALF_WIDTH, afClose(nRec), CInt(IIf(bUp, mlColorPriceUpBar, mlColorPriceDownBar)))
+                moPicture.Line(enuBoxType.enuBoxSolidBox, fX - BAR_HALF_WIDTH, afOpen(nRec), fX + BAR_HALF_WIDTH, afClose(nRec), RuleColor(manRuleBarColors, nRec, CInt(IIf(bUp, mlColorPriceUpBar, mlColorPriceDownBar))))
                 moPicture.Line(enuBoxType.enuBoxBox, fX - BAR_HALF_WIDTH, afOpen(nRec), fX + BAR_HALF_WIDTH, afClose(nRec), CInt(IIf(bUp, mlColorBarEdgeUp, mlColorBarEdgeDown)))
                 Return 3
             Case enuChartType.ePoint_End
@@ -424,7 +425,7 @@ Partial Public Class CChart
                 moPicture.Line(enuBoxType.enuBoxLine, alTBO(nRec - 1), afClose(nRec - 1), fX, afClose(nRec), mlColorPriceUpBar)
                 Return 1
             Case Else
-                Dim lColor As Integer = CInt(IIf(bUp, mlColorPriceUpBar, mlColorPriceDownBar))
+                Dim lColor As Integer = RuleColor(manRuleBarColors, nRec, CInt(IIf(bUp, mlColorPriceUpBar, mlColorPriceDownBar)))
                 moPicture.Line(enuBoxType.enuBoxLine, fX, afLow(nRec), fX, afHigh(nRec), lColor)
                 moPicture.Line(enuBoxType.enuBoxLine, fX - BAR_HALF_WIDTH, afOpen(nRec), fX, afOpen(nRec), lColor)
                 moPicture.Line(enuBoxType.enuBoxLine, fX, afClose(nRec), fX + BAR_HALF_WIDTH, afClose(nRec), lColor)
@@ -452,7 +453,7 @@ Partial Public Class CChart
     End Sub
 
     Private Sub DrawVolumeBar(ByVal nRec As Integer, ByRef alTBO() As Integer, ByRef afVolume() As Single, ByRef afOpen() As Single, ByRef afClose() As Single)
-        Dim lColor As Integer = CInt(IIf(afClose(nRec) >= afOpen(nRec), mlColorVolumeUp, mlColorVolumeDown))
+        Dim lColor As Integer = RuleColor(manRuleVolumeColors, nRec, CInt(IIf(afClose(nRec) >= afOpen(nRec), mlColorVolumeUp, mlColorVolumeDown)))
         moPicture.Line(enuBoxType.enuBoxSolidBox, alTBO(nRec) - BAR_HALF_WIDTH, 0, alTBO(nRec) + BAR_HALF_WIDTH, afVolume(nRec), lColor)
     End Sub
 

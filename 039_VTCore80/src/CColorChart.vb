@@ -96,6 +96,72 @@ Public Class CColorChart
         Return True
     End Function
 
+#Region "Bar colours"
+
+    ' The rules as the script IDE built them, by their criteria.
+    Private ReadOnly mcolBuilt As New Dictionary(Of String, VTVBA80.CVBAColorChartRule)
+
+    ''' <summary>
+    ''' The colour of each bar of oDP by the rules of the zone's pane (the first of an area's rules,
+    ''' in order of priority, that holds on the bar), -1 where none holds.
+    ''' </summary>
+    Friend Function BarColors(ByVal nZone As enuPCDChartZone, ByVal oDP As CNSDPBase) As Integer()
+        Dim nPaneIndex As Integer
+        Dim oPane As CColorPane = FindPane(nZone, nPaneIndex)
+        Dim anColors() As Integer = Enumerable.Repeat(-1, oDP.NumRec).ToArray()
+        BuildRules()
+        Dim oIndicators As New VTIndi80.CIndicatorLib
+        For nArea As Integer = 0 To oPane.NumAreas - 1
+            Dim oArea As CColorPaneArea = oPane.Area(nArea)
+            For nRule As Integer = oArea.NumRules - 1 To 0 Step -1
+                Dim abHolds() As Boolean = mcolBuilt(oArea.Rule(nRule)).EvaluateAll(oDP, oIndicators)
+                If abHolds Is Nothing Then Continue For
+                For nRec As Integer = 0 To Math.Min(abHolds.Length, anColors.Length) - 1
+                    If abHolds(nRec) Then anColors(nRec) = oArea.RuleColor(nRule)
+                Next
+            Next
+        Next
+        Return anColors
+    End Function
+
+    ''' <summary>
+    ''' Builds the rules (a colour chart script "Return criteria" each, in the template's project of
+    ''' AppPath\VBA\ColorCharts) with the script IDE when one is not built yet; a rule that doesn't
+    ''' build holds nowhere, and its errors are logged.
+    ''' </summary>
+    Private Sub BuildRules()
+        Dim colRules As List(Of String) = mcolPanes.SelectMany(Function(o) Enumerable.Range(0, o.NumAreas).Select(Function(n) o.Area(n))).SelectMany(Function(o) Enumerable.Range(0, o.NumRules).Select(Function(n) o.Rule(n))).Distinct().ToList()
+        If colRules.All(Function(s) mcolBuilt.ContainsKey(s)) Then Exit Sub
+
+        For Each oRule As VTVBA80.CVBAColorChartRule In mcolBuilt.Values
+            oRule.Dispose()
+        Next
+        mcolBuilt.Clear()
+        Dim sProject As String = VTVBA80.CIDE.MakeValidUniqueVBAIdentifier(moTemplate.Name)
+        Dim sFolder As String = IO.Path.Combine(AppPath(), "VBA", "ColorCharts", sProject)
+        If IO.Directory.Exists(sFolder) Then IO.Directory.Delete(sFolder, True)
+        For i As Integer = 0 To colRules.Count - 1
+            VTVBA80.CIDE.SaveScript(enumVBAScriptType.enuColorCharts, sProject, RuleName(sProject, i), "#ColorCharts" & vbCrLf & "Return " & colRules(i).Replace(vbCrLf, " "), True)
+        Next
+        If VTVBA80.goIDE Is Nothing Then
+            Dim oIDE As New VTVBA80.CIDE
+        End If
+        If Not VTVBA80.goIDE.GlobalCompiled() Then VTVBA80.goIDE.InitCompileGlobals()
+        Dim sErrors As String = ""
+        If Not VTVBA80.goIDE.Compile(enuVBACompileProject.enuColorChartsTempl, sProject, False, False, True, False, Nothing, sErrors) Then
+            Log("[Color chart] The rules of template " & moTemplate.Name & " did not build: " & sErrors)
+        End If
+        For i As Integer = 0 To colRules.Count - 1
+            mcolBuilt(colRules(i)) = New VTVBA80.CVBAColorChartRule(RuleName(sProject, i))
+        Next
+    End Sub
+
+    Private Shared Function RuleName(ByVal sProject As String, ByVal nRule As Integer) As String
+        Return "ColorChart" & sProject & "_" & nRule
+    End Function
+
+#End Region
+
     Friend Sub CopyFrom(ByVal oSource As CColorChart)
         For i As Integer = 0 To mcolPanes.Count - 1
             mcolPanes(i).CopyFrom(oSource.mcolPanes(i))

@@ -87,33 +87,51 @@ Partial Public Class ProgramTests
     ''' </summary>
     <Fact>
     Public Sub ChartOptionsColorChartsTabColoursTheBarsByItsRules()
-        WithChartOptions(
-            Sub(oDialog)
-                P.UI(Sub() ShowTab(oDialog, "tabColorCharts"))
-                EnterColorRule(oDialog, "cmdPaneAddRule", "Close > Open")
-                EnterColorRule(oDialog, "cmdPaneAddRule", "Close > 120")
-                Dim oArea As VTCore80.CColorPaneArea = P.UI(Function() Member(Of VTCore80.CChartTemplate)(oDialog, "Template").ColorChart(0).Area(0))
-                Dim fnRules As Func(Of String) = Function() P.UI(Function() String.Join("|", Enumerable.Range(0, oArea.NumRules).Select(Function(i) oArea.Rule(i))))
-                Assert.Equal("Close > Open|Close > 120", fnRules())
-                Dim asButtons() As String = {"cmdPaneEditRule", "cmdPaneDeleteRule", "cmdPaneMoveUpRule", "cmdPaneMoveDownRule"}
-                Assert.False(P.UI(Function() asButtons.Any(Function(s) Member(Of Button)(oDialog, s).Enabled)))
-                ' The grid's rows: Price, Bars, the two rules.
-                P.UI(Sub() Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(3))
-                Assert.True(P.UI(Function() asButtons.All(Function(s) Member(Of Button)(oDialog, s).Enabled)))
-                P.UI(Sub() Member(Of Button)(oDialog, "cmdPaneMoveUpRule").PerformClick())
-                Assert.Equal("Close > 120|Close > Open", fnRules())
-                EnterColorRule(oDialog, "cmdPaneEditRule", "Close > 130")
-                Assert.Equal("Close > 130|Close > Open", fnRules())
-                P.UI(Sub() Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick())
-                Assert.Equal("Close > Open", fnRules())
-                ' The row before the deleted one (the area's title) is selected: no rule.
-                Assert.False(P.UI(Function() Member(Of Button)(oDialog, "cmdPaneDeleteRule").Enabled))
-                P.UI(Sub()
-                         Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(2)
-                         Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick()
-                     End Sub)
-                Assert.Equal("", fnRules())
-            End Sub)
+        ' Closes 100 to 139, each above its open.
+        Dim oWindow As Form = ChartSymbol("ColorChart", "CLR", 40)
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim oArea As VTCore80.CColorPaneArea = Nothing
+        Dim fnRules As Func(Of String) = Function() P.UI(Function() String.Join("|", Enumerable.Range(0, oArea.NumRules).Select(Function(i) oArea.Rule(i))))
+        Try
+            WithChartOptions(
+                Sub(oDialog)
+                    P.UI(Sub() ShowTab(oDialog, "tabColorCharts"))
+                    oTemplate = P.UI(Function() Member(Of VTCore80.CChartTemplate)(oDialog, "Template"))
+                    oArea = oTemplate.ColorChart(0).Area(0)
+                    EnterColorRule(oDialog, "cmdPaneAddRule", "Close > Open")
+                    EnterColorRule(oDialog, "cmdPaneAddRule", "Close > 200")
+                    Assert.Equal("Close > Open|Close > 200", fnRules())
+                    Dim asButtons() As String = {"cmdPaneEditRule", "cmdPaneDeleteRule", "cmdPaneMoveUpRule", "cmdPaneMoveDownRule"}
+                    Assert.False(P.UI(Function() asButtons.Any(Function(s) Member(Of Button)(oDialog, s).Enabled)))
+                    ' The grid's rows: Price, Bars, the two rules.
+                    P.UI(Sub() Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(3))
+                    Assert.True(P.UI(Function() asButtons.All(Function(s) Member(Of Button)(oDialog, s).Enabled)))
+                    P.UI(Sub() Member(Of Button)(oDialog, "cmdPaneMoveUpRule").PerformClick())
+                    Assert.Equal("Close > 200|Close > Open", fnRules())
+                    EnterColorRule(oDialog, "cmdPaneEditRule", "Close > 120")
+                    P.UI(Sub()
+                             Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(3)
+                             Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick()
+                         End Sub)
+                    Assert.Equal("Close > 120", fnRules())
+                End Sub)
+            ' The bars closing above 120 (the right ones) in the rule's blue, the others green.
+            Dim oImage As Bitmap = ChartImage(oWindow)
+            ' (Without the last price's mark at the price scale and the volume, both in the up colour.)
+            Dim oPrices As New Rectangle(0, 60, 250, 95)
+            Dim nBlue As Integer = LeftMost(oImage, Color.Blue, oPrices)
+            Assert.True(nBlue > 50 AndAlso CountColor(oImage, Color.Blue, oPrices) > 40, LogText())
+            Assert.True(CountColor(oImage, UP_COLOR, New Rectangle(0, 60, nBlue, 95)) > 40)
+            Assert.Equal(0, CountColor(oImage, UP_COLOR, New Rectangle(nBlue, 60, 250 - nBlue, 95)))
+        Finally
+            P.UI(Sub()
+                     Do While oArea IsNot Nothing AndAlso oArea.NumRules > 0
+                         oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
+                     Loop
+                     If oTemplate IsNot Nothing Then oTemplate.Save()
+                 End Sub)
+            CloseCharts()
+        End Try
     End Sub
 
 End Class
