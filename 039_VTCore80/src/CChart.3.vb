@@ -792,6 +792,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
 
                 DrawFibonacciLevels()
                 DrawTradeScope(moTemplate.TradeScope, moTemplate.SymbolTradeScope, moTemplate.TradeScopeLowColor, moTemplate.TradeScopeMiddleColor, moTemplate.TradeScopeHighColor, moTemplate.TradeScopeLowColorValue, moTemplate.TradeScopeMiddleColorValue, moTemplate.TradeScopeHighColorValue)
+                DrawTargets()
             End If
             ' The flags are cleared even when the size guard above skipped all drawing.
             mbDirty = False
@@ -946,6 +947,7 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
         moPicture.DrawBuffer(mlGraphBuffer)
         moPicture.DrawBuffer(mlFibonacciBuffer)
         moPicture.DrawBuffer(mlTradeScopeBuffer)
+        DrawTargetsBuffer()
         moPicture.DrawBuffer(mlInformationLinkBuffer)
         goBrokerManager.DrawBuffers(msChartID)
     End Sub

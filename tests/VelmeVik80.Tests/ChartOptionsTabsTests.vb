@@ -134,4 +134,86 @@ Partial Public Class ProgramTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Targets tab: ticked, Plot Cycles draws the cycles between the pivots (fewer with fewer sub
+    ''' cycles or the directional ones, none when no turn is as large as the pivot sensitivity), Plot
+    ''' Projection the next cycle and Plot Rule of Eights the eighths levels; unticked they go. The
+    ''' dynamic target's targets, stop levels and time projection (licence DynamicTarget, refused
+    ''' here) are not drawn; its drawing, called past the check, shows them.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsTargetsTabDrawsItsSettingsOnTheChart()
+        Dim oCycle As Color = Color.FromArgb(255, 0, 255), oProjection As Color = Color.FromArgb(192, 0, 192), oEighths As Color = Color.FromArgb(192, 192, 0)
+        Dim oTarget As Color = Color.FromArgb(0, 128, 255), oStop As Color = Color.FromArgb(255, 128, 0), oTime As Color = Color.FromArgb(0, 128, 128)
+        ' A wave of closes 90 to 110 (about 25 bars a period), the last pivot a low 15 bars before the end, the next high due.
+        Dim oWindow As Form = ChartSymbol("Targets", "TGT", 84, Function(i) CSng(100 + 10 * Math.Sin(i / 4.0)))
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim fnSet As Action(Of Action(Of Form)) = Sub(oSet) WithChartOptions(Sub(oDialog)
+                                                                                 oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                                                 P.UI(Sub()
+                                                                                          ShowTab(oDialog, "tabTargets")
+                                                                                          oSet(oDialog)
+                                                                                      End Sub)
+                                                                             End Sub)
+        Dim fnCounts As Func(Of Color(), Integer()) = Function(aoColors)
+                                                          Dim oImage As Bitmap = ChartImage(oWindow)
+                                                          Return aoColors.Select(Function(o) CountColor(oImage, o, New Rectangle(0, 60, 264, 100))).ToArray()
+                                                      End Function
+        Try
+            Assert.Equal({0, 0, 0}, fnCounts({oCycle, oProjection, oEighths}))
+            fnSet(Sub(oDialog)
+                      For Each sBox As String In {"chkPlotCycles", "chkPlotCycleProjection", "chkPlotRuleOfEigths"}
+                          Member(Of CheckBox)(oDialog, sBox).Checked = True
+                      Next
+                  End Sub)
+            Dim anAll() As Integer = fnCounts({oCycle, oProjection, oEighths})
+            Assert.True(anAll(0) > 40 AndAlso anAll(1) > 5 AndAlso anAll(2) > 500, String.Join(",", anAll))
+            fnSet(Sub(oDialog) Member(Of TextBox)(oDialog, "txtCycles").Text = "1")
+            Dim nOne As Integer = fnCounts({oCycle})(0)
+            Assert.True(nOne > 5 AndAlso nOne < anAll(0), nOne & " of " & anAll(0))
+            fnSet(Sub(oDialog)
+                      Member(Of TextBox)(oDialog, "txtCycles").Text = "3"
+                      Member(Of RadioButton)(oDialog, "optDirectionalCycles").Checked = True
+                  End Sub)
+            Dim nDirectional As Integer = fnCounts({oCycle})(0)
+            Assert.True(nDirectional > 5 AndAlso nDirectional < anAll(0), nDirectional & " of " & anAll(0))
+            fnSet(Sub(oDialog) Member(Of TextBox)(oDialog, "txtPivotSensitivity").Text = "100")
+            Assert.Equal({0, 0, 0}, fnCounts({oCycle, oProjection, oEighths}))
+            fnSet(Sub(oDialog)
+                      Member(Of TextBox)(oDialog, "txtPivotSensitivity").Text = "3"
+                      For Each sBox As String In {"chkPlotCycles", "chkPlotCycleProjection", "chkPlotRuleOfEigths"}
+                          Member(Of CheckBox)(oDialog, sBox).Checked = False
+                      Next
+                  End Sub)
+            Assert.Equal({0, 0, 0}, fnCounts({oCycle, oProjection, oEighths}))
+
+            ' The dynamic target, automatic: up after the last low, down after a high.
+            fnSet(Sub(oDialog)
+                      Member(Of RadioButton)(oDialog, "optDTAuto").Checked = True
+                      For Each sBox As String In {"chkTarget1", "chkPlotWithStopLevels", "chkShowTimeProjection"}
+                          Member(Of CheckBox)(oDialog, sBox).Checked = True
+                      Next
+                  End Sub)
+            Assert.Equal({0, 0, 0}, fnCounts({oTarget, oStop, oTime}))
+            P.UI(Sub()
+                     Dim oChart As Object = Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).First(Function(o) o.Window Is oWindow).Chart
+                     oChart.GetType().GetMethod("DrawDynamicTarget", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, Nothing)
+                 End Sub)
+            Dim anTarget() As Integer = fnCounts({oTarget, oStop, oTime})
+            Assert.True(anTarget.All(Function(n) n > 40), String.Join(",", anTarget))
+            fnSet(Sub(oDialog) Member(Of RadioButton)(oDialog, "optDTNone").Checked = True)
+            Assert.Equal({0, 0, 0}, fnCounts({oTarget, oStop, oTime}))
+        Finally
+            P.UI(Sub()
+                     With oTemplate
+                         .PlotCycles = False : .PlotCycleProjection = False : .PlotRuleOfEights = False : .AllCycles = True
+                         .Cycles = 3 : .PivotSensitivity = 3 : .TargetMode = VTBase80.enuTargetMode.enuNone
+                         .PlotWithStopLevels = False : .ShowTimeProjection = False
+                         .Save()
+                     End With
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
 End Class

@@ -41,11 +41,11 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' A profile with the symbol and its bars; the chart window (300 x 200 inside) charts it as the
+    ''' A profile with the symbol and its bars (closes by fnClose); the chart window (300 x 200 inside) charts it as the
     ''' symbol box does.
     ''' </summary>
-    Private Function ChartSymbol(ByVal sProfile As String, ByVal sSymbol As String, ByVal nBars As Integer) As Form
-        WriteDailyBars(sSymbol, nBars)
+    Private Function ChartSymbol(ByVal sProfile As String, ByVal sSymbol As String, ByVal nBars As Integer, Optional ByVal fnClose As Func(Of Integer, Single) = Nothing) As Form
+        WriteDailyBars(sSymbol, nBars, fnClose)
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
         P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
         P.UI(Sub() P.Core.txtSymbolKeyPress(sSymbol.ToLower()))
