@@ -546,8 +546,89 @@ Public Class CTradePlanManager
     Private Sub DestroyPlot(ByVal sChartID As String) Implements ITradePlanManager.DestroyPlot
         If sChartID IsNot Nothing Then mcolCharts.Remove(sChartID)
     End Sub
+    ''' <summary>The client's portfolio is processed: each plan goes on (ProcessPlan).</summary>
     Private Sub ProcessTradePlans(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements ITradePlanManager.ProcessTradePlans
+        For Each oApplied As CAppliedPlan In mcolPlans.ToArray
+            ProcessPlan(oApplied, nPeriodicity, nCompression)
+        Next
     End Sub
+
+    ''' <summary>
+    ''' An applied plan goes on on its symbol's latest bar, by the rules of the strategy block's
+    ''' plans (018 CBlockTradePlans): the plan's orders the client filled are marked (with the bar
+    ''' they filled on, else their time); then its current step's conditions are tested, and the
+    ''' first that holds (each at most once) takes the plan to its next step (0 completes it), whose
+    ''' conditions are tested in turn. A completed plan whose position is closed is taken off.
+    ''' </summary>
+    Private Sub ProcessPlan(ByVal oApplied As CAppliedPlan, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+        Dim oPlan As CTradePlan = oApplied.Plan
+        Dim bChanged As Boolean
+        If moBrokerClient Is Nothing OrElse moDataManager Is Nothing Then Exit Sub
+        Dim oDP As CNSDPBase = moDataManager.GetDP(oApplied.Symbol, oApplied.Country, oApplied.Exchange, oApplied.SymbolType, nPeriodicity, nCompression)
+        If oDP Is Nothing OrElse oDP.NumRec = 0 Then Exit Sub
+        For Each oOrder As ITradePlanOrder In oPlan.AllOrders.FindAll(Function(o) o.OrderSubmitted AndAlso Not o.OrderFilled)
+            Dim oFill As IOrder = moBrokerClient.HistOrderCollection.OrderByToken(oOrder.OrderToken)
+            If oFill Is Nothing OrElse oFill.OrderEvent <> IOrder.enuOrderEvent.enuOrderExecuted Then Continue For
+            oOrder.OrderFilled = True
+            oOrder.ExecutedPrice = oFill.ExecutionPrice
+            oOrder.DateExecuted = If(oFill.BarExecutedDate = Nothing, oFill.ExecutionDate, oFill.BarExecutedDate)
+        Next
+        Do While Not oPlan.Completed AndAlso ProcessStep(oApplied, oDP)
+            bChanged = True
+        Loop
+        If oPlan.Completed AndAlso Not moBrokerClient.OpenPositionCollection.ContainsPosition(oApplied.AccountName, oApplied.Symbol, oApplied.Country, oApplied.Exchange, oApplied.SymbolType) Then bChanged = mcolPlans.Remove(oApplied) Or bChanged
+        If bChanged Then PlansChanged()
+    End Sub
+
+    ''' <summary>
+    ''' The plan's current step on oDP's latest bar: an order condition places its orders not yet
+    ''' placed and holds once they are all filled; a stop condition holds when its stop fires after
+    ''' the plan's last fill (at its price), a rule condition when its rule holds on the latest bar,
+    ''' and either then places its orders (a stop entry at the stop's level). True when a condition
+    ''' held and the plan went on.
+    ''' </summary>
+    Private Function ProcessStep(ByVal oApplied As CAppliedPlan, ByVal oDP As CNSDPBase) As Boolean
+        Dim oPlan As CTradePlan = oApplied.Plan
+        Dim oStep As ITradeStep = oPlan.Steps(oPlan.CurrentStep)
+        Dim oLastFill As ITradePlanOrder = oPlan.AllOrders.FindLast(Function(o) o.OrderFilled)
+        Dim nLastRec As Integer = oDP.NumRec - 1
+        Dim sError As String = ""
+
+        For nCondition As Integer = 0 To oStep.Conditions.Count - 1
+            Dim oCondition As ITradeCondition = oStep.Conditions(nCondition)
+            Dim nRec As Integer = nLastRec, nExitCode As Integer
+            Dim dLevel, dNextLevel As Double
+            Dim bActive, bDirection, bHolds As Boolean
+            Dim fThreshold As Single
+            If oCondition.Satisfied Then Continue For
+            If oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
+                For Each oOrder As ITradePlanOrder In oCondition.Orders.FindAll(Function(o) Not o.OrderSubmitted)
+                    If Not PlaceOrder(oApplied, oOrder, sError) Then Log(sError)
+                Next
+                bHolds = oCondition.Orders.TrueForAll(Function(o) o.OrderFilled)
+            ElseIf oCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+                bHolds = oLastFill IsNot Nothing AndAlso oCondition.TestStop(oDP, Nothing, oPlan.LongSide, oDP.FindRecordByDate(oLastFill.DateExecuted), oLastFill.ExecutedPrice, Nothing, Nothing, Nothing, nRec, dLevel, dNextLevel, bActive, fThreshold, nExitCode, bDirection)
+            ElseIf oCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBA Then
+                bHolds = oCondition.TestVBA(oDP, Nothing, enuMode.REAL_MODE, oPlan.CurrentStep, nCondition, nLastRec, Nothing, Nothing, nRec)
+            End If
+            If Not bHolds Then Continue For
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuOrder Then
+                For Each oOrder As ITradePlanOrder In oCondition.Orders
+                    If oOrder.OrderType = IOrder.enuOrderType.enuOrderType_STOPENTRY AndAlso dLevel <> 0 Then oOrder.StopOffset = dLevel
+                    If Not PlaceOrder(oApplied, oOrder, sError) Then Log(sError)
+                Next
+            End If
+            oCondition.Satisfied = True
+            oCondition.DateSatisfied = oDP.Date(nLastRec)
+            oPlan.Completed = (oCondition.NextStep = 0)
+            If oCondition.NextStep > oPlan.CurrentStep Then
+                oPlan.PreviousStep = oPlan.CurrentStep
+                oPlan.CurrentStep = oCondition.NextStep
+            End If
+            Return True
+        Next
+        Return False
+    End Function
     Private Sub SynchTradePlans() Implements ITradePlanManager.SynchTradePlans
     End Sub
     Private Function ValidateTradePlan(ByVal oTradePlan As ITradePlan, ByVal oOrderSupport As IOrderSupport, ByVal bValidateQuantity As Boolean, ByRef nError As ITradePlan.enuValidationError, ByRef sError As String) As Boolean Implements ITradePlanManager.ValidateTradePlan
@@ -679,7 +760,7 @@ Public Class CTradePlanManager
 
 #Region " INSAnalyzeNotify "
 
-    ' A bar's vote (lab mode, the analysis) evaluates the trade plans of the symbol: there are none here.
+    ' A bar's vote (lab mode, the brokerage's portfolio update) takes the symbol's plans on (ProcessPlan).
     Private ReadOnly Property NotifyName() As String Implements INSAnalyzeNotify.Name
         Get
             Return "TradePlanManager"
@@ -687,6 +768,9 @@ Public Class CTradePlanManager
     End Property
 
     Private Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String, ByVal nCurrentSignal As Integer, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Integer, ByVal nPreviousAdv As Short, ByVal nCurrentSignalOP As Integer, ByVal nPreviousSignalOP As Integer, ByVal nCurrentSignalEnum As enuSignals, ByVal nPevSignalEnum As enuSignals) Implements INSAnalyzeNotify.NotifyVote
+        For Each oApplied As CAppliedPlan In AppliedPlans(Nothing, sSymbol, sCountry, sExchange, nSymbolType)
+            ProcessPlan(oApplied, nPeriodicity, nCompression)
+        Next
     End Sub
 
     Private Sub NotifyPattern(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByRef atPatternInfo() As TypePatternInfo) Implements INSAnalyzeNotify.NotifyPattern

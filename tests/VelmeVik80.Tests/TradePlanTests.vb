@@ -47,6 +47,38 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' Quick Trade buys 100 QTS at 139 with the template "Stop" (Fixed Loss 2 %: 136.22); a later
+    ''' bar (low 129, close 130) is added to QTS's data and reloaded (the chart's Reload Data), and
+    ''' the brokerage updates the portfolio: the plan's stop fires and its stop sell at 136.22, placed
+    ''' through the paper client, sells the position at 130 (the price gapped below the stop); the
+    ''' completed plan is taken off.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickTradePlansStopSellsThePositionAtALaterPrice()
+        ' The last of QTS's 41 bars is held back until after the buy.
+        Dim oChart As Form = ChartSymbol("QuickStop", "QTS", 41)
+        Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", "QTS_1_2_1.csv")
+        Dim asBars() As String = IO.File.ReadAllLines(sBars)
+        IO.File.WriteAllLines(sBars, asBars.Take(40))
+        ClickChartMenu(oChart, "mnuReloadData")
+        Dim oQuick As Form = QuickTradeBuy("QuickStop")
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        Assert.Equal(139.0, WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("QuickStop").FirstOrDefault()).EntryPrice)
+        IO.File.AppendAllLines(sBars, {asBars(40).Split(","c)(0) & ",131,132,129,130,1000,0"})
+        ClickChartMenu(oChart, "mnuReloadData")
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.UpdatePortfolio())
+
+        Dim oSold As IPosition = WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("QuickStop").SingleOrDefault())
+        Dim oSell As IOrder = oPaper.HistOrderCollection.OrdersByAccount("QuickStop").Single(Function(o) o.OrderAction = IOrder.enuOrderAction.enuSell)
+        Assert.Equal({136.22, 130.0, -900.0}, {Math.Round(oSell.StopPrice, 2), oSell.ExecutionPrice, oSold.RealizedPL})
+        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("QuickStop"))
+        Assert.Null(P.UI(Function() oPaper.TradePlanManager.ActiveTradePlan("QuickStop", "QTS", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        P.UI(Sub() oQuick.Close())
+        CloseCharts()
+        P.UI(Function() oPaper.DeleteAccount("QuickStop", ""))
+    End Sub
+
+    ''' <summary>
     ''' A plan applied to a paper position in the charted symbol TPC (40 bars up to a close of 139) is
     ''' drawn on its chart: a marker on the last bar and its stop 2 % under the entry; taken off, it
     ''' is no longer drawn.

@@ -76,23 +76,33 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' View > Quick Trade on the charted symbol buys 100 with the template "Stop" for the new paper
+    ''' account sAccount; the window.
+    ''' </summary>
+    Private Function QuickTradeBuy(ByVal sAccount As String) As Form
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
+        P.UI(Function() Broker("Paper").AddAccount(sAccount, sAccount, 100000, Nothing, 1, False, ""))
+        PaperPlans()
+        P.UI(Sub() P.Core.mnuViewQuickTradeClick())
+        Dim oQuick As Form = OpenWindow("frmQuickTrade")
+        P.UI(Sub()
+                 Member(Of ComboBox)(oQuick, "cboAccount").SelectedItem = sAccount
+                 Member(Of ComboBox)(oQuick, "cboTemplate").SelectedItem = "Stop"
+                 Member(Of TextBox)(oQuick, "txtQuantity").Text = "100"
+                 Member(Of Button)(oQuick, "cmdBuy").PerformClick()
+             End Sub)
+        Return oQuick
+    End Function
+
+    ''' <summary>
     ''' View > Quick Trade on the charted QTC (40 bars, last close 139): 100 bought with the
     ''' template "Stop" for a paper account fill at 139, and the position has the plan.
     ''' </summary>
     <Fact>
     Public Sub QuickTradeBuysTheChartedSymbolWithATemplatesPlan()
         ChartSymbol("QuickTrade", "QTC", 40)
-        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
-        P.UI(Function() Broker("Paper").AddAccount("Quick", "Quick", 100000, Nothing, 1, False, ""))
-        Dim oPlans As ITradePlanManager = PaperPlans()
-        P.UI(Sub() P.Core.mnuViewQuickTradeClick())
-        Dim oQuick As Form = OpenWindow("frmQuickTrade")
-        P.UI(Sub()
-                 Member(Of ComboBox)(oQuick, "cboAccount").SelectedItem = "Quick"
-                 Member(Of ComboBox)(oQuick, "cboTemplate").SelectedItem = "Stop"
-                 Member(Of TextBox)(oQuick, "txtQuantity").Text = "100"
-                 Member(Of Button)(oQuick, "cmdBuy").PerformClick()
-             End Sub)
+        Dim oQuick As Form = QuickTradeBuy("Quick")
+        Dim oPlans As ITradePlanManager = Broker("Paper").TradePlanManager
         Dim oPosition As IPosition = WaitFor(Function() Broker("Paper").OpenPositionCollection.SubPositionsByAccount("Quick").FirstOrDefault())
         Assert.Equal({"QTC", "100", "139"}, {oPosition.Symbol, CStr(oPosition.CloseableQuantity), CStr(oPosition.EntryPrice)})
         Assert.NotNull(P.UI(Function() oPlans.ActiveTradePlan("Quick", "QTC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
