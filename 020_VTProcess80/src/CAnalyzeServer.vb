@@ -106,8 +106,9 @@ Partial Public Class CAnalyzeServer
 	End Structure
 	
 	''' <summary>
-	''' Disposes the symbol object and drops the analysis collection. The analyses in that
-	''' collection are not disposed here.
+	''' Waits for the worker thread, which ends once goGlobals.gbExit is set, then disposes the
+	''' symbol object and drops the analysis collection. The analyses in that collection are not
+	''' disposed here.
 	''' </summary>
 	Public Sub Terminate()
         Const PROCNAME As String = "Terminate"
@@ -115,6 +116,7 @@ Partial Public Class CAnalyzeServer
         Dim sStackTrace As String = String.Empty
 
         Try
+            moThread.Join(TIMEOUT)
             If (Not (moSymbolObject Is Nothing)) Then moSymbolObject.Dispose()
 			
 			mcolAnalysis = Nothing

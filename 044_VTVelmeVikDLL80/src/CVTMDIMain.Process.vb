@@ -67,7 +67,11 @@ Partial Public Class CVTMDIMain
         Next
     End Sub
 
+    ''' <summary>
+    ''' At Exit (gbExit is set): the analysis server's worker thread has ended before the library goes.
+    ''' </summary>
     Private Sub StopProcessLibrary()
+        VTProcess80.modMain.goAnalyzeServer.Terminate()
         If moProcessLib IsNot Nothing Then moProcessLib.Dispose()
         moProcessLib = Nothing
     End Sub

@@ -116,6 +116,13 @@ Public Class ProgramFixture
         Throw New MissingMemberException(sName)
     End Function
 
+    ''' <summary>
+    ''' True once the program's message loop (its window thread) has ended, waiting up to nWait ms.
+    ''' </summary>
+    Public Function Ended(ByVal nWait As Integer) As Boolean
+        Return moThread.Join(nWait)
+    End Function
+
     Public Function ProfilePath(ByVal sName As String) As String
         Return IO.Path.Combine(IO.Path.Combine(AppDir, "PROFILES"), sName & ".vtp")
     End Function

@@ -190,6 +190,12 @@ Public Class ProgramTests
         Loop
         Assert.Contains("--- Exit ---", LogText())
         Assert.False(Ini.LoadData("Options", "ConfirmClose", True))
+        ' The message loop has ended; the analysis thread ended before the brokers were shut down,
+        ' and nothing failed after Exit.
+        Assert.True(P.Ended(30000))
+        Dim sExit As String = LogText().Substring(LogText().IndexOf("--- Exit ---"))
+        Assert.InRange(sExit.IndexOf("Analysis thread terminated."), 0, sExit.IndexOf("Broker Paper disconnected"))
+        Assert.DoesNotContain("ERROR", sExit)
     End Sub
 
     Private Function WaitForForm(ByVal sName As String) As Form
