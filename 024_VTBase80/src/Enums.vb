@@ -154,8 +154,8 @@ Public Enum enuChartSpeed
 	enuCacheSignals = 3
 	enuFocusListSignalOnly = 4
 	' The names the process library (020) uses for these values:
-	' Every tick re-analyzes the chart.
-	Live = 5
+	' The whole chart is analyzed each time.
+	Live = enuAnalyzeEntireChart
 	' The names the chart core (039) uses for these values:
 	ChartSpeedAnalyzeEntireChart = enuAnalyzeEntireChart
 	ChartSpeedPoll = enuVoteLineOnly

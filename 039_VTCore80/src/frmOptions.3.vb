@@ -211,6 +211,7 @@ Partial Public Class frmOptions
                 newChartSpeed = enuChartSpeed.ChartSpeedFocusListSignalsOnly
         End Select
         goGlobals.goIni.SaveData(INI_SECT_OPTIONS, "ChartSpeed", CInt(newChartSpeed))
+        goGlobals.ChartSpeed = newChartSpeed
 
 
         'Save Multi-Timeframe Mouse Wheel Options

@@ -51,6 +51,8 @@ Partial Public Class CVTMDIMain
         goProcess = New CProcessStatus
         goGlobals.Mode = enuMode.REAL_MODE
         goGlobals.GeometryServer = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, INI_ITEM_GEOMETRY_SERVER, False)
+        ' Tools > Options' chart speed, which the analysis reads (frmOptions hands it on after OK).
+        goGlobals.ChartSpeed = goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "ChartSpeed", CInt(enuChartSpeed.ChartSpeedPoll))
         goBrokerManager = CreateBrokerManager()
         StartDataLibrary()
         ' The libraries' busy cursor (VTBase80's) is the program's.

@@ -9,6 +9,29 @@ Imports VTBase80
 Partial Public Class ProgramTests
 
     ''' <summary>
+    ''' The analysis' chart speed is Tools > Options': the one kept at the start (vote line only by
+    ''' default), "Analyze entire chart each time." (the analysis' Live) after OK.
+    ''' </summary>
+    <Fact>
+    Public Sub ToolsOptionsChartSpeedIsTheAnalysisSpeed()
+        Dim oGlobals As Object = P.Core.GetgoGlobals
+        Assert.Equal(enuChartSpeed.ChartSpeedPoll, CType(oGlobals.ChartSpeed, enuChartSpeed))
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("ChartSpeed")))
+        Try
+            WithDialog(Sub() P.Core.mnuToolsOptionsClick(), "frmOptions",
+                       Function(f)
+                           Member(Of RadioButton)(f, "optChartSpeedAnalyzeEntireChart").Checked = True
+                           Member(Of Button)(f, "cmdOK").PerformClick()
+                           Return True
+                       End Function)
+            Assert.Equal(enuChartSpeed.Live, CType(oGlobals.ChartSpeed, enuChartSpeed))
+        Finally
+            Ini.SaveData("Options", "ChartSpeed", CInt(enuChartSpeed.ChartSpeedPoll))
+            oGlobals.ChartSpeed = enuChartSpeed.ChartSpeedPoll
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Tools > Options shows the internet timeout kept, refuses a bad one with its message and saves
     ''' a good one on OK; Help > About shows the product and the edition of the licence.
     ''' </summary>
