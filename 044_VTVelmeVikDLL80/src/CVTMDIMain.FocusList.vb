@@ -259,7 +259,12 @@ Partial Public Class CVTMDIMain
         msChartSymbol = sCharted
         AddHandler frm.Paint, Sub() If moChartViews.ContainsKey(nWindowID) Then RenderChartView(moChartViews(nWindowID))
         AddHandler frm.Resize, Sub() FormResize(nWindowID)
-        AddHandler frm.FormClosed, Sub() DropChartView(nWindowID)
+        ' A chart window as the Charts window is: the Window menu tiles, hides and shows it too.
+        moWindows(nWindowID) = CType(frm, IWindowInfo)
+        AddHandler frm.FormClosed, Sub()
+                                       moWindows.Remove(nWindowID)
+                                       DropChartView(nWindowID)
+                                   End Sub
         Log("Charted {0} floating", sSymbol)
     End Sub
 

@@ -47,14 +47,14 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' One above the other, each as wide as the screen's working area.
+    ''' One above the other, each as wide as the main window's client area (below its menu).
     ''' </summary>
     Public Sub mnuWIndowTileHorizontalClick() Implements IVTMDIMain.mnuWIndowTileHorizontalClick
         TileCharts(True)
     End Sub
 
     ''' <summary>
-    ''' Side by side, each as high as the screen's working area.
+    ''' Side by side, each as high as the main window's client area (below its menu).
     ''' </summary>
     Public Sub mnuWindowTileVerticalClick() Implements IVTMDIMain.mnuWindowTileVerticalClick
         TileCharts(False)
@@ -62,7 +62,7 @@ Partial Public Class CVTMDIMain
 
     Private Sub TileCharts(ByVal bHorizontal As Boolean)
         If moWindows.Count = 0 Then Exit Sub
-        Dim oArea As Rectangle = Screen.FromHandle(New IntPtr(moUI.GetIWindowInfo().Handle)).WorkingArea
+        Dim oArea As Rectangle = CType(moUI, Control).RectangleToScreen(New Rectangle(CInt(moUI.ScaleLeft), CInt(moUI.ScaleTop), CInt(moUI.ScaleWidth), CInt(moUI.ScaleHeight)))
         Dim nCount As Integer = moWindows.Count
         Dim nIndex As Integer
         For Each oWindow As IWindowInfo In moWindows.Values

@@ -115,6 +115,37 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' Window > Tile Horizontal lays the Charts window and two floating charts one above the other
+    ''' in the main window's client area (below its menu); Hide/Show Charts hides and shows all three.
+    ''' </summary>
+    <Fact>
+    Public Sub WindowMenuTilesHidesAndShowsTheFloatingChartsToo()
+        Dim oGrid As DataGridView = ShowFocusList("FocusTile", 20, "FTA", "FTB")
+        Try
+            RightClickList(oGrid, 0, 0)
+            P.UI(Sub() P.Core.mnuPopupFLPlotClick())
+            P.UI(Sub() P.Core.mnuPopupFLPlotFloatingClick())
+            RightClickList(oGrid, 0, 1)
+            P.UI(Sub() P.Core.mnuPopupFLPlotFloatingClick())
+            Dim aoCharts() As Form = P.UI(Function() Application.OpenForms.Cast(Of Form).Where(Function(o) o.Name = "frmDirectX_1" OrElse o.GetType().Name = "frmChartFloating").ToArray())
+            Assert.Equal(3, aoCharts.Length)
+
+            P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuWindowTileHorizontal").PerformClick())
+            Dim oArea As Drawing.Rectangle = ChartsArea()
+            Dim nHeight As Integer = oArea.Height \ 3
+            Assert.Equal(Enumerable.Range(0, 3).Select(Function(n) New Drawing.Rectangle(oArea.Left, oArea.Top + n * nHeight, oArea.Width, nHeight)).ToArray(), P.UI(Function() aoCharts.Select(Function(o) o.Bounds).ToArray()))
+
+            P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuWindowHideShowCharts").PerformClick())
+            Assert.DoesNotContain(True, P.UI(Function() aoCharts.Select(Function(o) o.Visible).ToArray()))
+            P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuWindowHideShowCharts").PerformClick())
+            Assert.DoesNotContain(False, P.UI(Function() aoCharts.Select(Function(o) o.Visible).ToArray()))
+        Finally
+            CloseCharts()
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Groups: two added (the second placed after the first), symbols pasted into a group named for
     ''' them, one renamed; Reset places them by name, Restore back where Backup kept them; a group
     ''' removed leaves its symbols in no group.

@@ -135,8 +135,7 @@ Public Class ProgramTests
         Assert.True(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuViewCharts").Checked))
 
         P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuWindowTileVerticle").PerformClick())
-        Dim oArea As Drawing.Rectangle = P.UI(Function() Screen.FromControl(P.Main).WorkingArea)
-        Assert.Equal(oArea, P.UI(Function() oChart.Bounds))
+        Assert.Equal(ChartsArea(), P.UI(Function() oChart.Bounds))
 
         P.UI(Sub() P.Field(Of ToolStripMenuItem)("mnuWindowHideShowCharts").PerformClick())
         Assert.False(P.UI(Function() oChart.Visible))
@@ -197,6 +196,16 @@ Public Class ProgramTests
         Assert.InRange(sExit.IndexOf("Analysis thread terminated."), 0, sExit.IndexOf("Broker Paper disconnected"))
         Assert.DoesNotContain("ERROR", sExit)
     End Sub
+
+    ''' <summary>
+    ''' Where the Window menu tiles the charts: the main window's client area below its menu, on the screen.
+    ''' </summary>
+    Private Function ChartsArea() As Drawing.Rectangle
+        Return P.UI(Function()
+                        Dim nMenu As Integer = P.Field(Of MenuStrip)("MainMenu1").Height
+                        Return P.Main.RectangleToScreen(New Drawing.Rectangle(0, nMenu, P.Main.ClientSize.Width, P.Main.ClientSize.Height - nMenu))
+                    End Function)
+    End Function
 
     Private Function WaitForForm(ByVal sName As String) As Form
         Dim dEnd As Date = Now.AddSeconds(30)
