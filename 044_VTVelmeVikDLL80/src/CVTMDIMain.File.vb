@@ -11,6 +11,7 @@ Partial Public Class CVTMDIMain
     Private Const PROFILES_FOLDER As String = "PROFILES"
     Private Const SYMBOL_LISTS_FOLDER As String = "Lists\US"
     Private Const PROFILE_EXT As String = ".vtp"
+    Private Const INI_SECT_RECENT_PROFILES As String = "RecentProfileList"
 
     Private msProfilePath As String = String.Empty
 
@@ -97,6 +98,20 @@ Partial Public Class CVTMDIMain
         moUI.InitializeProfileList()
     End Sub
 
+    ''' <summary>
+    ''' At the start, as Tools > Options says (Choose Profile on Startup): the last profile used
+    ''' opens (one that is gone is dropped from the recent list with the list's message), or File >
+    ''' Open lets the user choose. A start with /AutoBuild (the build's remote control) opens none.
+    ''' </summary>
+    Private Sub OpenStartupProfile(ByVal sLastProfile As String)
+        If msCommandArgs.Contains("/AutoBuild") Then Exit Sub
+        If goGlobals.goIni.LoadData(INI_SECT_OPTIONS, "Choose Profile on Startup", False) Then
+            CType(CType(moUI, Form).MainMenuStrip.Items("mnuFile"), ToolStripMenuItem).DropDownItems("mnuFileOpen").PerformClick()
+        ElseIf sLastProfile.Length > 0 Then
+            mnuFileOpenProfileClick(sLastProfile)
+        End If
+    End Sub
+
     Private Sub OpenProfile(ByVal sProfile As String)
         If Not IO.File.Exists(sProfile) Then
             MsgBox(TL("The profile %1 does not exist.", sProfile), MsgBoxStyle.Exclamation)
@@ -112,8 +127,9 @@ Partial Public Class CVTMDIMain
         SetProcessProfile(sProfile)
         OpenProfileAlerts()
 
-        ' The caption names the profile; the recent profile list gets it on top.
-        moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile, True)
+        ' The caption names the profile; the recent profile list gets it on top, spelt with this
+        ' system's separators (the File dialogs give "...\PROFILES/A.vtp"), so that it is listed once.
+        moUI.SetProfileCaption(IO.Path.GetFileNameWithoutExtension(sProfile), sProfile.Replace("\"c, IO.Path.DirectorySeparatorChar).Replace("/"c, IO.Path.DirectorySeparatorChar), True)
         ' The Pro (VBA) and Elite Trader items follow the licence (037 CSecurity).
         moUI.EnableMenus(True, AuthorizedPRO, AuthorizedEliteTrader)
         Log("Profile opened: {0}", sProfile)

@@ -73,7 +73,9 @@ Partial Public Class CVTMDIMain
         ' Profiles live in the PROFILES folder of the program's folder.
         IO.Directory.CreateDirectory(ProfilesFolder)
 
-        ' No profile is open yet: only the File menu works until one is.
+        ' No profile is open yet: only the File menu works until one is. The last profile used is
+        ' read before the recent list drops those that are gone; it opens once the window shows.
+        Dim sLastProfile As String = If(goGlobals.goIni.LoadData(INI_SECT_RECENT_PROFILES, "NumFileList", 0) > 0, goGlobals.goIni.LoadData(INI_SECT_RECENT_PROFILES, "1", ""), "")
         moUI.SetProfileCaption("", "", False)
         moUI.UpdateRecentFileList("")
         moUI.EnableMenus(False, AuthorizedPRO, AuthorizedEliteTrader)
@@ -84,6 +86,7 @@ Partial Public Class CVTMDIMain
 
         moUI.Show()
         CType(moUI, Control).BeginInvoke(New MethodInvoker(AddressOf CheckForNewMessages))
+        CType(moUI, Control).BeginInvoke(New MethodInvoker(Sub() OpenStartupProfile(sLastProfile)))
         mbInitialized = True
         Log("VelmeVik started in {0}", msAppPath)
         Return True

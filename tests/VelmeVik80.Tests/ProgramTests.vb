@@ -85,6 +85,46 @@ Public Class ProgramTests
         Assert.DoesNotContain(RecentItems(), Function(s) s.EndsWith(sA))
     End Sub
 
+    ''' <summary>
+    ''' At the start (run here as the start runs it, with the recent list's first profile) the last
+    ''' profile opens, or File > Open shows when Tools > Options says "Let me choose"; a last profile
+    ''' that is gone is dropped with the list's message. A profile opened through the dialog (its
+    ''' "...\PROFILES/" spelling) and through the list is listed once.
+    ''' </summary>
+    <Fact>
+    Public Sub StartOpensTheLastProfileOrLetsTheUserChoose()
+        Const FLAGS As Reflection.BindingFlags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+        Dim sFirst As String = P.ProfilePath("StartFirst"), sLast As String = P.ProfilePath("StartLast")
+        Dim oStart As Action = Sub() P.Core.GetType().GetMethod("OpenStartupProfile", FLAGS).Invoke(P.Core, New Object() {Ini.LoadData("RecentProfileList", "1", "")})
+        Dim oClose As Action = Sub() P.Core.GetType().GetMethod("CloseProfile", FLAGS).Invoke(P.Core, Nothing)
+        P.UI(Sub() P.Core.mnuFileNewClick(sLast))
+        P.UI(Sub() P.Core.mnuFileNewClick(sFirst))
+        P.UI(Sub() P.Core.mnuFileOpenClick(P.AppDir & "\PROFILES/StartLast.vtp"))
+        Assert.Equal(New String() {"&1 " & sLast, "&2 " & sFirst}, RecentItems().Take(2).ToArray())
+        Assert.Single(RecentItems(), Function(s) s.EndsWith("StartLast.vtp"))
+
+        P.UI(oClose)
+        P.UI(oStart)
+        Assert.StartsWith("VelmeVik 8.0 - StartLast", P.UI(Function() P.Main.Text))
+        Assert.True(P.UI(Function() P.Field(Of ToolStripMenuItem)("mnuFile").DropDownItems.Cast(Of ToolStripItem).First(Function(o) o.Text = "&2 " & sFirst).Enabled))
+
+        Ini.SaveData("Options", "Choose Profile on Startup", True)
+        Try
+            Assert.True(WithDialog(oStart, "DialogForm", Function(f)
+                                                            f.DialogResult = DialogResult.Cancel
+                                                            Return True
+                                                        End Function))
+        Finally
+            Ini.SaveData("Options", "Choose Profile on Startup", False)
+        End Try
+
+        P.UI(oClose)
+        IO.File.Delete(sLast)
+        Assert.Equal("The profile " & sLast & " no longer exists.", WithMessage(oStart))
+        Assert.Equal("&1 " & sFirst, RecentItems().First())
+        Assert.Equal("VelmeVik 8.0", P.UI(Function() P.Main.Text))
+    End Sub
+
     <Fact>
     Public Sub ImportAddsOnlyTheSymbolsTheProfileLacks()
         ' A map and an OmniTrader profile, both with a FocusList, and a text list.
