@@ -103,14 +103,14 @@ Public Class CDataServer
     End Function
 
     ''' <summary>
-    ''' Releases one reference of oNotify on the data. With the last one the symbol's data is saved,
-    ''' closed on the feed and dropped.
+    ''' Releases one reference of oNotify (and the trade listener taken with it) on the data. With
+    ''' the last one the symbol's data is saved, closed on the feed and dropped.
     ''' </summary>
-    Public Sub FreeReference(ByVal oData As IOTRTData, ByVal oNotify As IOTDataNotify)
+    Public Sub FreeReference(ByVal oData As IOTRTData, ByVal oNotify As IOTDataNotify, Optional ByVal oNotifyTicks As IOTDataNotifyTicks = Nothing)
         Dim oRTData As CRTData = TryCast(oData, CRTData)
         If oRTData Is Nothing Then Exit Sub
 
-        oRTData.FreeReference(oNotify, Nothing)
+        oRTData.FreeReference(oNotify, oNotifyTicks)
         If oRTData.ReferenceCount > 0 Then Exit Sub
 
         SyncLock mcolData

@@ -15,6 +15,8 @@ Public Class CDataManager
     Private mcolSinks As New List(Of IOTDataNotify)
     Private mcolTickSinks As New List(Of IOTDataNotifyTicks)
     Private mcolFollowers As New Dictionary(Of String, List(Of Object))(StringComparer.OrdinalIgnoreCase)
+    ' The data through which the followers of a symbol hear its ticks and trades (the signal watch's).
+    Private mcolReferences As New Dictionary(Of String, IOTRTData)(StringComparer.OrdinalIgnoreCase)
 
     Public Sub New(ByVal oSignalWatch As IOTSignalWatch, ByVal oDPMgr As IOTDPMgr)
         moSignalWatch = oSignalWatch
@@ -40,20 +42,22 @@ Public Class CDataManager
     ''' </summary>
     Private Sub RemoveNotify(ByVal oDataNotify As IOTDataNotify) Implements IDataManager.RemoveNotify
         mcolSinks.Remove(oDataNotify)
-        For Each colFollowers As List(Of Object) In mcolFollowers.Values
-            colFollowers.Remove(oDataNotify)
+        For Each sKey As String In mcolFollowers.Keys
+            Leave(sKey, oDataNotify)
         Next
     End Sub
 
     Private Sub RemoveNotifyTicks(ByVal oDataNotify As IOTDataNotifyTicks) Implements IDataManager.RemoveNotifyTicks
         mcolTickSinks.Remove(oDataNotify)
-        For Each colFollowers As List(Of Object) In mcolFollowers.Values
-            colFollowers.Remove(oDataNotify)
+        For Each sKey As String In mcolFollowers.Keys
+            Leave(sKey, oDataNotify)
         Next
     End Sub
 
     ''' <summary>
-    ''' The sink follows the symbol, whose data object is obtained when not held yet.
+    ''' The sink follows the symbol, whose data object is obtained when not held yet; it hears the
+    ''' symbol's ticks (an IOTDataNotify) or trades (an IOTDataNotifyTicks) through a reference on the
+    ''' symbol's data that the signal watch takes with it.
     ''' </summary>
     Private Sub Notify(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oDataNotify As IOTDataNotify) Implements IDataManager.Notify
         Follow(sSymbol, sCountry, sExchange, nSymbolType, oDataNotify)
@@ -75,17 +79,28 @@ Public Class CDataManager
         Dim sKey As String = Key(sSymbol, sCountry, sExchange, nSymbolType)
         Dim colFollowers As List(Of Object) = Nothing
 
-        ObtainDataObject(sSymbol, sCountry, sExchange, nSymbolType)
         If Not mcolFollowers.TryGetValue(sKey, colFollowers) Then
             colFollowers = New List(Of Object)
             mcolFollowers.Add(sKey, colFollowers)
         End If
-        If Not colFollowers.Contains(oSink) Then colFollowers.Add(oSink)
+        If Not colFollowers.Contains(oSink) Then
+            colFollowers.Add(oSink)
+            If moSignalWatch IsNot Nothing Then mcolReferences(sKey) = moSignalWatch.GetDataReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, TryCast(oSink, IOTDataNotify), TryCast(oSink, IOTDataNotifyTicks))
+        End If
+        ObtainDataObject(sSymbol, sCountry, sExchange, nSymbolType)
     End Sub
 
     Private Sub Unfollow(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oSink As Object)
-        Dim colFollowers As List(Of Object) = Nothing
-        If mcolFollowers.TryGetValue(Key(sSymbol, sCountry, sExchange, nSymbolType), colFollowers) Then colFollowers.Remove(oSink)
+        Dim sKey As String = Key(sSymbol, sCountry, sExchange, nSymbolType)
+        If mcolFollowers.ContainsKey(sKey) Then Leave(sKey, oSink)
+    End Sub
+
+    ''' <summary>
+    ''' A follower of the symbol of sKey leaves it and gives back its reference on the symbol's data.
+    ''' </summary>
+    Private Sub Leave(ByVal sKey As String, ByVal oSink As Object)
+        If Not mcolFollowers(sKey).Remove(oSink) OrElse moSignalWatch Is Nothing Then Exit Sub
+        moSignalWatch.FreeDataReferenceEx(mcolReferences(sKey), TryCast(oSink, IOTDataNotify), TryCast(oSink, IOTDataNotifyTicks))
     End Sub
 
 #End Region

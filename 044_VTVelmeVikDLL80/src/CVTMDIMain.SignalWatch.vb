@@ -556,7 +556,8 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The symbol's live data from the data server's data pack manager (020); Nothing while that part
-    ''' is not installed.
+    ''' is not installed. A reference taken with a listener is the data server's, which tells the
+    ''' listener of the symbol's ticks (oNotify) and trades (oNotifyTicks).
     ''' </summary>
     Private Function SignalWatch_GetDataReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oNotify As IOTDataNotify) As IOTRTData Implements IOTSignalWatch.GetDataReference
         Return SignalWatch_GetDataReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, Nothing)
@@ -566,6 +567,7 @@ Partial Public Class CVTMDIMain
         Dim oRTData As IOTRTData = Nothing
         Dim tDPSymbol As tSymbol
         If moDPMgr Is Nothing Then Return Nothing
+        If oNotify IsNot Nothing OrElse oNotifyTicks IsNot Nothing Then Return VTProcess80.modMain.goDataServer.GetReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, oNotify, oNotifyTicks)
         moDPMgr.GetDataReference(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, goGlobals.MainPeriodicity, goGlobals.MainCompression, False, oRTData)
         Return oRTData
     End Function
@@ -575,7 +577,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Private Sub SignalWatch_FreeDataReferenceEx(ByVal oData As IOTRTData, ByVal oNotify As IOTDataNotify, ByVal oNotifyTicks As IOTDataNotifyTicks) Implements IOTSignalWatch.FreeDataReferenceEx
-        If moDPMgr IsNot Nothing AndAlso oData IsNot Nothing Then moDPMgr.FreeDataReference(oData)
+        If moDPMgr IsNot Nothing Then VTProcess80.modMain.goDataServer.FreeReference(oData, oNotify, oNotifyTicks)
     End Sub
 
     ''' <summary>

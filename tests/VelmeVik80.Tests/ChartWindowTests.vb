@@ -448,9 +448,10 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' Add Alert on the chart's menu sets a price alert (037's alert manager) at the price clicked,
-    ''' under the last close: it fires when the price falls to it, not above it. Draw Trendline
-    ''' with Alert sets the alert of the line once it is placed; Reset Alert Line on the line takes
-    ''' it off.
+    ''' under the last close: with the data feed connected (its stand-in here), a trade above it
+    ''' leaves it and the next one, under it, fires it (the log says its line is disabled). Draw
+    ''' Trendline with Alert sets the alert of the line once it is placed; Reset Alert Line on the
+    ''' line takes it off.
     ''' </summary>
     <Fact>
     Public Sub ChartMenuSetsPriceAndLineAlerts()
@@ -462,10 +463,27 @@ Partial Public Class ProgramTests
         Assert.Equal(oAlert.TrendlinePrice1, oAlert.TrendlinePrice2)
         Assert.InRange(oAlert.TrendlinePrice1, 105, 135)
         Assert.False(oAlert.PriceAbove)
-        P.UI(Sub() oAlert.CheckAlert(oAlert.TrendlinePrice1 + 2, Today, oAlert.Mode))
-        Assert.False(oAlert.Fired)
-        P.UI(Sub() oAlert.CheckAlert(oAlert.TrendlinePrice1 - 2, Today, oAlert.Mode))
-        Assert.True(oAlert.Fired)
+        Dim sDir As String = Path.Combine(P.AppDir, "AlertFeed")
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Dim dStart As Date = Now
+        ' The feed's last trade (its history) over the alert, then a trade over it and one under it.
+        Dim nPrice As Integer = CInt(oAlert.TrendlinePrice1)
+        Directory.CreateDirectory(sDir)
+        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd HH:mm:ss},ALR,T,{3},100{5}{1:yyyy-MM-dd HH:mm:ss},ALR,T,{4},100{5}{2:yyyy-MM-dd HH:mm:ss},ALR,T,{6},100{5}", dStart.AddMinutes(-1), dStart.AddSeconds(1), dStart.AddSeconds(2), nPrice + 3, nPrice + 2, vbLf, nPrice - 2))
+        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, 500)
+            Try
+                ConnectDataFeed(sDir, oServer)
+                Dim dEnd As Date = Now.AddSeconds(20)
+                Do Until P.UI(Function() oAlert.Fired) OrElse Now > dEnd
+                    Threading.Thread.Sleep(100)
+                Loop
+            Finally
+                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
+                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            End Try
+        End Using
+        Assert.Equal(CSng(nPrice - 2), oAlert.FiredAt)
+        Assert.Contains(String.Format("Alert {0} of ALR disabled", oAlert.AlertID), LogText())
 
         ClickChartMenu(oWindow, "mnuAlert")
         DragOnChart(oWindow, 200, 160, 250, 140)
