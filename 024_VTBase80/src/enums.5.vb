@@ -29,8 +29,8 @@
 
     enuStopEndOfData = &H1F0
     ' The names the voting engine (018) uses for these values:
-    ' Exit on the strategy's own (reversing) signal:
-    WaveSignals = enuStopReversing
+    ' No stop fired: the trade runs to the end of the data (496, as the stops block tests it):
+    WaveSignals = enuStopEndOfData
 End Enum
 
 <Global.System.Runtime.InteropServices.Guid("8200F6DD-091B-4A2F-9391-053E2A70BB0A")> Public Enum enuSystemPlotType

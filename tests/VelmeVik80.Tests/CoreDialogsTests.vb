@@ -51,7 +51,7 @@ Partial Public Class ProgramTests
     ''' the strategy of the name typed, enabled, opening its blocks' dialogs: the voting block's
     ''' offers the systems the loader found, and Dual MA is added there; edited again, MA Crossover
     ''' is removed. The profile reopened runs the strategy on Dual MA alone: the analysis of two
-    ''' symbols gives its votes.
+    ''' symbols gives its votes, and View > List shows a symbol's signal and strategy.
     ''' </summary>
     <Fact>
     Public Sub ToDoListNewStrategyFromTheShippedTemplateTakesTheSystemsChosen()
@@ -94,6 +94,7 @@ Partial Public Class ProgramTests
                 WriteDailyBars(oJump.Key, 300, Function(i) If(i = 299, oJump.Value, If(i < 150, 100 + i, 400 - i)))
             Next
             P.UI(Sub()
+                     VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.Daily, 1)
                      With VTUtility80.modUtilityMain.goProfileIni
                          .SaveData("Timeframes", "NumTimeframes", 1)
                          .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
@@ -132,6 +133,20 @@ Partial Public Class ProgramTests
                                 End Function)
                 End Function).ToArray
             Assert.Equal({"NSA:L5,S158,L299", "NSB:L5,S158"}, asOrders)
+            ' View > List at the main (daily) time frame: NSB's short, entered on bar 159, is still
+            ' open on its last bar, a trading short (32768) of Made New.
+            P.UI(Sub()
+                     P.Core.mnuViewListClick()
+                     P.Core.mnuPopupColumnsSignalClick()
+                     P.Core.mnuPopupColumnsStrategyNameClick()
+                 End Sub)
+            Dim oListGrid As DataGridView = ListGrid()
+            Dim dListEnd As Date = Now.AddSeconds(30)
+            Do Until ListRows(oListGrid).Contains("NSB|32768|Made New") OrElse Now > dListEnd
+                Threading.Thread.Sleep(100)
+            Loop
+            Assert.Contains("NSB|32768|Made New", ListRows(oListGrid))
+            P.UI(Sub() P.Core.mnuViewListClick())
         Finally
             P.UI(Sub()
                      If oList.Visible Then oList.Close()
