@@ -47,10 +47,13 @@ Partial Public Class CVTMDIMain
     ''' <summary>
     ''' The open profile's timeframes (its INI section Timeframes, as Options > Timeframes keeps
     ''' them: periodicity, compression, strategies and patterns analysed, bars loaded up to 2000)
-    ''' become the strategy manager's; those analysed run in the analysis.
+    ''' become the strategy manager's; those analysed run in the analysis. The main time frame (the
+    ''' list's, the charts' and the orders'; a chart asked for in another one switches it, 037
+    ''' COTUtility) stays while the profile analyses it, else is its first one analysed, daily when
+    ''' it analyses none.
     ''' </summary>
     Public Shared Sub LoadProfileTimeframes()
-        Dim oPeriod As CPeriod
+        Dim oPeriod As CPeriod, oMain As CPeriod = Nothing
         Dim nPeriodicity As enuPeriodicity
         Dim nCompression As Short
 
@@ -64,7 +67,10 @@ Partial Public Class CVTMDIMain
             oPeriod.AnalyzePatterns = goProfileIni.LoadData("Timeframes", "Patterns_" & i, False)
             oPeriod.MinRecs = Math.Min(2000, CInt(goProfileIni.LoadData("Timeframes", "BarsLoaded_" & i, 500)))
             goVote.AddPeriod(oPeriod)
+            If oPeriod.Analyze AndAlso (oMain Is Nothing OrElse (nPeriodicity = goGlobals.MainPeriodicity AndAlso nCompression = goGlobals.MainCompression)) Then oMain = oPeriod
         Next
+        goGlobals.MainPeriodicity = If(oMain Is Nothing, enuPeriodicity.Daily, oMain.Periodicity)
+        goGlobals.MainCompression = If(oMain Is Nothing, 1S, oMain.Compression)
     End Sub
 
     ''' <summary>

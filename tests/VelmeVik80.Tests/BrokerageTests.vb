@@ -138,14 +138,13 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' A new profile of sSymbol (NYSE), which the program's data store holds as daily bars of the
-    ''' last two days closing at 25; the main time frame, which orders take, is daily.
+    ''' last two days closing at 25; the main time frame, which orders take, is daily (the profile analyses none).
     ''' </summary>
     Private Sub NewProfileTrading(ByVal sProfile As String, ByVal sSymbol As String)
         Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", sSymbol & "_1_2_1.csv")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sBars))
         IO.File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
-        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
         Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
     End Sub
 

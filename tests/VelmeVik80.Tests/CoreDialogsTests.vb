@@ -117,7 +117,6 @@ Partial Public Class ProgramTests
                 WriteDailyBars(oJump.Key, 300, Function(i) If(i = 299, oJump.Value, If(i < 150, 100 + i, 400 - i)))
             Next
             P.UI(Sub()
-                     VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.Daily, 1)
                      With VTUtility80.modUtilityMain.goProfileIni
                          .SaveData("Timeframes", "NumTimeframes", 1)
                          .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))

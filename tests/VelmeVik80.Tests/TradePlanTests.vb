@@ -22,7 +22,6 @@ Partial Public Class ProgramTests
     Public Sub TradePlanOnAPaperPositionIsFoundAndTakenOffWhenThePositionCloses()
         WriteDailyBars("TPA", 5)
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("TradePlans")))
-        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
         P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("TPA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
         Dim oPaper As IBrokerClient = Broker("Paper")
         P.UI(Function() oPaper.AddAccount("Plans", "Plans", 100000, Nothing, 1, False, ""))

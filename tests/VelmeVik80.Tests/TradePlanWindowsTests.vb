@@ -80,7 +80,6 @@ Partial Public Class ProgramTests
     ''' account sAccount; the window.
     ''' </summary>
     Private Function QuickTradeBuy(ByVal sAccount As String) As Form
-        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.OTUtility.PeriodicityCompression(enuPeriodicity.enuPeriodDaily, 1))
         P.UI(Function() Broker("Paper").AddAccount(sAccount, sAccount, 100000, Nothing, 1, False, ""))
         PaperPlans()
         P.UI(Sub() P.Core.mnuViewQuickTradeClick())
