@@ -63,7 +63,10 @@ Public Class CBook
         Return oPage
     End Function
 
-    Private Function FindPage(ByVal sName As String) As Integer
+    ''' <summary>
+    ''' The index of the page of that name; -1 when there is none.
+    ''' </summary>
+    Public Function FindPage(ByVal sName As String) As Integer
         Return Pages.FindIndex(Function(o) String.Equals(o.Name, sName, StringComparison.OrdinalIgnoreCase))
     End Function
 

@@ -312,6 +312,20 @@ Public Class CChartTemplate
         End Get
     End Property
 
+    Private Shared ReadOnly mtDarkScheme As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
+        {"Background", &H0}, {"BackgroundStatistics", &H202020}, {"Text", &HFFFFFF}, {"TitleText", &HFFFFFF}, {"Grid", &H404040},
+        {"Divider", &H808080}, {"PriceUpBar", &HFF00&}, {"PriceDownBar", &HFF&}, {"BarEdgeUp", &HFF00&}, {"BarEdgeDown", &HFF&},
+        {"VolumeUp", &H8000&}, {"VolumeDown", &H80&}, {"DataValuesBackground", &H404040}, {"DataValuesText", &HFFFFFF}, {"RTStatsText", &HFFFFFF}}
+
+    ''' <summary>
+    ''' The colours of a scheme of Chart Options: Light the defaults, Dark (bDark) light on black.
+    ''' </summary>
+    Public Sub ApplyColorScheme(ByVal bDark As Boolean)
+        For Each sName As String In ColorNames
+            Color(sName) = If(bDark AndAlso mtDarkScheme.ContainsKey(sName), mtDarkScheme(sName), mcolDefaultColors(sName))
+        Next
+    End Sub
+
     ''' <summary>
     ''' The real-time statistic shown in slot n (0 to 13) of the statistics row.
     ''' </summary>

@@ -8,10 +8,6 @@
 Partial Friend Class frmChartOptions
 
     Private Shared ReadOnly masColorSchemes() As String = {"Light", "Dark", "Custom"}
-    Private Shared ReadOnly mtDarkScheme As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase) From {
-        {"Background", &H0}, {"BackgroundStatistics", &H202020}, {"Text", &HFFFFFF}, {"TitleText", &HFFFFFF}, {"Grid", &H404040},
-        {"Divider", &H808080}, {"PriceUpBar", &HFF00&}, {"PriceDownBar", &HFF&}, {"BarEdgeUp", &HFF00&}, {"BarEdgeDown", &HFF&},
-        {"VolumeUp", &H8000&}, {"VolumeDown", &H80&}, {"DataValuesBackground", &H404040}, {"DataValuesText", &HFFFFFF}, {"RTStatsText", &HFFFFFF}}
 
     ' Template-plot index behind each row of the indicators and systems grids.
     Private Const COL_ON As String = "On"
@@ -533,13 +529,10 @@ Partial Friend Class frmChartOptions
     ''' </summary>
     Private Sub cmbColorScheme_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cmbColorScheme.SelectedIndexChanged
         If mbInit OrElse cmbColorScheme.SelectedIndex < 0 OrElse cmbColorScheme.SelectedIndex = 2 Then Exit Sub
-        Dim oDefaults As New CChartTemplate
+        moTemplate.ApplyColorScheme(cmbColorScheme.SelectedIndex = 1)
         Dim colLabels As Dictionary(Of String, Label) = ColorLabels()
         For Each sName As String In CChartTemplate.ColorNames
-            Dim nColor As Integer = oDefaults.Color(sName)
-            If cmbColorScheme.SelectedIndex = 1 AndAlso mtDarkScheme.ContainsKey(sName) Then nColor = mtDarkScheme(sName)
-            moTemplate.Color(sName) = nColor
-            colLabels(sName).BackColor = ColorTranslator.FromOle(nColor)
+            colLabels(sName).BackColor = ColorTranslator.FromOle(moTemplate.Color(sName))
         Next
         ApplyTemplate()
     End Sub

@@ -3,7 +3,9 @@
 ''' opens on a right click on the chart's title row): a new page,
 ''' the chart's layout (its symbol, template and bars shown) added to the current page, the page
 ''' copied to a new one, renamed (asked), deleted, and printed: each layout charted in the chart
-''' window in turn and put on a page of its own, in a print preview.
+''' window in turn and put on a page of its own, in a print preview. The signal watch's clients
+''' make pages, add charts to them (their layouts hold the picture's width and height too) and
+''' save a page's chart as a picture.
 ''' </summary>
 Partial Public Class CVTMDIMain
 
@@ -104,21 +106,11 @@ Partial Public Class CVTMDIMain
         Using oDocument As New Printing.PrintDocument With {.DocumentName = CStr(oBook.CurrentPage.Name)}
             AddHandler oDocument.BeginPrint, Sub() nLayout = 0
             AddHandler oDocument.PrintPage, Sub(sender As Object, e As Printing.PrintPageEventArgs)
-                                                Dim asLayout() As String = asLayouts(nLayout).Split("|"c)
-                                                txtSymbolKeyPress(asLayout(0))
-                                                Dim oView As CChartView = moChartViews.Values.First()
-                                                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
-                                                oView.Chart.Template = oTemplates.GetTemplateEx(asLayout(1), True)
-                                                oView.Chart.NumRec = CInt(asLayout(2))
                                                 Using oImage As New Bitmap(e.MarginBounds.Width, e.MarginBounds.Height)
-                                                    Using oGraphics As Graphics = Graphics.FromImage(oImage)
-                                                        oView.Picture.GraphicsObject = oGraphics
-                                                        oView.Picture.Render()
-                                                        oView.Picture.GraphicsObject = Nothing
-                                                    End Using
+                                                    DrawLayout(asLayouts(nLayout), oImage)
                                                     e.Graphics.DrawImage(oImage, e.MarginBounds.Location)
                                                 End Using
-                                                e.Graphics.DrawString(asLayout(0), SystemFonts.DefaultFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top - 20)
+                                                e.Graphics.DrawString(asLayouts(nLayout).Split("|"c)(0), SystemFonts.DefaultFont, Brushes.Black, e.MarginBounds.Left, e.MarginBounds.Top - 20)
                                                 nLayout += 1
                                                 e.HasMorePages = nLayout < asLayouts.Length
                                             End Sub
@@ -127,6 +119,77 @@ Partial Public Class CVTMDIMain
             End Using
         End Using
         If sSymbol.Length > 0 Then txtSymbolKeyPress(sSymbol)
+    End Sub
+
+    ''' <summary>
+    ''' The chart window charts the layout (symbol|template|bars) and draws it into the image.
+    ''' </summary>
+    Private Sub DrawLayout(ByVal sLayout As String, ByVal oImage As Bitmap)
+        Dim asLayout() As String = sLayout.Split("|"c)
+        txtSymbolKeyPress(asLayout(0))
+        Dim oView As CChartView = moChartViews(CHARTS_WINDOW_ID)
+        Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
+        oView.Chart.Template = oTemplates.GetTemplateEx(asLayout(1), True)
+        oView.Chart.NumRec = CInt(asLayout(2))
+        RenderChartInto(oView, oImage)
+    End Sub
+
+    ''' <summary>
+    ''' A page of that name after the others (the current one); False when the book has one or the
+    ''' name is empty.
+    ''' </summary>
+    Private Function SignalWatch_CreatePage(ByVal sPageName As String) As Boolean Implements IOTSignalWatch.CreatePage
+        Dim oBook As Object = ChartBook("CreatePage")
+        If oBook Is Nothing OrElse oBook.FindPage(sPageName) >= 0 Then Return False
+        oBook.NewPage()
+        If Not oBook.RenamePage(sPageName) Then
+            oBook.DeletePage()
+            Return False
+        End If
+        oBook.Save()
+        Return True
+    End Function
+
+    Private Sub SignalWatch_DeletePage(ByVal sPageName As String) Implements IOTSignalWatch.DeletePage
+        Dim oBook As Object = ChartBook("DeletePage")
+        If oBook Is Nothing OrElse oBook.FindPage(sPageName) < 0 Then Exit Sub
+        oBook.CurrentIndex = oBook.FindPage(sPageName)
+        oBook.DeletePage()
+        oBook.Save()
+    End Sub
+
+    ''' <summary>
+    ''' The symbol's chart (the default template, nNumBars bars, a picture of nChartWidth by
+    ''' nChartHeight) onto the page; False when there is no such page. The book's charts show the
+    ''' main time frame.
+    ''' </summary>
+    Private Function SignalWatch_AddChart(ByVal sPageName As String, ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nChartWidth As Short, ByVal nChartHeight As Short, ByVal nNumBars As Integer) As Boolean Implements IOTSignalWatch.AddChart
+        Dim oBook As Object = ChartBook("AddChart")
+        If oBook Is Nothing OrElse oBook.FindPage(sPageName) < 0 Then Return False
+        oBook.Pages(oBook.FindPage(sPageName)).Layouts.Add(String.Join("|", sSymbol.ToUpperInvariant(), CreateObject("VTCore80.CChartTemplateMgr").GetDefaultTemplate(), nNumBars, nChartWidth, nChartHeight))
+        oBook.Save()
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' The page's chart of the symbol, drawn as the chart window charts it, saved as a PNG picture
+    ''' at sPath (in the chart window's size when the layout holds none); the chart window charts
+    ''' its symbol again.
+    ''' </summary>
+    Private Sub SignalWatch_SaveChart(ByVal sPageName As String, ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sPath As String) Implements IOTSignalWatch.SaveChart
+        Dim oBook As Object = ChartBook("SaveChart")
+        If oBook Is Nothing OrElse oBook.FindPage(sPageName) < 0 Then Exit Sub
+        Dim sLayout As String = CType(oBook.Pages(oBook.FindPage(sPageName)).Layouts, List(Of String)).FirstOrDefault(Function(s) String.Equals(s.Split("|"c)(0), sSymbol, StringComparison.OrdinalIgnoreCase))
+        If sLayout Is Nothing Then Exit Sub
+        Dim sCharted As String = msChartSymbol
+        Dim asLayout() As String = sLayout.Split("|"c)
+        txtSymbolKeyPress(sSymbol)
+        Dim oSize As Size = If(asLayout.Length > 4, New Size(CInt(asLayout(3)), CInt(asLayout(4))), moChartViews(CHARTS_WINDOW_ID).Window.ClientSize)
+        Using oImage As New Bitmap(oSize.Width, oSize.Height)
+            DrawLayout(sLayout, oImage)
+            oImage.Save(sPath, Imaging.ImageFormat.Png)
+        End Using
+        If sCharted.Length > 0 Then txtSymbolKeyPress(sCharted)
     End Sub
 
     ''' <summary>

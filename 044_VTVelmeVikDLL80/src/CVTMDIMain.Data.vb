@@ -31,11 +31,12 @@ Partial Public Class CVTMDIMain
         StartOmniScans()
     End Sub
 
-    ''' <summary>Starts OmniScans over the installed OmniData; notes whether its lists opened.</summary>
+    ''' <summary>Starts OmniScans over the installed OmniData; notes whether its lists opened (for the program's parts too: goGlobals.OmniScans).</summary>
     Private Sub StartOmniScans()
         mbOmniScansOpen = moOmniScans.IsInstalled
         moOmniScans.Initialize("", enuSymbolType.enuSymbolTypeStock, False)
         mbOmniScansOpen = mbOmniScansOpen AndAlso Not moOmniScans.IsCorrupted
+        goGlobals.OmniScans = mbOmniScansOpen
     End Sub
 
     ''' <summary>A credential of the data settings (TripleDES as Base64); "" when none is set.</summary>

@@ -97,16 +97,18 @@ Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' The auto mode: each profile in turn is opened; its data collected (the OmniData update of
-    ''' File > Import Data), its optionables' modelled data updated, and each symbol of its focus
-    ''' list analysed. A step greyed is as one checked.
+    ''' File > Import Data), the paper portfolio updated with the latest data (037
+    ''' CBrokerManager.UpdatePortfolio), its optionables' modelled data updated, and each symbol of
+    ''' its focus list analysed. A step greyed is as one checked.
     ''' </summary>
-    Private Sub RunAutoMode(ByVal asProfiles() As String, ByVal bCollectData As Boolean, ByVal bAnalyze As Boolean, ByVal bOptions As Boolean)
+    Private Sub RunAutoMode(ByVal asProfiles() As String, ByVal bCollectData As Boolean, ByVal bPortfolio As Boolean, ByVal bAnalyze As Boolean, ByVal bOptions As Boolean)
         For Each sProfile As String In asProfiles
             If Not SignalWatch_OpenProfile(sProfile, True) Then
                 Log("Auto mode: profile {0} not found", sProfile)
                 Continue For
             End If
             If bCollectData Then CollectData()
+            If bPortfolio Then goBrokerManager.UpdatePortfolio()
             If bOptions AndAlso Not goGlobals.goOptionsDataManager.UpdateOptionsData(CType(moUI, Control).Handle.ToInt32, False, True) Then
                 Log("Auto mode: the options data was not updated")
             End If

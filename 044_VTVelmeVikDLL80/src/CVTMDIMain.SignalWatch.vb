@@ -6,9 +6,9 @@
 ''' subscribers of the broker's events (CBrokerageEvents). The symbol objects and data come from the
 ''' data server's part (020 VTProcess80: CSymbol and the data pack manager CDPMgr), made by their
 ''' ProgIds when that part is in the program's folder.
-''' The lists, strategies and analysis (025/018/020) are reached through CVTMDIMain.Lists. The
-''' members whose part is not in the program yet (charts and chart book of 039), or that no part
-''' holds, say so (NotInProgram).
+''' The lists, strategies and analysis (025/018/020) are reached through CVTMDIMain.Lists, the
+''' chart book (039 CBook) through CVTMDIMain.ChartBook. The members whose job no part holds say so
+''' (NotInProgram).
 ''' </summary>
 Partial Public Class CVTMDIMain
     Implements IOTSignalWatch
@@ -23,6 +23,11 @@ Partial Public Class CVTMDIMain
     Private moBrokerEvents As CBrokerageEvents
     Private moIndicatorLib As INSIndicatorLib
     Private ReadOnly mcolAnalyzeNotify As New Dictionary(Of String, INSAnalyzeNotify)
+    ''' <summary>
+    ''' The real-time data GetRTField answers from, by symbol: held, so that the feed goes on
+    ''' moving it.
+    ''' </summary>
+    Private ReadOnly mcolRTFieldData As New Dictionary(Of String, IOTRTData)(StringComparer.OrdinalIgnoreCase)
     ''' <summary>
     ''' The trade graphics (orders, stops, targets) that the brokerage puts on each chart, by
     ''' symbol and time frame; the chart draws them.
@@ -442,6 +447,55 @@ Partial Public Class CVTMDIMain
         Log("Charted {0}", sSymbol)
     End Sub
 
+    ''' <summary>
+    ''' The chart window (opened when closed) draws in the font, chart type and colour scheme given
+    ''' (its template as the program holds it; Normal is Chart Options' Light scheme, Reversed its
+    ''' Dark one, the other schemes keep the colours as Custom does), lWidth by lHeight inside.
+    ''' </summary>
+    Private Sub SignalWatch_SetupChart(ByVal sFont As String, ByVal fFontSize As Single, ByVal nChartType As enuChartType, ByVal nColorScheme As enuChartColorScheme, ByVal lWidth As Integer, ByVal lHeight As Integer) Implements IOTSignalWatch.SetupChart
+        If Not moWindows.ContainsKey(CHARTS_WINDOW_ID) Then mnuViewChartsClick()
+        Dim oView As CChartView = moChartViews(CHARTS_WINDOW_ID)
+        Dim oTemplate As Object = oView.Chart.Template
+        oTemplate.Font = New Font(sFont, fFontSize)
+        oTemplate.ChartType = nChartType
+        If nColorScheme = enuChartColorScheme.enuChartColorSchemeNormal OrElse nColorScheme = enuChartColorScheme.enuChartColorSchemeReversed Then oTemplate.ApplyColorScheme(nColorScheme = enuChartColorScheme.enuChartColorSchemeReversed)
+        oTemplate.Refresh()
+        oView.Window.ClientSize = New Size(lWidth, lHeight)
+    End Sub
+
+    ''' <summary>
+    ''' A signal mark (003 CDrawSignal) at the symbol's bar of the date in that time frame, at its
+    ''' low for a long signal, else at its high: on the chart that shows the symbol, else with the
+    ''' graphs kept for its chart. Nothing without such a bar.
+    ''' </summary>
+    Private Sub SignalWatch_AddSignalToChart(ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dSigDate As Date, ByVal nSignal As enuSignals) Implements IOTSignalWatch.AddSignalToChart
+        Dim oRow As Dictionary(Of String, Object) = FocusListRow(sSymbol, "")
+        Dim tDPSymbol As tSymbol
+        If oRow Is Nothing OrElse moDPMgr Is Nothing Then Exit Sub
+        Dim oDP As CNSDPBase = TryCast(moDPMgr.GetDPEx(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), tDPSymbol, nPeriodicity, nCompression, False), CNSDPBase)
+        Dim nRec As Integer = If(oDP Is Nothing, -1, oDP.FindRecordByDate(dSigDate))
+        If nRec < 0 Then Exit Sub
+        Dim fPrice As Single = If(nSignal = enuSignals.enuSignalsLong OrElse nSignal = enuSignals.enuSignalsReinforcingLong, oDP.Low(nRec), oDP.High(nRec))
+        Dim oSignal As New VTGraphs80.CDrawSignal With {.Signal = nSignal}
+        oSignal.SetPoints(oDP.TBO(nRec), fPrice, oDP.TBO(nRec), fPrice)
+
+        For Each oPair As KeyValuePair(Of Short, VTProcess80.CRTData) In moChartData
+            If String.Equals(oPair.Value.Symbol, sSymbol, StringComparison.OrdinalIgnoreCase) Then
+                CType(moChartViews(oPair.Key).Chart, IOTGraphManager).AddGraph(oSignal, enuPCDChartZone.enuChartZonePrices)
+                Exit Sub
+            End If
+        Next
+        Dim abSettings() As Byte = CType(CType(oSignal, IOTGraph).GetSettings(), Byte())
+        Using oStream As New IO.MemoryStream, oWriter As New IO.BinaryWriter(oStream)
+            oWriter.Write(Convert.FromBase64String(goProfileIni.LoadData(INI_SECT_CHART_GRAPHS, CStr(oRow("Symbol")), "")))
+            oWriter.Write(CInt(enuGraphType.enuGraphTypeSignal))
+            oWriter.Write(abSettings.Length)
+            oWriter.Write(abSettings)
+            oWriter.Flush()
+            goProfileIni.SaveData(INI_SECT_CHART_GRAPHS, CStr(oRow("Symbol")), Convert.ToBase64String(oStream.ToArray()))
+        End Using
+    End Sub
+
     Private Sub SignalWatch_RefreshChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTSignalWatch.RefreshChart
         If String.Equals(msChartSymbol, sSymbol, StringComparison.OrdinalIgnoreCase) Then RefreshAllCharts()
     End Sub
@@ -579,18 +633,19 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' A live field of the symbol as text; empty without data.
+    ''' A live field of a symbol of the open profile as text; empty without data. The symbol's data
+    ''' is taken from the data server at the first call (opened on the feed while it is connected)
+    ''' and held, so the fields follow the feed.
     ''' </summary>
     Private Function SignalWatch_GetRTField(ByVal sSymbol As String, ByVal nFieldID As enuField) As String Implements IOTSignalWatch.GetRTField
         Dim oRow As Dictionary(Of String, Object) = FocusListRow(sSymbol, "")
+        Dim oRTData As IOTRTData = Nothing
         If oRow Is Nothing Then Return String.Empty
-        Dim oRTData As IOTRTData = SignalWatch_GetDataReference(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), Nothing)
-        If oRTData Is Nothing Then Return String.Empty
-        Try
-            Return oRTData.GetRTFieldString(nFieldID)
-        Finally
-            SignalWatch_FreeDataReference(oRTData, Nothing)
-        End Try
+        If Not mcolRTFieldData.TryGetValue(sSymbol, oRTData) Then
+            oRTData = VTProcess80.modMain.goDataServer.GetReference(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType))
+            mcolRTFieldData.Add(sSymbol, oRTData)
+        End If
+        Return oRTData.GetRTFieldString(nFieldID)
     End Function
 
     ''' <summary>
@@ -820,7 +875,7 @@ Partial Public Class CVTMDIMain
 
     Private ReadOnly Property SignalWatch_Version() As Short Implements IOTSignalWatch.Version
         Get
-            Throw NotInProgram("Version", "the program's version information")
+            Return CShort(goGlobals.PRODUCT_DISPLAY_VER)
         End Get
     End Property
 
@@ -857,14 +912,6 @@ Partial Public Class CVTMDIMain
         End Set
     End Property
 
-    Private Sub SignalWatch_SetupChart(ByVal sFont As String, ByVal fFontSize As Single, ByVal nChartType As enuChartType, ByVal nColorScheme As enuChartColorScheme, ByVal lWidth As Integer, ByVal lHeight As Integer) Implements IOTSignalWatch.SetupChart
-        Throw NotInProgram("SetupChart", "039 VTCore80 (charts)")
-    End Sub
-
-    Private Sub SignalWatch_AddSignalToChart(ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dSigDate As Date, ByVal nSignal As enuSignals) Implements IOTSignalWatch.AddSignalToChart
-        Throw NotInProgram("AddSignalToChart", "039 VTCore80 (charts)")
-    End Sub
-
     Private Sub SignalWatch_EnableFLFilter(ByVal nNumProfiles As Integer, ByRef asProfiles() As String) Implements IOTSignalWatch.EnableFLFilter
         Throw NotInProgram("EnableFLFilter", "039 VTCore80 (focus list)")
     End Sub
@@ -882,7 +929,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Private Sub SignalWatch_RunAutoMode(ByVal nNumProfiles As Integer, ByRef asProfiles() As String, ByVal nCollectData As IOTSignalWatch.enuCheckState, ByVal nUpdatePortfolio As IOTSignalWatch.enuCheckState, ByVal nAnalyze As IOTSignalWatch.enuCheckState, ByVal nOptionAsNeeded As IOTSignalWatch.enuCheckState) Implements IOTSignalWatch.RunAutoMode
-        RunAutoMode(asProfiles.Take(nNumProfiles).ToArray(), nCollectData <> IOTSignalWatch.enuCheckState.enuUnchecked, nAnalyze <> IOTSignalWatch.enuCheckState.enuUnchecked, nOptionAsNeeded <> IOTSignalWatch.enuCheckState.enuUnchecked)
+        RunAutoMode(asProfiles.Take(nNumProfiles).ToArray(), nCollectData <> IOTSignalWatch.enuCheckState.enuUnchecked, nUpdatePortfolio <> IOTSignalWatch.enuCheckState.enuUnchecked, nAnalyze <> IOTSignalWatch.enuCheckState.enuUnchecked, nOptionAsNeeded <> IOTSignalWatch.enuCheckState.enuUnchecked)
     End Sub
 
     Private Function SignalWatch_GetFLQuery(ByVal sList As String) As String Implements IOTSignalWatch.GetFLQuery
@@ -913,12 +960,17 @@ Partial Public Class CVTMDIMain
         Return FindScanList(sListID) IsNot Nothing AndAlso moOmniScans.AnalyzeList(FindScanList(sListID), True, "")
     End Function
 
+    ''' <summary>
+    ''' The profile's table sTableName of the symbols of the symbol list (019 COrders, as the
+    ''' reports make it); nothing without the list.
+    ''' </summary>
     Private Sub SignalWatch_CreateListSymbolsTable(ByVal sTableName As String, ByVal sListName As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTSignalWatch.CreateListSymbolsTable
-        Throw NotInProgram("CreateListSymbolsTable", "a profile table of a list's symbols (no part holds it)")
+        Dim oList As GalteRix.CSymbolList = FindScanList(sListName)
+        If oList IsNot Nothing Then Call New VTReportingEngine80.COrders().CreateListSymbolsTable(enuScanList.enuScanListSpecific, oList.ListID, nPeriodicity, nCompression, sTableName, moOmniScans)
     End Sub
 
     Private Sub SignalWatch_DeleteListSymbolsTable(ByVal sTableName As String) Implements IOTSignalWatch.DeleteListSymbolsTable
-        Throw NotInProgram("DeleteListSymbolsTable", "a profile table of a list's symbols (no part holds it)")
+        DAODeleteTable(goGlobals.gdbProfile, sTableName)
     End Sub
 
     Private Function SignalWatch_GetProfileTimeframes(ByVal sProfile As String, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Int32, ByRef abAnalysis() As Boolean) As Integer Implements IOTSignalWatch.GetProfileTimeframes
@@ -952,22 +1004,6 @@ Partial Public Class CVTMDIMain
     Private Function SignalWatch_GetAnalyzeSettings(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IOTSignalWatch.GetAnalyzeSettings
         Return goProfile IsNot Nothing AndAlso goProfile.GetAnalyzeSettings(Nothing, nPeriodicity, nCompression, tSettings)
     End Function
-
-    Private Function SignalWatch_CreatePage(ByVal sPageName As String) As Boolean Implements IOTSignalWatch.CreatePage
-        Throw NotInProgram("CreatePage", "039 VTCore80 (chart book)")
-    End Function
-
-    Private Sub SignalWatch_DeletePage(ByVal sPageName As String) Implements IOTSignalWatch.DeletePage
-        Throw NotInProgram("DeletePage", "039 VTCore80 (chart book)")
-    End Sub
-
-    Private Function SignalWatch_AddChart(ByVal sPageName As String, ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nChartWidth As Short, ByVal nChartHeight As Short, ByVal nNumBars As Integer) As Boolean Implements IOTSignalWatch.AddChart
-        Throw NotInProgram("AddChart", "039 VTCore80 (chart book)")
-    End Function
-
-    Private Sub SignalWatch_SaveChart(ByVal sPageName As String, ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sPath As String) Implements IOTSignalWatch.SaveChart
-        Throw NotInProgram("SaveChart", "039 VTCore80 (chart book)")
-    End Sub
 
     Private Function SignalWatch_ResetOpenPositions() As Boolean Implements IOTSignalWatch.ResetOpenPositions
         Throw NotInProgram("ResetOpenPositions", "039 VTCore80 (focus list positions)")

@@ -166,13 +166,20 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Shared Function ChartViewImage(ByVal oView As CChartView) As Bitmap
         Dim oImage As New Bitmap(oView.Window.ClientSize.Width, oView.Window.ClientSize.Height)
+        RenderChartInto(oView, oImage)
+        Return oImage
+    End Function
+
+    ''' <summary>
+    ''' The chart of a window rendered into the image.
+    ''' </summary>
+    Private Shared Sub RenderChartInto(ByVal oView As CChartView, ByVal oImage As Bitmap)
         Using oGraphics As Graphics = Graphics.FromImage(oImage)
             oView.Picture.GraphicsObject = oGraphics
             oView.Picture.Render()
             oView.Picture.GraphicsObject = Nothing
         End Using
-        Return oImage
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Draws every chart window again (after their template changed).

@@ -11,9 +11,6 @@ Partial Public Class ProgramTests
     ''' </summary>
     <Fact>
     Public Sub ChartOfASymbolWithoutBarsTakesTheFeedsHistory()
-        Dim sDir As String = Path.Combine(P.AppDir, "ChartHistory")
-        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
-        Directory.CreateDirectory(sDir)
         Dim sQuotes As String = "", dDay As Date = Today
         For i As Integer = 1 To 3
             Do
@@ -21,24 +18,18 @@ Partial Public Class ProgramTests
             Loop While dDay.DayOfWeek = DayOfWeek.Saturday OrElse dDay.DayOfWeek = DayOfWeek.Sunday
             sQuotes = String.Format("{0:yyyy-MM-dd} 10:00:00,RTH,T,100,10{1}{0:yyyy-MM-dd} 15:00:00,RTH,T,105,10{1}", dDay, vbLf) & sQuotes
         Next
-        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), sQuotes)
-        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), Now, 50)
-            Try
-                ConnectDataFeed(sDir, oServer)
-                Dim oWindow As Form = ChartSymbol("ChartHistory", "RTH", 0)
-                Dim nBars As Integer
-                Dim dEnd As Date = Now.AddSeconds(20)
-                Do
-                    Threading.Thread.Sleep(500)
-                    nBars = CountColor(ChartImage(oWindow), UP_COLOR, New Rectangle(0, 60, 264, 115))
-                Loop Until nBars > 20 OrElse Now > dEnd
-                CloseCharts()
-                Assert.True(nBars > 20, "The feed's bars were not drawn: " & nBars)
-            Finally
-                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
-                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
-            End Try
-        End Using
+        WithDataFeed("ChartHistory", sQuotes, Now, 50,
+                     Sub()
+                         Dim oWindow As Form = ChartSymbol("ChartHistory", "RTH", 0)
+                         Dim nBars As Integer
+                         Dim dEnd As Date = Now.AddSeconds(20)
+                         Do
+                             Threading.Thread.Sleep(500)
+                             nBars = CountColor(ChartImage(oWindow), UP_COLOR, New Rectangle(0, 60, 264, 115))
+                         Loop Until nBars > 20 OrElse Now > dEnd
+                         CloseCharts()
+                         Assert.True(nBars > 20, "The feed's bars were not drawn: " & nBars)
+                     End Sub)
     End Sub
 
 End Class

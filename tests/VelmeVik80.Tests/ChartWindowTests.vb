@@ -273,38 +273,29 @@ Partial Public Class ProgramTests
     ''' </summary>
     <Fact>
     Public Sub ChartFollowsATradeOfTheDataFeed()
-        Dim sDir As String = Path.Combine(P.AppDir, "ChartFeed")
-        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
-        Directory.CreateDirectory(sDir)
         ' Midday of the last weekday's session, whatever the clock says: a trade after the close
         ' would count for the next trade day.
         Dim dStart As Date = Today.AddHours(12)
         Do While dStart.DayOfWeek = DayOfWeek.Saturday OrElse dStart.DayOfWeek = DayOfWeek.Sunday
             dStart = dStart.AddDays(-1)
         Loop
-        ' Yesterday's trade (the feed's history), then one at 150 after the start.
-        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,RTC,T,118,100{2}{1:yyyy-MM-dd HH:mm:ss},RTC,T,150,100{2}", dStart.AddDays(-1), dStart.AddSeconds(1), vbLf))
-        ' The trade comes 4 s after the chart takes interest in the symbol.
-        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, 4000)
-            Try
-                ConnectDataFeed(sDir, oServer)
-                Dim oWindow As Form = ChartSymbol("ChartFeed", "RTC", 20)
-                ' The bars before the last one: at the top of the price area, until the last one reaches 150.
-                Dim oBefore As New Rectangle(0, 60, 250, 115)
-                Dim nTop As Integer = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
-                Dim nAfter As Integer
-                Dim dEnd As Date = Now.AddSeconds(20)
-                Do
-                    Threading.Thread.Sleep(500)
-                    nAfter = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
-                Loop Until nAfter > nTop + 30 OrElse Now > dEnd
-                CloseCharts()
-                Assert.True(nAfter > nTop + 30, String.Format("The bars' top went from {0} to {1}", nTop, nAfter))
-            Finally
-                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
-                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
-            End Try
-        End Using
+        ' Yesterday's trade (the feed's history), then one at 150 after the start; it comes 4 s
+        ' after the chart takes interest in the symbol.
+        WithDataFeed("ChartFeed", String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,RTC,T,118,100{2}{1:yyyy-MM-dd HH:mm:ss},RTC,T,150,100{2}", dStart.AddDays(-1), dStart.AddSeconds(1), vbLf), dStart, 4000,
+                     Sub()
+                         Dim oWindow As Form = ChartSymbol("ChartFeed", "RTC", 20)
+                         ' The bars before the last one: at the top of the price area, until the last one reaches 150.
+                         Dim oBefore As New Rectangle(0, 60, 250, 115)
+                         Dim nTop As Integer = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
+                         Dim nAfter As Integer
+                         Dim dEnd As Date = Now.AddSeconds(20)
+                         Do
+                             Threading.Thread.Sleep(500)
+                             nAfter = TopMost(ChartImage(oWindow), UP_COLOR, oBefore)
+                         Loop Until nAfter > nTop + 30 OrElse Now > dEnd
+                         CloseCharts()
+                         Assert.True(nAfter > nTop + 30, String.Format("The bars' top went from {0} to {1}", nTop, nAfter))
+                     End Sub)
     End Sub
 
     ''' <summary>

@@ -34,6 +34,26 @@ Partial Public Class ProgramTests
         Loop
     End Sub
 
+    ''' <summary>
+    ''' The feed's stand-in playing the quotes (written in a folder of that name; those after dStart
+    ''' nDelay ms apart) is connected while oWork runs, then disconnected.
+    ''' </summary>
+    Private Sub WithDataFeed(ByVal sName As String, ByVal sQuotes As String, ByVal dStart As Date, ByVal nDelay As Integer, ByVal oWork As Action)
+        Dim sDir As String = Path.Combine(P.AppDir, sName)
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Directory.CreateDirectory(sDir)
+        File.WriteAllText(Path.Combine(sDir, "quotes.csv"), sQuotes)
+        Using oServer As New NanexxServers.FeedServer(Path.Combine(sDir, "quotes.csv"), dStart, nDelay)
+            Try
+                ConnectDataFeed(sDir, oServer)
+                oWork()
+            Finally
+                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
+                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ToolsConnectsTheDataFeedAndDisconnects()
         Dim sDir As String = Path.Combine(P.AppDir, "Feed")

@@ -162,33 +162,27 @@ Partial Public Class ProgramTests
     ''' </summary>
     <Fact>
     Public Sub FocusListQuoteColumnsFollowTheFeedsQuotes()
-        Dim sDir As String = IO.Path.Combine(P.AppDir, "ListQuotes")
-        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
-        IO.Directory.CreateDirectory(sDir)
         Dim dStart As Date = Now
-        IO.File.WriteAllText(IO.Path.Combine(sDir, "quotes.csv"), String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd HH:mm:ss},QTA,Q,106.9,3,107.2,4{2}{0:yyyy-MM-dd HH:mm:ss},QTB,T,50,100{2}{1:yyyy-MM-dd HH:mm:ss},QTA,Q,107,5,107.3,6{2}", dStart.AddMinutes(-1), dStart.AddSeconds(1), vbLf))
         ' The next quote comes 3 s after the list takes interest in the symbols.
-        Using oServer As New NanexxServers.FeedServer(IO.Path.Combine(sDir, "quotes.csv"), dStart, 3000)
-            Try
-                ConnectDataFeed(sDir, oServer)
-                Dim oGrid As DataGridView = ShowFocusList("FocusQuotes", 5, "QTA", "QTB")
-                P.UI(Sub()
-                         P.Core.mnuPopupColumnsBidClick()
-                         P.Core.mnuPopupColumnsAskClick()
-                         P.Core.mnuPopupColumnsBidSizeClick()
-                         P.Core.mnuPopupColumnsAskSizeClick()
+        WithDataFeed("ListQuotes", String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd HH:mm:ss},QTA,Q,106.9,3,107.2,4{2}{0:yyyy-MM-dd HH:mm:ss},QTB,T,50,100{2}{1:yyyy-MM-dd HH:mm:ss},QTA,Q,107,5,107.3,6{2}", dStart.AddMinutes(-1), dStart.AddSeconds(1), vbLf), dStart, 3000,
+                     Sub()
+                         Dim oGrid As DataGridView = ShowFocusList("FocusQuotes", 5, "QTA", "QTB")
+                         Try
+                             P.UI(Sub()
+                                      P.Core.mnuPopupColumnsBidClick()
+                                      P.Core.mnuPopupColumnsAskClick()
+                                      P.Core.mnuPopupColumnsBidSizeClick()
+                                      P.Core.mnuPopupColumnsAskSizeClick()
+                                  End Sub)
+                             Dim dEnd As Date = Now.AddSeconds(20)
+                             Do Until ListRows(oGrid)(0) = "QTA|107|107.3|5|6" OrElse Now > dEnd
+                                 Threading.Thread.Sleep(100)
+                             Loop
+                             Assert.Equal(New String() {"QTA|107|107.3|5|6", "QTB||||"}, ListRows(oGrid))
+                         Finally
+                             P.UI(Sub() P.Core.mnuViewListClick())
+                         End Try
                      End Sub)
-                Dim dEnd As Date = Now.AddSeconds(20)
-                Do Until ListRows(oGrid)(0) = "QTA|107|107.3|5|6" OrElse Now > dEnd
-                    Threading.Thread.Sleep(100)
-                Loop
-                Assert.Equal(New String() {"QTA|107|107.3|5|6", "QTB||||"}, ListRows(oGrid))
-            Finally
-                P.UI(Sub() P.Core.mnuViewListClick())
-                P.UI(Sub() P.Core.mnuToolsDisconnectClick())
-                Environment.SetEnvironmentVariable("XDG_DATA_DIRS", sOldDataDirs)
-            End Try
-        End Using
     End Sub
 
     ''' <summary>

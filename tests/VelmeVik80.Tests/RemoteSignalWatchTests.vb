@@ -8,10 +8,14 @@ Imports VTBase80
 ''' </summary>
 Partial Public Class ProgramTests
 
+    Private Shared Function RemoteWatch() As IOTSignalWatch
+        If ChannelServices.GetChannel("http client") Is Nothing Then ChannelServices.RegisterChannel(New Http.HttpClientChannel(), False)
+        Return CType(Activator.GetObject(GetType(IOTSignalWatch), "http://localhost:2001/CCtrlSignalWatch"), IOTSignalWatch)
+    End Function
+
     <Fact>
     Public Sub RemoteSignalWatchOpensAProfileAddsSymbolsAndRunsTheAnalysis()
-        If ChannelServices.GetChannel("http client") Is Nothing Then ChannelServices.RegisterChannel(New Http.HttpClientChannel(), False)
-        Dim oWatch As IOTSignalWatch = CType(Activator.GetObject(GetType(IOTSignalWatch), "http://localhost:2001/CCtrlSignalWatch"), IOTSignalWatch)
+        Dim oWatch As IOTSignalWatch = RemoteWatch()
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Remote")))
         oWatch.CloseProfile()
 
@@ -20,11 +24,67 @@ Partial Public Class ProgramTests
         Assert.True(oWatch.AddSymbol("RMA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
         Assert.True(oWatch.AddSymbol("RMB", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
         Assert.True(oWatch.SymbolExists("RMB"))
-        oWatch.RunAutoMode(1, {"Remote"}, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked)
+        oWatch.RunAutoMode(1, {"Remote"}, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked)
         Assert.Contains("[Process] Analysis of 2 symbols done.", LogText())
         Assert.Equal(P.ProfilePath("Remote"), oWatch.ProfileName)
         ' What the core refuses reaches the client as the core's exception.
         Assert.Throws(Of NotSupportedException)(Sub() oWatch.SetDataSettings(IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuChecked))
+    End Sub
+
+    ''' <summary>
+    ''' A symbol of the profile that no window shows answers its field from the feed's quote.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoteSignalWatchAnswersAFieldOfTheFeed()
+        Dim oWatch As IOTSignalWatch = RemoteWatch()
+        WithDataFeed("RemoteFeed", String.Format("{0:yyyy-MM-dd HH:mm:ss},RFA,Q,106.9,3,107.2,4{1}", Now.AddMinutes(-1), vbLf), Now, 50,
+                     Sub()
+                         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("RemoteFeed")))
+                         Assert.True(oWatch.AddSymbol("RFA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+                         Dim dEnd As Date = Now.AddSeconds(20)
+                         Do Until Val(oWatch.GetRTField("RFA", enuField.enuFieldBid)) = 106.9 OrElse Now > dEnd
+                             Threading.Thread.Sleep(100)
+                         Loop
+                         Assert.Equal(107.2, Val(oWatch.GetRTField("RFA", enuField.enuFieldAsk)))
+                     End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The chart window set up (the Dark colours, its size) shows a signal put on the last bar; a
+    ''' chart book page gets the symbol's chart, saved as a picture of the size asked, and goes.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoteSignalWatchSetsUpAChartWithASignalAndABookPage()
+        Dim oWatch As IOTSignalWatch = RemoteWatch()
+        Dim oWindow As Windows.Forms.Form = ChartSymbol("RemoteChart", "RMC", 40)
+        Dim sPicture As String = IO.Path.Combine(P.AppDir, "RemoteChart.png")
+        Dim dLast As Date = Today
+        Do While dLast.DayOfWeek = DayOfWeek.Saturday OrElse dLast.DayOfWeek = DayOfWeek.Sunday
+            dLast = dLast.AddDays(-1)
+        Loop
+        Try
+            oWatch.SetupChart("Arial", 9, enuChartType.enuChartTypeBar, enuChartColorScheme.enuChartColorSchemeReversed, 320, 220)
+            ' Mono's SOAP formatter does not take a Date argument: this one is the core's own call.
+            P.UI(Sub() CType(P.Core, IOTSignalWatch).AddSignalToChart("RMC", enuPeriodicity.Daily, 1, dLast, enuSignals.enuSignalsLong))
+            Dim oImage As Drawing.Bitmap = ChartImage(oWindow)
+            Assert.Equal(New Drawing.Size(320, 220), oImage.Size)
+            Assert.True(CountColor(oImage, Drawing.Color.Black, New Drawing.Rectangle(0, 60, 264, 115)) > 10000)
+            Assert.True(CountColor(oImage, Drawing.Color.FromArgb(0, 192, 0), New Drawing.Rectangle(0, 0, 320, 220)) > 10)
+
+            Assert.True(oWatch.CreatePage("Remote Page"))
+            Assert.False(oWatch.CreatePage("Remote Page"))
+            Assert.True(oWatch.AddChart("Remote Page", "RMC", enuPeriodicity.Daily, 1, 200, 150, 40))
+            oWatch.SaveChart("Remote Page", "RMC", enuPeriodicity.Daily, 1, sPicture)
+            Using oPicture As New Drawing.Bitmap(sPicture)
+                Assert.Equal(New Drawing.Size(200, 150), oPicture.Size)
+                Assert.True(CountColor(oPicture, Drawing.Color.FromArgb(0, 255, 0), New Drawing.Rectangle(0, 0, 200, 150)) > 50)
+            End Using
+            oWatch.DeletePage("Remote Page")
+            Assert.False(oWatch.AddChart("Remote Page", "RMC", enuPeriodicity.Daily, 1, 200, 150, 40))
+        Finally
+            oWatch.SetupChart("Arial", 8.25, enuChartType.enuChartTypeBar, enuChartColorScheme.enuChartColorSchemeNormal, 300, 200)
+            CloseCharts()
+        End Try
     End Sub
 
 End Class
