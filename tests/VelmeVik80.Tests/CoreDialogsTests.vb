@@ -117,12 +117,7 @@ Partial Public Class ProgramTests
                 WriteDailyBars(oJump.Key, 300, Function(i) If(i = 299, oJump.Value, If(i < 150, 100 + i, 400 - i)))
             Next
             P.UI(Sub()
-                     With VTUtility80.modUtilityMain.goProfileIni
-                         .SaveData("Timeframes", "NumTimeframes", 1)
-                         .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
-                         .SaveData("Timeframes", "Compression_0", 1)
-                         .SaveData("Timeframes", "Voting_0", True)
-                     End With
+                     SaveDailyTimeframe()
                      For Each sSymbol As String In {"NSA", "NSB"}
                          CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
                      Next

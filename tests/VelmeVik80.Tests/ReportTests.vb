@@ -97,12 +97,7 @@ Partial Public Class ProgramTests
         P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
         P.UI(Sub()
                  VTUtility80.modUtilityMain.goVote.EnableStrategy("Reported")
-                 With VTUtility80.modUtilityMain.goProfileIni
-                     .SaveData("Timeframes", "NumTimeframes", 1)
-                     .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
-                     .SaveData("Timeframes", "Compression_0", 1)
-                     .SaveData("Timeframes", "Voting_0", True)
-                 End With
+                 SaveDailyTimeframe()
              End Sub)
         P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
         Assert.Contains("Reported", P.UI(Function() Enumerable.Range(0, VTUtility80.modUtilityMain.goVote.NumStrategies).Select(Function(n) VTUtility80.modUtilityMain.goVote.Strategy(n)).ToList()))

@@ -19,12 +19,7 @@ Partial Public Class ProgramTests
                  NewStrategy(sStrategy, "Fixed Loss")
                  P.Core.mnuFileNewClick(sProfile)
                  VTUtility80.modUtilityMain.goVote.EnableStrategy(sStrategy)
-                 With VTUtility80.modUtilityMain.goProfileIni
-                     .SaveData("Timeframes", "NumTimeframes", 1)
-                     .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
-                     .SaveData("Timeframes", "Compression_0", 1)
-                     .SaveData("Timeframes", "Voting_0", True)
-                 End With
+                 SaveDailyTimeframe()
                  P.Core.mnuFileOpenClick(sProfile)
                  CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
                  P.Core.txtSymbolKeyPress(sSymbol.ToLower())

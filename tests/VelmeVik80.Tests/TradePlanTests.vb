@@ -14,18 +14,26 @@ Partial Public Class ProgramTests
     End Function
 
     ''' <summary>
+    ''' A new profile of sSymbol (5 daily bars), a paper account of 100,000 and the paper client's
+    ''' trade plans with the template "Stop".
+    ''' </summary>
+    Private Function PaperPlansOn(ByVal sProfile As String, ByVal sSymbol As String, ByVal sAccount As String) As ITradePlanManager
+        WriteDailyBars(sSymbol, 5)
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
+        P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        P.UI(Function() Broker("Paper").AddAccount(sAccount, sAccount, 100000, Nothing, 1, False, ""))
+        Return PaperPlans()
+    End Function
+
+    ''' <summary>
     ''' A plan of the template "Stop" buys 100 TPA (last close 104) for a paper account: the fill
     ''' opens the position the client's plans find the plan on; the brokerage window's Close... (its
     ''' dialog) takes the plan off as it sells the position.
     ''' </summary>
     <Fact>
     Public Sub TradePlanOnAPaperPositionIsFoundAndTakenOffWhenThePositionCloses()
-        WriteDailyBars("TPA", 5)
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("TradePlans")))
-        P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("TPA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Dim oPlans As ITradePlanManager = PaperPlansOn("TradePlans", "TPA", "Plans")
         Dim oPaper As IBrokerClient = Broker("Paper")
-        P.UI(Function() oPaper.AddAccount("Plans", "Plans", 100000, Nothing, 1, False, ""))
-        Dim oPlans As ITradePlanManager = PaperPlans()
         Dim sError As String = ""
         Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Stop", "TPA", "US", "Plans", IOrder.enuOrderAction.enuBuy, 100, sError)), sError)
         Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Plans").FirstOrDefault())

@@ -117,12 +117,8 @@ Partial Public Class ProgramTests
     ''' </summary>
     <Fact>
     Public Sub TradeThrottleListsAndClosesAPlan()
-        WriteDailyBars("TTA", 5)
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Throttle")))
-        P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol("TTA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
+        Dim oPlans As ITradePlanManager = PaperPlansOn("Throttle", "TTA", "Throttle")
         Dim oPaper As IBrokerClient = Broker("Paper")
-        P.UI(Function() oPaper.AddAccount("Throttle", "Throttle", 100000, Nothing, 1, False, ""))
-        Dim oPlans As ITradePlanManager = PaperPlans()
         Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Stop", "TTA", "US", "Throttle", IOrder.enuOrderAction.enuBuy, 100, "")))
         WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Throttle").FirstOrDefault())
         P.UI(Sub() P.Core.mnuViewTradeThrottleClick())

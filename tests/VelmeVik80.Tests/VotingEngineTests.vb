@@ -101,6 +101,19 @@ Partial Public Class ProgramTests
         Assert.Contains("Strategies edited: 1 enabled, signals to run True", LogText())
     End Sub
 
+    ''' <summary>
+    ''' The open profile's one time frame, daily, voted on by its strategies (as Edit > Timeframes
+    ''' keeps it); on the program's window thread.
+    ''' </summary>
+    Private Shared Sub SaveDailyTimeframe()
+        With VTUtility80.modUtilityMain.goProfileIni
+            .SaveData("Timeframes", "NumTimeframes", 1)
+            .SaveData("Timeframes", "Periodicity_0", CInt(enuPeriodicity.Daily))
+            .SaveData("Timeframes", "Compression_0", 1)
+            .SaveData("Timeframes", "Voting_0", True)
+        End With
+    End Sub
+
     ''' Edit > Timeframes adds a daily time frame of 300 bars that the strategies analyse; the
     ''' strategy manager, once it has taken it.
     Private Function AddDailyTimeframeForStrategies() As CStrategyManager
