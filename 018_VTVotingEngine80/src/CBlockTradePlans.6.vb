@@ -1,4 +1,4 @@
-Option Strict On
+﻿Option Strict On
 Option Explicit On
 
 Imports VTBase80
@@ -463,7 +463,7 @@ PROC_ERR:
         TemplateToBinary(oTemplate, anTradePlanData)
 
         ' Insert specified analysis data
-        If anTradePlanData Is Nothing OrElse oTemplate.TemplateName Is Nothing Then Exit Sub
+        If anTradePlanData Is Nothing OrElse String.IsNullOrEmpty(oTemplate.TemplateName) Then Exit Sub
 
         ' OLE DB can't be had here: the row goes in through the connection's recordset, the
         ' template name and the binary data as the row's values.
@@ -500,9 +500,10 @@ PROC_ERR:
         LoadTradePlanData(sUniqueID, oConn, sTemplateBase, anTradePlanData)
         oTemplate = TemplateFromBinary(sUniqueID, oTradePlanMgr, sStrategyDisplayName, anTradePlanData)
         ' Missing data, empty data, or data that does not give a template all fall back to the
-        ' manager's default template, which is compiled here.
+        ' manager's default template (its empty one when it keeps none), which is compiled here.
         If oTemplate Is Nothing Then
             oTemplate = oTradePlanMgr.TradePlanTemplate(oTradePlanMgr.DefaultTemplate)
+            If oTemplate Is Nothing Then oTemplate = oTradePlanMgr.EmptyTemplate
             If Not CompileTemplate(sStrategyDisplayName, sUniqueID, oTemplate, sErrorVBA) Then
                 MsgBox(TL("A compiler error was encountered with your VBA Script: '%1'", sErrorVBA), MsgBoxStyle.Information, TL("VBA Compiler Error"))
             End If
