@@ -1231,6 +1231,8 @@ Public Class CBrokerManager
 
         End If
 
+        Return bRet
+
     End Function
 
     Private Function MouseUp(ByVal nButton As enuMouseButtons, _

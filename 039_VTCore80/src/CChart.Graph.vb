@@ -138,7 +138,26 @@ Partial Public Class CChart
             mfScaleDragY = fY
             Return True
         End If
+        GetAreaCoordinates(enuChartArea.enuChartAreaPrice, fLeft, fTop, fRight, fBottom)
+        If fX >= fLeft AndAlso fX <= fRight AndAlso fY >= fTop AndAlso fY <= fBottom AndAlso TradePlanMouse(Function(x, y, ox, oy, w, h) goBrokerManager.MouseDown(nButton, nShift, x, y, ox, oy, w, h, msChartID), fX, fY) Then Return True
         Return IOTGraphManager_MouseDown(nButton, nShift, fX, fY)
+    End Function
+
+    ''' <summary>
+    ''' The mouse goes to the trade plans drawn on the chart (through the broker manager) at the bar
+    ''' and price under it, with the price area's bars and prices (left, bottom, width, height):
+    ''' True when they took it (a plan's line is dragged), and the chart is drawn again.
+    ''' </summary>
+    Private Function TradePlanMouse(ByVal fnMouse As Func(Of Single, Single, Single, Single, Single, Single, Boolean), ByVal fX As Single, ByVal fY As Single) As Boolean
+        Dim fLeft, fTop, fRight, fBottom, fTBO, fPrice, fLeftTBO, fBottomPrice, fRightTBO, fTopPrice As Single
+        If goBrokerManager Is Nothing OrElse moDP Is Nothing Then Return False
+        GetAreaCoordinates(enuChartArea.enuChartAreaPrice, fLeft, fTop, fRight, fBottom)
+        ConvertCoordinates(enuChartArea.enuChartAreaPrice, False, fX, fY, fTBO, fPrice)
+        ConvertCoordinates(enuChartArea.enuChartAreaPrice, False, fLeft, fBottom, fLeftTBO, fBottomPrice)
+        ConvertCoordinates(enuChartArea.enuChartAreaPrice, False, fRight, fTop, fRightTBO, fTopPrice)
+        If Not fnMouse(fTBO, fPrice, fLeftTBO, fBottomPrice, fRightTBO - fLeftTBO, fTopPrice - fBottomPrice) Then Return False
+        mbRender = True
+        Return True
     End Function
 
     ''' <summary>
@@ -157,6 +176,7 @@ Partial Public Class CChart
             UpdateCrossHairs(bRefresh, bOK)
             If bRefresh Then mbRender = True
         End If
+        If TradePlanMouse(Function(x, y, ox, oy, w, h) goBrokerManager.MouseMove(nButton, nShift, x, y, ox, oy, w, h, msChartID), fX, fY) Then Return True
         Return IOTGraphManager_MouseMove(nButton, nShift, fX, fY) Or bRefresh
     End Function
 
@@ -166,6 +186,7 @@ Partial Public Class CChart
             mfScaleDragY = Single.NaN
             Return True
         End If
+        If TradePlanMouse(Function(x, y, ox, oy, w, h) goBrokerManager.MouseUp(nButton, nShift, x, y, ox, oy, w, h, msChartID), fX, fY) Then Return True
         Return IOTGraphManager_MouseUp(nButton, nShift, fX, fY)
     End Function
 

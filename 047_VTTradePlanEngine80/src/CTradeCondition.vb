@@ -186,10 +186,26 @@ Public Class CTradeCondition
         Return bFired
     End Function
 
+    ''' <summary>
+    ''' The stop's exit; a stop moved to a level (Adjusting, at AdjustedOffset) exits on the first
+    ''' bar after the entry that reaches that level.
+    ''' </summary>
     Private Function StopExit(ByVal oDP As CNSDPBase, ByVal oIndicators As CIndicatorLibBase, ByVal bLong As Boolean, ByVal nEntryRec As Integer, ByVal dEntry As Double, ByVal anLongAdvisor() As Short, ByVal anShortAdvisor() As Short, ByVal nLastRec As Integer) As INSStops.TypeExitInfo
         Dim tExit As INSStops.TypeExitInfo
         tExit.nExitBar = If(nLastRec > 0, nLastRec, oDP.NumRec - 1)
-        If moStop IsNot Nothing Then moStop.CalculateExit(bLong, oDP, oIndicators, nEntryRec, CSng(dEntry), False, anLongAdvisor, anShortAdvisor, tExit)
+        If Adjusting Then
+            tExit.fNextLossLevel = CSng(AdjustedOffset)
+            tExit.fCurrentLossLevel = CSng(AdjustedOffset)
+            For nRec As Integer = nEntryRec + 1 To tExit.nExitBar
+                If If(bLong, oDP.Low(nRec) <= AdjustedOffset, oDP.High(nRec) >= AdjustedOffset) Then
+                    tExit.nExitBar = nRec
+                    tExit.nSigExit = enuStops.enuStopFixedLoss
+                    Exit For
+                End If
+            Next
+        ElseIf moStop IsNot Nothing Then
+            moStop.CalculateExit(bLong, oDP, oIndicators, nEntryRec, CSng(dEntry), False, anLongAdvisor, anShortAdvisor, tExit)
+        End If
         Return tExit
     End Function
 

@@ -13,7 +13,11 @@ Friend Class CTradePlanGraph
 
     Friend DP As CNSDPBase
     Friend Plot As CSystemPlotBase
+    Friend Manager As ITradePlanManager
     Private msDrawn As String
+    ' The stops' lines drawn (step, condition, level) and the one being dragged.
+    Private ReadOnly mcolStops As New List(Of Tuple(Of Integer, Integer, Double))
+    Private mtDragged As Tuple(Of Integer, Integer, Double)
 
     Public Overrides ReadOnly Property DataObject() As CNSDPBase
         Get
@@ -21,15 +25,30 @@ Friend Class CTradePlanGraph
         End Get
     End Property
 
-    ''' <summary>The plans' lines are not dragged in this version: the chart keeps its mouse events.</summary>
+    ''' <summary>
+    ''' A left press on a stop's line (within a 40th of the price area's range) picks the stop up,
+    ''' a move drags it to the price under the mouse and the release leaves it there, its order
+    ''' replaced through the client. The chart gives the mouse at its bar and price (fX, fY) and
+    ''' its price area's range in fHeight.
+    ''' </summary>
     Public Overrides Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Return False
+        If nButton <> enuMouseButtons.enuLeftButton Then Return False
+        mtDragged = mcolStops.Find(Function(t) Math.Abs(t.Item3 - fY) <= Math.Abs(fHeight) / 40)
+        Return mtDragged IsNot Nothing
     End Function
     Public Overrides Function MouseMove(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Return False
+        Dim fThreshold As Single
+        If mtDragged Is Nothing Then Return False
+        Manager.AdjustStop(DP, mtDragged.Item1, mtDragged.Item2, False, fThreshold, fY)
+        Return True
     End Function
     Public Overrides Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single) As Boolean
-        Return False
+        Dim fThreshold As Single
+        Dim sError As String = ""
+        If mtDragged Is Nothing Then Return False
+        If Not Manager.ReplaceStop(DP, mtDragged.Item1, mtDragged.Item2, False, fThreshold, fY, sError) Then Log(sError)
+        mtDragged = Nothing
+        Return True
     End Function
 
     ''' <summary>What the plans are now (which, on which step, which orders filled).</summary>
@@ -46,6 +65,7 @@ Friend Class CTradePlanGraph
     ''' <summary>Each plan from its current step on, from the record it was applied on.</summary>
     Friend Sub Draw(ByVal colPlans As List(Of CAppliedPlan))
         msDrawn = State(colPlans)
+        mcolStops.Clear()
         If DP Is Nothing OrElse Plot Is Nothing OrElse DP.NumRec = 0 Then Exit Sub
         Dim nLastRec As Integer = DP.NumRec - 1
         For Each oApplied As CAppliedPlan In colPlans
@@ -53,8 +73,9 @@ Friend Class CTradePlanGraph
             If nEntryRec < 0 OrElse nEntryRec > nLastRec Then nEntryRec = nLastRec
             Plot.PlotPriceVerticalMarker(nEntryRec, DP.High(nEntryRec), DP.Low(nEntryRec), MARKER_COLOR, enuLineStyle.enuLineStyleSolid, 1)
             For nStep As Integer = oApplied.Plan.CurrentStep To oApplied.Plan.Steps.Count - 1
-                For Each oCondition As ITradeCondition In oApplied.Plan.Steps(nStep).Conditions
-                    DrawStop(oApplied.Plan, oCondition, nEntryRec, nLastRec)
+                For nCondition As Integer = 0 To oApplied.Plan.Steps(nStep).Conditions.Count - 1
+                    Dim oCondition As ITradeCondition = oApplied.Plan.Steps(nStep).Conditions(nCondition)
+                    DrawStop(oApplied.Plan, nStep, nCondition, nEntryRec, nLastRec)
                     For Each oOrder As ITradePlanOrder In oCondition.Orders
                         For Each dPrice As Double In {oOrder.StopOffset, oOrder.LimitOffset}
                             If dPrice > 0 AndAlso oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.ActualValue Then Plot.PlotPriceLine(Math.Max(0, Math.Min(nEntryRec, nLastRec - 1)), CSng(dPrice), nLastRec, CSng(dPrice), ORDER_COLOR, enuLineStyle.enuLineStyleDash, 1)
@@ -66,7 +87,8 @@ Friend Class CTradePlanGraph
     End Sub
 
     ''' <summary>A stop's level for an entry at the entry record's close, up to its exit or the last record.</summary>
-    Private Sub DrawStop(ByVal oPlan As CTradePlan, ByVal oCondition As ITradeCondition, ByVal nEntryRec As Integer, ByVal nLastRec As Integer)
+    Private Sub DrawStop(ByVal oPlan As CTradePlan, ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nEntryRec As Integer, ByVal nLastRec As Integer)
+        Dim oCondition As ITradeCondition = oPlan.Steps(nStep).Conditions(nCondition)
         If oCondition.Stop Is Nothing Then Exit Sub
         Dim nExitRec As Integer = nLastRec, nExitCode As Integer
         Dim dLevel, dNextLevel As Double
@@ -74,6 +96,7 @@ Friend Class CTradePlanGraph
         Dim fThreshold As Single
         oCondition.TestStop(DP, Nothing, oPlan.LongSide, nEntryRec, DP.Close(nEntryRec), Nothing, Nothing, Nothing, nExitRec, dLevel, dNextLevel, bActive, fThreshold, nExitCode, bDirection)
         If dNextLevel <= 0 Then Exit Sub
+        mcolStops.Add(Tuple.Create(nStep, nCondition, dNextLevel))
         ' At least a bar wide (a plan applied on the last bar), with the stop's short name.
         Plot.PlotPriceLine(Math.Max(0, Math.Min(nEntryRec, nExitRec - 1)), CSng(dNextLevel), nExitRec, CSng(dNextLevel), STOP_COLOR, enuLineStyle.enuLineStyleSolid, 1)
         If TypeOf Plot Is IOTSystemPlotEx Then CType(Plot, IOTSystemPlotEx).PlotPriceText(nEntryRec, CSng(dNextLevel), oCondition.Stop.ShortName)

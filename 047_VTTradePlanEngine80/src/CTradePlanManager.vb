@@ -249,15 +249,14 @@ Public Class CTradePlanManager
 
     ''' <summary>
     ''' An order of an applied plan placed through the client for its share of the plan's
-    ''' quantity (an order at the open or close goes as a market order here).
+    ''' quantity, of the plan's order type (an order at the open or close is filled by the client
+    ''' there).
     ''' </summary>
     Private Function PlaceOrder(ByVal oApplied As CAppliedPlan, ByVal oOrder As ITradePlanOrder, ByRef sError As String) As Boolean
-        Dim nType As IOrder.enuOrderType = oOrder.OrderType
         Dim fQuantity As Single = oApplied.Plan.InitialQuantity * oOrder.QuantityPercent / 100
         Dim sToken As String = ""
 
-        If nType = IOrder.enuOrderType.MARKET_ON_OPEN OrElse nType = IOrder.enuOrderType.MARKET_ON_CLOSE Then nType = IOrder.enuOrderType.enuMarket
-        If Not PlaceOrder(oApplied.AccountName, oApplied.Symbol, oApplied.SymbolType, oOrder.OrderAction, nType, oOrder.OrderTIF, oOrder.OrderRoute, fQuantity, oOrder.StopOffset, oOrder.LimitOffset, sToken) Then
+        If Not PlaceOrder(oApplied.AccountName, oApplied.Symbol, oApplied.SymbolType, oOrder.OrderAction, oOrder.OrderType, oOrder.OrderTIF, oOrder.OrderRoute, fQuantity, oOrder.StopOffset, oOrder.LimitOffset, sToken) Then
             sError = sToken
             Return False
         End If
@@ -482,11 +481,47 @@ Public Class CTradePlanManager
     End Function
     Private Sub CancelOrder(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nConditionIndex As Integer, ByVal nOrderIndex As Integer) Implements ITradePlanManager.CancelOrder
     End Sub
+    ''' <summary>
+    ''' The stop of the condition nCondition of step nStep of oDP's symbol's plans moves to
+    ''' fStopLevel (a stop's line dragged on the chart): it fires at that level from now on, and
+    ''' its stop orders go there.
+    ''' </summary>
     Private Sub AdjustStop(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nCondition As Integer, ByVal bThreshold As Boolean, ByRef fThreshold As Single, ByRef fStopLevel As Single) Implements ITradePlanManager.AdjustStop
+        For Each oCondition As ITradeCondition In StopConditions(oDP, nStep, nCondition).Values
+            oCondition.Adjusting = True
+            oCondition.AdjustedOffset = fStopLevel
+            For Each oOrder As ITradePlanOrder In oCondition.Orders
+                If COrderUtils.IsStopOrder(oOrder.OrderType) Then oOrder.StopOffset = fStopLevel
+            Next
+        Next
+        PlansChanged()
     End Sub
+    ''' <summary>
+    ''' As AdjustStop; the stop orders the client holds open are replaced through it at the new
+    ''' level. False, with the client's reason, when it refuses one.
+    ''' </summary>
     Private Function ReplaceStop(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nCondition As Integer, ByVal bThreshold As Boolean, ByRef fThreshold As Single, ByRef fStopLevel As Single, ByRef sError As String) As Boolean Implements ITradePlanManager.ReplaceStop
-        sError = NOT_AVAILABLE
-        Return False
+        Dim bAll As Boolean = True
+        AdjustStop(oDP, nStep, nCondition, bThreshold, fThreshold, fStopLevel)
+        For Each oCondition As ITradeCondition In StopConditions(oDP, nStep, nCondition).Values
+            For Each oOrder As ITradePlanOrder In oCondition.Orders.FindAll(Function(o) o.OrderSubmitted AndAlso Not o.OrderFilled AndAlso COrderUtils.IsStopOrder(o.OrderType))
+                Dim oOpen As IOrder = moBrokerClient.OpenOrderCollection.OrderByToken(oOrder.OrderToken)
+                If oOpen Is Nothing Then Continue For
+                Dim tOrder As New IBrokerClient.TypePlaceOrderDetails With {.sAccountName = oOpen.AccountName, .sSymbol = oOpen.Symbol, .nSymbolType = oOpen.SymbolType, .nOrderAction = oOpen.OrderAction, .nOrderType = oOpen.OrderType, .nOrderTIF = oOpen.TimeInForce, .fQuantity = oOpen.Quantity, .dLimitPrice = oOpen.LimitPrice, .dStopPrice = fStopLevel, .dTrailOffset = oOpen.TrailOffset}
+                If moBrokerClient.ReplaceOrder(oOpen.OrderNumber, tOrder, sError) Then oOrder.SubmittedStopPrice = fStopLevel Else bAll = False
+            Next
+        Next
+        Return bAll
+    End Function
+    ''' <summary>The stop conditions nCondition of step nStep of oDP's symbol's plans, by plan.</summary>
+    Private Function StopConditions(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nCondition As Integer) As Dictionary(Of CAppliedPlan, ITradeCondition)
+        Dim colConditions As New Dictionary(Of CAppliedPlan, ITradeCondition)
+        For Each oApplied As CAppliedPlan In AppliedPlans(Nothing, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+            If nStep >= oApplied.Plan.Steps.Count OrElse nCondition >= oApplied.Plan.Steps(nStep).Conditions.Count Then Continue For
+            Dim oCondition As ITradeCondition = oApplied.Plan.Steps(nStep).Conditions(nCondition)
+            If oCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then colConditions.Add(oApplied, oCondition)
+        Next
+        Return colConditions
     End Function
     Private Sub RemoveStop(ByVal oDP As CNSDPBase, ByVal nStep As Integer, ByVal nStopIndex As Integer) Implements ITradePlanManager.RemoveStop
     End Sub
@@ -522,7 +557,7 @@ Public Class CTradePlanManager
         Dim oGraph As CTradePlanGraph = Nothing
         If oDP Is Nothing OrElse sChartID Is Nothing Then Exit Sub
         If Not mcolCharts.TryGetValue(sChartID, oGraph) Then
-            oGraph = New CTradePlanGraph
+            oGraph = New CTradePlanGraph With {.Manager = Me}
             mcolCharts.Add(sChartID, oGraph)
         End If
         oGraph.DP = oDP
