@@ -2,16 +2,16 @@
 Public Module TradePlanTemplates
 
     ''' <summary>
-    ''' A template sName as the manager makes it: buy at the next open, then exit on the shipped
+    ''' A template sName as the manager makes it: buy at the next open (or by nEntry), then exit on the shipped
     ''' Fixed Loss stop (2 %) with a stop order at its level; the short plan is the long one turned
     ''' short.
     ''' </summary>
-    Public Function StopTemplate(ByVal oManager As VTBase80.ITradePlanManager, ByVal sName As String) As VTBase80.ITradePlanTemplate
+    Public Function StopTemplate(ByVal oManager As VTBase80.ITradePlanManager, ByVal sName As String, Optional ByVal nEntry As VTBase80.IOrder.enuOrderType = VTBase80.IOrder.enuOrderType.MARKET_ON_OPEN) As VTBase80.ITradePlanTemplate
         Dim oTemplate As VTBase80.ITradePlanTemplate = oManager.EmptyTemplate
         oTemplate.TemplateName = sName
         oTemplate.CopyLong = True
         Dim oEntry As New VTTradePlanEngine80.CTradeCondition With {.NextStep = 1}
-        oEntry.Orders.Add(New VTTradePlanEngine80.CTradePlanOrder With {.OrderAction = VTBase80.IOrder.enuOrderAction.enuBuy, .OrderType = VTBase80.IOrder.enuOrderType.MARKET_ON_OPEN})
+        oEntry.Orders.Add(New VTTradePlanEngine80.CTradePlanOrder With {.OrderAction = VTBase80.IOrder.enuOrderAction.enuBuy, .OrderType = nEntry})
         Dim oExit As New VTTradePlanEngine80.CTradeCondition With {.ConditionType = VTBase80.ITradeCondition.enuConditionType.enuVirtual, .VirtualType = VTBase80.ITradeCondition.enuVirtualType.enuStop}
         oExit.StopInfo = New VTBase80.ITradeCondition.TypeStopInfo With {.sName = "Fixed Loss", .nNumParams = 1, .asParamNames = {"Distance"}, .afParamValues = {2}, .nUnit = VTBase80.enuPriceUnit.enuPriceUnitPercent}
         oExit.Orders.Add(New VTTradePlanEngine80.CTradePlanOrder With {.OrderAction = VTBase80.IOrder.enuOrderAction.enuSell, .OrderType = VTBase80.IOrder.enuOrderType.STOP_ON_MARKET})

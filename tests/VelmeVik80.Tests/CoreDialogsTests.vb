@@ -131,24 +131,7 @@ Partial Public Class ProgramTests
             ' short on bar 158 (its 5-bar average, 244, under the 20-bar one, 244.9; the close
             ' went under the 20-bar average on bar 156, MA Crossover's vote), long on NSA's last
             ' bar, none on NSB's.
-            Dim asOrders() As String = {"NSA", "NSB"}.Select(
-                Function(sSymbol)
-                    Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function()
-                                                                    Dim oReference As VTProcess80.CAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference(sSymbol, "US", "NYSE", enuSymbolType.Stock, Nothing)
-                                                                    VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", sSymbol, "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
-                                                                    Return oReference
-                                                                End Function)
-                    Dim dEnd As Date = Now.AddSeconds(30)
-                    Do Until P.UI(Function() oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1) IsNot Nothing) OrElse Now > dEnd
-                        Threading.Thread.Sleep(100)
-                    Loop
-                    Return P.UI(Function()
-                                    Dim aoOrders() As COrderStrategy = Nothing
-                                    oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1).GetOrders(enuPeriodicity.Daily, 1, aoOrders)
-                                    VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
-                                    Return sSymbol & ":" & String.Join(",", aoOrders.Select(Function(o) If(o.bLong, "L", "S") & o.nSigEntryRec))
-                                End Function)
-                End Function).ToArray
+            Dim asOrders() As String = {"NSA", "NSB"}.Select(Function(sSymbol) sSymbol & ":" & String.Join(",", StrategyOrders(sSymbol).Select(Function(o) If(o.bLong, "L", "S") & o.nSigEntryRec))).ToArray
             Assert.Equal({"NSA:L5,S158,L299", "NSB:L5,S158"}, asOrders)
             ' View > List at the main (daily) time frame: NSB's short, entered on bar 159, is still
             ' open on its last bar, a trading short (32768) of Made New.
@@ -193,6 +176,25 @@ Partial Public Class ProgramTests
                        Return True
                    End Function)
         Return asSystems
+    End Function
+
+    ''' <summary>The orders of the profile's strategy on sSymbol, once analysed (at the daily time frame).</summary>
+    Private Function StrategyOrders(ByVal sSymbol As String) As COrderStrategy()
+        Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function()
+                                                        Dim oReference As VTProcess80.CAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference(sSymbol, "US", "NYSE", enuSymbolType.Stock, Nothing)
+                                                        VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", sSymbol, "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
+                                                        Return oReference
+                                                    End Function)
+        Dim dEnd As Date = Now.AddSeconds(30)
+        Do Until P.UI(Function() oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1) IsNot Nothing) OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        Return P.UI(Function()
+                        Dim aoOrders() As COrderStrategy = Nothing
+                        oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1).GetOrders(enuPeriodicity.Daily, 1, aoOrders)
+                        VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+                        Return If(aoOrders, {})
+                    End Function)
     End Function
 
     ''' <summary>

@@ -76,17 +76,17 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' View > Quick Trade on the charted symbol buys 100 with the template "Stop" for the new paper
+    ''' View > Quick Trade on the charted symbol buys 100 with the template sTemplate for the new paper
     ''' account sAccount; the window.
     ''' </summary>
-    Private Function QuickTradeBuy(ByVal sAccount As String) As Form
+    Private Function QuickTradeBuy(ByVal sAccount As String, Optional ByVal sTemplate As String = "Stop") As Form
         P.UI(Function() Broker("Paper").AddAccount(sAccount, sAccount, 100000, Nothing, 1, False, ""))
         PaperPlans()
         P.UI(Sub() P.Core.mnuViewQuickTradeClick())
         Dim oQuick As Form = OpenWindow("frmQuickTrade")
         P.UI(Sub()
                  Member(Of ComboBox)(oQuick, "cboAccount").SelectedItem = sAccount
-                 Member(Of ComboBox)(oQuick, "cboTemplate").SelectedItem = "Stop"
+                 Member(Of ComboBox)(oQuick, "cboTemplate").SelectedItem = sTemplate
                  Member(Of TextBox)(oQuick, "txtQuantity").Text = "100"
                  Member(Of Button)(oQuick, "cmdBuy").PerformClick()
              End Sub)
@@ -94,16 +94,23 @@ Partial Public Class ProgramTests
     End Function
 
     ''' <summary>
-    ''' View > Quick Trade on the charted QTC (40 bars, last close 139): 100 bought with the
-    ''' template "Stop" for a paper account fill at 139, and the position has the plan.
+    ''' View > Quick Trade on the charted QTC (40 bars of 41, last close 139): 100 bought with the
+    ''' template "Next Open" for a paper account wait for the next bar (open 139.5, close 140), whose
+    ''' open they fill at, and the position has the plan.
     ''' </summary>
     <Fact>
     Public Sub QuickTradeBuysTheChartedSymbolWithATemplatesPlan()
-        ChartSymbol("QuickTrade", "QTC", 40)
-        Dim oQuick As Form = QuickTradeBuy("Quick")
+        ' The last of QTC's 41 bars is held back until after the buy.
+        Dim oChart As Form = Nothing, asBars() As String = Nothing
+        Dim sBars As String = ChartHoldingBackABar("QuickTrade", "QTC", oChart, asBars)
+        Dim oQuick As Form = QuickTradeBuy("Quick", "Next Open")
         Dim oPlans As ITradePlanManager = Broker("Paper").TradePlanManager
+        Assert.Empty(Broker("Paper").OpenPositionCollection.SubPositionsByAccount("Quick"))
+        IO.File.WriteAllLines(sBars, asBars)
+        ClickChartMenu(oChart, "mnuReloadData")
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.UpdatePortfolio())
         Dim oPosition As IPosition = WaitFor(Function() Broker("Paper").OpenPositionCollection.SubPositionsByAccount("Quick").FirstOrDefault())
-        Assert.Equal({"QTC", "100", "139"}, {oPosition.Symbol, CStr(oPosition.CloseableQuantity), CStr(oPosition.EntryPrice)})
+        Assert.Equal({"QTC", "100", "139.5"}, {oPosition.Symbol, CStr(oPosition.CloseableQuantity), CStr(oPosition.EntryPrice)})
         Assert.NotNull(P.UI(Function() oPlans.ActiveTradePlan("Quick", "QTC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
         Assert.Equal({"QTC", "139.00"}, P.UI(Function() {Member(Of Label)(oQuick, "lblSymbol").Text, Member(Of Label)(oQuick, "lblPrice").Text}))
         P.UI(Sub() oQuick.Close())
