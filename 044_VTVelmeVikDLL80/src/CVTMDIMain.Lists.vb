@@ -48,11 +48,13 @@ Partial Public Class CVTMDIMain
     End Function
 
     ''' <summary>
-    ''' The names of the symbol lists analysed in a profile (its OmniScanLists table).
+    ''' The names of the symbol lists analysed in a profile (its OmniScanLists table); none for a
+    ''' profile that is not there.
     ''' </summary>
     Private Function ProfileScanLists(ByVal sProfile As String) As String()
         Dim colLists As New List(Of String)
-        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(sProfile)
+        If ProfileFile(sProfile).Length = 0 Then Return colLists.ToArray()
+        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(ProfileFile(sProfile))
         Try
             If Not DAOTableExists(oDB, "OmniScanLists") Then Return colLists.ToArray()
             Dim rs As DAO.Recordset = oDB.OpenRecordset("SELECT [ListId] FROM [OmniScanLists] WHERE [IsAnalyzed] <> 0")
@@ -69,10 +71,12 @@ Partial Public Class CVTMDIMain
     End Function
 
     ''' <summary>
-    ''' A profile's time frames as Options > Timeframes keeps them (its INI Timeframes section).
+    ''' A profile's time frames as Options > Timeframes keeps them (its INI Timeframes section); 0
+    ''' for a profile that is not there.
     ''' </summary>
     Private Function ProfileTimeframes(ByVal sProfile As String, ByRef anPeriodicity() As enuPeriodicity, ByRef anCompression() As Int32, ByRef abAnalysis() As Boolean) As Integer
-        Dim oIni As New CIni(sProfile, INI_TABLE)
+        If ProfileFile(sProfile).Length = 0 Then Return 0
+        Dim oIni As New CIni(ProfileFile(sProfile), INI_TABLE)
         Try
             Dim nCount As Integer = CInt(oIni.LoadData("Timeframes", "NumTimeframes", 0))
             ReDim anPeriodicity(nCount - 1), anCompression(nCount - 1), abAnalysis(nCount - 1)
@@ -91,7 +95,7 @@ Partial Public Class CVTMDIMain
     ''' The strategies loaded for the open profile (none for another one).
     ''' </summary>
     Private Function EnabledStrategies(ByVal sProfile As String) As String()
-        If goVote Is Nothing OrElse Not String.Equals(sProfile, msProfilePath, StringComparison.OrdinalIgnoreCase) Then Return New String() {}
+        If goVote Is Nothing OrElse msProfilePath.Length = 0 OrElse Not String.Equals(ProfileFile(sProfile), msProfilePath, StringComparison.OrdinalIgnoreCase) Then Return New String() {}
         Return Enumerable.Range(0, goVote.NumStrategies).Select(Function(i) goVote.Strategy(i)).ToArray()
     End Function
 

@@ -103,12 +103,22 @@ Partial Public Class CVTMDIMain
 #Region "Profile and focus list"
 
     ''' <summary>
-    ''' A profile by its path, or by its name in the PROFILES folder. False when there is none.
+    ''' The file of a profile that a client names: by its name in the PROFILES folder, else by its
+    ''' path; empty when there is none.
+    ''' </summary>
+    Private Function ProfileFile(ByVal sProfile As String) As String
+        For Each sPath As String In {IO.Path.Combine(ProfilesFolder, sProfile & PROFILE_EXT), sProfile}
+            If IO.File.Exists(sPath) Then Return sPath
+        Next
+        Return String.Empty
+    End Function
+
+    ''' <summary>
+    ''' A profile by its name in the PROFILES folder, or by its path. False when there is none.
     ''' </summary>
     Private Function SignalWatch_OpenProfile(ByVal sProfileName As String, ByVal bBypassQueue As Boolean) As Boolean Implements IOTSignalWatch.OpenProfile
-        Dim sPath As String = sProfileName
-        If Not IO.File.Exists(sPath) Then sPath = IO.Path.Combine(ProfilesFolder, sProfileName & PROFILE_EXT)
-        If Not IO.File.Exists(sPath) Then Return False
+        Dim sPath As String = ProfileFile(sProfileName)
+        If sPath.Length = 0 Then Return False
         OpenProfile(sPath)
         Return String.Equals(msProfilePath, sPath, StringComparison.OrdinalIgnoreCase)
     End Function
@@ -201,8 +211,8 @@ Partial Public Class CVTMDIMain
     ''' Adds the symbols of another profile that the open one lacks.
     ''' </summary>
     Private Function SignalWatch_ImportMySymbols(ByVal sProfile As String) As Boolean Implements IOTSignalWatch.ImportMySymbols
-        If msProfilePath.Length = 0 OrElse Not IO.File.Exists(sProfile) Then Return False
-        ImportSymbols(sProfile)
+        If msProfilePath.Length = 0 OrElse ProfileFile(sProfile).Length = 0 Then Return False
+        ImportSymbols(ProfileFile(sProfile))
         Return True
     End Function
 

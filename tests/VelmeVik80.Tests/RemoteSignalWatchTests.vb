@@ -87,4 +87,28 @@ Partial Public Class ProgramTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A profile named as PROFILES holds it answers its time frames and lists and opens; a wrong
+    ''' name is answered 0 and False; neither leaves a file in the working folder.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoteSignalWatchTakesProfilesByNameWithoutMakingFiles()
+        Dim oWatch As IOTSignalWatch = RemoteWatch()
+        Dim anPeriodicity() As enuPeriodicity = Nothing, anCompression() As Integer = Nothing, abAnalysis() As Boolean = Nothing
+        P.UI(Sub()
+                 P.Core.mnuFileNewClick(P.ProfilePath("Named"))
+                 SaveDailyTimeframe()
+             End Sub)
+        oWatch.CloseProfile()
+
+        Assert.Equal(1, oWatch.GetProfileTimeframes("Named", anPeriodicity, anCompression, abAnalysis))
+        Assert.Equal({enuPeriodicity.Daily}, anPeriodicity)
+        Assert.Empty(oWatch.GetProfileLists("Named"))
+        Assert.Equal(0, oWatch.GetProfileTimeframes("NoProfile", anPeriodicity, anCompression, abAnalysis))
+        Assert.Empty(oWatch.GetProfileLists("NoProfile"))
+        Assert.True(oWatch.OpenProfile("Named", True))
+        Assert.Equal(P.ProfilePath("Named"), oWatch.ProfileName)
+        Assert.False(IO.File.Exists("Named") OrElse IO.File.Exists("NoProfile"))
+    End Sub
+
 End Class
