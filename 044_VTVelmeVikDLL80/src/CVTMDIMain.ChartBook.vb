@@ -122,7 +122,8 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The chart window charts the layout (symbol|template|bars) and draws it into the image.
+    ''' The chart window charts the layout (symbol|template|bars) and draws it into the image, at
+    ''' the image's size (the window takes that size while it draws).
     ''' </summary>
     Private Sub DrawLayout(ByVal sLayout As String, ByVal oImage As Bitmap)
         Dim asLayout() As String = sLayout.Split("|"c)
@@ -131,7 +132,12 @@ Partial Public Class CVTMDIMain
         Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
         oView.Chart.Template = oTemplates.GetTemplateEx(asLayout(1), True)
         oView.Chart.NumRec = CInt(asLayout(2))
+        Dim oSize As Size = oView.Window.ClientSize
+        oView.Window.ClientSize = oImage.Size
+        oView.Picture.Resize()
         RenderChartInto(oView, oImage)
+        oView.Window.ClientSize = oSize
+        oView.Picture.Resize()
     End Sub
 
     ''' <summary>

@@ -51,7 +51,8 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' The chart window set up (the Dark colours, its size) shows a signal put on the last bar; a
-    ''' chart book page gets the symbol's chart, saved as a picture of the size asked, and goes.
+    ''' chart book page gets the symbol's chart, saved as a picture of the whole chart at the size
+    ''' asked, and goes.
     ''' </summary>
     <Fact>
     Public Sub RemoteSignalWatchSetsUpAChartWithASignalAndABookPage()
@@ -78,6 +79,8 @@ Partial Public Class ProgramTests
             Using oPicture As New Drawing.Bitmap(sPicture)
                 Assert.Equal(New Drawing.Size(200, 150), oPicture.Size)
                 Assert.True(CountColor(oPicture, Drawing.Color.FromArgb(0, 255, 0), New Drawing.Rectangle(0, 0, 200, 150)) > 50)
+                ' The whole chart at that size: the label of its last price on the price scale, at the right.
+                Assert.True(Enumerable.Range(50, 80).Any(Function(y) CountColor(oPicture, Drawing.Color.FromArgb(0, 255, 0), New Drawing.Rectangle(150, y, 50, 1)) >= 40))
             End Using
             oWatch.DeletePage("Remote Page")
             Assert.False(oWatch.AddChart("Remote Page", "RMC", enuPeriodicity.Daily, 1, 200, 150, 40))
