@@ -184,14 +184,19 @@ Partial Public Class CVTMDIMain
     ''' One of the symbol lists shipped in Lists\US (the menu shows its name).
     ''' </summary>
     Public Sub mnuFileImportListClick(ByVal sCaption As String) Implements IVTMDIMain.mnuFileImportListClick
-        ImportSymbols(IO.Path.Combine(IO.Path.Combine(msAppPath, SYMBOL_LISTS_FOLDER), sCaption & PROFILE_EXT))
+        ImportSymbols(ShippedList(sCaption))
     End Sub
 
+    Private Function ShippedList(ByVal sName As String) As String
+        Return IO.Path.Combine(IO.Path.Combine(msAppPath, SYMBOL_LISTS_FOLDER), sName & PROFILE_EXT)
+    End Function
+
     ''' <summary>
-    ''' Adds the symbols of sSource that the open profile lacks; returns how many were added.
+    ''' Adds the symbols of sSource that the open profile (or the profile database oTarget) lacks;
+    ''' returns how many were added.
     ''' </summary>
-    Friend Function ImportSymbols(ByVal sSource As String) As Integer
-        If msProfilePath.Length = 0 Then
+    Friend Function ImportSymbols(ByVal sSource As String, Optional ByVal oTarget As DAO.Database = Nothing) As Integer
+        If oTarget Is Nothing AndAlso msProfilePath.Length = 0 Then
             MsgBox(TL("Open a profile first."), MsgBoxStyle.Exclamation)
             Return 0
         End If
@@ -217,7 +222,7 @@ Partial Public Class CVTMDIMain
             End Try
         End If
 
-        Dim rsTarget As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset(FOCUS_LIST_TABLE)
+        Dim rsTarget As DAO.Recordset = If(oTarget, goGlobals.gdbProfile).OpenRecordset(FOCUS_LIST_TABLE)
         Dim oHave As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Do While Not rsTarget.EOF
             oHave.Add(SymbolKey(rsTarget.Fields("Symbol").Value, rsTarget.Fields("Country").Value, rsTarget.Fields("ExchangeName").Value))
@@ -237,7 +242,7 @@ Partial Public Class CVTMDIMain
         Next
         rsTarget.Close()
 
-        Log("Imported {0} symbols from {1} into {2}", nAdded, sSource, msProfilePath)
+        Log("Imported {0} symbols from {1} into {2}", nAdded, sSource, If(oTarget Is Nothing, msProfilePath, oTarget.Name))
         Return nAdded
     End Function
 

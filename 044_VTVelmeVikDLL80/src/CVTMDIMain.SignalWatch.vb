@@ -690,12 +690,13 @@ Partial Public Class CVTMDIMain
     End Function
 
     ''' <summary>
-    ''' The stops the program holds: none while the stops library (VTStops80) is not in it.
+    ''' The stops the plug-in loader holds (018 modSDK: those of Dlls\VTStops80.dll, Plugins, SDK
+    ''' and the scripts): their names and ProgIDs.
     ''' </summary>
     Private Function SignalWatch_GetAllStops(ByRef SasNames() As String, ByRef asProgIDs() As String) As Integer Implements IOTSignalWatch.GetAllStops
-        SasNames = New String() {}
-        asProgIDs = New String() {}
-        Return 0
+        SasNames = VTVotingEngine80.modSDK.gcolAllStops.Keys.Cast(Of String).ToArray()
+        asProgIDs = VTVotingEngine80.modSDK.gcolAllStops.Values.Cast(Of String).ToArray()
+        Return SasNames.Length
     End Function
 
     Private Sub SignalWatch_CancelProcess() Implements IOTSignalWatch.CancelProcess
@@ -707,25 +708,54 @@ Partial Public Class CVTMDIMain
     End Function
 
     ''' <summary>
-    ''' The current signals and patterns of the analysis: none while no strategy or pattern analysis
-    ''' (018/020) has run.
+    ''' The current signals and patterns of the open profile's symbols as the analysis stored them
+    ''' (the latest whole-record signal statistics of each symbol at the main time frame, table
+    ''' SignalStats): the symbols with a long signal (a new, reinforcing, pending or trading one)
+    ''' and those with a short one, each with its signal and pattern direction.
     ''' </summary>
     Private Sub SignalWatch_GetCurrentSignalsAndPatterns(ByRef atSymbolsLong() As tSymbol, ByRef anSignalsLong() As enuSignals, ByRef anPatternsLong() As enuPatternDirection, ByRef atSymbolsShort() As tSymbol, ByRef anSignalsShort() As enuSignals, ByRef anPatternsShort() As enuPatternDirection, ByRef bUseSecondList As Boolean) Implements IOTSignalWatch.GetCurrentSignalsAndPatterns
-        atSymbolsLong = New tSymbol() {}
-        anSignalsLong = New enuSignals() {}
-        anPatternsLong = New enuPatternDirection() {}
-        atSymbolsShort = New tSymbol() {}
-        anSignalsShort = New enuSignals() {}
-        anPatternsShort = New enuPatternDirection() {}
+        Dim colLatest As New Dictionary(Of String, Object())(StringComparer.OrdinalIgnoreCase)
+        If msProfilePath.Length > 0 AndAlso DAOTableExists(goGlobals.gdbProfile, "SignalStats") Then
+            Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT * FROM [SignalStats] ORDER BY [SIGRUNDATE]")
+            Do While Not rs.EOF
+                If CStr(ScreenForNull(rs.Fields("Name").Value, "")).Length = 0 AndAlso CInt(rs.Fields("Periodicity").Value) = goGlobals.MainPeriodicity AndAlso CInt(rs.Fields("Compression").Value) = goGlobals.MainCompression Then
+                    colLatest(CStr(rs.Fields("SYMBOL").Value)) = New Object() {New tSymbol With {.sSymbol = CStr(rs.Fields("SYMBOL").Value), .sCountry = CStr(rs.Fields("COUNTRY").Value), .sExchange = CStr(rs.Fields("EXCHANGE").Value), .nSymbolType = CType(CInt(rs.Fields("SYMBOLTYPE").Value), enuSymbolType)},
+                                                                               CType(CInt(ScreenForNull(rs.Fields("SIG").Value, 0)), enuSignals), CType(CInt(ScreenForNull(rs.Fields("PD").Value, enuPatternDirection.enuNone)), enuPatternDirection)}
+                End If
+                rs.MoveNext()
+            Loop
+            rs.Close()
+        End If
+        Dim aoLong As Object()() = colLatest.Values.Where(Function(a) a(1) > 0 AndAlso (a(1) And (enuSignals.enuSignalsLong Or enuSignals.enuSignalsReinforcingLong Or enuSignals.enuSignalsTradingLong Or enuSignals.enuSignalsPendingLong)) <> 0).ToArray()
+        Dim aoShort As Object()() = colLatest.Values.Where(Function(a) a(1) > 0 AndAlso (a(1) And (enuSignals.enuSignalsShort Or enuSignals.enuSignalsReinforcingShort Or enuSignals.enuSignalsTradingShort Or enuSignals.enuSignalsPendingShort)) <> 0).ToArray()
+        atSymbolsLong = aoLong.Select(Function(a) CType(a(0), tSymbol)).ToArray()
+        anSignalsLong = aoLong.Select(Function(a) CType(a(1), enuSignals)).ToArray()
+        anPatternsLong = aoLong.Select(Function(a) CType(a(2), enuPatternDirection)).ToArray()
+        atSymbolsShort = aoShort.Select(Function(a) CType(a(0), tSymbol)).ToArray()
+        anSignalsShort = aoShort.Select(Function(a) CType(a(1), enuSignals)).ToArray()
+        anPatternsShort = aoShort.Select(Function(a) CType(a(2), enuPatternDirection)).ToArray()
         bUseSecondList = False
     End Sub
 
     ''' <summary>
-    ''' The strategy's details of the symbol's current signal: none while no strategy (018/020) has
-    ''' run.
+    ''' The strategy manager's details of the order at the last bar of a symbol of the open profile
+    ''' in that time frame (018 CStrategyManager.CurrentOrderDetails), from the symbol's data and
+    ''' the signals of its analysis (run as needed when it holds none). False without the symbol,
+    ''' its data or its signals.
     ''' </summary>
     Private Function SignalWatch_CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single, ByRef sChartTemplate As String) As Boolean Implements IOTSignalWatch.CurrentOrderDetails
-        Return False
+        Dim oRow As Dictionary(Of String, Object) = FocusListRow(sSymbol, sCountry)
+        If oRow Is Nothing OrElse goVote Is Nothing Then Return False
+        Dim oAnalyze As VTProcess80.CAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), Nothing)
+        ' The analysis's data is the data server's reference of the symbol.
+        Dim oData As VTProcess80.CRTData = VTProcess80.modMain.goDataServer.GetReference(CStr(oRow("Symbol")), CStr(oRow("Country")), CStr(oRow("ExchangeName")), CType(CInt(oRow("Type")), enuSymbolType), Nothing)
+        Try
+            If oAnalyze.SignalsPC("", nPeriodicity, nCompression) Is Nothing Then oAnalyze.RunAnalysisAsNeeded(nPeriodicity, nCompression)
+            Return CType(goVote, CStrategyBlockBase).CurrentOrderDetails(oData.DPObject(nPeriodicity, nCompression), oAnalyze.SignalsPC("", nPeriodicity, nCompression), nPeriodicity, nCompression, dSignalDate, dEntryDate, nAdvisor, sClosestStop, fClosestStopLevel, sChartTemplate)
+        Finally
+            VTProcess80.modMain.goDataServer.FreeReference(oData, Nothing)
+            VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+        End Try
     End Function
 
     Private Sub SignalWatch_SubscribeAnalyzeNotification(ByVal oNotifee As INSAnalyzeNotify, ByRef sHandle As String) Implements IOTSignalWatch.SubscribeAnalyzeNotification
@@ -915,12 +945,25 @@ Partial Public Class CVTMDIMain
         End Set
     End Property
 
+    ''' <summary>
+    ''' The focus list's chosen symbol list, by its name: the open profile's [OmniScans] ActiveList
+    ''' keeps its ID (which the reports' list filter reads, 019 COrders). A list that is not there
+    ''' is not set.
+    ''' </summary>
     Private Property SignalWatch_FLList() As String Implements IOTSignalWatch.FLList
         Get
-            Throw NotInProgram("FLList", "039 VTCore80 (focus list)")
+            If msProfilePath.Length = 0 Then Return String.Empty
+            Dim sListID As String = goProfileIni.LoadData("OmniScans", "ActiveList", "0")
+            Dim oList As GalteRix.CSymbolList = FindScanList(sListID)
+            Return If(oList Is Nothing, sListID, oList.ListName)
         End Get
         Set(ByVal sValue As String)
-            Throw NotInProgram("FLList", "039 VTCore80 (focus list)")
+            Dim oList As GalteRix.CSymbolList = FindScanList(sValue)
+            If msProfilePath.Length = 0 OrElse oList Is Nothing Then
+                Log("[Info] FLList: no profile is open or no list is named {0}", sValue)
+                Exit Property
+            End If
+            goProfileIni.SaveData("OmniScans", "ActiveList", CStr(oList.ListID))
         End Set
     End Property
 
@@ -964,8 +1007,24 @@ Partial Public Class CVTMDIMain
         Return InScanList(sListName, sSymbol, sCountry, sExchange, nSymbolType)
     End Function
 
+    ''' <summary>
+    ''' The symbols of a shipped symbol list (as File > Import Symbols imports it) into the profile;
+    ''' False when the profile or the list is not there.
+    ''' </summary>
     Private Function SignalWatch_ImportList(ByVal sProfile As String, ByVal sListName As String) As Boolean Implements IOTSignalWatch.ImportList
-        Throw NotInProgram("ImportList", "a list import from another profile (no part holds it)")
+        Dim sPath As String = ProfileFile(sProfile)
+        If sPath.Length = 0 OrElse Not IO.File.Exists(ShippedList(sListName)) Then Return False
+        If String.Equals(sPath, msProfilePath, StringComparison.OrdinalIgnoreCase) Then
+            ImportSymbols(ShippedList(sListName))
+            Return True
+        End If
+        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(sPath)
+        Try
+            ImportSymbols(ShippedList(sListName), oDB)
+        Finally
+            oDB.Close()
+        End Try
+        Return True
     End Function
 
     Private Function SignalWatch_RefreshList(ByVal sListID As String) As Boolean Implements IOTSignalWatch.RefreshList

@@ -186,4 +186,68 @@ Partial Public Class ProgramTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The signal watch answers from what the program holds: the shipped stops; after an analysis
+    ''' by an MA crossover strategy, the dates of a symbol's open trade and the symbols trading long
+    ''' and short; the focus list's chosen list, kept in the profile; a shipped list imported into
+    ''' a profile that is not open.
+    ''' </summary>
+    <Fact>
+    Public Sub SignalWatchAnswersStopsOrdersSignalsAndListsTheProgramHolds()
+        Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
+        Dim oServer As OmniDataServer.Server = StartOmniData(Path.Combine(P.AppDir, "Held"))
+        Dim sProfile As String = P.ProfilePath("Held")
+        Try
+            WriteDailyBars("UPW", 300, Function(i) CSng(100 + 10 * Math.Sin(i / 8.0)))
+            WriteDailyBars("DNW", 300, Function(i) CSng(100 - 10 * Math.Sin(i / 8.0)))
+            P.UI(Sub()
+                     NewStrategy("Held")
+                     P.Core.mnuFileNewClick(sProfile)
+                     VTUtility80.modUtilityMain.goVote.EnableStrategy("Held")
+                     SaveDailyTimeframe()
+                     Watch.AddSymbol("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                     Watch.AddSymbol("DNW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                     Watch.RunAutoMode(1, {sProfile}, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked)
+                 End Sub)
+
+            Dim asNames() As String = Nothing, asProgIDs() As String = Nothing
+            Assert.Equal(4, P.UI(Function() Watch.GetAllStops(asNames, asProgIDs)))
+            Assert.Equal("VTStops80.CStops_FixedLoss", asProgIDs(Array.IndexOf(asNames, "Fixed Loss")))
+
+            ' UPW's last order, the analysis's, is open: its signal and entry dates.
+            Dim adDates(1) As Date, nAdvisor As Integer, sStop As String = Nothing, fStop As Single, sTemplate As String = Nothing
+            Dim adOrder() As Date = P.UI(Function()
+                                             Dim oAnalyze As VTProcess80.CAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing)
+                                             Dim oData As VTProcess80.CRTData = VTProcess80.modMain.goDataServer.GetReference("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing)
+                                             Dim aoOrders() As COrderStrategy = Nothing
+                                             Try
+                                                 If Not Watch.CurrentOrderDetails("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.Daily, 1, adDates(0), adDates(1), nAdvisor, sStop, fStop, sTemplate) Then Return New Date() {}
+                                                 oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1).GetOrders(enuPeriodicity.Daily, 1, aoOrders)
+                                                 Dim oDP As CNSDPBase = oData.DPObject(enuPeriodicity.Daily, 1)
+                                                 Return If(aoOrders.Last().nExitRec = oDP.NumRec - 1, {oDP.Date(aoOrders.Last().nSigEntryRec), oDP.Date(aoOrders.Last().nEntryRec)}, New Date() {})
+                                             Finally
+                                                 VTProcess80.modMain.goDataServer.FreeReference(oData, Nothing)
+                                                 VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+                                             End Try
+                                         End Function)
+            Assert.Equal(adOrder, adDates)
+
+            Dim atLong() As tSymbol = Nothing, anLong() As enuSignals = Nothing, anPatternsLong() As enuPatternDirection = Nothing
+            Dim atShort() As tSymbol = Nothing, anShort() As enuSignals = Nothing, anPatternsShort() As enuPatternDirection = Nothing, bSecond As Boolean
+            P.UI(Sub() Watch.GetCurrentSignalsAndPatterns(atLong, anLong, anPatternsLong, atShort, anShort, anPatternsShort, bSecond))
+            Assert.Equal(New Object() {"UPW", enuSignals.enuSignalsTradingLong, enuPatternDirection.enuNone}, New Object() {atLong.Single().sSymbol, anLong.Single(), anPatternsLong.Single()})
+            Assert.Equal(New Object() {"DNW", enuSignals.enuSignalsTradingShort, enuPatternDirection.enuNone}, New Object() {atShort.Single().sSymbol, anShort.Single(), anPatternsShort.Single()})
+
+            P.UI(Sub() Watch.FLList = "All Stocks")
+            Assert.Equal({"All Stocks", "5"}, P.UI(Function() {Watch.FLList, VTUtility80.goProfileIni.LoadData("OmniScans", "ActiveList", "")}))
+            P.UI(Sub() Watch.CloseProfile())
+            Assert.True(P.UI(Function() Watch.ImportList("Held", "Dow")))
+            Assert.False(P.UI(Function() Watch.ImportList("Held", "NoList")))
+            Assert.True(P.UI(Function() Watch.OpenProfile("Held", True) AndAlso Watch.SymbolExists("DD")))
+        Finally
+            StopOmniData(oServer, sOldDataDirs)
+            P.UI(Sub() CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager).DeleteStrategy("Held"))
+        End Try
+    End Sub
+
 End Class
