@@ -51,7 +51,8 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' The chart window set up (the Dark colours, its size) shows a signal put on the last bar; a
-    ''' chart book page gets the symbol's chart, saved as a picture of the size asked, and goes.
+    ''' chart book page gets the symbol's chart, saved as a picture of the whole chart at the size
+    ''' asked, and goes.
     ''' </summary>
     <Fact>
     Public Sub RemoteSignalWatchSetsUpAChartWithASignalAndABookPage()
@@ -78,6 +79,8 @@ Partial Public Class ProgramTests
             Using oPicture As New Drawing.Bitmap(sPicture)
                 Assert.Equal(New Drawing.Size(200, 150), oPicture.Size)
                 Assert.True(CountColor(oPicture, Drawing.Color.FromArgb(0, 255, 0), New Drawing.Rectangle(0, 0, 200, 150)) > 50)
+                ' The whole chart at that size: the label of its last price on the price scale, at the right.
+                Assert.True(Enumerable.Range(50, 80).Any(Function(y) CountColor(oPicture, Drawing.Color.FromArgb(0, 255, 0), New Drawing.Rectangle(150, y, 50, 1)) >= 40))
             End Using
             oWatch.DeletePage("Remote Page")
             Assert.False(oWatch.AddChart("Remote Page", "RMC", enuPeriodicity.Daily, 1, 200, 150, 40))
@@ -85,6 +88,30 @@ Partial Public Class ProgramTests
             oWatch.SetupChart("Arial", 8.25, enuChartType.enuChartTypeBar, enuChartColorScheme.enuChartColorSchemeNormal, 300, 200)
             CloseCharts()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A profile named as PROFILES holds it answers its time frames and lists and opens; a wrong
+    ''' name is answered 0 and False; neither leaves a file in the working folder.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoteSignalWatchTakesProfilesByNameWithoutMakingFiles()
+        Dim oWatch As IOTSignalWatch = RemoteWatch()
+        Dim anPeriodicity() As enuPeriodicity = Nothing, anCompression() As Integer = Nothing, abAnalysis() As Boolean = Nothing
+        P.UI(Sub()
+                 P.Core.mnuFileNewClick(P.ProfilePath("Named"))
+                 SaveDailyTimeframe()
+             End Sub)
+        oWatch.CloseProfile()
+
+        Assert.Equal(1, oWatch.GetProfileTimeframes("Named", anPeriodicity, anCompression, abAnalysis))
+        Assert.Equal({enuPeriodicity.Daily}, anPeriodicity)
+        Assert.Empty(oWatch.GetProfileLists("Named"))
+        Assert.Equal(0, oWatch.GetProfileTimeframes("NoProfile", anPeriodicity, anCompression, abAnalysis))
+        Assert.Empty(oWatch.GetProfileLists("NoProfile"))
+        Assert.True(oWatch.OpenProfile("Named", True))
+        Assert.Equal(P.ProfilePath("Named"), oWatch.ProfileName)
+        Assert.False(IO.File.Exists("Named") OrElse IO.File.Exists("NoProfile"))
     End Sub
 
 End Class
