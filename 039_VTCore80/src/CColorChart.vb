@@ -98,7 +98,7 @@ Public Class CColorChart
 
 #Region "Bar colours"
 
-    ' The rules as the script IDE built them, by their criteria.
+    ' The rules as the script IDE built them, by their criteria (Nothing for one that did not build).
     Private ReadOnly mcolBuilt As New Dictionary(Of String, VTVBA80.CVBAColorChartRule)
 
     ''' <summary>
@@ -114,6 +114,7 @@ Public Class CColorChart
         For nArea As Integer = 0 To oPane.NumAreas - 1
             Dim oArea As CColorPaneArea = oPane.Area(nArea)
             For nRule As Integer = oArea.NumRules - 1 To 0 Step -1
+                If mcolBuilt(oArea.Rule(nRule)) Is Nothing Then Continue For
                 Dim abHolds() As Boolean = mcolBuilt(oArea.Rule(nRule)).EvaluateAll(oDP, oIndicators)
                 If abHolds Is Nothing Then Continue For
                 For nRec As Integer = 0 To Math.Min(abHolds.Length, anColors.Length) - 1
@@ -133,7 +134,7 @@ Public Class CColorChart
         Dim colRules As List(Of String) = mcolPanes.SelectMany(Function(o) Enumerable.Range(0, o.NumAreas).Select(Function(n) o.Area(n))).SelectMany(Function(o) Enumerable.Range(0, o.NumRules).Select(Function(n) o.Rule(n))).Distinct().ToList()
         If colRules.All(Function(s) mcolBuilt.ContainsKey(s)) Then Exit Sub
 
-        For Each oRule As VTVBA80.CVBAColorChartRule In mcolBuilt.Values
+        For Each oRule As VTVBA80.CVBAColorChartRule In mcolBuilt.Values.Where(Function(o) o IsNot Nothing)
             oRule.Dispose()
         Next
         mcolBuilt.Clear()
@@ -148,11 +149,19 @@ Public Class CColorChart
         End If
         If Not VTVBA80.goIDE.GlobalCompiled() Then VTVBA80.goIDE.InitCompileGlobals()
         Dim sErrors As String = ""
+        Dim colFailed As New List(Of String)
         If Not VTVBA80.goIDE.Compile(enuVBACompileProject.enuColorChartsTempl, sProject, False, False, True, False, Nothing, sErrors) Then
             Log("[Color chart] The rules of template " & moTemplate.Name & " did not build: " & sErrors)
+            ' The others are built again without the rules named in the errors; when they still do
+            ' not build, no rule is bound (the build loaded is an older one).
+            colFailed = VTVBA80.CIDE.GetFailedFileVBAErrorMsg(sErrors).Select(Function(t) IO.Path.GetFileNameWithoutExtension(t.sName)).ToList()
+            For Each sRule As String In colFailed
+                VTVBA80.CIDE.DeleteScript(sRule, enumVBAScriptType.enuColorCharts, sProject)
+            Next
+            If Not VTVBA80.goIDE.Compile(enuVBACompileProject.enuColorChartsTempl, sProject, False, False, True, False, Nothing, sErrors) Then colFailed = Enumerable.Range(0, colRules.Count).Select(Function(i) RuleName(sProject, i)).ToList()
         End If
         For i As Integer = 0 To colRules.Count - 1
-            mcolBuilt(colRules(i)) = New VTVBA80.CVBAColorChartRule(RuleName(sProject, i))
+            mcolBuilt(colRules(i)) = If(colFailed.Contains(RuleName(sProject, i)), Nothing, New VTVBA80.CVBAColorChartRule(RuleName(sProject, i)))
         Next
     End Sub
 

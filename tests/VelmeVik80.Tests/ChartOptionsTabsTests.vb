@@ -135,6 +135,55 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' Color Charts tab: a rule that does not build (added after one before the others is deleted)
+    ''' colours no bar, and the others keep their own colours, also once it is deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsColorRuleThatDoesNotBuildColoursNoBar()
+        ' Closes 90 to 129: lows under 96 on the first 7 bars, closes above 120 on the last 9.
+        Dim oWindow As Form = ChartSymbol("ColorRuleBad", "CLB", 40, Function(i) 90 + i)
+        Dim aoColors() As Color = {Color.Blue, Color.FromArgb(255, 0, 255), Color.FromArgb(0, 128, 128)}
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim fnAdd As Action(Of String, Integer) = Sub(sRule, nColor) oTemplate.ColorChart.AddColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", sRule, nColor, "")
+        Dim fnCounts As Func(Of Integer()) = Function() aoColors.Select(Function(o) CountColor(ChartImage(oWindow), o, New Rectangle(0, 60, 250, 95))).ToArray()
+        Try
+            WithChartOptions(Sub(oDialog) P.UI(Sub()
+                                                   oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                   fnAdd("Close > 200", &HFFFF)
+                                                   fnAdd("Close > 120", &HFF0000)
+                                                   fnAdd("Low < 96", &HFF00FF)
+                                               End Sub))
+            Dim anGood() As Integer = fnCounts()
+            Dim oImage As Bitmap = ChartImage(oWindow)
+            Assert.True(anGood(0) > 20 AndAlso anGood(1) > 10 AndAlso anGood(2) = 0, String.Join(",", anGood))
+            Assert.True(LeftMost(oImage, aoColors(1), New Rectangle(0, 60, 250, 95)) < LeftMost(oImage, aoColors(0), New Rectangle(0, 60, 250, 95)))
+            ' The grid's rows: Price, Bars, the rules.
+            Dim fnDelete As Action(Of Form, Integer) = Sub(oDialog, nRow) P.UI(Sub()
+                                                                                 ShowTab(oDialog, "tabColorCharts")
+                                                                                 Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(nRow)
+                                                                                 Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick()
+                                                                             End Sub)
+            WithChartOptions(Sub(oDialog)
+                                 fnDelete(oDialog, 2)
+                                 P.UI(Sub() fnAdd("Close >", &H808000))
+                             End Sub)
+            Assert.Equal(anGood, fnCounts())
+            Assert.Contains("did not build", LogText())
+            WithChartOptions(Sub(oDialog) fnDelete(oDialog, 4))
+            Assert.Equal(2, P.UI(Function() oTemplate.ColorChart(0).Area(0).NumRules))
+            Assert.Equal(anGood, fnCounts())
+        Finally
+            P.UI(Sub()
+                     Do While oTemplate IsNot Nothing AndAlso oTemplate.ColorChart(0).Area(0).NumRules > 0
+                         oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
+                     Loop
+                     If oTemplate IsNot Nothing Then oTemplate.Save()
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Targets tab: ticked, Plot Cycles draws the cycles between the pivots (fewer with fewer sub
     ''' cycles or the directional ones, none when no turn is as large as the pivot sensitivity), Plot
     ''' Projection the next cycle and Plot Rule of Eights the eighths levels; unticked they go. The
