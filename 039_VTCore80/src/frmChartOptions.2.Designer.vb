@@ -2496,7 +2496,6 @@ Partial Friend Class frmChartOptions
         Me.cmbTargetMethod.Location = New System.Drawing.Point(137, 19)
         Me.cmbTargetMethod.Name = "cmbTargetMethod"
         Me.cmbTargetMethod.Size = New System.Drawing.Size(251, 21)
-        Me.cmbTargetMethod.Sorted = True
         Me.cmbTargetMethod.TabIndex = 1
         '
         'lblTargetMethod

@@ -244,10 +244,7 @@ Partial Public Class ProgramTests
                       Next
                   End Sub)
             Assert.Equal({0, 0, 0}, fnCounts({oTarget, oStop, oTime}))
-            P.UI(Sub()
-                     Dim oChart As Object = Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).First(Function(o) o.Window Is oWindow).Chart
-                     oChart.GetType().GetMethod("DrawDynamicTarget", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, Nothing)
-                 End Sub)
+            DrawDynamicTarget(oWindow)
             Dim anTarget() As Integer = fnCounts({oTarget, oStop, oTime})
             Assert.True(anTarget.All(Function(n) n > 40), String.Join(",", anTarget))
             fnSet(Sub(oDialog) Member(Of RadioButton)(oDialog, "optDTNone").Checked = True)
@@ -260,6 +257,60 @@ Partial Public Class ProgramTests
                          .PlotWithStopLevels = False : .ShowTimeProjection = False
                          .Save()
                      End With
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The chart's dynamic target drawn past its licence check.
+    ''' </summary>
+    Private Sub DrawDynamicTarget(ByVal oWindow As Form)
+        P.UI(Sub()
+                 Dim oChart As Object = Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).First(Function(o) o.Window Is oWindow).Chart
+                 oChart.GetType().GetMethod("DrawDynamicTarget", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, Nothing)
+             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Targets tab: the Target Method picked is the one the dynamic target (drawn past its licence
+    ''' check) goes by, and the one shown when the dialog opens again.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsTargetMethodDrawsAndShowsThePickedMethod()
+        ' Swings growing (the last cycle the largest), the last pivot a low 4 bars before the end.
+        Dim oWindow As Form = ChartSymbol("TargetMethod", "TGM", 76, Function(i) CSng(100 + i / 4.0 * Math.Sin(i / 4.0)))
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim sShown As String = Nothing
+        ' The method picked: the row of its target line.
+        Dim fnRow As Func(Of String, Integer) = Function(sMethod)
+                                                    WithChartOptions(Sub(oDialog) P.UI(Sub()
+                                                                                           oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                                                           ShowTab(oDialog, "tabTargets")
+                                                                                           Dim cmbMethod As ComboBox = Member(Of ComboBox)(oDialog, "cmbTargetMethod")
+                                                                                           sShown = cmbMethod.Text
+                                                                                           cmbMethod.SelectedIndex = cmbMethod.FindStringExact(sMethod)
+                                                                                           Member(Of RadioButton)(oDialog, "optDTAuto").Checked = True
+                                                                                       End Sub))
+                                                    DrawDynamicTarget(oWindow)
+                                                    Dim oImage As Bitmap = ChartImage(oWindow)
+                                                    Return Enumerable.Range(60, 100).OrderByDescending(Function(y) CountColor(oImage, Color.FromArgb(0, 128, 255), New Rectangle(0, y, 264, 1))).First()
+                                                End Function
+        Try
+            Dim nATR As Integer = fnRow("Average True Range")
+            Dim nPivots As Integer = fnRow("Pivots")
+            Assert.Equal("Average True Range", sShown)
+            Dim nCycles As Integer = fnRow("Cycles")
+            Assert.Equal("Pivots", sShown)
+            Assert.Equal(nCycles, fnRow("Cycles"))
+            Assert.Equal("Cycles", sShown)
+            ' Up from the last close by half the last cycle (Pivots), the average one (Cycles), the ATR.
+            Assert.True(nPivots < nCycles - 3 AndAlso nCycles < nATR - 3, nPivots & "," & nCycles & "," & nATR)
+        Finally
+            P.UI(Sub()
+                     oTemplate.TargetMode = VTBase80.enuTargetMode.enuNone
+                     oTemplate.TargetMethod = 0
+                     oTemplate.Save()
                  End Sub)
             CloseCharts()
         End Try
