@@ -88,13 +88,14 @@ Partial Public Class CChart
     End Function
 
     ''' <summary>
-    ''' The custom margin of the template (pixels left empty right of the last bar) in bars, as
-    ''' the distance the right edge lies past the right date (so it is negative).
+    ''' The custom margin of the template (pixels left empty right of the last bar) in bars, with
+    ''' its horizontal projection (bars) while the target mode is not None, as the distance the
+    ''' right edge lies past the right date (so it is negative).
     ''' </summary>
     Private Function DateOffsetPixelToTBO() As Integer
         Dim fWidth As Single = Math.Abs(matScales(enuChartArea.enuChartAreaZMin).tDevScale.fWidth)
         If moTemplate Is Nothing OrElse fWidth <= 0 OrElse mlNumRec <= 0 Then Return 0
-        Return -CInt(moTemplate.DateScaleOffset * mlNumRec / fWidth)
+        Return -CInt(moTemplate.DateScaleOffset * mlNumRec / fWidth) - CInt(IIf(moTemplate.TargetMode <> enuTargetMode.enuNone, moTemplate.HorizontalProjection, 0))
     End Function
 
     ''' <summary>

@@ -83,6 +83,19 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' The template's rules of the price bars deleted, and the template kept (a test's clean-up).
+    ''' </summary>
+    Private Sub ClearColorRules(ByVal oTemplate As VTCore80.CChartTemplate)
+        If oTemplate Is Nothing Then Exit Sub
+        P.UI(Sub()
+                 Do While oTemplate.ColorChart(0).Area(0).NumRules > 0
+                     oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
+                 Loop
+                 oTemplate.Save()
+             End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Color Charts tab: a rule selected enables its buttons, which move, edit and delete it.
     ''' </summary>
     <Fact>
@@ -124,12 +137,7 @@ Partial Public Class ProgramTests
             Assert.True(CountColor(oImage, UP_COLOR, New Rectangle(0, 60, nBlue, 95)) > 40)
             Assert.Equal(0, CountColor(oImage, UP_COLOR, New Rectangle(nBlue, 60, 250 - nBlue, 95)))
         Finally
-            P.UI(Sub()
-                     Do While oArea IsNot Nothing AndAlso oArea.NumRules > 0
-                         oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
-                     Loop
-                     If oTemplate IsNot Nothing Then oTemplate.Save()
-                 End Sub)
+            ClearColorRules(oTemplate)
             CloseCharts()
         End Try
     End Sub
@@ -173,12 +181,7 @@ Partial Public Class ProgramTests
             Assert.Equal(2, P.UI(Function() oTemplate.ColorChart(0).Area(0).NumRules))
             Assert.Equal(anGood, fnCounts())
         Finally
-            P.UI(Sub()
-                     Do While oTemplate IsNot Nothing AndAlso oTemplate.ColorChart(0).Area(0).NumRules > 0
-                         oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
-                     Loop
-                     If oTemplate IsNot Nothing Then oTemplate.Save()
-                 End Sub)
+            ClearColorRules(oTemplate)
             CloseCharts()
         End Try
     End Sub
@@ -310,6 +313,37 @@ Partial Public Class ProgramTests
             P.UI(Sub()
                      oTemplate.TargetMode = VTBase80.enuTargetMode.enuNone
                      oTemplate.TargetMethod = 0
+                     oTemplate.Save()
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Targets tab: while the target mode is not None, Horizontal Projection leaves that many bars
+    ''' of room right of the last bar (the price area ends at 255).
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsHorizontalProjectionLeavesRoomRightOfTheLastBar()
+        Dim oWindow As Form = ChartSymbol("Projection", "HPJ", 40)
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim colRoom As New List(Of Double)
+        Try
+            For Each sBars As String In {"10", "30", ""}
+                WithChartOptions(Sub(oDialog) P.UI(Sub()
+                                                       oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                       ShowTab(oDialog, "tabTargets")
+                                                       Member(Of TextBox)(oDialog, "txtHorizontalProjection").Text = If(sBars.Length > 0, sBars, "10")
+                                                       Member(Of RadioButton)(oDialog, If(sBars.Length > 0, "optDTAuto", "optDTNone")).Checked = True
+                                                   End Sub))
+                Dim oImage As Bitmap = ChartImage(oWindow)
+                Dim anBars() As Integer = Enumerable.Range(0, 254).Where(Function(x) CountColor(oImage, UP_COLOR, New Rectangle(x, 52, 1, 110)) > 0).ToArray()
+                colRoom.Add((255 - anBars.Last()) / ((anBars.Last() - anBars.First()) / 39.0))
+            Next
+            Assert.True(Math.Abs(colRoom(0) - 10) < 1.5 AndAlso Math.Abs(colRoom(1) - 30) < 1.5 AndAlso colRoom(2) < 1.5, String.Join(",", colRoom))
+        Finally
+            P.UI(Sub()
+                     oTemplate.TargetMode = VTBase80.enuTargetMode.enuNone
                      oTemplate.Save()
                  End Sub)
             CloseCharts()
