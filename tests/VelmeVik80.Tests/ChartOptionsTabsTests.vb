@@ -83,6 +83,19 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' The template's rules of the price bars deleted, and the template kept (a test's clean-up).
+    ''' </summary>
+    Private Sub ClearColorRules(ByVal oTemplate As VTCore80.CChartTemplate)
+        If oTemplate Is Nothing Then Exit Sub
+        P.UI(Sub()
+                 Do While oTemplate.ColorChart(0).Area(0).NumRules > 0
+                     oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
+                 Loop
+                 oTemplate.Save()
+             End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Color Charts tab: a rule selected enables its buttons, which move, edit and delete it.
     ''' </summary>
     <Fact>
@@ -124,12 +137,51 @@ Partial Public Class ProgramTests
             Assert.True(CountColor(oImage, UP_COLOR, New Rectangle(0, 60, nBlue, 95)) > 40)
             Assert.Equal(0, CountColor(oImage, UP_COLOR, New Rectangle(nBlue, 60, 250 - nBlue, 95)))
         Finally
-            P.UI(Sub()
-                     Do While oArea IsNot Nothing AndAlso oArea.NumRules > 0
-                         oTemplate.ColorChart.DeleteColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", 1)
-                     Loop
-                     If oTemplate IsNot Nothing Then oTemplate.Save()
-                 End Sub)
+            ClearColorRules(oTemplate)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Color Charts tab: a rule that does not build (added after one before the others is deleted)
+    ''' colours no bar, and the others keep their own colours, also once it is deleted.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsColorRuleThatDoesNotBuildColoursNoBar()
+        ' Closes 90 to 129: lows under 96 on the first 7 bars, closes above 120 on the last 9.
+        Dim oWindow As Form = ChartSymbol("ColorRuleBad", "CLB", 40, Function(i) 90 + i)
+        Dim aoColors() As Color = {Color.Blue, Color.FromArgb(255, 0, 255), Color.FromArgb(0, 128, 128)}
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim fnAdd As Action(Of String, Integer) = Sub(sRule, nColor) oTemplate.ColorChart.AddColorChartRule(VTBase80.enuPCDChartZone.enuChartZonePricePlot, "Bars", sRule, nColor, "")
+        Dim fnCounts As Func(Of Integer()) = Function() aoColors.Select(Function(o) CountColor(ChartImage(oWindow), o, New Rectangle(0, 60, 250, 95))).ToArray()
+        Try
+            WithChartOptions(Sub(oDialog) P.UI(Sub()
+                                                   oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                   fnAdd("Close > 200", &HFFFF)
+                                                   fnAdd("Close > 120", &HFF0000)
+                                                   fnAdd("Low < 96", &HFF00FF)
+                                               End Sub))
+            Dim anGood() As Integer = fnCounts()
+            Dim oImage As Bitmap = ChartImage(oWindow)
+            Assert.True(anGood(0) > 20 AndAlso anGood(1) > 10 AndAlso anGood(2) = 0, String.Join(",", anGood))
+            Assert.True(LeftMost(oImage, aoColors(1), New Rectangle(0, 60, 250, 95)) < LeftMost(oImage, aoColors(0), New Rectangle(0, 60, 250, 95)))
+            ' The grid's rows: Price, Bars, the rules.
+            Dim fnDelete As Action(Of Form, Integer) = Sub(oDialog, nRow) P.UI(Sub()
+                                                                                 ShowTab(oDialog, "tabColorCharts")
+                                                                                 Member(Of VTUtility80.CGrid)(oDialog, "moGridPanes").SelectRow(nRow)
+                                                                                 Member(Of Button)(oDialog, "cmdPaneDeleteRule").PerformClick()
+                                                                             End Sub)
+            WithChartOptions(Sub(oDialog)
+                                 fnDelete(oDialog, 2)
+                                 P.UI(Sub() fnAdd("Close >", &H808000))
+                             End Sub)
+            Assert.Equal(anGood, fnCounts())
+            Assert.Contains("did not build", LogText())
+            WithChartOptions(Sub(oDialog) fnDelete(oDialog, 4))
+            Assert.Equal(2, P.UI(Function() oTemplate.ColorChart(0).Area(0).NumRules))
+            Assert.Equal(anGood, fnCounts())
+        Finally
+            ClearColorRules(oTemplate)
             CloseCharts()
         End Try
     End Sub
@@ -195,10 +247,7 @@ Partial Public Class ProgramTests
                       Next
                   End Sub)
             Assert.Equal({0, 0, 0}, fnCounts({oTarget, oStop, oTime}))
-            P.UI(Sub()
-                     Dim oChart As Object = Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).First(Function(o) o.Window Is oWindow).Chart
-                     oChart.GetType().GetMethod("DrawDynamicTarget", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, Nothing)
-                 End Sub)
+            DrawDynamicTarget(oWindow)
             Dim anTarget() As Integer = fnCounts({oTarget, oStop, oTime})
             Assert.True(anTarget.All(Function(n) n > 40), String.Join(",", anTarget))
             fnSet(Sub(oDialog) Member(Of RadioButton)(oDialog, "optDTNone").Checked = True)
@@ -211,6 +260,91 @@ Partial Public Class ProgramTests
                          .PlotWithStopLevels = False : .ShowTimeProjection = False
                          .Save()
                      End With
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The chart's dynamic target drawn past its licence check.
+    ''' </summary>
+    Private Sub DrawDynamicTarget(ByVal oWindow As Form)
+        P.UI(Sub()
+                 Dim oChart As Object = Member(Of IDictionary)(P.Core, "moChartViews").Values.Cast(Of Object).First(Function(o) o.Window Is oWindow).Chart
+                 oChart.GetType().GetMethod("DrawDynamicTarget", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, Nothing)
+             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Targets tab: the Target Method picked is the one the dynamic target (drawn past its licence
+    ''' check) goes by, and the one shown when the dialog opens again.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsTargetMethodDrawsAndShowsThePickedMethod()
+        ' Swings growing (the last cycle the largest), the last pivot a low 4 bars before the end.
+        Dim oWindow As Form = ChartSymbol("TargetMethod", "TGM", 76, Function(i) CSng(100 + i / 4.0 * Math.Sin(i / 4.0)))
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim sShown As String = Nothing
+        ' The method picked: the row of its target line.
+        Dim fnRow As Func(Of String, Integer) = Function(sMethod)
+                                                    WithChartOptions(Sub(oDialog) P.UI(Sub()
+                                                                                           oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                                                           ShowTab(oDialog, "tabTargets")
+                                                                                           Dim cmbMethod As ComboBox = Member(Of ComboBox)(oDialog, "cmbTargetMethod")
+                                                                                           sShown = cmbMethod.Text
+                                                                                           cmbMethod.SelectedIndex = cmbMethod.FindStringExact(sMethod)
+                                                                                           Member(Of RadioButton)(oDialog, "optDTAuto").Checked = True
+                                                                                       End Sub))
+                                                    DrawDynamicTarget(oWindow)
+                                                    Dim oImage As Bitmap = ChartImage(oWindow)
+                                                    Return Enumerable.Range(60, 100).OrderByDescending(Function(y) CountColor(oImage, Color.FromArgb(0, 128, 255), New Rectangle(0, y, 264, 1))).First()
+                                                End Function
+        Try
+            Dim nATR As Integer = fnRow("Average True Range")
+            Dim nPivots As Integer = fnRow("Pivots")
+            Assert.Equal("Average True Range", sShown)
+            Dim nCycles As Integer = fnRow("Cycles")
+            Assert.Equal("Pivots", sShown)
+            Assert.Equal(nCycles, fnRow("Cycles"))
+            Assert.Equal("Cycles", sShown)
+            ' Up from the last close by half the last cycle (Pivots), the average one (Cycles), the ATR.
+            Assert.True(nPivots < nCycles - 3 AndAlso nCycles < nATR - 3, nPivots & "," & nCycles & "," & nATR)
+        Finally
+            P.UI(Sub()
+                     oTemplate.TargetMode = VTBase80.enuTargetMode.enuNone
+                     oTemplate.TargetMethod = 0
+                     oTemplate.Save()
+                 End Sub)
+            CloseCharts()
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Targets tab: while the target mode is not None, Horizontal Projection leaves that many bars
+    ''' of room right of the last bar (the price area ends at 255).
+    ''' </summary>
+    <Fact>
+    Public Sub ChartOptionsHorizontalProjectionLeavesRoomRightOfTheLastBar()
+        Dim oWindow As Form = ChartSymbol("Projection", "HPJ", 40)
+        Dim oTemplate As VTCore80.CChartTemplate = Nothing
+        Dim colRoom As New List(Of Double)
+        Try
+            For Each sBars As String In {"10", "30", ""}
+                WithChartOptions(Sub(oDialog) P.UI(Sub()
+                                                       oTemplate = Member(Of VTCore80.CChartTemplate)(oDialog, "Template")
+                                                       ShowTab(oDialog, "tabTargets")
+                                                       Member(Of TextBox)(oDialog, "txtHorizontalProjection").Text = If(sBars.Length > 0, sBars, "10")
+                                                       Member(Of RadioButton)(oDialog, If(sBars.Length > 0, "optDTAuto", "optDTNone")).Checked = True
+                                                   End Sub))
+                Dim oImage As Bitmap = ChartImage(oWindow)
+                Dim anBars() As Integer = Enumerable.Range(0, 254).Where(Function(x) CountColor(oImage, UP_COLOR, New Rectangle(x, 52, 1, 110)) > 0).ToArray()
+                colRoom.Add((255 - anBars.Last()) / ((anBars.Last() - anBars.First()) / 39.0))
+            Next
+            Assert.True(Math.Abs(colRoom(0) - 10) < 1.5 AndAlso Math.Abs(colRoom(1) - 30) < 1.5 AndAlso colRoom(2) < 1.5, String.Join(",", colRoom))
+        Finally
+            P.UI(Sub()
+                     oTemplate.TargetMode = VTBase80.enuTargetMode.enuNone
+                     oTemplate.Save()
                  End Sub)
             CloseCharts()
         End Try
