@@ -1377,7 +1377,6 @@ Partial Friend Class frmChartOptions
         Me.cmbColorScheme.Location = New System.Drawing.Point(85, 4)
         Me.cmbColorScheme.Name = "cmbColorScheme"
         Me.cmbColorScheme.Size = New System.Drawing.Size(116, 21)
-        Me.cmbColorScheme.Sorted = True
         Me.cmbColorScheme.TabIndex = 0
         '
         'lblColorScheme
