@@ -845,6 +845,10 @@ Public Class CSecurity
         Return (mbAuthorizedDynamicTarget)
     End Function
 
+    Public Function AuthorizedTradeThrottle() As Boolean
+        Return (mbAuthorizedTradeThrottle)
+    End Function
+
     Public Function AuthorizedRecurring() As Boolean
         Return (mbAuthorizedRecurring)
     End Function

@@ -55,7 +55,7 @@ Public Class CFocusList
     Public Sub Initialize(ByVal oWindow As Control, ByVal nList As Integer)
         msColumnsItem = "Columns" & nList
         moGrid = New DataGridView With {.Dock = DockStyle.Fill, .ReadOnly = True, .AllowUserToAddRows = False, .AllowUserToDeleteRows = False,
-                                        .RowHeadersVisible = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False,
+                                        .RowHeadersVisible = False, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = True,
                                         .Name = "grdFocusList"}
         oWindow.Controls.Add(moGrid)
         Refresh()
@@ -88,10 +88,11 @@ Public Class CFocusList
 
     ''' <summary>
     ''' The list anew from the open profile: its columns, its groups by place with their symbols
-    ''' (the symbols of no group first), and the values.
+    ''' (the symbols of no group first), and the values; the rows selected stay selected.
     ''' </summary>
     Public Sub Refresh()
         Dim sSelected As String = SelectedName()
+        Dim asSelected() As String = moGrid.SelectedRows.Cast(Of DataGridViewRow).Select(Function(o) CStr(o.Cells(0).Value)).ToArray()
         moGrid.Rows.Clear()
         moGrid.Columns.Clear()
         moGrid.Columns.Add("Symbol", TL("Symbol"))
@@ -113,6 +114,9 @@ Public Class CFocusList
         Next
         For Each oRow As DataGridViewRow In moGrid.Rows
             If String.Equals(CStr(oRow.Cells(0).Value), sSelected, StringComparison.OrdinalIgnoreCase) Then oRow.Selected = True : moGrid.CurrentCell = oRow.Cells(0)
+        Next
+        For Each oRow As DataGridViewRow In moGrid.Rows
+            If asSelected.Contains(CStr(oRow.Cells(0).Value), StringComparer.OrdinalIgnoreCase) Then oRow.Selected = True
         Next
     End Sub
 
@@ -476,6 +480,15 @@ Public Class CFocusList
         End Get
     End Property
 
+    ''' <summary>
+    ''' The symbols of the selected rows (the list lets several be selected), in the list's order.
+    ''' </summary>
+    Public ReadOnly Property SelectedSymbols() As String()
+        Get
+            Return moGrid.SelectedRows.Cast(Of DataGridViewRow).OrderBy(Function(o) o.Index).Select(Function(o) CType(o.Tag, String())(0)).Where(Function(sSymbol) sSymbol.Length > 0).ToArray()
+        End Get
+    End Property
+
     Private Function SelectedName() As String
         If moGrid.CurrentRow Is Nothing Then Return String.Empty
         Return CStr(moGrid.CurrentRow.Cells(0).Value)
@@ -489,7 +502,14 @@ Public Class CFocusList
             RaiseEvent MenuRequested(True)
             Exit Sub
         End If
-        If oHit.RowIndex >= 0 Then moGrid.CurrentCell = moGrid.Rows(oHit.RowIndex).Cells(0)
+        If oHit.RowIndex >= 0 AndAlso Not moGrid.Rows(oHit.RowIndex).Selected Then
+            moGrid.CurrentCell = moGrid.Rows(oHit.RowIndex).Cells(0)
+        ElseIf oHit.RowIndex >= 0 Then
+            ' A right click on a selected row keeps the rows selected (Mono's grid selects the row
+            ' clicked alone once this event is done).
+            Dim aoRows() As DataGridViewRow = moGrid.SelectedRows.Cast(Of DataGridViewRow).ToArray()
+            moGrid.BeginInvoke(New Action(Sub() Array.ForEach(aoRows, Sub(oRow) oRow.Selected = True)))
+        End If
         RaiseEvent MenuRequested(False)
     End Sub
 

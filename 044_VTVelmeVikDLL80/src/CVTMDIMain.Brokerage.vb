@@ -1,7 +1,7 @@
 ''' <summary>
 ''' The chart window's context menus of the brokerage: the positions and alerts of the charted
-''' symbol and the trade basket of the profile's symbol list, through the brokerage engine (037)
-''' that the program started (goBrokerManager).
+''' symbol and the trade basket of the symbols selected in the list, through the brokerage engine
+''' (037) that the program started (goBrokerManager).
 ''' </summary>
 Partial Public Class CVTMDIMain
 
@@ -48,14 +48,16 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The symbols of the open profile's list, as the trade basket takes them.
+    ''' The symbols selected in the list whose menu was used last, as the trade basket takes them.
     ''' </summary>
     Private Sub BasketSymbols(ByRef asSymbol() As String, ByRef asCountry() As String, ByRef asExchange() As String, ByRef anSymbolType() As enuSymbolType)
         Dim colRows As New List(Of String())
-        If msProfilePath.Length > 0 Then
+        Dim oList As Object = ActiveFocusList()
+        If msProfilePath.Length > 0 AndAlso oList IsNot Nothing Then
+            Dim asSelected() As String = oList.SelectedSymbols
             Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT [Symbol], [Country], [ExchangeName], [Type] FROM [" & FOCUS_LIST_TABLE & "]")
             Do While Not rs.EOF
-                colRows.Add(New String() {CStr(rs.Fields("Symbol").Value), CStr(rs.Fields("Country").Value), CStr(rs.Fields("ExchangeName").Value), CStr(rs.Fields("Type").Value)})
+                If asSelected.Contains(CStr(rs.Fields("Symbol").Value), StringComparer.OrdinalIgnoreCase) Then colRows.Add(New String() {CStr(rs.Fields("Symbol").Value), CStr(rs.Fields("Country").Value), CStr(rs.Fields("ExchangeName").Value), CStr(rs.Fields("Type").Value)})
                 rs.MoveNext()
             Loop
             rs.Close()

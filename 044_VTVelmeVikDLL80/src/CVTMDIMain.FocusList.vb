@@ -26,7 +26,8 @@ Partial Public Class CVTMDIMain
     End Function
 
     ''' <summary>
-    ''' Opens the list window (its list on the open profile), or closes it when it is open.
+    ''' Opens the list window (its list on the open profile; its Trade Basket and Close Basket
+    ''' follow the trade throttle's licence), or closes it when it is open.
     ''' </summary>
     Private Sub ToggleFocusList(ByVal nWindowID As Short, ByVal sTitle As String)
         If moFocusLists.ContainsKey(nWindowID) Then
@@ -38,6 +39,7 @@ Partial Public Class CVTMDIMain
         Dim oList As Object = CoreObject("CFocusList", "ToggleFocusList")
         If oList Is Nothing Then Exit Sub
         Dim oWindow As IWindowInfo = moUI.CreateDirectXForm(nWindowID, sTitle)
+        CType(oWindow, IVTMDIMainUIPopup).mnuPopupTradeBasketVisible = AuthorizedTradeThrottle
         oList.Initialize(CType(oWindow, Control), nWindowID - LIST_WINDOW_ID + 1)
         Dim oSink As New CFocusListSink With {.Core = Me, .WindowID = nWindowID}
         For Each sEvent As String In {"MenuRequested", "SymbolOpened"}

@@ -129,6 +129,12 @@ Partial Public Class CVTMDIMain
         End Get
     End Property
 
+    Friend ReadOnly Property AuthorizedTradeThrottle() As Boolean
+        Get
+            Return Security IsNot Nothing AndAlso Security.AuthorizedTradeThrottle()
+        End Get
+    End Property
+
     Private ReadOnly Property Security() As VTBrokerageEngine80.CSecurity
         Get
             Return VTBrokerageEngine80.modBrokerageEngine.goSecurity
@@ -142,7 +148,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub UpdateMenuStatus()
         Dim bSecurity As Boolean = Security IsNot Nothing
-        moUI.UpdateMenuStatus(goGlobals.GeometryServer, bSecurity AndAlso Security.AuthorizedFulcrum(), False, bSecurity AndAlso Security.AuthorizedMoneyZone(), bSecurity AndAlso Security.AuthorizedGroupTrader())
+        moUI.UpdateMenuStatus(goGlobals.GeometryServer, bSecurity AndAlso Security.AuthorizedFulcrum(), False, bSecurity AndAlso Security.AuthorizedMoneyZone(), AuthorizedTradeThrottle)
     End Sub
 
     Private Const MANUALS_FOLDER As String = "Manuals"

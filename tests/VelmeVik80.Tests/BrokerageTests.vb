@@ -15,7 +15,7 @@ Partial Public Class ProgramTests
     ''' <summary>
     ''' View > Brokerage of a paper account: a limit order placed, edited and cancelled in the
     ''' window; a market order filled at XYZ's last close (the program's data store), and the
-    ''' chart's positions menu and the trade basket closing the position.
+    ''' chart's positions menu and the list's Close Basket (XYZ selected) closing the position.
     ''' </summary>
     <Fact>
     Public Sub BrokerageWindowTradesAPaperAccountAndTheChartsMenuClosesItsPosition()
@@ -53,9 +53,12 @@ Partial Public Class ProgramTests
         Assert.Empty(oPaper.OpenOrderCollection.OrdersByAccount("Orders"))
         Assert.Equal(IOrder.enuOrderEvent.enuOrderCanceled, oPaper.HistOrderCollection.Orders.Last(Function(o) o.AccountName = "Orders").OrderEvent)
 
-        ' A market buy of 100 fills at 25; the chart's positions menu, then the trade basket's
-        ' Close Positions (the profile's list), sell it at 25 again.
+        ' A market buy of 100 fills at 25; the chart's positions menu, then the list's Close
+        ' Basket (XYZ selected in View > List), sell it at 25 again.
         P.UI(Sub() P.Core.ReplaceChart("XYZ", True, False))
+        P.UI(Sub() P.Core.mnuViewListClick())
+        Dim oGrid As DataGridView = ListGrid()
+        P.UI(Sub() oGrid.Rows(0).Selected = True)
         For Each oClose As Action In {Sub() P.Core.mnuPopupPositionsClosePositionClick(), Sub() P.Core.mnuPopupCloseBasketPositionsClick()}
             WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
                        Function(oDialog)
@@ -72,6 +75,7 @@ Partial Public Class ProgramTests
             Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Orders"))
             Assert.Equal(10000.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
         Next
+        P.UI(Sub() P.Core.mnuViewListClick())
     End Sub
 
     ''' <summary>View > Brokerage, on its tab sTab for the account sAccount.</summary>

@@ -143,28 +143,54 @@ Partial Public Class ProgramTests
         P.UI(Sub() oList.Close())
     End Sub
 
-    ''' <summary>The list's Trade Basket on a profile of BKA and BKB buys 10 of each for a paper account.</summary>
+    ''' <summary>
+    ''' View > List's menu hides Trade Basket and Close Basket, as the main window hides View >
+    ''' Trade Throttle, while the trade throttle's licence is refused.
+    ''' </summary>
     <Fact>
-    Public Sub TradeBasketBuysTheListsSymbols()
-        WriteDailyBars("BKA", 5)
-        WriteDailyBars("BKB", 5)
-        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("Basket")))
-        For Each sSymbol As String In {"BKA", "BKB"}
-            P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock))
-        Next
+    Public Sub ListMenuHidesTheBasketWhileItsLicenceIsRefused()
+        Dim oGrid As DataGridView = ShowFocusList("BasketLicence", 5)
+        Try
+            Assert.Equal({False, False, False}, P.UI(Function() {Member(Of ToolStripMenuItem)(oGrid.FindForm(), "mnuPopupTradeBasket").Available,
+                                                                 Member(Of ToolStripMenuItem)(oGrid.FindForm(), "mnuPopupCloseBasket").Available,
+                                                                 P.Field(Of ToolStripMenuItem)("mnuViewTradeThrottle").Available}))
+        Finally
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The list's Trade Basket with BKA and BKB selected in View > List (of BKA, BKB and BKC; the
+    ''' right click on BKB keeps both) buys 10 of each for a paper account at their last close,
+    ''' 104: the account's cash is 100,000 less 2,080.
+    ''' </summary>
+    <Fact>
+    Public Sub TradeBasketBuysTheSymbolsSelectedInTheList()
+        Dim oGrid As DataGridView = ShowFocusList("Basket", 5, "BKA", "BKB", "BKC")
         Dim oPaper As IBrokerClient = Broker("Paper")
         P.UI(Function() oPaper.AddAccount("Basket", "Basket", 100000, Nothing, 1, False, ""))
-        P.UI(Sub() P.Core.mnuPopupTradeBasketClick())
-        Dim oBasket As Form = OpenWindow("frmBasket")
-        P.UI(Sub()
-                 Member(Of ComboBox)(oBasket, "cboAccount").SelectedItem = "Basket"
-                 Member(Of TextBox)(oBasket, "txtQuantity").Text = "10"
-                 Member(Of Button)(oBasket, "cmdPlace").PerformClick()
-             End Sub)
-        WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Basket").Count = 2)
-        Assert.Equal({"BKA 10", "BKB 10"}, P.UI(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Basket").Select(Function(o) o.Symbol & " " & o.CloseableQuantity).OrderBy(Function(s) s).ToArray()))
-        P.UI(Sub() oBasket.Close())
-        P.UI(Function() oPaper.DeleteAccount("Basket", ""))
+        Try
+            P.UI(Sub()
+                     oGrid.ClearSelection()
+                     oGrid.Rows(0).Selected = True
+                     oGrid.Rows(1).Selected = True
+                 End Sub)
+            RightClickList(oGrid, 0, 1)
+            P.UI(Sub() P.Core.mnuPopupTradeBasketClick())
+            Dim oBasket As Form = OpenWindow("frmBasket")
+            P.UI(Sub()
+                     Member(Of ComboBox)(oBasket, "cboAccount").SelectedItem = "Basket"
+                     Member(Of TextBox)(oBasket, "txtQuantity").Text = "10"
+                     Member(Of Button)(oBasket, "cmdPlace").PerformClick()
+                 End Sub)
+            WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Basket").Count = 2)
+            Assert.Equal({"BKA 10", "BKB 10"}, P.UI(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Basket").Select(Function(o) o.Symbol & " " & o.CloseableQuantity).OrderBy(Function(s) s).ToArray()))
+            Assert.Equal(97920.0, P.UI(Function() oPaper.AccountCollection.Account("Basket").CurrentCash))
+            P.UI(Sub() oBasket.Close())
+        Finally
+            P.UI(Sub() P.Core.mnuViewListClick())
+            P.UI(Function() oPaper.DeleteAccount("Basket", ""))
+        End Try
     End Sub
 
 End Class
