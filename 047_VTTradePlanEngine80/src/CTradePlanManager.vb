@@ -162,6 +162,11 @@ Public Class CTradePlanManager
         End Get
     End Property
 
+    ''' <summary>The quantity of the applied plan's position that the client holds (0 for none).</summary>
+    Friend Function PositionQuantity(ByVal oApplied As CAppliedPlan) As Single
+        Return moBrokerClient.OpenPositionCollection.SubPositionsByAccount(oApplied.AccountName).Where(Function(o) oApplied.IsFor(o.AccountName, o.Symbol, o.Country, o.Exchange, o.SymbolType)).Sum(Function(o) Math.Abs(o.AggregateQuantity))
+    End Function
+
     Private Function HasActiveTradePlan(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Boolean Implements ITradePlanManager.HasActiveTradePlan
         Return AppliedPlans(Nothing, sSymbol, sCountry, sExchange, nSymbolType).Count > 0
     End Function

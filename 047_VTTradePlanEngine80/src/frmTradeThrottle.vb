@@ -1,6 +1,7 @@
 ''' <summary>
-''' View > Trade Throttle: the plans applied to the client's positions, account by account;
-''' Close Plan closes the selected plan's position (and takes the plan off), Close All all of them.
+''' View > Trade Throttle: the plans applied to the client's positions, account by account, with
+''' each position's quantity; Close Plan closes the selected plan's position (and takes the plan
+''' off), Close All all of them.
 ''' </summary>
 Friend Class frmTradeThrottle
     Inherits Form
@@ -30,7 +31,7 @@ Friend Class frmTradeThrottle
     Friend Sub ShowPlans()
         lvwPlans.Items.Clear()
         For Each oApplied As CAppliedPlan In moManager.Plans
-            lvwPlans.Items.Add(New ListViewItem({oApplied.AccountName, oApplied.Symbol, If(oApplied.Plan.LongSide, TL("Long"), TL("Short")), CStr(oApplied.Plan.InitialQuantity), CStr(oApplied.Plan.CurrentStep + 1)}) With {.Tag = oApplied})
+            lvwPlans.Items.Add(New ListViewItem({oApplied.AccountName, oApplied.Symbol, If(oApplied.Plan.LongSide, TL("Long"), TL("Short")), CStr(moManager.PositionQuantity(oApplied)), CStr(oApplied.Plan.CurrentStep + 1)}) With {.Tag = oApplied})
         Next
     End Sub
 

@@ -112,19 +112,23 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' View > Trade Throttle lists the plan of a paper position in TTA (Long, 100); Close Plan
-    ''' sells the position and the plan leaves the list.
+    ''' View > Trade Throttle lists the plan of 100 TTA with the template "Half" (its buy is half
+    ''' the plan's quantity) with its paper position's quantity (Long, 50); Close Plan sells the
+    ''' position and the plan leaves the list.
     ''' </summary>
     <Fact>
-    Public Sub TradeThrottleListsAndClosesAPlan()
+    Public Sub TradeThrottleListsThePositionsQuantityAndClosesAPlan()
         Dim oPlans As ITradePlanManager = PaperPlansOn("Throttle", "TTA", "Throttle")
         Dim oPaper As IBrokerClient = Broker("Paper")
-        Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Stop", "TTA", "US", "Throttle", IOrder.enuOrderAction.enuBuy, 100, "")))
+        Dim oHalf As ITradePlanTemplate = P.UI(Function() TradePlanTemplates.StopTemplate(oPlans, "Half"))
+        oHalf.LongPlan.Steps(0).Conditions(0).Orders(0).QuantityPercent = 50
+        Assert.True(P.UI(Function() oPlans.SaveTemplate(oHalf, "")))
+        Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Half", "TTA", "US", "Throttle", IOrder.enuOrderAction.enuBuy, 100, "")))
         WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Throttle").FirstOrDefault())
         P.UI(Sub() P.Core.mnuViewTradeThrottleClick())
         Dim oThrottle As Form = OpenWindow("frmTradeThrottle")
         Dim fnRows As Func(Of List(Of String)) = Function() P.UI(Function() Member(Of ListView)(oThrottle, "lvwPlans").Items.Cast(Of ListViewItem).Select(Function(o) String.Join(" ", o.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))).ToList())
-        Assert.Contains("Throttle TTA Long 100 1", fnRows())
+        Assert.Contains("Throttle TTA Long 50 1", fnRows())
         P.UI(Sub()
                  Member(Of ListView)(oThrottle, "lvwPlans").Items.Cast(Of ListViewItem).Single(Function(o) o.SubItems(1).Text = "TTA").Selected = True
                  Member(Of Button)(oThrottle, "cmdClosePlan").PerformClick()
