@@ -116,6 +116,8 @@ Public Class CChartTemplateMgr
     ''' Writes a template (a new one joins the names).
     ''' </summary>
     Public Sub SaveTemplate(ByVal oTemplate As CChartTemplate)
+        ' Written through goChartTemplateMgr, whose settings answer the lists and Chart Options.
+        If Me IsNot goChartTemplateMgr Then goChartTemplateMgr.SaveTemplate(oTemplate) : Exit Sub
         oTemplate.SaveTo(Ini, SectionOf(oTemplate.Name))
         Dim colNames As New List(Of String)(GetTemplateNames())
         If Not colNames.Contains(oTemplate.Name, StringComparer.OrdinalIgnoreCase) Then

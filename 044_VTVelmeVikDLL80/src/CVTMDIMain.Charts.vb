@@ -22,6 +22,10 @@ Partial Public Class CVTMDIMain
     ''' The chart menu last shown (CChart.CreateChartMenus).
     ''' </summary>
     Private moChartMenu As Object
+    ''' <summary>
+    ''' The alert line that the next drag places (Draw ... with Alert), until it is placed.
+    ''' </summary>
+    Private moPlacedAlertLine As IOTGraph
 
     ''' <summary>
     ''' The time frame the charts show: the main one once set, else daily bars.
@@ -202,6 +206,7 @@ Partial Public Class CVTMDIMain
                 Dim oLine As VTGraphs80.CDrawTrendline = NewChartGraph(nType)
                 oLine.LineType = nType
                 oGraphs.AddGraph(oLine, enuPCDChartZone.enuChartZonePrices)
+                moPlacedAlertLine = oLine
             Case "mnuAddAlert"
                 AddChartPriceAlert(nWindowID)
             Case "mnuSetAsAlertLine"
@@ -317,11 +322,9 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub SetPlacedLineAlert(ByVal nWindowID As Short)
         Dim oGraph As IOTGraph = CType(moChartViews(nWindowID).Chart, IOTGraphManager).SelectedGraph
-        If oGraph Is Nothing OrElse oGraph.IsEmpty Then Exit Sub
-        Select Case oGraph.Type
-            Case enuGraphType.GRAPHTYPE_ALERT_TRENDLINE, enuGraphType.GRAPHTYPE_ALERT_LINE, enuGraphType.GRAPHTYPE_ALERT_EIGHTS
-                If Not CBool(oGraph.GetProperties(enuTrendlineProp.enuLinePropAlertEnabled)) Then SetChartLineAlert(nWindowID, oGraph)
-        End Select
+        If oGraph Is Nothing OrElse oGraph IsNot moPlacedAlertLine OrElse oGraph.IsEmpty Then Exit Sub
+        moPlacedAlertLine = Nothing
+        SetChartLineAlert(nWindowID, oGraph)
     End Sub
 
     ''' <summary>

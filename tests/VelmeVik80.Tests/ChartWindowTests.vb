@@ -540,6 +540,66 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' Reset Alert Line takes the line's alert off for good: a click and a drag on the line set
+    ''' none (the alert manager, the log); Set as Alert Line sets one again.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartAlertLineResetStaysOffUntilSetAgain()
+        Dim oAlerts As VTBrokerageEngine80.CVTAlertManager = CType(VTUtility80.modUtilityMain.goBrokerManager.AlertManager, VTBrokerageEngine80.CVTAlertManager)
+        Dim fnAlerts As Func(Of Integer) = Function() P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Count(Function(o) o.Symbol = "RST"))
+        Dim oWindow As Form = ChartSymbol("ChartAlertReset", "RST", 40)
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuAlert")
+        DragOnChart(oWindow, 200, 160, 250, 140)
+        Assert.Equal(1, fnAlerts())
+        ClickChartMenu(oWindow, "mnuSetAsAlertLine", 225, 150)
+        Dim nLog As Integer = LogText().Length
+        DragOnChart(oWindow, 225, 150, 225, 150)
+        DragOnChart(oWindow, 225, 150, 240, 120)
+        Assert.Equal(0, fnAlerts())
+        Assert.DoesNotContain(" of RST set at ", LogText().Substring(nLog))
+        ClickChartMenu(oWindow, "mnuSetAsAlertLine", 225, 150)
+        CloseCharts()
+        Assert.Equal(1, fnAlerts())
+    End Sub
+
+    ''' <summary>
+    ''' Template Save As of a template with an indicator (BOP, in a pane of its own): Apply on a
+    ''' second chart offers the new template at once and draws its pane, and Manage opens it with
+    ''' the indicator; the same once the program's template manager is made anew from the settings,
+    ''' as at the program's start.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartTemplateSavedAsANewNameIsAppliedAndManagedWithItsIndicator()
+        Dim oWindow As Form = ChartSymbol("ChartTemplates", "TPL", 40)
+        Dim fnFrames As Func(Of Integer) = Function() RowsWith(ChartImage(oWindow), Color.FromArgb(128, 128, 128), New Rectangle(0, 0, 264, 200), 200)
+        Dim nFrames As Integer = fnFrames()
+        For Each sName As String In {"Wide", "Wide 2"}
+            WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+            AnswerInputBox(Sub() ChartMenuItemClick("mnuTemplateSaveAs"), sName)
+            If sName = "Wide" Then ClickChartMenu(oWindow, "mnuAddIndicator|VTIndi80.CBalanceOfPower")
+        Next
+        For Each bStart As Boolean In {False, True}
+            If bStart Then
+                CloseCharts()
+                P.UI(Sub() AppDomain.CurrentDomain.GetAssemblies().Single(Function(o) o.GetName().Name = "VTCore80").GetType("VTCore80.modMain").GetField("moChartTemplateMgr", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, Nothing))
+            End If
+            oWindow = ChartAgain("TPL")
+            Assert.Equal(nFrames, fnFrames())
+            ClickChartMenu(oWindow, "mnuTemplateApply|Wide 2")
+            Assert.True(fnFrames() > nFrames)
+            WindowEvent(oWindow, "OnMouseDown", New MouseEventArgs(MouseButtons.Right, 1, 150, 100, 0))
+            Dim sIndicators As String = WithDialog(Sub() ChartMenuItemClick("mnuTemplateManage"), "frmChartOptions",
+                                                   Function(oDialog)
+                                                       oDialog.Close()
+                                                       Return String.Join("|", Member(Of DataTable)(oDialog, "mdtIndicators").Rows.Cast(Of DataRow).Select(Function(o) o(1)))
+                                                   End Function)
+            Assert.Contains("BalanceOfPower", sIndicators)
+        Next
+        CloseCharts()
+    End Sub
+
+    ''' <summary>
     ''' A right click on the chart's title row opens the chart window's chart book menu; its New
     ''' Page adds a page to the book, and Add Layout puts the chart's layout on it.
     ''' </summary>
