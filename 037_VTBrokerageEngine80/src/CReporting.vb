@@ -156,7 +156,7 @@ Public Class CReporting
         Dim oField As Reflection.FieldInfo = oType.GetField(sName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
 
         If oField IsNot Nothing Then Return oField.GetValue(oSource)
-        If TypeOf oSource Is IPosition AndAlso String.Compare(sName, "Quantity", True) = 0 Then Return Quantity(CType(oSource, IPosition))
+        If TypeOf oSource Is IPosition AndAlso String.Compare(sName, "Quantity", True) = 0 Then Return VTBrokerageUtility80.CBrokerUtils.HeldQuantity(CType(oSource, IPosition))
         For Each oInterface As Type In New Type() {GetType(IAccount), GetType(IPosition), GetType(IOrder)}
             If oInterface.IsInstanceOfType(oSource) Then
                 Dim oProperty As Reflection.PropertyInfo = oInterface.GetProperty(sName, Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance Or Reflection.BindingFlags.IgnoreCase)
@@ -164,15 +164,6 @@ Public Class CReporting
             End If
         Next
         Return Nothing
-    End Function
-
-    ''' <summary>
-    ''' What the position holds (short &lt; 0); a closed one, which holds nothing, what it held:
-    ''' the quantity of its entries.
-    ''' </summary>
-    Private Shared Function Quantity(ByVal oPosition As IPosition) As Single
-        If oPosition.AggregateQuantity <> 0 OrElse oPosition.Transactions Is Nothing Then Return oPosition.AggregateQuantity
-        Return oPosition.Transactions.Sum(Function(t) If(t.nOrderAction = IOrder.enuOrderAction.enuBuy, t.fQuantity, If(t.nOrderAction = IOrder.enuOrderAction.enuSellShort, -t.fQuantity, 0)))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

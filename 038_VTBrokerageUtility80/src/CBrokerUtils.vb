@@ -92,6 +92,15 @@ Public Class CBrokerUtils
     End Function
 
     ''' <summary>
+    ''' What the position holds (short &lt; 0); a closed one, which holds nothing, what it held:
+    ''' the quantity of its entries.
+    ''' </summary>
+    Public Shared Function HeldQuantity(ByVal oPosition As IPosition) As Single
+        If oPosition.AggregateQuantity <> 0 OrElse oPosition.Transactions Is Nothing Then Return oPosition.AggregateQuantity
+        Return oPosition.Transactions.Sum(Function(t) If(t.nOrderAction = IOrder.enuOrderAction.enuBuy, t.fQuantity, If(t.nOrderAction = IOrder.enuOrderAction.enuSellShort, -t.fQuantity, 0)))
+    End Function
+
+    ''' <summary>
     ''' Open while any of its sub-positions is.
     ''' </summary>
     Public Shared Function IsPositionActive(ByVal oManager As IPositionManager) As Boolean

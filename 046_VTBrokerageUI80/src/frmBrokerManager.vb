@@ -270,7 +270,7 @@ Public Class frmBrokerManager
         End If
         If mcolHistPositions IsNot Nothing Then
             For Each oPosition As IPosition In mcolHistPositions.SubPositions
-                AddItem(lvwHistPositions, oPosition, oPosition.AccountName, oPosition.Symbol, oPosition.AggregateQuantity.ToString(), oPosition.EntryPrice.ToString(), oPosition.ExitPrice.ToString(), oPosition.RealizedPL.ToString("N2"))
+                AddItem(lvwHistPositions, oPosition, oPosition.AccountName, oPosition.Symbol, CBrokerUtils.HeldQuantity(oPosition).ToString(), oPosition.EntryPrice.ToString(), oPosition.ExitPrice.ToString(), oPosition.RealizedPL.ToString("N2"))
             Next
         End If
     End Sub

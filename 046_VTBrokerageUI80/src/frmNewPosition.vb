@@ -1,12 +1,13 @@
 ''' <summary>
-''' Entering or editing a position by hand: instrument, side and quantity, entry (and for a
-''' historical position exit) date and price, and a memo.
+''' Entering or editing a position by hand: instrument (a new one's country, exchange and type
+''' proposed as the profile holds its symbol), side and quantity, entry (and for a historical
+''' position exit) date and price, and a memo.
 ''' </summary>
 Public Class frmNewPosition
     Inherits Form
 
     Private txtAccount As New TextBox
-    Private txtSymbol As New TextBox
+    Private WithEvents txtSymbol As New TextBox
     Private txtCountry As New TextBox
     Private txtExchange As New TextBox
     Private cboSymbolType As ComboBox = EnumCombo([Enum].GetValues(GetType(enuSymbolType)))
@@ -19,6 +20,7 @@ Public Class frmNewPosition
 
     Private mbPaperClient As Boolean
     Private mbHistorical As Boolean
+    Private moOTUtility As IOTUtility
 
     Public Sub New()
         AddField(Me, 0, TL("Account:"), txtAccount)
@@ -73,6 +75,19 @@ Public Class frmNewPosition
         cboSymbolType.Enabled = txtSymbol.Enabled
         dtpExitDate.Enabled = bHistorical
         txtExitPrice.Enabled = bHistorical
+        If Not bEdit Then moOTUtility = oOTUtility
+    End Sub
+
+    ''' <summary>
+    ''' A new position's symbol typed: the country, exchange and type the profile holds for it,
+    ''' which orders take, so that they find the position.
+    ''' </summary>
+    Private Sub txtSymbol_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles txtSymbol.TextChanged
+        Dim oSymbol As INSSymbol = Nothing
+        If moOTUtility Is Nothing OrElse Not moOTUtility.GetSymbolInfo(txtSymbol.Text.Trim().ToUpperInvariant(), "", oSymbol) Then Exit Sub
+        txtCountry.Text = oSymbol.Country
+        txtExchange.Text = oSymbol.Exchange
+        cboSymbolType.SelectedItem = oSymbol.SymbolType
     End Sub
 
     Public Sub GetValues(ByVal oPosition As IPosition)

@@ -137,15 +137,86 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' The Positions tab's closed list shows what each closed position held (100, 200), also once
+    ''' the paper client has read its portfolio again, as at the program's start.
+    ''' </summary>
+    <Fact>
+    Public Sub BrokerageWindowsClosedListShowsWhatThePositionsHeld()
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        NewProfileTrading("ClosedQuantity", "CLQ")
+        P.UI(Function() oPaper.AddAccount("Closed", "Closed", 100000, Nothing, 1, True, ""))
+        Dim sError As String = ""
+        For Each fQuantity As Single In {100, 200}
+            For Each nAction As IOrder.enuOrderAction In {IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell}
+                Dim tOrder As New IBrokerClient.TypePlaceOrderDetails With {.sAccountName = "Closed", .sSymbol = "CLQ", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1, .nOrderAction = nAction, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC, .fQuantity = fQuantity}
+                Assert.True(P.UI(Function() oPaper.PlaceOrder(tOrder, sError)), sError)
+            Next
+        Next
+        For Each bStart As Boolean In {False, True}
+            If bStart Then P.UI(Sub()
+                                    oPaper.Disconnect()
+                                    oPaper.Connect("", "", "", "", 0, 0, 0, 0.0!, "", "", sError)
+                                End Sub)
+            Dim oWindow As Form = BrokerageWindow("tabPositions", "Closed")
+            Assert.Equal({"100", "200"}, P.UI(Function() Member(Of ListView)(oWindow, "lvwHistPositions").Items.Cast(Of ListViewItem).Where(Function(o) o.SubItems(1).Text = "CLQ").Select(Function(o) o.SubItems(2).Text).ToArray()))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A symbol typed into the symbol box joins the profile with no exchange: Open... proposes the
+    ''' country and exchange the profile holds for it; the position opened with them (100 at 20)
+    ''' is sold in part by a market order (10 at 25: 50 realized) and closed by Close... (at 25:
+    ''' 500 realized in all).
+    ''' </summary>
+    <Fact>
+    Public Sub AHandOpenedPositionOfATypedSymbolIsSoldAndClosed()
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        NewProfileTrading("Typed", "DDD", True)
+        P.UI(Function() oPaper.AddAccount("Typed", "Typed", 10000, Nothing, 1, True, ""))
+        Dim oWindow As Form = BrokerageWindow("tabPositions", "Typed")
+        Dim asProposed() As String = WithDialog(Sub() Member(Of Button)(oWindow, "cmdOpenPosition").PerformClick(), "frmNewPosition",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "ddd"
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                       Member(Of TextBox)(oDialog, "txtEntryPrice").Text = "20"
+                       Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value = Today.AddDays(-2)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return {Member(Of TextBox)(oDialog, "txtCountry").Text, Member(Of TextBox)(oDialog, "txtExchange").Text}
+                   End Function)
+        Assert.Equal({"US", ""}, asProposed)
+        Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Typed").SingleOrDefault())
+
+        Dim tSell As New IBrokerClient.TypePlaceOrderDetails With {.sAccountName = "Typed", .sSymbol = "DDD", .nSymbolType = enuSymbolType.enuSymbolTypeStock, .nPeriodicity = enuPeriodicity.enuPeriodDaily, .nCompression = 1, .nOrderAction = IOrder.enuOrderAction.enuSell, .nOrderType = IOrder.enuOrderType.enuMarket, .nOrderTIF = IOrder.enuTimeInForce.enuGTC, .fQuantity = 10}
+        Dim sError As String = ""
+        Assert.True(P.UI(Function() oPaper.PlaceOrder(tSell, sError)), sError)
+        Assert.Equal({90.0, 50.0}, P.UI(Function() {CDbl(oPosition.AggregateQuantity), oPosition.RealizedPL}))
+
+        P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenPositions").Items(0).Selected = True)
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdClosePosition").PerformClick(), "frmClosePosition",
+                   Function(oDialog)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        Assert.Equal(500.0, WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("Typed").SingleOrDefault()).RealizedPL)
+        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Typed"))
+        Assert.Equal(10500.0, oPaper.AccountCollection.Account("Typed").CurrentCash)
+    End Sub
+
+    ''' <summary>
     ''' A new profile of sSymbol (NYSE), which the program's data store holds as daily bars of the
     ''' last two days closing at 25; the main time frame, which orders take, is daily (the profile analyses none).
+    ''' With bTyped the symbol is typed into the symbol box, which adds it with no exchange.
     ''' </summary>
-    Private Sub NewProfileTrading(ByVal sProfile As String, ByVal sSymbol As String)
+    Private Sub NewProfileTrading(ByVal sProfile As String, ByVal sSymbol As String, Optional ByVal bTyped As Boolean = False)
         Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", sSymbol & "_1_2_1.csv")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sBars))
         IO.File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
-        Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        If bTyped Then
+            P.UI(Sub() P.Core.txtSymbolKeyPress(sSymbol.ToLower()))
+        Else
+            Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+        End If
     End Sub
 
     ''' <summary>
