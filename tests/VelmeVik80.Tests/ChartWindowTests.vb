@@ -579,10 +579,12 @@ Partial Public Class ProgramTests
             AnswerInputBox(Sub() ChartMenuItemClick("mnuTemplateSaveAs"), sName)
             If sName = "Wide" Then ClickChartMenu(oWindow, "mnuAddIndicator|VTIndi80.CBalanceOfPower")
         Next
+        Dim oManager As Reflection.FieldInfo = AppDomain.CurrentDomain.GetAssemblies().Single(Function(o) o.GetName().Name = "VTCore80").GetType("VTCore80.modMain").GetField("moChartTemplateMgr", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
+        Dim oShared As Object = P.UI(Function() oManager.GetValue(Nothing))
         For Each bStart As Boolean In {False, True}
             If bStart Then
                 CloseCharts()
-                P.UI(Sub() AppDomain.CurrentDomain.GetAssemblies().Single(Function(o) o.GetName().Name = "VTCore80").GetType("VTCore80.modMain").GetField("moChartTemplateMgr", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic).SetValue(Nothing, Nothing))
+                P.UI(Sub() oManager.SetValue(Nothing, Nothing))
             End If
             oWindow = ChartAgain("TPL")
             Assert.Equal(nFrames, fnFrames())
@@ -597,6 +599,8 @@ Partial Public Class ProgramTests
             Assert.Contains("BalanceOfPower", sIndicators)
         Next
         CloseCharts()
+        ' The other windows' charts keep the templates of the manager they had.
+        P.UI(Sub() oManager.SetValue(Nothing, oShared))
     End Sub
 
     ''' <summary>
