@@ -184,6 +184,12 @@ Public Class CParser
         Dim i As Integer = 0
         Dim bStatementStart As Boolean = True
         Do While i < nEnd
+            ' Spaces before a Return
+            Do While bStatementStart AndAlso i < nEnd AndAlso colTokens(i).nKind = enuTokenKind.enuSpace
+                sb.Append(colTokens(i).sText)
+                i += 1
+            Loop
+            If i = nEnd Then Exit Do
             Dim oToken As CToken = colTokens(i)
             If bStatementStart AndAlso oToken.nKind = enuTokenKind.enuIdentifier AndAlso String.Equals(oToken.sText, "Return", StringComparison.OrdinalIgnoreCase) Then
                 ' The value runs to the end of the statement (":" or the Else of a one-line If).
@@ -217,11 +223,6 @@ Public Class CParser
             sb.Append(TranslateRange(colTokens, i, nNext, False))
             i = nNext
             bStatementStart = True
-            ' Spaces before a Return
-            Do While i < nEnd AndAlso colTokens(i).nKind = enuTokenKind.enuSpace
-                sb.Append(colTokens(i).sText)
-                i += 1
-            Loop
         Loop
         Return sb.ToString & sComment
     End Function

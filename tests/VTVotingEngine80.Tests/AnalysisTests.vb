@@ -112,13 +112,16 @@ Public Class AnalysisTests
     ''' built by the script IDE and listed by the loader (behind the Pro check, called here), votes
     ''' in a strategy's systems block. On the wave the close is highest on bar 13, so bar 14 votes
     ''' short and the trade opens on bar 15; it is lowest on bar 38, so the long trade opens on 40.
-    <Fact>
-    Public Sub ScriptSystemVotesInTheSystemsBlock()
+    ''' The rule written as a block If, its Returns indented, votes alike.
+    <Theory>
+    <InlineData("If Close > Close[1] Then Return 1 Else Return 2")>
+    <InlineData("If Close > Close[1] Then" & vbCrLf & "    Return 1" & vbCrLf & "Else" & vbCrLf & vbTab & "Return 2" & vbCrLf & "End If")>
+    Public Sub ScriptSystemVotesInTheSystemsBlock(ByVal sRule As String)
         Using oFolder As New CEngineFolder(False)
             Dim oIDE As New VTVBA80.CIDE
             Try
                 Dim sErrors As String = Nothing
-                VTVBA80.CIDE.SaveScript(enumVBAScriptType.enuSystems, "", "Rising", "#System" & vbCrLf & "If Close > Close[1] Then Return 1 Else Return 2", True)
+                VTVBA80.CIDE.SaveScript(enumVBAScriptType.enuSystems, "", "Rising", "#System" & vbCrLf & sRule, True)
                 Assert.True(oIDE.Compile(enuVBACompileProject.enuGlobalAndOmniPilot, "", False, False, False, False, Nothing, sErrors), sErrors)
                 CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
                 modSDK.AddVBAScript(enumVBAScriptType.ciVBASystemScript, gcolAllSystems, gcolAllSystemsPath, gcolAllSystemObjects, "VBASystem.")
