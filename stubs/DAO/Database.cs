@@ -118,9 +118,7 @@ namespace DAO
         internal Database(string sPath)
         {
             msName = sPath;
-            // Jet takes Windows paths; on other systems their backslashes are the folder separator.
-            string sFile = Path.DirectorySeparatorChar == '/' ? sPath.Replace('\\', '/') : sPath;
-            moConnection = new SqliteConnection("Data Source=" + sFile + ";Version=3;");
+            moConnection = new SqliteConnection("Data Source=" + FilePath(sPath) + ";Version=3;");
             moConnection.Open();
             using (var oCmd = moConnection.CreateCommand())
             {
@@ -129,6 +127,9 @@ namespace DAO
             }
             moTableDefs = new TableDefs(this);
         }
+
+        // Jet takes Windows paths; on other systems their backslashes are the folder separator.
+        private static string FilePath(string sPath) => Path.DirectorySeparatorChar == '/' ? sPath.Replace('\\', '/') : sPath;
 
         public string Name => msName;
         public int RecordsAffected { get; private set; }
@@ -204,7 +205,7 @@ namespace DAO
             using (var oCmd = Connection.CreateCommand())
             {
                 oCmd.CommandText = "ATTACH DATABASE @path AS " + sAlias;
-                oCmd.Parameters.AddWithValue("@path", sPath);
+                oCmd.Parameters.AddWithValue("@path", FilePath(sPath));
                 oCmd.ExecuteNonQuery();
             }
             return sAlias;

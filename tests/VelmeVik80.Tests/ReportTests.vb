@@ -99,7 +99,9 @@ Partial Public Class ProgramTests
                  VTUtility80.modUtilityMain.goVote.EnableStrategy("Reported")
                  SaveDailyTimeframe()
              End Sub)
-        P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
+        ' Opened by the path the File dialogs give (the program's folder joined with a backslash).
+        Dim nLogStart As Integer = LogText().Length
+        P.UI(Sub() P.Core.mnuFileOpenClick(P.AppDir & "\PROFILES/Votes.vtp"))
         Assert.Contains("Reported", P.UI(Function() Enumerable.Range(0, VTUtility80.modUtilityMain.goVote.NumStrategies).Select(Function(n) VTUtility80.modUtilityMain.goVote.Strategy(n)).ToList()))
         VTUtility80.modUtilityMain.goProfile.EnableDataForReports = True
         ' Options > Chart speed Live: the analysis keeps each symbol's vote line in the results.
@@ -138,6 +140,7 @@ Partial Public Class ProgramTests
         Dim asTrend() As String = asLines.SkipWhile(Function(s) s <> "All Trades").First(Function(s) s.StartsWith("Reported ")).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray()
         Assert.True(CInt(asTrend(0)) > 0, String.Join(vbLf, asLines))
         Assert.Equal(asAll, asTrend)
+        Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
     End Sub
 
     ''' <summary>
