@@ -27,6 +27,8 @@ Partial Public Class CProfile
         Dim nStep As Integer = Math.Max(1, CInt(nUpdateCompression))
         Select Case nUpdatePeriodicity
             Case enuPeriodicity.Weekly
+                ' The first days of the calendar have no week start before them: the earliest date stands for it.
+                If (dEnd - Date.MinValue).TotalDays < CInt(dEnd.DayOfWeek) + 7 * nStep * nOffset Then Return Date.MinValue
                 dEnd = dEnd.AddDays(-CInt(dEnd.DayOfWeek)).AddDays(-7 * nStep * nOffset)
             Case enuPeriodicity.Monthly
                 dEnd = New Date(dEnd.Year, dEnd.Month, 1).AddMonths(-nStep * nOffset)

@@ -3519,7 +3519,8 @@ Partial Friend Class CVotingSignals
           Next nI
         End If
       ElseIf Not (nExit = 0) And nRec = nDPRec Then
-        tStats.sig = nSig And 496
+        ' A reversal keeps its new entry beside the exit code, as sigOP has them.
+        tStats.sig = IIf(nExit = StopSignal.ReversalStop, tStats.sigOP, nSig And 496)
       ElseIf Not ((nSig And 786432) = 0) And nRec = nDPRec Then
         'Sig sticks around for the length of the order when a position is closed
         For nI = nSigRec To 0 Step -1

@@ -186,4 +186,64 @@ Partial Public Class ProgramTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' A profile whose daily time frame the strategy sStrategy (MA crossover) analyses, with 300
+    ''' daily bars of sSymbol (closes by fnClose) analysed.
+    ''' </summary>
+    Private Sub AnalyseSymbol(ByVal sStrategy As String, ByVal sSymbol As String, ByVal fnClose As Func(Of Integer, Single))
+        Dim sProfile As String = P.ProfilePath(sStrategy)
+        WriteDailyBars(sSymbol, 300, fnClose)
+        P.UI(Sub()
+                 NewStrategy(sStrategy)
+                 P.Core.mnuFileNewClick(sProfile)
+                 VTUtility80.modUtilityMain.goVote.EnableStrategy(sStrategy)
+                 SaveDailyTimeframe()
+                 P.Core.mnuFileOpenClick(sProfile)
+                 Watch.AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                 VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", sSymbol, "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
+             End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The closes fall from bar 280, so the vote goes short, and jump on the last bar, where the vote
+    ''' reverses to long: View > List shows the new long (pending, the next bar's order) and the
+    ''' strategy's name, as for a plain entry.
+    ''' </summary>
+    <Fact>
+    Public Sub ViewListShowsTheLongOfAReversalOnTheLastBar()
+        AnalyseSymbol("Reversed", "REV", Function(i) If(i = 299, 150, If(i >= 280, 370 - i, 100)))
+        P.UI(Sub() P.Core.mnuViewListClick())
+        Try
+            P.UI(Sub() P.Core.mnuPopupColumnsSignalClick())
+            P.UI(Sub() P.Core.mnuPopupColumnsStrategyNameClick())
+            Assert.Equal({"REV|" & CInt(enuSignals.enuSignalsPendingLong) & "|Reversed"}, ListRows(ListGrid()))
+        Finally
+            P.UI(Sub() P.Core.mnuViewListClick())
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' An analysis whose back test is out of date, then Edit > Strategies OK: nothing errs (the
+    ''' date the analysis keeps for its back test, the earliest, has no week before it).
+    ''' </summary>
+    <Fact>
+    Public Sub EditStrategiesOKAfterAnAnalysisLogsNoError()
+        Dim nLogStart As Integer = LogText().Length
+        AnalyseSymbol("Again", "AGN", Function(i) CSng(100 + 10 * Math.Sin(i / 8.0)))
+        ' The profile's market date fixed two weeks back: the back test of the analysis is out of
+        ' date, and the analysis again tests the strategies over it.
+        P.UI(Sub()
+                 VTUtility80.modUtilityMain.goProfile.FixedMarketDate = True
+                 VTUtility80.modUtilityMain.goProfile.MarketDate = Today.AddDays(-14)
+                 VTUtility80.modUtilityMain.goOTProcessCallback.CmdRequestAddSymbolToAnalyze("", "", "AGN", "US", "NYSE", enuSymbolType.Stock, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
+             End Sub)
+        Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+        Dim dEnd As Date = Now.AddSeconds(10)
+        Do Until LogText().Substring(nLogStart).Contains("Strategies edited") OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
+    End Sub
+
 End Class
