@@ -127,7 +127,7 @@ Partial Public Class ProgramTests
     Public Sub TradeThrottleListsThePositionsQuantityAndClosesAPlan()
         Dim oPlans As ITradePlanManager = PaperPlansOn("Throttle", "TTA", "Throttle")
         Dim oPaper As IBrokerClient = Broker("Paper")
-        Dim oHalf As ITradePlanTemplate = P.UI(Function() TradePlanTemplates.StopTemplate(oPlans, "Half"))
+        Dim oHalf As ITradePlanTemplate = P.UI(Function() TradePlanTemplates.StopTemplate(oPlans, "Half", IOrder.enuOrderType.enuMarket))
         oHalf.LongPlan.Steps(0).Conditions(0).Orders(0).QuantityPercent = 50
         Assert.True(P.UI(Function() oPlans.SaveTemplate(oHalf, "")))
         Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Half", "TTA", "US", "Throttle", IOrder.enuOrderAction.enuBuy, 100, "")))
