@@ -152,8 +152,10 @@ namespace DAO
                 {
                     foreach (Parameter oParam in moParameters)
                     {
-                        sSQL = Regex.Replace(sSQL, @"\[" + Regex.Escape(oParam.Name) + @"\]", "@" + oParam.Name, RegexOptions.IgnoreCase);
-                        oCmd.Parameters.AddWithValue("@" + oParam.Name, Recordset.ToParameter(oParam.Value));
+                        // SQLite's names are plain words; a DAO name may hold spaces (a strategy's name).
+                        string sName = "@p" + oCmd.Parameters.Count;
+                        sSQL = Regex.Replace(sSQL, @"\[" + Regex.Escape(oParam.Name) + @"\]", sName, RegexOptions.IgnoreCase);
+                        oCmd.Parameters.AddWithValue(sName, Recordset.ToParameter(oParam.Value));
                     }
                     oCmd.CommandText = sSQL;
                     RecordsAffected = oCmd.ExecuteNonQuery();

@@ -66,8 +66,9 @@ namespace DAO
                     if (moParameters != null)
                         foreach (Parameter oParam in moParameters)
                         {
-                            oCmd.CommandText = Regex.Replace(oCmd.CommandText, @"\[" + Regex.Escape(oParam.Name) + @"\]", "@" + oParam.Name, RegexOptions.IgnoreCase);
-                            oCmd.Parameters.AddWithValue("@" + oParam.Name, ToParameter(oParam.Value));
+                            string sName = "@p" + oCmd.Parameters.Count;
+                            oCmd.CommandText = Regex.Replace(oCmd.CommandText, @"\[" + Regex.Escape(oParam.Name) + @"\]", sName, RegexOptions.IgnoreCase);
+                            oCmd.Parameters.AddWithValue(sName, ToParameter(oParam.Value));
                         }
                     using (var oReader = oCmd.ExecuteReader())
                     {
