@@ -409,6 +409,10 @@ Partial Public Class CRTData
             .DataLoadIsPending = False
          ElseIf .oDP.NumRec <= 0 Then
             .DataLoadIsPending = True
+         ElseIf goWorld.IsEODProfile Then
+            ' An end-of-day profile's bars are the store's, which the batch download keeps up to
+            ' date: the feed is asked only for a symbol the store holds none of.
+            .DataLoadIsPending = False
          ElseIf goSecurity.AuthorizedRT() = False Then
             ' Without real-time authorization, the pending flag is cleared only once the last bar
             ' reaches today's trade date. Otherwise it keeps its earlier value.
@@ -447,7 +451,12 @@ Partial Public Class CRTData
          Next
       End With
    End Sub
+   ''' <summary>
+   ''' An end-of-day profile's bars load from the store as a real-time profile's do, without being
+   ''' brought up to the minute from the feed (see the pending load in CreateDP_RT).
+   ''' </summary>
    Private Sub CreateDP_EOD(ByVal nIndex As Integer)
+      CreateDP_RT(nIndex)
    End Sub
    Private Sub SetWeeklyDPFields(ByRef oDp As CDP, ByVal oDPMgr As IOTDPMgr, ByVal oSymbol As CSymbol, ByVal bAdjustNumRec As Boolean, ByVal dStartDate As Date)
       Dim nNumRecs As Integer

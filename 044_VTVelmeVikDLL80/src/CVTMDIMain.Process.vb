@@ -29,20 +29,44 @@ Partial Public Class CVTMDIMain
     End Sub
 
     ''' <summary>
-    ''' The open profile becomes the library's profile (and world), with its time frames, strategies
-    ''' and strategy focus lists; Nothing when it closes.
+    ''' The open profile becomes the library's profile (and world), with its time frames, mode,
+    ''' strategies and strategy focus lists; Nothing when it closes.
     ''' </summary>
     Private Sub SetProcessProfile(ByVal sProfile As String)
         If moProcessGlobals Is Nothing Then Exit Sub
         If String.IsNullOrEmpty(sProfile) Then
             moProcessGlobals.goProfile = Nothing
         Else
-            moProcessGlobals.goProfile = New CProfile With {.Name = IO.Path.GetFileNameWithoutExtension(sProfile), .ProfileMode = enuProfileMode.enuRT}
-            LoadProfileTimeframes()
-            goVote.LoadStrategies(sProfile, enuProfileMode.enuRT, New VTProcess80.CSymbol, False)
-            goOTProcessCallback.UpdateAllStrategyTables()
+            moProcessGlobals.goProfile = New CProfile With {.Name = IO.Path.GetFileNameWithoutExtension(sProfile)}
+            LoadProfileStrategies(sProfile)
         End If
     End Sub
+
+    ''' <summary>
+    ''' The profile's time frames, then its mode, then its strategies (loaded in that mode) and
+    ''' their focus lists.
+    ''' </summary>
+    Private Sub LoadProfileStrategies(ByVal sProfile As String)
+        LoadProfileTimeframes()
+        goProfile.ProfileMode = AuthorizedProfileMode()
+        goVote.LoadStrategies(sProfile, goProfile.ProfileMode, New VTProcess80.CSymbol, False)
+        goOTProcessCallback.UpdateAllStrategyTables()
+    End Sub
+
+    ''' <summary>
+    ''' A profile that analyses an intraday time frame is real-time when the licence allows a
+    ''' real-time profile (037 CSecurity.AuthorizedProfile); any other is end-of-day.
+    ''' </summary>
+    Private Function AuthorizedProfileMode() As enuProfileMode
+        For i As Integer = 0 To goVote.NumPeriods - 1
+            If goVote.Period(i).Analyze AndAlso CPeriod.IsIntradayPeriodicity(goVote.Period(i).Periodicity) Then
+                If Security IsNot Nothing AndAlso Security.AuthorizedProfile(goProfile.ProfileType, enuProfileMode.enuRT) Then Return enuProfileMode.enuRT
+                Log("[Info] Profile {0} analyses an intraday time frame; without the real-time licence it is end-of-day", goProfile.Name)
+                Exit For
+            End If
+        Next
+        Return enuProfileMode.enuEOD
+    End Function
 
     ''' <summary>
     ''' The open profile's timeframes (its INI section Timeframes, as Options > Timeframes keeps

@@ -31,9 +31,7 @@ Partial Public Class CVTMDIMain
     ''' </summary>
     Private Sub VoteTimeframesChanged()
         goProfileIni.Reload()
-        LoadProfileTimeframes()
-        goVote.LoadStrategies(ProfilePath, enuProfileMode.enuRT, New VTProcess80.CSymbol, False)
-        goOTProcessCallback.UpdateAllStrategyTables()
+        LoadProfileStrategies(ProfilePath)
     End Sub
 
 End Class
