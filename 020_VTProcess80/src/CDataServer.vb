@@ -286,6 +286,15 @@ Public Class CDataServer
         Next
     End Sub
 
+    ''' <summary>
+    ''' The data in use loaded again from its store (once a download has updated the store).
+    ''' </summary>
+    Public Sub ReloadAllData()
+        For Each oData As CRTData In DataList()
+            oData.ReloadData(False, False)
+        Next
+    End Sub
+
     Private Function DataList() As CRTData()
         SyncLock mcolData
             Return New List(Of CRTData)(mcolData.Values).ToArray()

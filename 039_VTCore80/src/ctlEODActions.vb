@@ -53,7 +53,8 @@ Friend Class ctlEODActions
 
     ''' <summary>
     ''' Shows each task's last date (never for Date.MinValue); training only when the strategies
-    ''' can be trained, COT only with its licence.
+    ''' can be trained, COT only with its licence. Confirm orders is not offered: no part of the
+    ''' program confirms an end-of-day run's orders.
     ''' </summary>
     Public Sub Initialize(ByVal bTrainable As Boolean, ByVal dTrainingDate As Date, ByVal dDownloadDataDate As Date, ByVal dAnalyzeDate As Date, ByVal dUpdatePortfolioDate As Date, ByVal dConfirmOrdersDate As Date, ByVal bAuthorizedForCOT As Boolean, ByVal dCOTDate As Date)
         ShowDate("Download", dDownloadDataDate)
@@ -67,6 +68,9 @@ Friend Class ctlEODActions
         mcolTasks("COT").Visible = bAuthorizedForCOT
         mcolButtons("COT").Visible = bAuthorizedForCOT
         mcolDates("COT").Visible = bAuthorizedForCOT
+        mcolTasks("Orders").Visible = False
+        mcolButtons("Orders").Visible = False
+        mcolDates("Orders").Visible = False
     End Sub
 
     Private Sub ShowDate(ByVal sTask As String, ByVal dDate As Date)

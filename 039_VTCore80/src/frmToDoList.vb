@@ -101,6 +101,15 @@ Imports VTVotingEngine80
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace + ControlChars.NewLine + ControlChars.NewLine + "NATIVE EXCEPTION INFO/STACK:" + ControlChars.NewLine + sMsg, False)
         End Try
     End Sub
+    ''' <summary>
+    ''' Whether the strategies or their voting changed while the list showed (ShowRT hands it back
+    ''' as bRunSignals; ShowEOD's caller reads it here).
+    ''' </summary>
+    Public ReadOnly Property RunSignals() As Boolean
+        Get
+            Return mbRunSignals
+        End Get
+    End Property
     Private Sub Initialize(ByVal sProfilePath As String, ByVal sProfileName As String, ByVal oVote As CStrategyManager, ByVal oTradePeriodPC As INSTradePeriodPC, ByVal nNumBarsLoaded As Integer, ByVal bEOD As Boolean)
         moVote = oVote
         msProfilePath = sProfilePath

@@ -69,10 +69,20 @@ Partial Public Class CVTMDIMain
     ''' the data service.
     ''' </summary>
     Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
-        Dim anTypes() As enuSymbolType = {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeFuture}
+        DownloadData(IMPORT_TYPES)
+    End Sub
+
+    Private Shared ReadOnly IMPORT_TYPES() As enuSymbolType = {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeIndex, enuSymbolType.enuSymbolTypeFuture}
+
+    ''' <summary>
+    ''' File > Import Data's batch download of the installed OmniData of the types given; the data
+    ''' in use (charts, lists, the paper positions) then holds the bars downloaded.
+    ''' </summary>
+    Private Sub DownloadData(ByVal anTypes() As enuSymbolType)
         Dim abSymbolsDBUpdated() As Boolean = Nothing, abFieldsUpdated() As Boolean = Nothing
         If goGlobals.goOmniDataBatchDownload.DownloadBatch(CType(moUI, Control).Handle.ToInt32, False, anTypes, anTypes.Length, True, abSymbolsDBUpdated, abFieldsUpdated) Then
             Log("OmniData updated.")
+            VTProcess80.modMain.goDataServer.ReloadAllData()
         End If
     End Sub
 

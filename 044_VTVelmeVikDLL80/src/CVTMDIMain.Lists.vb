@@ -154,14 +154,7 @@ Partial Public Class CVTMDIMain
     ''' (goOTProcessCallback); the progress goes to goProcess.
     ''' </summary>
     Friend Sub AnalyzeFocusList()
-        Dim colSymbols As New List(Of Object())
-        Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset(FOCUS_LIST_TABLE)
-        Do While Not rs.EOF
-            colSymbols.Add(New Object() {rs.Fields("Symbol").Value, rs.Fields("Country").Value, rs.Fields("ExchangeName").Value, rs.Fields("Type").Value})
-            rs.MoveNext()
-        Loop
-        rs.Close()
-
+        Dim colSymbols As List(Of Object()) = FocusListSymbols()
         For i As Integer = 0 To colSymbols.Count - 1
             goProcess.ProcessMajor = TL("Analyzing %1 of %2 symbols...", CStr(i + 1), CStr(colSymbols.Count))
             goProcess.ProcessPercent = CSng(100 * i / colSymbols.Count)
@@ -170,5 +163,19 @@ Partial Public Class CVTMDIMain
         goProcess.ProcessPercent = 100
         goProcess.ProcessMajor = TL("Analysis of %1 symbols done.", CStr(colSymbols.Count))
     End Sub
+
+    ''' <summary>
+    ''' The symbols of the open profile's focus list: symbol, country, exchange and type.
+    ''' </summary>
+    Private Function FocusListSymbols() As List(Of Object())
+        Dim colSymbols As New List(Of Object())
+        Dim rs As DAO.Recordset = goGlobals.gdbProfile.OpenRecordset(FOCUS_LIST_TABLE)
+        Do While Not rs.EOF
+            colSymbols.Add(New Object() {rs.Fields("Symbol").Value, rs.Fields("Country").Value, rs.Fields("ExchangeName").Value, rs.Fields("Type").Value})
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        Return colSymbols
+    End Function
 
 End Class
