@@ -5,7 +5,8 @@
 ''' with their place in the list (Location, and the place kept by Backup Groups Location), are the
 ''' profile's FocusListGroups table. The columns of each list, with their widths, are kept in the
 ''' profile's settings (section Focus List, Columns1 or Columns2). A column shows the symbol's
-''' daily bars (prices, ATR, 52-week range), its signal statistics of the latest analysis (table
+''' daily bars (prices, ATR, 52-week range; while the feed is connected they take the feed's bars
+''' and follow its trades), its signal statistics of the latest analysis (table
 ''' SignalStats: the whole record's at the main time frame, or at the time frame the column
 ''' names), the last quote of its real-time data (bid, ask and their sizes, which follow the
 ''' feed's quotes), the setup its analysis found (while a list shows the Setup column, the
@@ -29,6 +30,7 @@ Public Class CFocusList
     Public Const TIMEFRAME_COLUMN As String = "STime:"
     Public Const CLOCK_COLUMN As String = "LTime:"
     Private Shared ReadOnly QUOTE_COLUMNS() As String = {"Bid", "Ask", "BidSize", "AskSize"}
+    Private Shared ReadOnly PRICE_COLUMNS() As String = {"Open", "High", "Low", "Close", "Volume", "LastPrice", "PrevClose", "Net", "NetPct", "52High", "52Low", "ATR"}
 
     Public Event MenuRequested(ByVal bColumns As Boolean)
     Public Event SymbolOpened()
@@ -265,13 +267,12 @@ Public Class CFocusList
         MainPeriod(nPeriodicity, nCompression)
 
         If QUOTE_COLUMNS.Contains(sKey) Then Return QuoteValue(sKey, Data(oSymbol))
+        If PRICE_COLUMNS.Contains(sKey) Then Return PriceValue(sKey, Data(oSymbol).DP(enuPeriodicity.Daily, 1))
         Select Case sKey
             Case "Exchange"
                 Return oSymbol("ExchangeName")
             Case "Setup"
                 Return SetupName(Analysis(oSymbol).SetupData("", nPeriodicity, nCompression))
-            Case "Open", "High", "Low", "Close", "Volume", "LastPrice", "PrevClose", "Net", "NetPct", "52High", "52Low", "ATR"
-                Return PriceValue(sKey, Data(oSymbol).DP(enuPeriodicity.Daily, 1))
             Case "Signal", "Adv", "Bars", "StrategyName", "Pattern", "PatternName", "BTNT", "BTNL", "BTNS", "BTHR", "BTAPR", "BTProf", "FTNT", "FTNL", "FTNS", "FTHR", "FTAPR", "FTProf"
                 If Not colStats.TryGetValue(StatsKey(sSymbol, nPeriodicity, nCompression), oStats) Then Return Nothing
                 Return oStats(StatsField(sKey))
@@ -377,7 +378,8 @@ Public Class CFocusList
 #Region "Data"
 
     ''' <summary>
-    ''' The symbol's daily data from the data server, loaded the first time the list needs it.
+    ''' The symbol's daily data from the data server, loaded the first time the list needs it and,
+    ''' while the feed is connected, opened on it (its missing bars asked for).
     ''' </summary>
     Private Function Data(ByVal oSymbol As Dictionary(Of String, Object)) As VTProcess80.CRTData
         Dim oData As VTProcess80.CRTData = Nothing
@@ -385,6 +387,7 @@ Public Class CFocusList
         oData = VTProcess80.modMain.goDataServer.GetReference(CStr(oSymbol("Symbol")), CStr(oSymbol("Country")), CStr(oSymbol("ExchangeName")), CType(CInt(oSymbol("Type")), enuSymbolType), Me)
         oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
         oData.LoadData("", 0)
+        If VTProcess80.modMain.goDataServer.RTManager IsNot Nothing Then oData.StartRT(True)
         moData(CStr(oSymbol("Symbol"))) = oData
         Return oData
     End Function
@@ -401,13 +404,25 @@ Public Class CFocusList
     End Function
 
     ''' <summary>
-    ''' A tick of a symbol's data: its row's quote columns show the quote.
+    ''' A tick of a symbol's data: its row's quote columns show the quote; after a trade its
+    ''' columns of the daily bars show them as the trade left them.
     ''' </summary>
     Private Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+        ShowData(oRTData, True, bTrade)
+    End Sub
+
+    ''' <summary>
+    ''' The symbol's row shows its data anew: the quote columns (bQuotes), the columns of its daily
+    ''' bars (bPrices).
+    ''' </summary>
+    Private Sub ShowData(ByVal oRTData As IOTRTData, ByVal bQuotes As Boolean, ByVal bPrices As Boolean)
+        Dim oData As VTProcess80.CRTData = Nothing
+        If Not moData.TryGetValue(oRTData.Symbol, oData) Then Exit Sub
         For Each oRow As DataGridViewRow In moGrid.Rows
             If Not String.Equals(CType(oRow.Tag, String())(0), oRTData.Symbol, StringComparison.OrdinalIgnoreCase) Then Continue For
             For Each oColumn As DataGridViewColumn In moGrid.Columns
-                If QUOTE_COLUMNS.Contains(oColumn.Name) Then oRow.Cells(oColumn.Index).Value = QuoteValue(oColumn.Name, oRTData)
+                If bQuotes AndAlso QUOTE_COLUMNS.Contains(oColumn.Name) Then oRow.Cells(oColumn.Index).Value = QuoteValue(oColumn.Name, oRTData)
+                If bPrices AndAlso PRICE_COLUMNS.Contains(oColumn.Name) Then oRow.Cells(oColumn.Index).Value = PriceValue(oColumn.Name, oData.DP(enuPeriodicity.Daily, 1))
             Next
         Next
     End Sub
@@ -415,10 +430,15 @@ Public Class CFocusList
     Private ReadOnly Property NotifyName As String = "Focus list" Implements IOTDataNotify.Name
     Private ReadOnly Property IsChart As Boolean = False Implements IOTDataNotify.IsChart
 
+    ''' <summary>
+    ''' Bars came (the feed's history) or the data changed: the row's columns of the daily bars show them.
+    ''' </summary>
     Private Sub NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
+        ShowData(oRTData, False, True)
     End Sub
 
     Private Sub NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
+        ShowData(oRTData, False, True)
     End Sub
 
     ''' <summary>

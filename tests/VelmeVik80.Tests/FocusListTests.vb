@@ -217,6 +217,36 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' With the data feed connected, the Last column of two symbols never charted (no bars in their
+    ''' files) shows the feed's last trade of each, then follows the feed's next trade.
+    ''' </summary>
+    <Fact>
+    Public Sub FocusListLastColumnShowsAndFollowsTheFeedsTrades()
+        ' Midday of the last weekday, whatever the clock says: the day's trades before it are the feed's history.
+        Dim dStart As Date = Today.AddHours(12)
+        Do While dStart.DayOfWeek = DayOfWeek.Saturday OrElse dStart.DayOfWeek = DayOfWeek.Sunday
+            dStart = dStart.AddDays(-1)
+        Loop
+        ' The next trade comes 4 s after the list takes interest in the symbols.
+        WithDataFeed("ListTrades", String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd} 10:00:00,LTA,T,20,100{2}{0:yyyy-MM-dd} 10:00:00,LTB,T,30,100{2}{1:yyyy-MM-dd HH:mm:ss},LTA,T,20.5,100{2}", dStart, dStart.AddSeconds(1), vbLf), dStart, 4000,
+                     Sub()
+                         Dim oGrid As DataGridView = ShowFocusList("FocusLast", 0, "LTA", "LTB")
+                         Try
+                             P.UI(Sub() P.Core.mnuPopupColumnsLastPriceClick())
+                             For Each asRows As String() In {New String() {"LTA|20", "LTB|30"}, New String() {"LTA|20.5", "LTB|30"}}
+                                 Dim dEnd As Date = Now.AddSeconds(20)
+                                 Do Until ListRows(oGrid).SequenceEqual(asRows) OrElse Now > dEnd
+                                     Threading.Thread.Sleep(100)
+                                 Loop
+                                 Assert.Equal(asRows, ListRows(oGrid))
+                             Next
+                         Finally
+                             P.UI(Sub() P.Core.mnuViewListClick())
+                         End Try
+                     End Sub)
+    End Sub
+
+    ''' <summary>
     ''' Add to Watch List on the list's menu puts the symbol on the alert manager's watch list and
     ''' in the profile's WatchList table (its type as a number); the log says it was added.
     ''' </summary>
