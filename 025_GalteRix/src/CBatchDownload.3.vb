@@ -327,6 +327,7 @@ Partial Public Class CBatchDownload
     End Sub
 
     Private Function GetFileSize(ByVal sURL As String) As Long
+        If sURL.Length = 0 Then Return -1
         Try
             Return CInet.RemoteFileSize(sURL, 5)
         Catch ex As Exception

@@ -318,8 +318,9 @@ Partial Public Class CBatchDownload
 
     ''' <summary>
     ''' Offers to install a type's history: futures through the futures setup, the other types
-    ''' through frmDownloadInstallData and the OmniData install package. The user's "don't ask
-    ''' again" is kept in gsDalrizaINI [OmniData].
+    ''' through frmDownloadInstallData and the OmniData install package, whose addresses the web
+    ''' service gives (Database\VTWeb.INI [OmniData]). The user's "don't ask again" is kept in
+    ''' gsDalrizaINI [OmniData].
     ''' </summary>
     Private Sub CheckInstallSymbolType(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal bUsingOmniDataFeed As Boolean, ByVal bOutdated As Boolean)
         If nSymbolType = enuSymbolType.enuSymbolTypeFuture Then
@@ -338,9 +339,11 @@ Partial Public Class CBatchDownload
         Dim sDontAskKey As String = If(bOptions, "DontAskToInstallOptionsV2", "DontAskToInstall")
         If CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", sDontAskKey, False) Then Exit Sub
 
+        goOTProcessCallback.DownloadWEBIniFile(False)
+        Dim asURLs() As String = {GetInstallURL(True, True, False, False), GetInstallURL(False, True, False, False), GetInstallURL(True, False, True, False), GetInstallURL(True, True, True, False), GetInstallURL(True, False, False, True)}
+        If asURLs.All(Function(s) s.Length = 0) Then Log("The OmniData install offer has no download address (Database\VTWeb.INI [OmniData]): the sizes are not known.")
         Using oForm As New frmDownloadInstallData
-            oForm.Initialize(bUsingOmniDataFeed, bOutdated, GetFileSize(GetInstallURL(True, True, False, False)), GetFileSize(GetInstallURL(False, True, False, False)), _
-                GetFileSize(GetInstallURL(True, False, True, False)), GetFileSize(GetInstallURL(True, True, True, False)), GetFileSize(GetInstallURL(True, False, False, True)))
+            oForm.Initialize(bUsingOmniDataFeed, bOutdated, GetFileSize(asURLs(0)), GetFileSize(asURLs(1)), GetFileSize(asURLs(2)), GetFileSize(asURLs(3)), GetFileSize(asURLs(4)))
             Dim nResult As DialogResult = oForm.ShowDialog()
             If oForm.chkDontAskAgain.Checked Then CIni.SaveStringBooleanToIni(gsDalrizaINI, "OmniData", sDontAskKey, True)
             If nResult <> DialogResult.OK OrElse oForm.optNo.Checked Then Exit Sub

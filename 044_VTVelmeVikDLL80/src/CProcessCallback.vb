@@ -1,7 +1,8 @@
 ''' <summary>
 ''' How the process library (020) calls back into the program (goOTProcessCallback): the data stores
 ''' and the default data source, the feed's requests (through the data server), symbols resolved by
-''' the focus list, the analyses asked for, and the focus list told of new signals. The program's
+''' the focus list, the analyses asked for, the focus list told of new signals, and the web
+''' service's OmniData settings (install addresses and dates) kept for the data library. The program's
 ''' other calls of the interface have no job of their own here: they change nothing.
 ''' </summary>
 Public Class CProcessCallback
@@ -340,7 +341,23 @@ Public Class CProcessCallback
         Return gsAppPath
     End Function
 
+    ''' <summary>
+    ''' The web service's OmniData settings (023 CWebComm) written into Database\VTWeb.INI [OmniData],
+    ''' where the data library reads them; asked once more with bRetry when the service gave none.
+    ''' </summary>
     Public Sub DownloadWEBIniFile(ByVal bRetry As Boolean) Implements IOTProcessCallback.DownloadWEBIniFile
+        Dim oSettings As Specialized.StringDictionary = Nothing
+        For nTry As Integer = 0 To If(bRetry, 1, 0)
+            Using oWebComm As New VTWeb80.CWebComm
+                oSettings = oWebComm.GetOmniDataSettings()
+            End Using
+            If oSettings IsNot Nothing Then Exit For
+        Next
+        ' Nothing when the service did not answer; CWebComm has logged why.
+        If oSettings Is Nothing Then Exit Sub
+        For Each oSetting As DictionaryEntry In oSettings
+            CIni.SaveStringToIni(gsAppPath & "\Database\VTWeb.INI", "OmniData", CStr(oSetting.Key), CStr(oSetting.Value))
+        Next
     End Sub
 
     Public Sub ShowSplash(ByVal bShow As Boolean) Implements IOTProcessCallback.ShowSplash

@@ -51,10 +51,20 @@ Partial Public Class ProgramTests
         oServer.Stop()
     End Sub
 
+    ''' <summary>
+    ''' The auto mode; the web service's stand-in gives the OmniData settings, among them the
+    ''' address of the stocks' install package (a file of 3 MB), which the install offer sizes.
+    ''' </summary>
     <Fact>
     Public Sub RunAutoModeCollectsTheDataAndAnalysesTheFocusList()
         Dim sOldDataDirs As String = Environment.GetEnvironmentVariable("XDG_DATA_DIRS")
         Dim oServer As OmniDataServer.Server = StartOmniData(Path.Combine(P.AppDir, "AutoMode"))
+        Dim sWebIni As String = Path.Combine(P.AppDir, "web.ini"), sOldUrl As String = VCheck.CIni.LoadStringFromIni(sWebIni, "WebService", "URL", "")
+        Dim sPackage As String = Path.Combine(P.AppDir, "AutoMode", "OmniDataStocks.exe")
+        File.WriteAllBytes(sPackage, New Byte(3 * 1048576 - 1) {})
+        File.WriteAllText(Path.Combine(P.AppDir, "AutoMode", "settings.txt"), "StocksFull=" & New Uri(sPackage).AbsoluteUri & vbCrLf)
+        Dim oWeb As New OTWebServiceServer.OTWebServiceStandIn(Path.Combine(P.AppDir, "AutoMode"))
+        VCheck.CIni.SaveStringToIni(sWebIni, "WebService", "URL", oWeb.Url)
         Try
             ' A profile analysing daily bars, with AAA, and sixty days of AAA's quotes at the data service.
             Dim sProfile As String = P.ProfilePath("Auto")
@@ -75,12 +85,16 @@ Partial Public Class ProgramTests
             ' offered once: no, and not again.
             Dim sOffer As String = WithDialog(Sub() Watch.RunAutoMode(1, {sProfile}, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuUnchecked, IOTSignalWatch.enuCheckState.enuChecked, IOTSignalWatch.enuCheckState.enuGreyed),
                                               "frmDownloadInstallData", Function(f)
+                                                                            Dim sShown As String = Member(Of Label)(f, "lblMessage").Text & "|" & Member(Of Label)(f, "lblDownloadSize").Text
                                                                             Member(Of CheckBox)(f, "chkDontAskAgain").Checked = True
                                                                             Member(Of RadioButton)(f, "optNo").Checked = True
                                                                             Member(Of Button)(f, "cmdOK").PerformClick()
-                                                                            Return Member(Of Label)(f, "lblMessage").Text
+                                                                            Return sShown
                                                                         End Function)
             Assert.Contains("don't have OmniData history installed", sOffer)
+            Assert.EndsWith("|3 MB", sOffer)
+            Assert.Equal(New Uri(sPackage).AbsoluteUri, VCheck.CIni.LoadStringFromIni(Path.Combine(P.AppDir, "Database", "VTWeb.INI"), "OmniData", "StocksFull", ""))
+            Assert.DoesNotContain("Invalid URI", LogText())
             Dim dEnd As Date = Now.AddSeconds(60)
             Do Until LogText().Contains("[Process] Analysis of 1 symbols done.")
                 If Now > dEnd Then Throw New TimeoutException("The auto mode did not end: " & LogText())
@@ -106,6 +120,8 @@ Partial Public Class ProgramTests
                                  Return bFound
                              End Function), LogText())
         Finally
+            VCheck.CIni.SaveStringToIni(sWebIni, "WebService", "URL", sOldUrl)
+            oWeb.Dispose()
             StopOmniData(oServer, sOldDataDirs)
         End Try
     End Sub
