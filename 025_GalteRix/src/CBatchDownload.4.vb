@@ -339,7 +339,7 @@ Partial Public Class CBatchDownload
         Dim sDontAskKey As String = If(bOptions, "DontAskToInstallOptionsV2", "DontAskToInstall")
         If CIni.LoadStringBooleanFromIni(gsDalrizaINI, "OmniData", sDontAskKey, False) Then Exit Sub
 
-        goOTProcessCallback.DownloadWEBIniFile(False)
+        If goOTProcessCallback IsNot Nothing Then goOTProcessCallback.DownloadWEBIniFile(False)
         Dim asURLs() As String = {GetInstallURL(True, True, False, False), GetInstallURL(False, True, False, False), GetInstallURL(True, False, True, False), GetInstallURL(True, True, True, False), GetInstallURL(True, False, False, True)}
         If asURLs.All(Function(s) s.Length = 0) Then Log("The OmniData install offer has no download address (Database\VTWeb.INI [OmniData]): the sizes are not known.")
         Using oForm As New frmDownloadInstallData
