@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Windows.Forms
 Imports VTBase80
 
 ''' <summary>
@@ -141,6 +142,57 @@ Partial Public Class ProgramTests
         Assert.True(CInt(asTrend(0)) > 0, String.Join(vbLf, asLines))
         Assert.Equal(asAll, asTrend)
         Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
+    End Sub
+
+    ''' <summary>
+    ''' A strategy made in the To-Do list from the shipped Classic template with Dual MA alone, on
+    ''' the profile's daily time frame and two symbols: Print Reports has their analysis store the
+    ''' trades, which no analysis kept before, and prints their performance summary.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReportsPrintsTheTradesOfTheStrategyItAnalysesForTheReport()
+        Dim sProfile As String = P.ProfilePath("DualReport")
+        Dim sFile As String = PrintedReport("Performance Summary Report")
+        P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
+        Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        Dim oNew As Form = WithDialog(Sub() Member(Of Button)(Member(Of Object)(oList, "ctlStrategySelector"), "cmdNew").PerformClick(), "frmStrategyNew", Function(f) f)
+        P.UI(Sub() Member(Of TextBox)(oNew, "txtStrategyName").Text = "Dual Report")
+        EditSystems(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick(),
+                    Sub(f)
+                        Member(Of ComboBox)(f, "cboSystem").SelectedItem = "Dual MA"
+                        Member(Of Button)(f, "cmdAdd").PerformClick()
+                        Member(Of DataGridView)(f, "grdSystems").Rows(0).Selected = True
+                        Member(Of Button)(f, "cmdRemove").PerformClick()
+                    End Sub)
+        P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+        ' RPA's closes: 100, up 2 a bar from bar 200 (102, the 5-bar average over the 20-bar one:
+        ' long) to 120 on bar 209, then flat; RPB's 50, down 1 a bar from bar 100 (49: short) to 40
+        ' on bar 109, then flat. Each bar opens 0.5 under its close, its high and low 1 off it.
+        WriteDailyBars("RPA", 300, Function(i) If(i < 200, 100, 100 + 2 * Math.Min(i - 199, 10)))
+        WriteDailyBars("RPB", 300, Function(i) If(i < 100, 50, 50 - Math.Min(i - 99, 10)))
+        P.UI(Sub()
+                 SaveDailyTimeframe()
+                 For Each sSymbol As String In {"RPA", "RPB"}
+                     CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                 Next
+             End Sub)
+        P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
+        File.Delete(sFile)
+
+        P.UI(Sub() P.Core.mnuPrintReportsClick())
+
+        Assert.True(File.Exists(sFile), LogText())
+        Dim asLines() As String = File.ReadAllLines(sFile)
+        Dim fnRow As Func(Of String, String()) = Function(sSection) asLines.SkipWhile(Function(s) s <> sSection).First(Function(s) s.StartsWith("Dual Report ")).Substring(11).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        ' Entered at the signal bar's close, in the market from the next bar, and left at the close
+        ' two bars after the next pivot (the Classic template's exit): RPA long at 102, the highs'
+        ' pivot on bar 209, out at 120 on bar 211; RPB short at 49, the lows' pivot on bar 109, out
+        ' at 40 on bar 111. Both won, in the backtest, in 10 bars.
+        Dim fLong As Double = (120 - 102) / 102 * 100, fShort As Double = (49 - 40) / 49 * 100
+        Dim asFT() As String = {"0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}
+        Assert.Equal({"2", "2", 100.0.ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("All Trades"))
+        Assert.Equal({"1", "1", 100.0.ToString("N2"), fLong.ToString("N2"), fLong.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Long Trades"))
+        Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Short Trades"))
     End Sub
 
     ''' <summary>
