@@ -125,8 +125,9 @@ Public Class CVTAlert
 
     ''' <summary>
     ''' Places the trendline through (dX1, fY1) and (dX2, fY2). With bAutoPriceCalc the side it
-    ''' watches follows the price now (last price of the live data, else the second anchor's
-    ''' price): below the line it watches for a rise to it, and bPriceAbove returns that side.
+    ''' watches follows the price now (last price of the live data, else before the feed's first
+    ''' trade the close of its last bar of the alert's period, else the second anchor's price):
+    ''' below the line it watches for a rise to it, and bPriceAbove returns that side.
     ''' Otherwise bPriceAbove sets the side.
     ''' </summary>
     Public Sub EditTrendlineAlert(ByVal dX1 As Date, ByVal fY1 As Single, ByVal dX2 As Date, ByVal fY2 As Single, ByVal bAutoPriceCalc As Boolean, ByRef bPriceAbove As Boolean, ByVal oDataManager As IDataManager)
@@ -143,6 +144,7 @@ Public Class CVTAlert
             dPrice = fY2
             If moRTData IsNot Nothing Then
                 dPrice = moRTData.GetRTFieldDouble(enuField.enuFieldLast)
+                If dPrice = 0 Then oDataManager.GetLastBarInfo(TryCast(moRTData.DP(mnPeriodicity, mnCompression), CNSDPBase), False, 0, Nothing, dPrice)
                 If dPrice = 0 Then dPrice = fY2
             End If
             bPriceAbove = (dPrice < mfLimit)

@@ -487,6 +487,42 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' Two lines of Draw Trendline with Alert placed before the data feed is connected (no trade
+    ''' yet), one over the last close and one under it, watch their sides of that close: once
+    ''' connected, trades between them fire neither, a fall through the lower one fires it and a
+    ''' rise through the upper one fires that.
+    ''' </summary>
+    <Fact>
+    Public Sub AlertLinesPlacedBeforeTheFeedWatchTheirSidesOfTheLastClose()
+        Dim oAlerts As VTBrokerageEngine80.CVTAlertManager = CType(VTUtility80.modUtilityMain.goBrokerManager.AlertManager, VTBrokerageEngine80.CVTAlertManager)
+        ' Closes 100, 110 and 120 in turn, the last 110.
+        Dim oWindow As Form = ChartSymbol("ChartAlertSides", "ALS", 41, Function(i) 110 + 10 * (i Mod 3 - 1))
+        ChartImage(oWindow)
+        ClickChartMenu(oWindow, "mnuAlert", 40, 120)
+        DragOnChart(oWindow, 150, 95, 250, 95)
+        ClickChartMenu(oWindow, "mnuAlert", 40, 120)
+        DragOnChart(oWindow, 150, 145, 250, 145)
+        Dim aoLines() As VTBrokerageEngine80.CVTAlert = P.UI(Function() oAlerts.Alerts.Values.Cast(Of VTBrokerageEngine80.CVTAlert).Where(Function(o) o.Symbol = "ALS").OrderByDescending(Function(o) o.TrendlinePrice2).ToArray())
+        Assert.Equal(2, aoLines.Length)
+        Assert.InRange(aoLines(0).TrendlinePrice2, 112.5F, 116)
+        Assert.InRange(aoLines(1).TrendlinePrice2, 101, 103.5F)
+        ' The feed's last trade (its history) at the last close, then trades between the lines, a
+        ' fall under the lower one, and a rise over the upper one (steps within the feed's bad tick
+        ' level, 6%).
+        Dim anTrades() As Integer = {110, 107, 104, CInt(aoLines(1).TrendlinePrice2) - 2, 105, 109, 112, CInt(aoLines(0).TrendlinePrice2) + 2}
+        Dim dStart As Date = Now
+        WithDataFeed("AlertSidesFeed", String.Concat(anTrades.Select(Function(n, i) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:yyyy-MM-dd HH:mm:ss},ALS,T,{1},100{2}", dStart.AddSeconds(If(i = 0, -60, i)), n, vbLf))), dStart, 500,
+                     Sub()
+                         Dim dEnd As Date = Now.AddSeconds(20)
+                         Do Until P.UI(Function() aoLines.All(Function(o) o.Fired)) OrElse Now > dEnd
+                             Threading.Thread.Sleep(100)
+                         Loop
+                     End Sub)
+        CloseCharts()
+        Assert.Equal({CSng(anTrades(7)), CSng(anTrades(3))}, aoLines.Select(Function(o) o.FiredAt).ToArray())
+    End Sub
+
+    ''' <summary>
     ''' The chart menu's panes (one inserted and removed again: the frames of the panes), Print (on
     ''' this machine without a printer, the chart's image in the temp folder's Charts), Add Color
     ''' Chart (the chart options on Color Charts), Template Save As (a new template that takes an
