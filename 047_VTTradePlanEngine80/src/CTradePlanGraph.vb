@@ -51,10 +51,11 @@ Friend Class CTradePlanGraph
         Return True
     End Function
 
-    ''' <summary>What the plans are now (which, on which step, which orders filled).</summary>
+    ''' <summary>What the plans are now (which, on which step, which orders filled, where their stops were moved).</summary>
     Private Shared Function State(ByVal colPlans As List(Of CAppliedPlan)) As String
         Return String.Join("|", colPlans.ConvertAll(Function(oApplied) oApplied.AccountName & ":" & oApplied.Plan.CurrentStep & ":" &
-            String.Join(",", oApplied.Plan.AllOrders.ConvertAll(Function(oOrder) CStr(oOrder.OrderFilled)))))
+            String.Join(",", oApplied.Plan.AllOrders.ConvertAll(Function(oOrder) CStr(oOrder.OrderFilled))) & ":" &
+            String.Join(",", oApplied.Plan.Steps.SelectMany(Function(oStep) oStep.Conditions).Select(Function(oCondition) oCondition.AdjustedOffset))))
     End Function
 
     ''' <summary>True when the plans changed since they were drawn.</summary>
@@ -86,7 +87,10 @@ Friend Class CTradePlanGraph
         Next
     End Sub
 
-    ''' <summary>A stop's level for an entry at the entry record's close, up to its exit or the last record.</summary>
+    ''' <summary>
+    ''' A stop's level for the plan's entry (its last fill, as the plan's stop is tested; before a
+    ''' fill, at the entry record's close), up to its exit or the last record.
+    ''' </summary>
     Private Sub DrawStop(ByVal oPlan As CTradePlan, ByVal nStep As Integer, ByVal nCondition As Integer, ByVal nEntryRec As Integer, ByVal nLastRec As Integer)
         Dim oCondition As ITradeCondition = oPlan.Steps(nStep).Conditions(nCondition)
         If oCondition.Stop Is Nothing Then Exit Sub
@@ -94,7 +98,9 @@ Friend Class CTradePlanGraph
         Dim dLevel, dNextLevel As Double
         Dim bActive, bDirection As Boolean
         Dim fThreshold As Single
-        oCondition.TestStop(DP, Nothing, oPlan.LongSide, nEntryRec, DP.Close(nEntryRec), Nothing, Nothing, Nothing, nExitRec, dLevel, dNextLevel, bActive, fThreshold, nExitCode, bDirection)
+        Dim oLastFill As ITradePlanOrder = oPlan.AllOrders.FindLast(Function(o) o.OrderFilled)
+        If oLastFill IsNot Nothing Then nEntryRec = DP.FindRecordByDate(oLastFill.DateExecuted)
+        oCondition.TestStop(DP, Nothing, oPlan.LongSide, nEntryRec, If(oLastFill Is Nothing, DP.Close(nEntryRec), oLastFill.ExecutedPrice), Nothing, Nothing, Nothing, nExitRec, dLevel, dNextLevel, bActive, fThreshold, nExitCode, bDirection)
         If dNextLevel <= 0 Then Exit Sub
         mcolStops.Add(Tuple.Create(nStep, nCondition, dNextLevel))
         ' At least a bar wide (a plan applied on the last bar), with the stop's short name.

@@ -571,8 +571,8 @@ Public Class CTradePlanManager
     End Sub
     ''' <summary>
     ''' Before the chart shows its buffers: when the symbol's plans changed since they were drawn
-    ''' (applied, taken off, an order filled, a step on), its plan plot is cleared and they are
-    ''' drawn again.
+    ''' (applied, taken off, an order filled, a step on, a stop moved), its plan plot is cleared
+    ''' and they are drawn again.
     ''' </summary>
     Private Sub DrawBuffers(ByVal sChartID As String) Implements ITradePlanManager.DrawBuffers
         Dim oGraph As CTradePlanGraph = Nothing

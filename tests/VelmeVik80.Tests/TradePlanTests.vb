@@ -190,28 +190,37 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' A plan of "Stop" buys 100 TPD (40 bars of 41 charted, last close 139) at once; the next bar
-    ''' (low 136, close 138) reaches its stop (136.22), whose stop sell waits at the paper client.
-    ''' The stop's line (drawn at 2 % under the last close), dragged 10 pixels down on the chart,
-    ''' moves the plan's stop to the price dropped at, and the client's order there with it.
+    ''' A plan of "Stop" buys 100 TPD (39 bars of 41 charted, last close 138) at once: its stop's
+    ''' line stands at the plan's stop, 2 % under the fill (135.24). The next bar (low 135, close
+    ''' 137) reaches the stop, whose stop sell waits at the paper client there: the line stays at the
+    ''' order's level (not 2 % under the last close). Dragged 10 pixels down on the chart, the line
+    ''' moves the plan's stop and the client's order to the price dropped at and is drawn there at
+    ''' once; the last bar (open 135, low 120) fills the sell there.
     ''' </summary>
     <Fact>
     Public Sub DraggedStopLineMovesThePlansStopAndReplacesItsOrder()
         Dim oWindow As Form = Nothing, asBars() As String = Nothing
         Dim sBars As String = ChartHoldingBackABar("PlanDrag", "TPD", oWindow, asBars)
+        IO.File.WriteAllLines(sBars, asBars.Take(39))
+        ClickChartMenu(oWindow, "mnuReloadData")
         Dim oPaper As IBrokerClient = Broker("Paper")
         P.UI(Function() oPaper.AddAccount("PlanDrag", "PlanDrag", 100000, Nothing, 1, False, ""))
         Dim oPlans As ITradePlanManager = PaperPlans()
         Assert.True(P.UI(Function() oPlans.CreateTradePlanAutoEx("", "Stop", "TPD", "US", "PlanDrag", IOrder.enuOrderAction.enuBuy, 100, "")))
-        IO.File.WriteAllLines(sBars, asBars.Take(40).Concat({asBars(40).Split(","c)(0) & ",138,139,136,138,1000,0"}))
+        Dim oChart As Object = P.UI(Function() Member(Of Object)(Member(Of IDictionary)(P.Core, "moChartViews")(Member(Of Short)(oWindow, "mnWindowID")), "Chart"))
+        Dim fnLine As Func(Of Single) = Function()
+                                            ChartImage(oWindow)
+                                            Return P.UI(Function() Member(Of List(Of Drawing.PointF()))(Member(Of Object)(oChart, "moTradePlanPlot"), "mcolLines")(1)(0).Y)
+                                        End Function
+        Assert.Equal(138 * 0.98F, fnLine(), 3)
+        Dim sFireBar As String = asBars(39).Split(","c)(0) & ",137,138,135,137,1000,0"
+        IO.File.WriteAllLines(sBars, asBars.Take(39).Concat({sFireBar}))
         ClickChartMenu(oWindow, "mnuReloadData")
         P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.UpdatePortfolio())
         Dim oStop As IOrder = WaitFor(Function() oPaper.OpenOrderCollection.OrdersByAccount("PlanDrag").FirstOrDefault())
-        Assert.Equal(136.22, Math.Round(oStop.StopPrice, 2))
+        Dim fLine As Single = fnLine()
+        Assert.Equal({135.24, CSng(oStop.StopPrice)}, {Math.Round(oStop.StopPrice, 2), fLine})
 
-        ChartImage(oWindow)
-        Dim oChart As Object = P.UI(Function() Member(Of Object)(Member(Of IDictionary)(P.Core, "moChartViews")(Member(Of Short)(oWindow, "mnWindowID")), "Chart"))
-        Dim fLine As Single = P.UI(Function() Member(Of List(Of Drawing.PointF()))(Member(Of Object)(oChart, "moTradePlanPlot"), "mcolLines")(1)(0).Y)
         Dim fnConvert As Func(Of Boolean, Single, Single) = Function(bToDevice, fValue) P.UI(Function()
                                                                                                    Dim aoArgs() As Object = {[Enum].Parse(oChart.GetType().GetNestedType("enuChartArea"), "enuChartAreaPrice"), bToDevice, 100.0F, fValue, 0.0F, 0.0F}
                                                                                                    oChart.GetType().GetMethod("ConvertCoordinates", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(oChart, aoArgs)
@@ -227,7 +236,13 @@ Partial Public Class ProgramTests
         Dim fDropped As Single = fnConvert(False, fY + 10)
         Dim oCondition As ITradeCondition = P.UI(Function() oPlans.ActiveTradePlan("PlanDrag", "TPD", "US", "NYSE", enuSymbolType.enuSymbolTypeStock).Steps(1).Conditions(0))
         Assert.True(fDropped < fLine - 1)
-        Assert.Equal({fDropped, fDropped}, {CSng(oCondition.AdjustedOffset), CSng(oPaper.OpenOrderCollection.OrdersByAccount("PlanDrag").Single.StopPrice)})
+        Assert.Equal({fDropped, fDropped, fDropped}, {CSng(oCondition.AdjustedOffset), CSng(oPaper.OpenOrderCollection.OrdersByAccount("PlanDrag").Single.StopPrice), fnLine()})
+
+        IO.File.WriteAllLines(sBars, asBars.Take(39).Concat({sFireBar, asBars(40).Split(","c)(0) & ",135,136,120,121,1000,0"}))
+        ClickChartMenu(oWindow, "mnuReloadData")
+        P.UI(Sub() VTUtility80.modUtilityMain.goBrokerManager.UpdatePortfolio())
+        Dim oSell As IOrder = WaitFor(Function() oPaper.HistOrderCollection.OrdersByAccount("PlanDrag").FirstOrDefault(Function(o) o.OrderAction = IOrder.enuOrderAction.enuSell AndAlso o.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted))
+        Assert.Equal(fDropped, CSng(oSell.ExecutionPrice))
         CloseCharts()
         P.UI(Function() oPaper.DeleteAccount("PlanDrag", ""))
     End Sub
