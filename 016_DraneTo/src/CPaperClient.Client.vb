@@ -289,13 +289,13 @@ Partial Public Class CPaperClient
     ''' <summary>
     ''' A new paper order from the details: the instrument as the program knows it, the bar it
     ''' was placed on (nBar of oDP, when given) and a new order number, which is also its token.
-    ''' Nothing when the symbol is unknown.
+    ''' Nothing when the symbol is unknown. The symbol is the profile's, of any country.
     ''' </summary>
     Private Function CreateOrder(ByVal tOrderDetails As VTBase80.IBrokerClient.TypePlaceOrderDetails, ByVal oDP As VTBase80.CNSDPBase, ByVal nBar As Integer, ByVal dBarDate As Date, ByVal dNow As Date) As VTBase80.IOrder
         Dim oOrder As VTBase80.IOrder = New VTBrokerageUtility80.COrder
         Dim oSymbol As VTBase80.INSSymbol = Nothing
 
-        If moOTUtility IsNot Nothing Then moOTUtility.GetSymbolInfo(tOrderDetails.sSymbol, Country, oSymbol)
+        If moOTUtility IsNot Nothing Then moOTUtility.GetSymbolInfo(tOrderDetails.sSymbol, "", oSymbol)
         If oSymbol Is Nothing Then Return Nothing
 
         With tOrderDetails

@@ -156,8 +156,9 @@ Partial Public Class CPaperClient
             If oDlgOrder.ShowDialog(moNSManager) = System.Windows.Forms.DialogResult.OK Then
                 oDlgOrder.GetValues(oOrder)
 
-                ' Unknown symbols are reported to the user and no order is placed.
-                Call moOTUtility.GetSymbolInfo(oOrder.Symbol, Country(), oSymbolInfo)
+                ' Unknown symbols are reported to the user and no order is placed. The symbol is
+                ' looked up in the country entered (any when none is).
+                Call moOTUtility.GetSymbolInfo(oOrder.Symbol, oOrder.Country, oSymbolInfo)
                 If Not oSymbolInfo Is Nothing Then
                     Dim oSymbolInfoOption As VTBase80.INSSymbol = Nothing
                     Dim bIsCall As Boolean

@@ -207,19 +207,67 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' A new profile of sSymbol (NYSE), which the program's data store holds as daily bars of the
+    ''' A position of a CA/TSX symbol, opened with what Open... proposes (100 at 22), is sold in
+    ''' part by Place... (a market sell of 40 at 25: 3 x 40 = 120 realized) and closed by Close...
+    ''' (60 at 25: 180 more, 300 in all; cash 10000 - 2200 + 1000 + 1500 = 10300).
+    ''' </summary>
+    <Fact>
+    Public Sub AHandOpenedPositionOfACanadianSymbolIsSoldAndClosed()
+        Dim oPaper As IBrokerClient = Broker("Paper")
+        NewProfileTrading("Canadian", "FFF", False, "CA", "TSX")
+        P.UI(Function() oPaper.AddAccount("Canadian", "Canadian", 10000, Nothing, 1, True, ""))
+        Dim oWindow As Form = BrokerageWindow("tabPositions", "Canadian")
+        Dim asProposed() As String = WithDialog(Sub() Member(Of Button)(oWindow, "cmdOpenPosition").PerformClick(), "frmNewPosition",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "fff"
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                       Member(Of TextBox)(oDialog, "txtEntryPrice").Text = "22"
+                       Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value = Today.AddDays(-2)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return {Member(Of TextBox)(oDialog, "txtCountry").Text, Member(Of TextBox)(oDialog, "txtExchange").Text}
+                   End Function)
+        Assert.Equal({"CA", "TSX"}, asProposed)
+        Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Canadian").SingleOrDefault())
+
+        BrokerageWindow("tabOrders", "Canadian")
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "fff"
+                       Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
+                       Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuSell
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "40"
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        Assert.Equal({60.0, 120.0}, P.UI(Function() {CDbl(oPosition.AggregateQuantity), oPosition.RealizedPL}))
+
+        BrokerageWindow("tabPositions", "Canadian")
+        P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenPositions").Items(0).Selected = True)
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdClosePosition").PerformClick(), "frmClosePosition",
+                   Function(oDialog)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+        Dim oClosed As IPosition = WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("Canadian").SingleOrDefault())
+        Assert.Equal({"CA", "TSX", "300"}, {oClosed.Country, oClosed.Exchange, CStr(oClosed.RealizedPL)})
+        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Canadian"))
+        Assert.Equal(10300.0, oPaper.AccountCollection.Account("Canadian").CurrentCash)
+    End Sub
+
+    ''' <summary>
+    ''' A new profile of sSymbol (NYSE, or sCountry/sExchange), which the program's data store holds as daily bars of the
     ''' last two days closing at 25; the main time frame, which orders take, is daily (the profile analyses none).
     ''' With bTyped the symbol is typed into the symbol box, which adds it with no exchange.
     ''' </summary>
-    Private Sub NewProfileTrading(ByVal sProfile As String, ByVal sSymbol As String, Optional ByVal bTyped As Boolean = False)
-        Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", "US", "NYSE", sSymbol & "_1_2_1.csv")
+    Private Sub NewProfileTrading(ByVal sProfile As String, ByVal sSymbol As String, Optional ByVal bTyped As Boolean = False, Optional ByVal sCountry As String = "US", Optional ByVal sExchange As String = "NYSE")
+        Dim sBars As String = IO.Path.Combine(P.AppDir, "Data", sCountry, sExchange, sSymbol & "_1_2_1.csv")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(sBars))
         IO.File.WriteAllLines(sBars, {-2, -1}.Select(Function(n) Today.AddDays(n).ToString("yyyy-MM-dd HH:mm:ss") & ",24,26,23,25,1000,0").ToArray())
         P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath(sProfile)))
         If bTyped Then
             P.UI(Sub() P.Core.txtSymbolKeyPress(sSymbol.ToLower()))
         Else
-            Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
+            Assert.True(P.UI(Function() CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeStock)))
         End If
     End Sub
 
