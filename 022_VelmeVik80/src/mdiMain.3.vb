@@ -136,9 +136,10 @@ Partial Public Class mdiMain
                 nPort = 2001
 
                 chanprops("port") = nPort
+                chanprops("name") = "VT80-Channel"
 
 
-                goRemoteChannel = New Runtime.Remoting.Channels.Http.HttpServerChannel("VT80-Channel", nPort)
+                goRemoteChannel = New Runtime.Remoting.Channels.Http.HttpChannel(chanprops, cprovider, sinkProvider)
 
 
                 Runtime.Remoting.Channels.ChannelServices.RegisterChannel(goRemoteChannel, False)

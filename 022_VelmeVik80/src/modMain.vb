@@ -11,7 +11,7 @@ Module modMain
     ''' </summary>
     Public goConverted As VTBase80.IVTMDIMain
 
-    Public goRemoteChannel As HttpServerChannel
+    Public goRemoteChannel As HttpChannel
 
     ''' <summary>
     ''' The VB6 scale modes that IVTMDIMainUI.ScaleX and ScaleY convert between.

@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-<Global.System.Runtime.InteropServices.Guid("7E3449D6-8BB3-4F33-9672-1CA7605CE16B")> Public Structure tSymbol
+<Serializable()> <Global.System.Runtime.InteropServices.Guid("7E3449D6-8BB3-4F33-9672-1CA7605CE16B")> Public Structure tSymbol
     ''' <summary>
     ''' When this structure is marshalled to unmanaged code, each String field with this attribute
     ''' crosses as a BSTR. A zero-initialised nSymbolType matches no enuSymbolType member.

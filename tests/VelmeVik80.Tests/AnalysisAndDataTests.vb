@@ -150,8 +150,8 @@ Partial Public Class ProgramTests
             Dim nLists As Integer, asLists() As String = Nothing, atSymbols() As tSymbol = Nothing, nSymbols As Integer
             P.UI(Sub() Watch.GetFLLists(False, nLists, asLists))
             Assert.Contains("Low PE", asLists)
-            P.UI(Sub() Watch.GetListSymbols("Low PE", True, atSymbols, nSymbols))
-            Assert.Equal({"AAA"}, atSymbols.Take(nSymbols).Select(Function(t) t.sSymbol).ToArray())
+            RemoteWatch().GetListSymbols("Low PE", True, atSymbols, nSymbols)
+            Assert.Equal(asPassed, atSymbols.Take(nSymbols).Select(Function(t) t.sSymbol).ToArray())
             Assert.True(P.UI(Function() Watch.InList("Low PE", "AAA", "", "", CType(-1, enuSymbolType))))
             Assert.False(P.UI(Function() Watch.InList("Low PE", "BBB", "", "", CType(-1, enuSymbolType))))
             P.UI(Sub() SymbolListsWindow().FindForm().Close())
@@ -232,25 +232,27 @@ Partial Public Class ProgramTests
 
             ' UPW's last order, the analysis's, is open: its signal and entry dates.
             Dim adDates(1) As Date, nAdvisor As Integer, sStop As String = Nothing, fStop As Single, sTemplate As String = Nothing
-            Dim adOrder() As Date = P.UI(Function()
-                                             Dim oAnalyze As VTProcess80.CAnalyze = VTProcess80.modMain.goAnalyzeServer.GetReference("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing)
-                                             Dim oData As VTProcess80.CRTData = VTProcess80.modMain.goDataServer.GetReference("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing)
-                                             Dim aoOrders() As COrderStrategy = Nothing
-                                             Try
-                                                 If Not Watch.CurrentOrderDetails("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.Daily, 1, adDates(0), adDates(1), nAdvisor, sStop, fStop, sTemplate) Then Return New Date() {}
+            Dim oAnalyze As VTProcess80.CAnalyze = P.UI(Function() VTProcess80.modMain.goAnalyzeServer.GetReference("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing))
+            Dim oData As VTProcess80.CRTData = P.UI(Function() VTProcess80.modMain.goDataServer.GetReference("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing))
+            Try
+                Assert.True(RemoteWatch().CurrentOrderDetails("UPW", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.Daily, 1, adDates(0), adDates(1), nAdvisor, sStop, fStop, sTemplate))
+                Dim adOrder() As Date = P.UI(Function()
+                                                 Dim aoOrders() As COrderStrategy = Nothing
                                                  oAnalyze.SignalsPC("", enuPeriodicity.Daily, 1).GetOrders(enuPeriodicity.Daily, 1, aoOrders)
                                                  Dim oDP As CNSDPBase = oData.DPObject(enuPeriodicity.Daily, 1)
                                                  Return If(aoOrders.Last().nExitRec = oDP.NumRec - 1, {oDP.Date(aoOrders.Last().nSigEntryRec), oDP.Date(aoOrders.Last().nEntryRec)}, New Date() {})
-                                             Finally
-                                                 VTProcess80.modMain.goDataServer.FreeReference(oData, Nothing)
-                                                 VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
-                                             End Try
-                                         End Function)
-            Assert.Equal(adOrder, adDates)
+                                             End Function)
+                Assert.Equal(adOrder, adDates)
+            Finally
+                P.UI(Sub()
+                         VTProcess80.modMain.goDataServer.FreeReference(oData, Nothing)
+                         VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+                     End Sub)
+            End Try
 
             Dim atLong() As tSymbol = Nothing, anLong() As enuSignals = Nothing, anPatternsLong() As enuPatternDirection = Nothing
             Dim atShort() As tSymbol = Nothing, anShort() As enuSignals = Nothing, anPatternsShort() As enuPatternDirection = Nothing, bSecond As Boolean
-            P.UI(Sub() Watch.GetCurrentSignalsAndPatterns(atLong, anLong, anPatternsLong, atShort, anShort, anPatternsShort, bSecond))
+            RemoteWatch().GetCurrentSignalsAndPatterns(atLong, anLong, anPatternsLong, atShort, anShort, anPatternsShort, bSecond)
             Assert.Equal(New Object() {"UPW", enuSignals.enuSignalsTradingLong, enuPatternDirection.enuNone}, New Object() {atLong.Single().sSymbol, anLong.Single(), anPatternsLong.Single()})
             Assert.Equal(New Object() {"DNW", enuSignals.enuSignalsTradingShort, enuPatternDirection.enuNone}, New Object() {atShort.Single().sSymbol, anShort.Single(), anPatternsShort.Single()})
 

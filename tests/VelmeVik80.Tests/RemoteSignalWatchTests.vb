@@ -9,9 +9,50 @@ Imports VTBase80
 Partial Public Class ProgramTests
 
     Private Shared Function RemoteWatch() As IOTSignalWatch
-        If ChannelServices.GetChannel("http client") Is Nothing Then ChannelServices.RegisterChannel(New Http.HttpClientChannel(), False)
+        ' The README's client, ahead of the program's own channel (these tests run in its process).
+        If ChannelServices.GetChannel("http client") Is Nothing Then ChannelServices.RegisterChannel(New Http.HttpClientChannel(New Hashtable From {{"priority", 2}}, New BinaryClientFormatterSinkProvider With {.Next = New ClosingSink()}), False)
         Return CType(Activator.GetObject(GetType(IOTSignalWatch), "http://localhost:2001/CCtrlSignalWatch"), IOTSignalWatch)
     End Function
+
+    ''' <summary>
+    ''' Between the binary formatter and the HTTP transport: reads each answer and closes it, which
+    ''' Mono's BinaryClientFormatterSink does not (its connections stay taken: the third call waits).
+    ''' </summary>
+    Private Class ClosingSink
+        Implements IClientChannelSinkProvider, IClientChannelSink
+        Private moNext As IClientChannelSink
+        Public Property [Next] As IClientChannelSinkProvider Implements IClientChannelSinkProvider.Next
+        Public Function CreateSink(ByVal oChannel As IChannelSender, ByVal sUrl As String, ByVal oData As Object) As IClientChannelSink Implements IClientChannelSinkProvider.CreateSink
+            Return New ClosingSink With {.moNext = [Next].CreateSink(oChannel, sUrl, oData)}
+        End Function
+        Public Sub ProcessMessage(ByVal oMsg As Runtime.Remoting.Messaging.IMessage, ByVal oHeaders As ITransportHeaders, ByVal oStream As IO.Stream, ByRef oResponseHeaders As ITransportHeaders, ByRef oResponseStream As IO.Stream) Implements IClientChannelSink.ProcessMessage
+            Dim oAnswer As IO.Stream = Nothing
+            moNext.ProcessMessage(oMsg, oHeaders, oStream, oResponseHeaders, oAnswer)
+            oResponseStream = New IO.MemoryStream
+            oAnswer.CopyTo(oResponseStream)
+            oAnswer.Close()
+            oResponseStream.Position = 0
+        End Sub
+        Public Sub AsyncProcessRequest(ByVal oStack As IClientChannelSinkStack, ByVal oMsg As Runtime.Remoting.Messaging.IMessage, ByVal oHeaders As ITransportHeaders, ByVal oStream As IO.Stream) Implements IClientChannelSink.AsyncProcessRequest
+            moNext.AsyncProcessRequest(oStack, oMsg, oHeaders, oStream)
+        End Sub
+        Public Sub AsyncProcessResponse(ByVal oStack As IClientResponseChannelSinkStack, ByVal oState As Object, ByVal oHeaders As ITransportHeaders, ByVal oStream As IO.Stream) Implements IClientChannelSink.AsyncProcessResponse
+            oStack.AsyncProcessResponse(oHeaders, oStream)
+        End Sub
+        Public Function GetRequestStream(ByVal oMsg As Runtime.Remoting.Messaging.IMessage, ByVal oHeaders As ITransportHeaders) As IO.Stream Implements IClientChannelSink.GetRequestStream
+            Return Nothing
+        End Function
+        Public ReadOnly Property NextChannelSink As IClientChannelSink Implements IClientChannelSink.NextChannelSink
+            Get
+                Return moNext
+            End Get
+        End Property
+        Public ReadOnly Property Properties As IDictionary Implements IChannelSinkBase.Properties
+            Get
+                Return Nothing
+            End Get
+        End Property
+    End Class
 
     <Fact>
     Public Sub RemoteSignalWatchOpensAProfileAddsSymbolsAndRunsTheAnalysis()
@@ -65,8 +106,7 @@ Partial Public Class ProgramTests
         Loop
         Try
             oWatch.SetupChart("Arial", 9, enuChartType.enuChartTypeBar, enuChartColorScheme.enuChartColorSchemeReversed, 320, 220)
-            ' Mono's SOAP formatter does not take a Date argument: this one is the core's own call.
-            P.UI(Sub() CType(P.Core, IOTSignalWatch).AddSignalToChart("RMC", enuPeriodicity.Daily, 1, dLast, enuSignals.enuSignalsLong))
+            oWatch.AddSignalToChart("RMC", enuPeriodicity.Daily, 1, dLast, enuSignals.enuSignalsLong)
             Dim oImage As Drawing.Bitmap = ChartImage(oWindow)
             Assert.Equal(New Drawing.Size(320, 220), oImage.Size)
             Assert.True(CountColor(oImage, Drawing.Color.Black, New Drawing.Rectangle(0, 60, 264, 115)) > 10000)
