@@ -178,15 +178,7 @@ Partial Public Class ProgramTests
         NewProfileTrading("Typed", "DDD", True)
         P.UI(Function() oPaper.AddAccount("Typed", "Typed", 10000, Nothing, 1, True, ""))
         Dim oWindow As Form = BrokerageWindow("tabPositions", "Typed")
-        Dim asProposed() As String = WithDialog(Sub() Member(Of Button)(oWindow, "cmdOpenPosition").PerformClick(), "frmNewPosition",
-                   Function(oDialog)
-                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "ddd"
-                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
-                       Member(Of TextBox)(oDialog, "txtEntryPrice").Text = "20"
-                       Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value = Today.AddDays(-2)
-                       oDialog.DialogResult = DialogResult.OK
-                       Return {Member(Of TextBox)(oDialog, "txtCountry").Text, Member(Of TextBox)(oDialog, "txtExchange").Text}
-                   End Function)
+        Dim asProposed() As String = OpenByHand(oWindow, "ddd", "20")
         Assert.Equal({"US", ""}, asProposed)
         Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Typed").SingleOrDefault())
 
@@ -206,6 +198,19 @@ Partial Public Class ProgramTests
         Assert.Equal(10500.0, oPaper.AccountCollection.Account("Typed").CurrentCash)
     End Sub
 
+    ''' <summary>Open... of the positions window: 100 of the typed symbol at the price, two days ago; the country and exchange it proposed.</summary>
+    Private Function OpenByHand(ByVal oWindow As Form, ByVal sTyped As String, ByVal sPrice As String) As String()
+        Return WithDialog(Sub() Member(Of Button)(oWindow, "cmdOpenPosition").PerformClick(), "frmNewPosition",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = sTyped
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
+                       Member(Of TextBox)(oDialog, "txtEntryPrice").Text = sPrice
+                       Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value = Today.AddDays(-2)
+                       oDialog.DialogResult = DialogResult.OK
+                       Return {Member(Of TextBox)(oDialog, "txtCountry").Text, Member(Of TextBox)(oDialog, "txtExchange").Text}
+                   End Function)
+    End Function
+
     ''' <summary>
     ''' A position of a CA/TSX symbol, opened with what Open... proposes (100 at 22), is sold in
     ''' part by Place... (a market sell of 40 at 25: 3 x 40 = 120 realized) and closed by Close...
@@ -217,15 +222,7 @@ Partial Public Class ProgramTests
         NewProfileTrading("Canadian", "FFF", False, "CA", "TSX")
         P.UI(Function() oPaper.AddAccount("Canadian", "Canadian", 10000, Nothing, 1, True, ""))
         Dim oWindow As Form = BrokerageWindow("tabPositions", "Canadian")
-        Dim asProposed() As String = WithDialog(Sub() Member(Of Button)(oWindow, "cmdOpenPosition").PerformClick(), "frmNewPosition",
-                   Function(oDialog)
-                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "fff"
-                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
-                       Member(Of TextBox)(oDialog, "txtEntryPrice").Text = "22"
-                       Member(Of DateTimePicker)(oDialog, "dtpEntryDate").Value = Today.AddDays(-2)
-                       oDialog.DialogResult = DialogResult.OK
-                       Return {Member(Of TextBox)(oDialog, "txtCountry").Text, Member(Of TextBox)(oDialog, "txtExchange").Text}
-                   End Function)
+        Dim asProposed() As String = OpenByHand(oWindow, "fff", "22")
         Assert.Equal({"CA", "TSX"}, asProposed)
         Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Canadian").SingleOrDefault())
 
