@@ -60,15 +60,7 @@ Partial Public Class ProgramTests
         Dim oGrid As DataGridView = ListGrid()
         P.UI(Sub() oGrid.Rows(0).Selected = True)
         For Each oClose As Action In {Sub() P.Core.mnuPopupPositionsClosePositionClick(), Sub() P.Core.mnuPopupCloseBasketPositionsClick()}
-            WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
-                       Function(oDialog)
-                           Member(Of TextBox)(oDialog, "txtSymbol").Text = "XYZ"
-                           Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
-                           Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuBuy
-                           Member(Of TextBox)(oDialog, "txtQuantity").Text = "100"
-                           oDialog.DialogResult = DialogResult.OK
-                           Return True
-                       End Function)
+            PlaceMarketOrder(oWindow, "XYZ", IOrder.enuOrderAction.enuBuy, "100")
             WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Orders").Any())
             Assert.Equal(7500.0, oPaper.AccountCollection.Account("Orders").CurrentCash)
             P.UI(oClose)
@@ -188,14 +180,32 @@ Partial Public Class ProgramTests
         Assert.Equal({90.0, 50.0}, P.UI(Function() {CDbl(oPosition.AggregateQuantity), oPosition.RealizedPL}))
 
         P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenPositions").Items(0).Selected = True)
+        ClosePosition(oWindow)
+        Assert.Equal(500.0, WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("Typed").SingleOrDefault()).RealizedPL)
+        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Typed"))
+        Assert.Equal(10500.0, oPaper.AccountCollection.Account("Typed").CurrentCash)
+    End Sub
+
+    ''' <summary>Place... of the orders window: a market order of the typed symbol.</summary>
+    Private Sub PlaceMarketOrder(ByVal oWindow As Form, ByVal sTyped As String, ByVal nAction As IOrder.enuOrderAction, ByVal sQuantity As String)
+        WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
+                   Function(oDialog)
+                       Member(Of TextBox)(oDialog, "txtSymbol").Text = sTyped
+                       Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
+                       Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = nAction
+                       Member(Of TextBox)(oDialog, "txtQuantity").Text = sQuantity
+                       oDialog.DialogResult = DialogResult.OK
+                       Return True
+                   End Function)
+    End Sub
+
+    ''' <summary>Close... of the positions window on the selected position, answered OK.</summary>
+    Private Sub ClosePosition(ByVal oWindow As Form)
         WithDialog(Sub() Member(Of Button)(oWindow, "cmdClosePosition").PerformClick(), "frmClosePosition",
                    Function(oDialog)
                        oDialog.DialogResult = DialogResult.OK
                        Return True
                    End Function)
-        Assert.Equal(500.0, WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("Typed").SingleOrDefault()).RealizedPL)
-        Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Typed"))
-        Assert.Equal(10500.0, oPaper.AccountCollection.Account("Typed").CurrentCash)
     End Sub
 
     ''' <summary>Open... of the positions window: 100 of the typed symbol at the price, two days ago; the country and exchange it proposed.</summary>
@@ -227,24 +237,12 @@ Partial Public Class ProgramTests
         Dim oPosition As IPosition = WaitFor(Function() oPaper.OpenPositionCollection.SubPositionsByAccount("Canadian").SingleOrDefault())
 
         BrokerageWindow("tabOrders", "Canadian")
-        WithDialog(Sub() Member(Of Button)(oWindow, "cmdPlaceOrder").PerformClick(), "frmOrderSetup",
-                   Function(oDialog)
-                       Member(Of TextBox)(oDialog, "txtSymbol").Text = "fff"
-                       Member(Of ComboBox)(oDialog, "cboOrderType").SelectedItem = IOrder.enuOrderType.enuMarket
-                       Member(Of ComboBox)(oDialog, "cboAction").SelectedItem = IOrder.enuOrderAction.enuSell
-                       Member(Of TextBox)(oDialog, "txtQuantity").Text = "40"
-                       oDialog.DialogResult = DialogResult.OK
-                       Return True
-                   End Function)
+        PlaceMarketOrder(oWindow, "fff", IOrder.enuOrderAction.enuSell, "40")
         Assert.Equal({60.0, 120.0}, P.UI(Function() {CDbl(oPosition.AggregateQuantity), oPosition.RealizedPL}))
 
         BrokerageWindow("tabPositions", "Canadian")
         P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenPositions").Items(0).Selected = True)
-        WithDialog(Sub() Member(Of Button)(oWindow, "cmdClosePosition").PerformClick(), "frmClosePosition",
-                   Function(oDialog)
-                       oDialog.DialogResult = DialogResult.OK
-                       Return True
-                   End Function)
+        ClosePosition(oWindow)
         Dim oClosed As IPosition = WaitFor(Function() oPaper.HistPositionCollection.SubPositionsByAccount("Canadian").SingleOrDefault())
         Assert.Equal({"CA", "TSX", "300"}, {oClosed.Country, oClosed.Exchange, CStr(oClosed.RealizedPL)})
         Assert.Empty(oPaper.OpenPositionCollection.SubPositionsByAccount("Canadian"))

@@ -60,11 +60,7 @@ Partial Public Class ProgramTests
 
         Dim oWindow As Form = BrokerageWindow("tabPositions", "Plans")
         P.UI(Sub() Member(Of ListView)(oWindow, "lvwOpenPositions").Items.Cast(Of ListViewItem).Single(Function(o) CType(o.Tag, IPosition).Symbol = "TPA").Selected = True)
-        WithDialog(Sub() Member(Of Button)(oWindow, "cmdClosePosition").PerformClick(), "frmClosePosition",
-                   Function(oDialog)
-                       oDialog.DialogResult = DialogResult.OK
-                       Return True
-                   End Function)
+        ClosePosition(oWindow)
         WaitFor(Function() Not oPaper.OpenPositionCollection.SubPositionsByAccount("Plans").Any())
         Assert.Null(P.UI(Function() oPlans.ActiveTradePlan("Plans", "TPA", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)))
         P.UI(Sub() oWindow.Close())
