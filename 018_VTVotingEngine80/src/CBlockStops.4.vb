@@ -487,7 +487,7 @@ Partial Public Class CBlockStops
         If mtEntryExecution.mnExecution = enumEntryExecution.enuStopMarketDisabled Then mtEntryExecution.mnExecution = enumEntryExecution.enuMarketOnClose
         ' Falls back to the General OptimizeBy setting, which itself defaults to max profit.
         mtEntryExecution.mnOptimizeBy = CType(oIni.LoadData("Execution", "OptimizeEntryBy", CInt(iOptimizeBy)), enuCalculationType)
-        mtEntryExecution.mnEnterTrades = CType(oIni.LoadData("Execution", "EnterTrades", CInt(enumEnterTrades.enuLongs)), enumEnterTrades)
+        mtEntryExecution.mnEnterTrades = CType(oIni.LoadData("Execution", "EnterTrades", CInt(enumEnterTrades.enuBoth)), enumEnterTrades)
         mtEntryExecution.msName = "Entry_" & mtEntryExecution.mnExecution.ToString & "_" & mtEntryExecution.mnEnterTrades.ToString
 
         mtEntryExecution.mnNumParam = mdtEntryParameters.Rows.Count

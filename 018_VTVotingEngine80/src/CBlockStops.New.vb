@@ -5,7 +5,7 @@ Partial Public Class CBlockStops
 
     ''' <summary>
     ''' A block with no stops yet and the default entry, exit and re-entry executions, until its
-    ''' settings are loaded.
+    ''' settings are loaded, with its entry settings in use.
     ''' </summary>
     Public Sub New()
         MyBase.New()
@@ -15,6 +15,7 @@ Partial Public Class CBlockStops
         InitDefaultEntryExecution()
         InitDefaultExitExecution()
         InitDefaultReEntryExecution()
+        mbUseEntries = True
     End Sub
 
 End Class

@@ -157,10 +157,10 @@ Partial Public Class ProgramTests
 
     ''' <summary>
     ''' A strategy's blocks edited as their dialogs open (oOpen): the voting block's systems, which
-    ''' oEdit changes before OK, then the stops block's, cancelled. The systems the first dialog
-    ''' offered, and those it listed on OK.
+    ''' oEdit changes before OK, then the stops block's, cancelled, or changed by oStops before OK.
+    ''' The systems the first dialog offered, and those it listed on OK.
     ''' </summary>
-    Private Function EditSystems(ByVal oOpen As Action, ByVal oEdit As Action(Of Form)) As String()()
+    Private Function EditSystems(ByVal oOpen As Action, ByVal oEdit As Action(Of Form), Optional ByVal oStops As Action(Of Form) = Nothing) As String()()
         Dim asSystems()() As String = WithDialog(oOpen, "frmBlockSystems",
                                                  Function(f)
                                                      Dim asOffered() As String = Member(Of ComboBox)(f, "cboSystem").Items.Cast(Of String).ToArray
@@ -172,7 +172,8 @@ Partial Public Class ProgramTests
         WithDialog(Sub()
                    End Sub, "frmBlockStops",
                    Function(f)
-                       Member(Of Button)(f, "cmdCancel").PerformClick()
+                       If oStops IsNot Nothing Then oStops(f)
+                       Member(Of Button)(f, If(oStops Is Nothing, "cmdCancel", "cmdOK")).PerformClick()
                        Return True
                    End Function)
         Return asSystems

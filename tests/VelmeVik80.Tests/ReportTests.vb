@@ -151,27 +151,73 @@ Partial Public Class ProgramTests
     ''' </summary>
     <Fact>
     Public Sub PrintReportsPrintsTheTradesOfTheStrategyItAnalysesForTheReport()
-        Dim sProfile As String = P.ProfilePath("DualReport")
+        Dim fnRow As Func(Of String, String()) = PrintDualReport("DualReport", New Dictionary(Of String, String) From {{"Dual Report", Nothing}})("Dual Report")
+        ' Entered at the signal bar's close, in the market from the next bar, and left at the close
+        ' two bars after the next pivot (the Classic template's exit): RPA long at 102, the highs'
+        ' pivot on bar 209, out at 120 on bar 211; RPB short at 49, the lows' pivot on bar 109, out
+        ' at 40 on bar 111. Both won, in the backtest, in 10 bars.
+        Dim fLong As Double = (120 - 102) / 102 * 100, fShort As Double = (49 - 40) / 49 * 100
+        Dim asFT() As String = {"0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}
+        Assert.Equal({"2", "2", 100.0.ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("All Trades"))
+        Assert.Equal({"1", "1", 100.0.ToString("N2"), fLong.ToString("N2"), fLong.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Long Trades"))
+        Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Short Trades"))
+    End Sub
+
+    ''' <summary>
+    ''' Two strategies from the Classic template whose stops dialogs are set to enter longs and
+    ''' shorts only: each trades its side alone, as above, RPA's long from 102 to 120 (17.65 %),
+    ''' RPB's short from 49 to 40 (18.37 %).
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReportsPrintsTheTradesOfTheSideTheStopsDialogEnters()
+        Dim fnReport As Func(Of String, Func(Of String, String())) = PrintDualReport("EnterTrades", New Dictionary(Of String, String) From {{"Dual Longs", "enuLongs"}, {"Dual Shorts", "enuShorts"}})
+        ' Backtest trades, won, hit rate, % a symbol, % a trade, bars; then the forward test's.
+        Dim asNone() As String = {"0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}
+        Dim asLong() As String = {"1", "1", 100.0.ToString("N2"), 17.65.ToString("N2"), 17.65.ToString("N2"), 10.0.ToString("N2")}
+        Dim asShort() As String = {"1", "1", 100.0.ToString("N2"), 18.37.ToString("N2"), 18.37.ToString("N2"), 10.0.ToString("N2")}
+        Assert.Equal(asLong.Concat(asNone), fnReport("Dual Longs")("All Trades"))
+        Assert.Equal(asLong.Concat(asNone), fnReport("Dual Longs")("Long Trades"))
+        Assert.Equal(asNone.Concat(asNone), fnReport("Dual Longs")("Short Trades"))
+        Assert.Equal(asShort.Concat(asNone), fnReport("Dual Shorts")("All Trades"))
+        Assert.Equal(asNone.Concat(asNone), fnReport("Dual Shorts")("Long Trades"))
+        Assert.Equal(asShort.Concat(asNone), fnReport("Dual Shorts")("Short Trades"))
+    End Sub
+
+    ''' <summary>
+    ''' File > Print Reports on a new profile whose strategies (by name), made in the To-Do list
+    ''' from the shipped Classic template with Dual MA alone, enter the trades chosen in their stops
+    ''' dialogs (Nothing leaves the template's); its Test Settings a floating back test of all the
+    ''' bars, no forward test and no costs. RPA's closes: 100, up 2 a bar from bar 200 (102, the
+    ''' 5-bar average over the 20-bar one: long) to 120 on bar 209, then flat; RPB's 50, down 1 a bar
+    ''' from bar 100 (49: short) to 40 on bar 109, then flat. Each bar opens 0.5 under its close,
+    ''' its high and low 1 off it. The performance summary's row of a strategy in a section, without
+    ''' its name.
+    ''' </summary>
+    Private Function PrintDualReport(ByVal sName As String, ByVal colEnterTrades As Dictionary(Of String, String)) As Func(Of String, Func(Of String, String()))
+        Dim sProfile As String = P.ProfilePath(sName)
         Dim sFile As String = PrintedReport("Performance Summary Report")
         P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
         Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
-        Dim oNew As Form = WithDialog(Sub() Member(Of Button)(Member(Of Object)(oList, "ctlStrategySelector"), "cmdNew").PerformClick(), "frmStrategyNew", Function(f) f)
-        P.UI(Sub() Member(Of TextBox)(oNew, "txtStrategyName").Text = "Dual Report")
-        EditSystems(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick(),
-                    Sub(f)
-                        Member(Of ComboBox)(f, "cboSystem").SelectedItem = "Dual MA"
-                        Member(Of Button)(f, "cmdAdd").PerformClick()
-                        Member(Of DataGridView)(f, "grdSystems").Rows(0).Selected = True
-                        Member(Of Button)(f, "cmdRemove").PerformClick()
-                    End Sub)
+        For Each oStrategy As KeyValuePair(Of String, String) In colEnterTrades
+            Dim oNew As Form = WithDialog(Sub() Member(Of Button)(Member(Of Object)(oList, "ctlStrategySelector"), "cmdNew").PerformClick(), "frmStrategyNew", Function(f) f)
+            P.UI(Sub() Member(Of TextBox)(oNew, "txtStrategyName").Text = oStrategy.Key)
+            EditSystems(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick(),
+                        Sub(f)
+                            Member(Of ComboBox)(f, "cboSystem").SelectedItem = "Dual MA"
+                            Member(Of Button)(f, "cmdAdd").PerformClick()
+                            Member(Of DataGridView)(f, "grdSystems").Rows(0).Selected = True
+                            Member(Of Button)(f, "cmdRemove").PerformClick()
+                        End Sub, If(oStrategy.Value Is Nothing, Nothing, Sub(f) Member(Of ComboBox)(f, "cboEnterTrades").SelectedItem = oStrategy.Value))
+        Next
         P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
-        ' RPA's closes: 100, up 2 a bar from bar 200 (102, the 5-bar average over the 20-bar one:
-        ' long) to 120 on bar 209, then flat; RPB's 50, down 1 a bar from bar 100 (49: short) to 40
-        ' on bar 109, then flat. Each bar opens 0.5 under its close, its high and low 1 off it.
         WriteDailyBars("RPA", 300, Function(i) If(i < 200, 100, 100 + 2 * Math.Min(i - 199, 10)))
         WriteDailyBars("RPB", 300, Function(i) If(i < 100, 50, 50 - Math.Min(i - 99, 10)))
         P.UI(Sub()
                  SaveDailyTimeframe()
+                 Dim oVote As VTVotingEngine80.CStrategyManager = CType(VTUtility80.modUtilityMain.goVote, VTVotingEngine80.CStrategyManager)
+                 Dim bFloating, bDontOptimize, bDynamic As Boolean, nBT, nFT As Integer, oFixed As VTUtility80.CPeriod = Nothing, dStart, dEnd As Date, nProfit As enuCalculationMethod, fSlippage, fEntry, fExit As Single
+                 oVote.LoadTestSettings(bFloating, nBT, nFT, oFixed, dStart, dEnd, nProfit, fSlippage, fEntry, fExit, bDontOptimize, bDynamic)
+                 oVote.SaveTestSettings(True, 300, 0, oFixed, dStart, dEnd, enuCalculationMethod.enuCalculationMethodPercent, 0, 0, 0, bDontOptimize, bDynamic)
                  For Each sSymbol As String In {"RPA", "RPB"}
                      CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
                  Next
@@ -183,17 +229,8 @@ Partial Public Class ProgramTests
 
         Assert.True(File.Exists(sFile), LogText())
         Dim asLines() As String = File.ReadAllLines(sFile)
-        Dim fnRow As Func(Of String, String()) = Function(sSection) asLines.SkipWhile(Function(s) s <> sSection).First(Function(s) s.StartsWith("Dual Report ")).Substring(11).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-        ' Entered at the signal bar's close, in the market from the next bar, and left at the close
-        ' two bars after the next pivot (the Classic template's exit): RPA long at 102, the highs'
-        ' pivot on bar 209, out at 120 on bar 211; RPB short at 49, the lows' pivot on bar 109, out
-        ' at 40 on bar 111. Both won, in the backtest, in 10 bars.
-        Dim fLong As Double = (120 - 102) / 102 * 100, fShort As Double = (49 - 40) / 49 * 100
-        Dim asFT() As String = {"0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}
-        Assert.Equal({"2", "2", 100.0.ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("All Trades"))
-        Assert.Equal({"1", "1", 100.0.ToString("N2"), fLong.ToString("N2"), fLong.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Long Trades"))
-        Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Short Trades"))
-    End Sub
+        Return Function(sStrategy) Function(sSection) asLines.SkipWhile(Function(s) s <> sSection).First(Function(s) s.StartsWith(sStrategy & " ")).Substring(sStrategy.Length + 1).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
 
     ''' <summary>
     ''' The GA block's probe found a rule of the block's GA (trained here by its run window on
