@@ -43,9 +43,12 @@ Partial Public Class CProfile
     End Function
 
     ''' <summary>
-    ''' The analysis settings from the profile's Analysis section: every strategy, statistics at
-    ''' the last bar, a floating backtest of BTLength days ending at the update period of the
-    ''' market date (weekly by default). True when they were read.
+    ''' The analysis settings: every strategy, statistics at the last bar, and the test settings of
+    ''' Edit > Strategies > Test Settings (sections Time Periods and Profit Calculation, with the
+    ''' keys and defaults of the strategy manager's LoadTestSettings, 018, which the tab shows and
+    ''' saves): a floating backtest of LenBT bars ending at the update period of the market date
+    ''' (250 bars, monthly by default) or fixed dates, and the profit calculation's slippage and
+    ''' commissions. True when they were read.
     ''' </summary>
     Public Function GetAnalyzeSettings(ByVal oTradePeriod As INSTradePeriodPC, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings) As Boolean Implements IWorld.GetAnalyzeSettings
         Dim oIni As VCheck.CIni = modUtilityMain.goProfileIni
@@ -57,18 +60,25 @@ Partial Public Class CProfile
             .nAnalyzedStrategies = enuAnalyzedStrategies.enuAll
             .bStatsAtLastBar = True
             .dStatsDate = dMarket
-            .nUpdatePeriodicity = enuPeriodicity.Weekly
+            .nUpdatePeriodicity = enuPeriodicity.Monthly
             .nUpdateCompression = 1
-            .nLenBT = 365
+            .nLenBT = 250
             .nLenFT = 0
             .bFloatingBacktest = True
             .bOptimizeAsNeeded = True
             If oIni IsNot Nothing Then
-                .nLenBT = oIni.LoadData("Analysis", "BTLength", .nLenBT)
-                .nLenFT = oIni.LoadData("Analysis", "FTLength", .nLenFT)
-                .bFloatingBacktest = oIni.LoadData("Analysis", "FloatingBacktest", .bFloatingBacktest)
-                .bDynamicBacktest = oIni.LoadData("Analysis", "DynamicBacktest", False)
-                .nUpdatePeriodicity = CType(oIni.LoadData("Analysis", "UpdatePeriodicity", CInt(.nUpdatePeriodicity)), enuPeriodicity)
+                .nLenBT = oIni.LoadData("Time Periods", "LenBT", .nLenBT)
+                .nLenFT = oIni.LoadData("Time Periods", "LenFT", .nLenFT)
+                .bFloatingBacktest = oIni.LoadData("Time Periods", "FloatingBacktest", .bFloatingBacktest)
+                .bDynamicBacktest = oIni.LoadData("Time Periods", "DynamicBacktest", False)
+                .nUpdatePeriodicity = CType(oIni.LoadData("Time Periods", "UpdatePeriodicity", CInt(.nUpdatePeriodicity)), enuPeriodicity)
+                .nUpdateCompression = CShort(oIni.LoadData("Time Periods", "UpdateCompression", 1))
+                .dBTFixedStartDate = oIni.LoadData("Time Periods", "FixedStartDate", Now)
+                .dBTFixedEndDate = oIni.LoadData("Time Periods", "FixedEndDate", Now)
+                .tCommissions.nCalculationMethod = CType(oIni.LoadData("Profit Calculation", "CalculationMethod", 0), enuCalculationMethod)
+                .tCommissions.fSlippage = oIni.LoadData("Profit Calculation", "Slippage", 0.02F)
+                .tCommissions.fEntryCommission = oIni.LoadData("Profit Calculation", "EntryCommission", 0.01F)
+                .tCommissions.fExitCommission = oIni.LoadData("Profit Calculation", "ExitCommission", 0.01F)
                 .dLastOptimized = oIni.LoadData("Analysis", "LastOptimized", #1/1/1970#)
             End If
             .dBTEndDate = CalculateBTEndDate(oTradePeriod, dMarket, .nUpdatePeriodicity, .nUpdateCompression, 0)

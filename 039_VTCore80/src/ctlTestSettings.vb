@@ -70,8 +70,12 @@ Friend Class ctlTestSettings
         colLabels(6).Text = TL("Exit commission:")
         chkDontOptimize.Text = TL("Don't test open positions")
         chkOptimizedBackTest.Text = TL("Dynamic back test")
+        ' The list is filled again when the control loads (ctlBase.OnLoad), after Initialize chose
+        ' the saved method: the choice is kept.
+        Dim nProfit As Integer = cmbProfit.SelectedIndex
         cmbProfit.Items.Clear()
         cmbProfit.Items.AddRange(New Object() {TL("Per share (net)"), TL("Percent")})
+        cmbProfit.SelectedIndex = nProfit
     End Sub
 
     ''' <summary>

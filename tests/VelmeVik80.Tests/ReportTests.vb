@@ -145,18 +145,15 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
-    ''' A strategy made in the To-Do list from the shipped Classic template with Dual MA alone, on
-    ''' the profile's daily time frame and two symbols: Print Reports has their analysis store the
-    ''' trades, which no analysis kept before, and prints their performance summary.
+    ''' A new profile with a strategy made in the To-Do list from the shipped Classic template with
+    ''' Dual MA alone, on the profile's daily time frame and the symbols (their daily bars written
+    ''' before); the profile opened again.
     ''' </summary>
-    <Fact>
-    Public Sub PrintReportsPrintsTheTradesOfTheStrategyItAnalysesForTheReport()
-        Dim sProfile As String = P.ProfilePath("DualReport")
-        Dim sFile As String = PrintedReport("Performance Summary Report")
+    Private Sub NewDualMAProfile(ByVal sProfile As String, ByVal sStrategy As String, ByVal ParamArray asSymbols() As String)
         P.UI(Sub() P.Core.mnuFileNewClick(sProfile))
         Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
         Dim oNew As Form = WithDialog(Sub() Member(Of Button)(Member(Of Object)(oList, "ctlStrategySelector"), "cmdNew").PerformClick(), "frmStrategyNew", Function(f) f)
-        P.UI(Sub() Member(Of TextBox)(oNew, "txtStrategyName").Text = "Dual Report")
+        P.UI(Sub() Member(Of TextBox)(oNew, "txtStrategyName").Text = sStrategy)
         EditSystems(Sub() Member(Of Button)(oNew, "cmdOK").PerformClick(),
                     Sub(f)
                         Member(Of ComboBox)(f, "cboSystem").SelectedItem = "Dual MA"
@@ -165,34 +162,104 @@ Partial Public Class ProgramTests
                         Member(Of Button)(f, "cmdRemove").PerformClick()
                     End Sub)
         P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+        P.UI(Sub()
+                 SaveDailyTimeframe()
+                 For Each sSymbol As String In asSymbols
+                     CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                 Next
+             End Sub)
+        P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
+    End Sub
+
+    ''' <summary>
+    ''' File > Print Reports: the performance summary's row of the strategy in a section (All
+    ''' Trades, Long Trades ...), backtest then forward test.
+    ''' </summary>
+    Private Function PrintPerformanceSummary(ByVal sStrategy As String) As Func(Of String, String())
+        Dim sFile As String = PrintedReport("Performance Summary Report")
+        File.Delete(sFile)
+        P.UI(Sub() P.Core.mnuPrintReportsClick())
+        Assert.True(File.Exists(sFile), LogText())
+        Dim asLines() As String = File.ReadAllLines(sFile)
+        Return Function(sSection) asLines.SkipWhile(Function(s) s <> sSection).First(Function(s) s.StartsWith(sStrategy & " ")).Substring(sStrategy.Length + 1).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    ''' <summary>
+    ''' A strategy made in the To-Do list from the shipped Classic template with Dual MA alone, on
+    ''' the profile's daily time frame and two symbols: Print Reports has their analysis store the
+    ''' trades, which no analysis kept before, and prints their performance summary, under the
+    ''' test settings the tab shows for a profile that never saved them.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReportsPrintsTheTradesOfTheStrategyItAnalysesForTheReport()
         ' RPA's closes: 100, up 2 a bar from bar 200 (102, the 5-bar average over the 20-bar one:
         ' long) to 120 on bar 209, then flat; RPB's 50, down 1 a bar from bar 100 (49: short) to 40
         ' on bar 109, then flat. Each bar opens 0.5 under its close, its high and low 1 off it.
         WriteDailyBars("RPA", 300, Function(i) If(i < 200, 100, 100 + 2 * Math.Min(i - 199, 10)))
         WriteDailyBars("RPB", 300, Function(i) If(i < 100, 50, 50 - Math.Min(i - 99, 10)))
-        P.UI(Sub()
-                 SaveDailyTimeframe()
-                 For Each sSymbol As String In {"RPA", "RPB"}
-                     CType(P.Core, IOTSignalWatch).AddSymbol(sSymbol, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
-                 Next
-             End Sub)
-        P.UI(Sub() P.Core.mnuFileOpenClick(sProfile))
-        File.Delete(sFile)
+        NewDualMAProfile(P.ProfilePath("DualReport"), "Dual Report", "RPA", "RPB")
 
-        P.UI(Sub() P.Core.mnuPrintReportsClick())
-
-        Assert.True(File.Exists(sFile), LogText())
-        Dim asLines() As String = File.ReadAllLines(sFile)
-        Dim fnRow As Func(Of String, String()) = Function(sSection) asLines.SkipWhile(Function(s) s <> sSection).First(Function(s) s.StartsWith("Dual Report ")).Substring(11).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim fnRow As Func(Of String, String()) = PrintPerformanceSummary("Dual Report")
         ' Entered at the signal bar's close, in the market from the next bar, and left at the close
         ' two bars after the next pivot (the Classic template's exit): RPA long at 102, the highs'
         ' pivot on bar 209, out at 120 on bar 211; RPB short at 49, the lows' pivot on bar 109, out
-        ' at 40 on bar 111. Both won, in the backtest, in 10 bars.
-        Dim fLong As Double = (120 - 102) / 102 * 100, fShort As Double = (49 - 40) / 49 * 100
+        ' at 40 on bar 111. Both won, in the backtest (the 250 bars up to this month's start, from
+        ' bar 50 or earlier), in 10 bars. Profit per share (net) of a slippage of 0.02 and
+        ' commissions of 0.01 on entry and on exit: 0.04 a trade.
+        Dim fLong As Double = (120 - 102 - 0.04) / 102 * 100, fShort As Double = (49 - 40 - 0.04) / 49 * 100
         Dim asFT() As String = {"0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}
         Assert.Equal({"2", "2", 100.0.ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("All Trades"))
         Assert.Equal({"1", "1", 100.0.ToString("N2"), fLong.ToString("N2"), fLong.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Long Trades"))
         Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("Short Trades"))
+    End Sub
+
+    ''' <summary>
+    ''' Edit > Strategies' Test Settings tab opened, changed by oEdit, then OK; the profit method it
+    ''' showed when it opened.
+    ''' </summary>
+    Private Function EditTestSettings(ByVal oEdit As Action(Of Object)) As String
+        Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        P.UI(Sub() Member(Of TabControl)(oList, "tabMain").SelectedTab = Member(Of TabPage)(oList, "tabTestSettings"))
+        Return P.UI(Function()
+                        Dim oTab As Object = Member(Of Object)(oList, "ctlTestSettings")
+                        Dim sProfit As String = Member(Of ComboBox)(oTab, "cmbProfit").Text
+                        oEdit(oTab)
+                        Member(Of Button)(oList, "cmdOK").PerformClick()
+                        Return sProfit
+                    End Function)
+    End Function
+
+    ''' <summary>
+    ''' Edit > Strategies > Test Settings as a user saves them (a floating back test of 40 bars, a
+    ''' forward test of 10, profit in percent, slippage 0.25, commissions of 1 on entry and exit)
+    ''' make the trades Print Reports prints; the tab opened again shows Percent, which a later OK
+    ''' keeps.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintReportsPrintsTheTradesUnderTheSavedTestSettings()
+        ' TSA's closes: 100, up 2 a bar from bar 20 (102: long) to 120 on bar 29, then flat; TSB's
+        ' 50, down 1 a bar from bar 55 (49: short) to 40 on bar 64, then flat.
+        WriteDailyBars("TSA", 90, Function(i) If(i < 20, 100, 100 + 2 * Math.Min(i - 19, 10)))
+        WriteDailyBars("TSB", 90, Function(i) If(i < 55, 50, 50 - Math.Min(i - 54, 10)))
+        NewDualMAProfile(P.ProfilePath("TestSettings"), "Dual Costs", "TSA", "TSB")
+        Assert.Equal("Per share (net)", EditTestSettings(Sub(o)
+                                                             Member(Of TextBox)(o, "txtBackTest").Text = "40"
+                                                             Member(Of TextBox)(o, "txtForwardTest").Text = "10"
+                                                             Member(Of ComboBox)(o, "cmbProfit").SelectedIndex = 1
+                                                             Member(Of TextBox)(o, "txtSlippage").Text = "0.25"
+                                                             Member(Of TextBox)(o, "txtEntryCommission").Text = "1"
+                                                             Member(Of TextBox)(o, "txtExitCommission").Text = "1"
+                                                         End Sub))
+
+        Dim fnRow As Func(Of String, String()) = PrintPerformanceSummary("Dual Costs")
+        ' The back test is the 40 bars up to this month's start (the update period the tab keeps:
+        ' its last bar 67 to 89, its first 28 to 50): TSA's long, entered on bar 21, is not in it,
+        ' nor in the forward test after it. TSB's short, entered on bar 56 at 49 and out at 40 on bar 66, pays 1 % and 0.25 % of
+        ' 49 on entry and 1 % of 40 on exit.
+        Dim fShort As Double = (49 - 40 - 0.0125 * 49 - 0.01 * 40) / 49 * 100
+        Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2"), "0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}, fnRow("All Trades"))
+        Assert.Equal("Percent", EditTestSettings(Sub(o) Member(Of TextBox)(o, "txtForwardTest").Text = "11"))
+        Assert.Equal(1, P.UI(Function() CInt(VTUtility80.modUtilityMain.goProfileIni.LoadData("Profit Calculation", "CalculationMethod", 0))))
     End Sub
 
     ''' <summary>
