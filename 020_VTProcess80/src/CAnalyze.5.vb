@@ -559,6 +559,7 @@ Partial Public Class CAnalyze
             .dLastVote = Nothing
             .dLastUpdate = Now
 
+            .colStats = New SortedList(Of String, TSTATS)
             .colSetupData = New SortedList(Of String, CSetupData)(3)
         End With
 
