@@ -328,4 +328,23 @@ Partial Public Class ProgramTests
         Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
     End Sub
 
+    ''' <summary>
+    ''' A symbol typed into the symbol box of a new profile is charted before the profile has its
+    ''' time frames: the chart's drawing asks the symbol's analysis (kept while the chart shows it)
+    ''' for its daily signal, which adds the daily record. Edit > Timeframes, then Edit > Strategies
+    ''' OK analyse the charted symbol on that record: nothing errs and its vote stands in the
+    ''' strategy's focus list.
+    ''' </summary>
+    <Fact>
+    Public Sub EditStrategiesOKAnalysesASymbolChartedBeforeTheTimeFramesWithoutError()
+        Dim nLogStart As Integer = LogText().Length
+        P.UI(Sub() NewStrategy("Charted"))
+        ChartImage(ChartSymbol("Charted", "CHW", 300, Function(i) CSng(100 + 10 * Math.Sin(i / 8.0))))
+        AddDailyTimeframeForStrategies()
+        Dim sStored As String = EnableStrategyForTheSymbolsInUse("Charted")
+        CloseCharts()
+        Assert.True(sStored = "CHW", LogText().Substring(nLogStart))
+        Assert.Empty(LogText().Substring(nLogStart).Split(CChar(vbLf)).Where(Function(s) s.Contains(" ERROR ") AndAlso Not s.Contains("WebException")))
+    End Sub
+
 End Class

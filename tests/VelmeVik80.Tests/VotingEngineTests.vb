@@ -136,6 +136,33 @@ Partial Public Class ProgramTests
         Return oVote
     End Function
 
+    ''' Edit > Strategies: the strategy enabled, OK; the symbol in use that the analysis then stores
+    ''' in the strategy's focus-list table (Nothing after 30 s).
+    Private Function EnableStrategyForTheSymbolsInUse(ByVal sStrategy As String) As String
+        WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList",
+                   Function(oList)
+                       Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
+                       oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {sStrategy, True})
+                       Member(Of Button)(oList, "cmdOK").PerformClick()
+                       Return True
+                   End Function)
+        ' The analysis stores the symbol in the strategy's focus-list table once it has analysed it.
+        Dim sStored As String = Nothing
+        Dim dEnd As Date = Now.AddSeconds(30)
+        Do Until sStored IsNot Nothing OrElse Now > dEnd
+            Threading.Thread.Sleep(100)
+            sStored = P.UI(Function()
+                               Dim oDB As DAO.Database = VTUtility80.modUtilityMain.goGlobals.gdbProfile
+                               If Not VTUtility80.modDBUtils.DAOTableExists(oDB, "FocusList_" & sStrategy & "_2_1") Then Return Nothing
+                               Dim rs As DAO.Recordset = oDB.OpenRecordset("SELECT [Symbol] FROM [FocusList_" & sStrategy & "_2_1]")
+                               Dim sSymbol As String = If(rs.EOF, Nothing, CStr(rs.Fields(0).Value))
+                               rs.Close()
+                               Return sSymbol
+                           End Function)
+        Loop
+        Return sStored
+    End Function
+
     ''' Edit > Timeframes: a daily time frame added (300 bars) and ticked for the strategies reaches
     ''' the profile's strategy manager on OK. A strategy then enabled in Edit > Strategies analyses
     ''' the symbol in use (as a chart holds it) again: its vote stands in the strategy's focus list.
@@ -146,7 +173,6 @@ Partial Public Class ProgramTests
                  P.Core.mnuFileNewClick(P.ProfilePath("Timeframes"))
              End Sub)
         Dim oVote As CStrategyManager = AddDailyTimeframeForStrategies()
-        Dim dEnd As Date
         Assert.Equal(1, oVote.NumPeriods)
         Assert.Equal(enuPeriodicity.enuPeriodDaily, oVote.Period(0).Periodicity)
         Assert.True(oVote.Period(0).AnalyzeStrategies)
@@ -166,27 +192,7 @@ Partial Public Class ProgramTests
                                                         CType(P.Core, IOTSignalWatch).AddSymbol("ROT", "US", "NYSE", enuSymbolType.Stock)
                                                         Return VTProcess80.modMain.goAnalyzeServer.GetReference("ROT", "US", "NYSE", enuSymbolType.Stock, Nothing)
                                                     End Function)
-        WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList",
-                   Function(oList)
-                       Dim oSelector As Object = Member(Of Object)(oList, "ctlStrategySelector")
-                       oSelector.GetType().GetMethod("EnableStrategy").Invoke(oSelector, New Object() {"Rotation", True})
-                       Member(Of Button)(oList, "cmdOK").PerformClick()
-                       Return True
-                   End Function)
-        ' The analysis stores the symbol in the strategy's focus-list table once it has analysed it.
-        Dim sStored As String = Nothing
-        dEnd = Now.AddSeconds(30)
-        Do Until sStored IsNot Nothing OrElse Now > dEnd
-            Threading.Thread.Sleep(100)
-            sStored = P.UI(Function()
-                               Dim oDB As DAO.Database = VTUtility80.modUtilityMain.goGlobals.gdbProfile
-                               If Not VTUtility80.modDBUtils.DAOTableExists(oDB, "FocusList_Rotation_2_1") Then Return Nothing
-                               Dim rs As DAO.Recordset = oDB.OpenRecordset("SELECT [Symbol] FROM [FocusList_Rotation_2_1]")
-                               Dim sSymbol As String = If(rs.EOF, Nothing, CStr(rs.Fields(0).Value))
-                               rs.Close()
-                               Return sSymbol
-                           End Function)
-        Loop
+        Dim sStored As String = EnableStrategyForTheSymbolsInUse("Rotation")
         P.UI(Sub() VTProcess80.modMain.goAnalyzeServer.FreeReference(oAnalyze, Nothing))
         Assert.True(sStored = "ROT", LogText())
     End Sub
