@@ -41,7 +41,8 @@ Partial Public Class CVTMDIMain
     ''' <summary>
     ''' The vote line report of the open profile's strategies at a time frame, printed; nothing when
     ''' the analysis stored no trades for them. Its data is made first: the profile's symbols
-    ''' analysed at the time frame with their orders kept for the reports.
+    ''' analysed at the time frame with their orders kept for the reports, in place of those an
+    ''' earlier analysis kept.
     ''' </summary>
     Private Sub moReportingEngine_GenerateVotingLineReportDB(ByVal sSymbol As String, ByVal nReportType As enuReportTypes, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Handles moReportingEngine.GenerateVotingLineReportDB
         Dim oSummary As New VTReportingEngine80.CPerformanceSummary
@@ -50,6 +51,7 @@ Partial Public Class CVTMDIMain
 
         goProfile.EnableDataForReports = True
         For Each aoSymbol As Object() In FocusListSymbols()
+            goVote.DeleteSymbolOrders(goProfile.Name, CStr(aoSymbol(0)), CStr(aoSymbol(1)), CType(CInt(aoSymbol(3)), enuSymbolType))
             goOTProcessCallback.CmdRequestAddSymbolToAnalyzeEx("", "", CStr(aoSymbol(0)), CStr(aoSymbol(1)), CStr(aoSymbol(2)), CType(CInt(aoSymbol(3)), enuSymbolType), nPeriodicity, nCompression, enuSymbolCommand.enuSymbolAnalyze, enuSymbolTestPriority.enuPriorityBulk, enuProcessRequire.enuTestCommandAnalyze, enuNeuralNetworkPass.enuAnalyze)
         Next
         goProfile.EnableDataForReports = False

@@ -245,6 +245,11 @@ Partial Public Class ProgramTests
         WriteDailyBars("TSA", 90, Function(i) If(i < 20, 100, 100 + 2 * Math.Min(i - 19, 10)))
         WriteDailyBars("TSB", 90, Function(i) If(i < 55, 50, 50 - Math.Min(i - 54, 10)))
         NewDualMAProfile(P.ProfilePath("TestSettings"), New Dictionary(Of String, String) From {{"Dual Costs", Nothing}}, "TSA", "TSB")
+        ' First under the defaults (250 bars, per share net, 0.04 a trade): TSA's long from 102 to 120
+        ' and TSB's short from 49 to 40 both in the back test.
+        Dim fLong As Double = (120 - 102 - 0.04) / 102 * 100, fShort As Double = (49 - 40 - 0.04) / 49 * 100
+        Dim asFT() As String = {"0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}
+        Assert.Equal({"2", "2", 100.0.ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), ((fLong + fShort) / 2).ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), PrintPerformanceSummary("Dual Costs")("All Trades"))
         Assert.Equal("Per share (net)", EditTestSettings(Sub(o)
                                                              Member(Of TextBox)(o, "txtBackTest").Text = "40"
                                                              Member(Of TextBox)(o, "txtForwardTest").Text = "10"
@@ -259,8 +264,8 @@ Partial Public Class ProgramTests
         ' its last bar 67 to 89, its first 28 to 50): TSA's long, entered on bar 21, is not in it,
         ' nor in the forward test after it. TSB's short, entered on bar 56 at 49 and out at 40 on bar 66, pays 1 % and 0.25 % of
         ' 49 on entry and 1 % of 40 on exit.
-        Dim fShort As Double = (49 - 40 - 0.0125 * 49 - 0.01 * 40) / 49 * 100
-        Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2"), "0", "0", 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2"), 0.0.ToString("N2")}, fnRow("All Trades"))
+        fShort = (49 - 40 - 0.0125 * 49 - 0.01 * 40) / 49 * 100
+        Assert.Equal({"1", "1", 100.0.ToString("N2"), fShort.ToString("N2"), fShort.ToString("N2"), 10.0.ToString("N2")}.Concat(asFT), fnRow("All Trades"))
         Assert.Equal("Percent", EditTestSettings(Sub(o) Member(Of TextBox)(o, "txtForwardTest").Text = "11"))
         Assert.Equal(1, P.UI(Function() CInt(VTUtility80.modUtilityMain.goProfileIni.LoadData("Profit Calculation", "CalculationMethod", 0))))
     End Sub
