@@ -71,11 +71,12 @@ Friend Class ctlTestSettings
         chkDontOptimize.Text = TL("Don't test open positions")
         chkOptimizedBackTest.Text = TL("Dynamic back test")
         ' The list is filled again when the control loads (ctlBase.OnLoad), after Initialize chose
-        ' the saved method: the choice is kept.
-        Dim nProfit As Integer = cmbProfit.SelectedIndex
+        ' the saved method: the choice is kept, and the filling is no change of the user's.
+        Dim nProfit As Integer = cmbProfit.SelectedIndex, bDirty As Boolean = mbDirty
         cmbProfit.Items.Clear()
         cmbProfit.Items.AddRange(New Object() {TL("Per share (net)"), TL("Percent")})
         cmbProfit.SelectedIndex = nProfit
+        mbDirty = bDirty
     End Sub
 
     ''' <summary>

@@ -271,6 +271,41 @@ Partial Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' Edit > Strategies on a profile whose daily time frame loads 90 bars, fewer than the 250 of
+    ''' the back test the Test Settings tab shows: selecting the tab and the Strategies tab again
+    ''' changes nothing, so OK closes the list and saves no test settings; a back test of 300 bars
+    ''' typed in the tab is refused, and one of 40 is saved.
+    ''' </summary>
+    <Fact>
+    Public Sub EditStrategiesTestSettingsTabSavesOnlyWhatTheUserChanged()
+        P.UI(Sub() P.Core.mnuFileNewClick(P.ProfilePath("ShortBackTest")))
+        AddDailyTimeframeForStrategies("90")
+        Dim oList As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        Dim oTabs As TabControl = Member(Of TabControl)(oList, "tabMain")
+        P.Main.BeginInvoke(New Action(Sub() oTabs.SelectedTab = Member(Of TabPage)(oList, "tabTestSettings")))
+        P.Main.BeginInvoke(New Action(Sub() oTabs.SelectedTab = Member(Of TabPage)(oList, "tabStrategies")))
+        Assert.False(P.UI(Function() Application.OpenForms.Cast(Of Form).Any(Function(f) f.GetType().Name = "MessageBoxForm")))
+        P.UI(Sub() Member(Of Button)(oList, "cmdOK").PerformClick())
+        Assert.False(P.UI(Function() oList.Visible))
+        Dim fnSaved As Func(Of String, String, Integer) = Function(sSection, sItem) P.UI(Function() VTUtility80.modUtilityMain.goProfileIni.LoadData(sSection, sItem, -1))
+        Assert.Equal({-1, -1}, {fnSaved("Time Periods", "LenBT"), fnSaved("Profit Calculation", "CalculationMethod")})
+
+        oList = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditToDoList").PerformClick(), "frmToDoList", Function(f) f)
+        Dim oBackTest As TextBox = Member(Of TextBox)(Member(Of Object)(oList, "ctlTestSettings"), "txtBackTest")
+        P.UI(Sub()
+                 Member(Of TabControl)(oList, "tabMain").SelectedTab = Member(Of TabPage)(oList, "tabTestSettings")
+                 oBackTest.Text = "300"
+             End Sub)
+        Assert.Equal("The back test cannot be longer than the 90 bars loaded.", WithMessage(Sub() Member(Of Button)(oList, "cmdOK").PerformClick()))
+        P.UI(Sub()
+                 oBackTest.Text = "40"
+                 Member(Of Button)(oList, "cmdOK").PerformClick()
+             End Sub)
+        Assert.False(P.UI(Function() oList.Visible))
+        Assert.Equal(40, fnSaved("Time Periods", "LenBT"))
+    End Sub
+
+    ''' <summary>
     ''' Two strategies from the Classic template whose stops dialogs are set to enter longs and
     ''' shorts only, on RPA and RPB as above with no costs: each trades its side alone, RPA's long
     ''' from 102 to 120 (17.65 %), RPB's short from 49 to 40 (18.37 %).

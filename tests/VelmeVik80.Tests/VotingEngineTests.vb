@@ -114,13 +114,13 @@ Partial Public Class ProgramTests
         End With
     End Sub
 
-    ''' Edit > Timeframes adds a daily time frame of 300 bars that the strategies analyse; the
-    ''' strategy manager, once it has taken it.
-    Private Function AddDailyTimeframeForStrategies() As CStrategyManager
+    ''' Edit > Timeframes adds a daily time frame of 300 bars (sBars) that the strategies analyse;
+    ''' the strategy manager, once it has taken it.
+    Private Function AddDailyTimeframeForStrategies(Optional ByVal sBars As String = "300") As CStrategyManager
         Dim oTimeframes As Form = WithDialog(Sub() P.Field(Of ToolStripMenuItem)("mnuEditVotePCs").PerformClick(), "frmTimeframes", Function(f) f)
         WithDialog(Sub() Member(Of Button)(oTimeframes, "cmdAdd").PerformClick(), "frmDataPeriodsAdd",
                    Function(oDialog)
-                       Member(Of TextBox)(oDialog, "txtBars").Text = "300"
+                       Member(Of TextBox)(oDialog, "txtBars").Text = sBars
                        Member(Of Button)(oDialog, "cmdOK").PerformClick()
                        Return True
                    End Function)
