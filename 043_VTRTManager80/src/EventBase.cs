@@ -34,7 +34,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnStatusMessage(msStatusMessage);
+      if (oClient != null)
+        oClient.OnStatusMessage(msStatusMessage);
     }
   }
   
@@ -52,7 +53,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnLogon(mnStatus);
+      if (oClient != null)
+        oClient.OnLogon(mnStatus);
     }
   }
   
@@ -80,7 +82,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnServerCorrection(msCountry, msExchange, mnSymbolType, msSymbol, mnPeriodicity, mnCompression);
+      if (oClient != null)
+        oClient.OnServerCorrection(msCountry, msExchange, mnSymbolType, msSymbol, mnPeriodicity, mnCompression);
     }
   }
 
@@ -100,7 +103,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnSymbolError(mnSymbolHandle, mnErrorCode);
+      if (oClient != null)
+        oClient.OnSymbolError(mnSymbolHandle, mnErrorCode);
     }
   }
 
