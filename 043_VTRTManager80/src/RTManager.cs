@@ -271,6 +271,7 @@ namespace VTRTManager80
         // Clears any previous session first: stops the timer and empties the queues.
         Terminate(); // Call Terminate just in case it wasn't called.
         mbTerminating = false;
+        moDelSendEvent = new DelegateSendEvent(SendEventDelegate);
 
         // The first tick fires after 500 ms, then every 100 ms on thread-pool threads.
         moProcessEventsTimer = new System.Threading.Timer(new TimerCallback(ProcessEventsTimer), null, 500, 100);
@@ -310,8 +311,7 @@ namespace VTRTManager80
           waitHandle.Close();
           moProcessEventsTimer = null;
 
-          // Reset on every Initialize through CreateObject only, so calling Initialize again after
-          // Terminate needs CreateObject first.
+          // Recreated by CreateObject and by every Initialize.
           moDelSendEvent = null;
         }
 
@@ -776,11 +776,8 @@ namespace VTRTManager80
             mlistEventsLock.AcquireWriterLock();
             try
             {
-              // Copy unprocessed events back into the current list. New events will be added after these.
-              for (; i < listEvents.Count; i++)
-              {
-                mlistEvents.Add(listEvents[i]);
-              }
+              // Copy unprocessed events back to the front of the current list, ahead of any newer events.
+              mlistEvents.InsertRange(0, listEvents.GetRange(i, listEvents.Count - i));
               break;
             }
             finally

@@ -62,6 +62,10 @@ namespace VTRTManager80.Tests
 
                 m.Terminate();
                 Assert.False(m.Connected(enuService.enuServiceQuotes));
+
+                // Initialized again without a new CreateObject: the feed's events still come.
+                m.Initialize("", "trader", "secret", 5);
+                oEnv.WaitFor(() => oEnv.Events.Of("Connect").Count() == 2, "the second connection");
             }
         }
 
