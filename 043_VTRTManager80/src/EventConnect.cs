@@ -12,7 +12,8 @@ namespace VTRTManager80
   {
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnConnect();
+      if (oClient != null)
+        oClient.OnConnect();
     }
   }
 }

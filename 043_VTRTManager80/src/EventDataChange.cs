@@ -51,7 +51,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnDataChange(mnSymbolHandle, mnPeriodicity, mnCompression, mnNumRecs, madDateTime, mafOpen, mafHigh, mafLow, mafClose, mafVolume, mafOpenInt, mbEndOfData, mbCorrection);
+      if (oClient != null)
+        oClient.OnDataChange(mnSymbolHandle, mnPeriodicity, mnCompression, mnNumRecs, madDateTime, mafOpen, mafHigh, mafLow, mafClose, mafVolume, mafOpenInt, mbEndOfData, mbCorrection);
     }
   }
 }

@@ -19,7 +19,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnDisconnect(mnError);
+      if (oClient != null)
+        oClient.OnDisconnect(mnError);
     }
   }
 }

@@ -23,7 +23,8 @@ namespace VTRTManager80
 
     public override void Send(IRTManagerEvents oClient)
     {
-      oClient.OnError(mnErrorCode, msErrorDescription, msErrorSource);
+      if (oClient != null)
+        oClient.OnError(mnErrorCode, msErrorDescription, msErrorSource);
     }
   }
 }

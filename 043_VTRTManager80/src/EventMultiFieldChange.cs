@@ -58,7 +58,8 @@ namespace VTRTManager80
       try
       {
         // Passes the whole backing array along with the valid count.
-        oClient.OnMultiFieldChange(mnSymbolHandle, mnNumFieldChanges, matFieldChanges);
+        if (oClient != null)
+          oClient.OnMultiFieldChange(mnSymbolHandle, mnNumFieldChanges, matFieldChanges);
       }
       finally
       {
