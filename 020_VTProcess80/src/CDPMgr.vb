@@ -307,7 +307,7 @@ EXIT_FUNCTION:
     '	is being done in a scan list, then sCurrentplottingSymbol is set to nothing (since 
     '	many symbols can plot in the group - hence no need to track)
     '
-    'Bug 3608 - was put in this module because the scan list coloring code was being changed to use a dummy group when calculating Scans, GridScans, MatrixScans, and basically
+    'This variable is in this module because the scan list coloring code was being changed to use a dummy group when calculating Scans, GridScans, MatrixScans, and basically
     '	anything that goes in a formula.  This change would result in the VTUtility80 DataGrid and/or any NSData in commodity groups (and not just plotting and not just those in SC_PLOT_GP) to
     '	be forced to color (due to a change in ObjContainer.CRTData.Load, and new RTD delay object manager in VTUtility80).  In order to affect the color coding only for those objects
     '	that really were intended to be recolored only when the scan is run and not for objects with data from the dummy group to get colored we use this variable to tell who's plotting and who's

@@ -927,12 +927,12 @@ Partial Public Class CChart : Implements INSChart, IOTGraph, IOTDataNotify, IOTA
                     0, 0)
             End If
 
-            'Bug#7257 Chart not fully updated if chart ends on the right date
+            'Draws the bars, volume and price scale again when the chart ends on the right date
             If moDP.TBO(lTBORightRecord) >= mlTBOLeftDate And moDP.TBO(lTBORightRecord) <= mlTBORightDate Then
                 moPicture.DrawBuffer(mlBarBuffer2)
                 moPicture.DrawBuffer(mlVolumeBuffer2)
                 moPicture.DrawBuffer(mlPriceScaleBuffer2)
-                'This moves bugwork 571 so that the price scale isn't redrawn when an arrow key is pressed if there is no bar on the right date
+                'Drawn here so that the price scale isn't redrawn when an arrow key is pressed if there is no bar on the right date
             End If
         End If
 

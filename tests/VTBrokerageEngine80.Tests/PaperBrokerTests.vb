@@ -23,7 +23,7 @@ End Class
 
 ''' The program in its own folder (an app domain whose base is a temp folder): the engine is made
 ''' and started as the program's start would, with what the main window hands it (its signal
-''' watch, data packs and event sinks, which no part of the program implements yet: fakes here).
+''' watch, data packs and event sinks, fakes here).
 Public Class CPaperProgram
     Inherits MarshalByRefObject
 
