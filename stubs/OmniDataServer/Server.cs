@@ -66,7 +66,7 @@ namespace OmniDataServer
 
         private void StartAccepting(TcpListener oListener, bool bGateway)
         {
-            var t = new Thread(() =>
+            new Thread(() =>
             {
                 while (!mbStopping)
                 {
@@ -74,11 +74,9 @@ namespace OmniDataServer
                     try { oClient = oListener.AcceptTcpClient(); }
                     catch (SocketException) { return; }
                     catch (ObjectDisposedException) { return; }
-                    var c = new Thread(() => Serve(oClient, bGateway)) { IsBackground = true };
-                    c.Start();
+                    new Thread(() => Serve(oClient, bGateway)) { IsBackground = true }.Start();
                 }
-            }) { IsBackground = true };
-            t.Start();
+            }) { IsBackground = true }.Start();
         }
 
         private void Serve(TcpClient oClient, bool bGateway)
