@@ -103,7 +103,7 @@ Public Class CClientDatabase
 
     ''' <summary>A dated setting of [Dates]; 1/1/1900 when it was never set.</summary>
     Friend Function DateSetting(ByVal sKey As String) As Date
-        Return Settings.LoadData(SECT_DATES, sKey, #1/1/1900#)
+        Return Settings.LoadData(SECT_DATES, sKey, gdNULL_DATE)
     End Function
 
     Friend Sub SetDateSetting(ByVal sKey As String, ByVal dValue As Date)

@@ -259,7 +259,7 @@ Public Class CFileDatabase
 
     Private Function GetDate(ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal sKey As String) As Date
         Dim oDB As CClientDatabase = GetSymbolsDatabase(sCountry, nSymbolType)
-        If oDB Is Nothing Then Return #1/1/1900#
+        If oDB Is Nothing Then Return gdNULL_DATE
         Return oDB.DateSetting(sKey)
     End Function
 

@@ -15,7 +15,7 @@ Public Class CHistoryCacheFile
 
     Private mcolBars As Dictionary(Of String, TypeBar())
     Private mnMaxNumBars As Integer
-    Private mdEndDate As Date = #1/1/1900#
+    Private mdEndDate As Date = gdNULL_DATE
     Private moOnStatus As DelegateFileStatus
     Private moOnProgress As DelegateFileProgress
     Private moIsCancelled As DelegateIsCancelled
@@ -51,7 +51,7 @@ Public Class CHistoryCacheFile
     End Sub
 
     Private Function LastDataChange() As Date
-        Dim dLast As Date = #1/1/1900#
+        Dim dLast As Date = gdNULL_DATE
         For Each oStore As CFileDatabase In New CFileDatabase() {goDBCD, goDBUpdates}
             Dim sPath As String = Path.Combine(oStore.GetTypePath("US", enuSymbolType.enuSymbolTypeStock), "History")
             If Directory.Exists(sPath) AndAlso Directory.GetLastWriteTime(sPath) > dLast Then dLast = Directory.GetLastWriteTime(sPath)
@@ -74,7 +74,7 @@ Public Class CHistoryCacheFile
         goDBCD.GetSymbolListSQL("US", enuSymbolType.enuSymbolTypeStock, "", True, atSymbols, nNumSymbols)
 
         mcolBars = New Dictionary(Of String, TypeBar())(StringComparer.OrdinalIgnoreCase)
-        mdEndDate = #1/1/1900#
+        mdEndDate = gdNULL_DATE
         For i As Integer = 0 To nNumSymbols - 1
             If moIsCancelled IsNot Nothing AndAlso moIsCancelled() Then Exit For
             If moOnStatus IsNot Nothing Then moOnStatus(TL("Caching %1...", atSymbols(i).sSymbol))
@@ -103,7 +103,7 @@ Public Class CHistoryCacheFile
 
     Public Sub Load()
         mcolBars = New Dictionary(Of String, TypeBar())(StringComparer.OrdinalIgnoreCase)
-        mdEndDate = #1/1/1900#
+        mdEndDate = gdNULL_DATE
         Using oReader As New BinaryReader(File.OpenRead(FileName))
             If New String(oReader.ReadChars(4)) <> CACHE_MAGIC Then Throw New CNSException(enuNSError.enuBadData, "Not a cache file: " & FileName)
             Dim nSymbols As Integer = oReader.ReadInt32()

@@ -253,7 +253,7 @@ Public Class COptionContract
         mfOpenInterest = Number(oNode, "@OpenInterest") : mfIV = Number(oNode, "@IV") : mfDelta = Number(oNode, "@Delta")
         mfGamma = Number(oNode, "@Gamma") : mfTheta = Number(oNode, "@Theta") : mfVega = Number(oNode, "@Vega")
         mdDate = DateStringToUS(GetXMLValue(oNode, "@Date"))
-        Return moContract.StrikePrice > 0 AndAlso moContract.ExpirationDate > #1/1/1900#
+        Return moContract.StrikePrice > 0 AndAlso moContract.ExpirationDate > gdNULL_DATE
     End Function
 
     Private Shared Function Number(ByVal oNode As XmlNode, ByVal sXPath As String) As Single

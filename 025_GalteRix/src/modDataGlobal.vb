@@ -32,7 +32,7 @@ Public Module modDataGlobal
 
     Friend gbOmniScanInstalled As Boolean
     Friend gbOmniScanEntitled As Boolean
-    Friend gdStocksLastCompleteDate As Date = #1/1/1900#
+    Friend gdStocksLastCompleteDate As Date = gdNULL_DATE
 
     Private mbInitialized As Boolean
     Private ReadOnly mcolCache As New Dictionary(Of enuSymbolType, Dictionary(Of String, TypeBar()))

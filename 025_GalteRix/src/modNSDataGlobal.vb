@@ -37,7 +37,7 @@ Public Module modNSDataGlobal
     Public Function DateStringToUS(ByVal sDate As String) As Date
         Dim dDate As Date
         If Date.TryParse(sDate, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dDate) Then Return dDate
-        Return #1/1/1900#
+        Return gdNULL_DATE
     End Function
 
     ''' <summary>-1, 0 or 1 as dDate1 is before, at or after dDate2.</summary>
