@@ -39,7 +39,7 @@ Public Class CVBASetupRule
         Dim abResult() As Boolean = Nothing
         Dim delScript As DelegateSetupRule = CType(moScript.Delegate, DelegateSetupRule)
         If Not moScript.Run(enumVBAScriptType.enuSetups, oDP, oIndicators, _
-                Sub() VTLanguage80._modMain._PushObjects(enumVBAScriptType.enuSetups, oDP, nRec, nRec, Nothing, Nothing, CType(0, enuSignals), -1, -1, 0, Nothing, Nothing), _
+                Sub() VTLanguage80._modMain._PushObjects(enumVBAScriptType.enuSetups, oDP, nRec, nRec, Nothing, Nothing, enuSignals.enuSignalsNone, -1, -1, 0, Nothing, Nothing), _
                 Sub() abResult = delScript()) Then Return False
         Return abResult IsNot Nothing AndAlso nRec >= 0 AndAlso nRec < abResult.Length AndAlso abResult(nRec)
     End Function

@@ -55,7 +55,7 @@ Public Class CVBAStop
         Dim afParams() As Single = CType(mafParamValue.Clone, Single())
         Dim delScript As DelegateStop = CType(moScript.Delegate, DelegateStop)
         If Not moScript.Run(enumVBAScriptType.enuStops, oDP, oIndicators, _
-                Sub() VTLanguage80._modMain._PushObjects(enumVBAScriptType.enuStops, oDP, Nothing, Nothing, CType(0, enuSignals), nEntryRec, nExitRec, fEntryValue, anLongAdvisor, anShortAdvisor), _
+                Sub() VTLanguage80._modMain._PushObjects(enumVBAScriptType.enuStops, oDP, Nothing, Nothing, enuSignals.enuSignalsNone, nEntryRec, nExitRec, fEntryValue, anLongAdvisor, anShortAdvisor), _
                 Sub() afLevels = delScript(bLong, fEntryValue, afParams)) Then Return Nothing
         Return afLevels
     End Function

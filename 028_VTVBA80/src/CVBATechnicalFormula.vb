@@ -38,7 +38,7 @@ Public Class CVBATechnicalFormula
         Dim bResult As Boolean
         Dim delScript As DelegateTechnicalFormula = CType(moScript.Delegate, DelegateTechnicalFormula)
         If Not moScript.Run(enumVBAScriptType.enuTechnicalFormula, oDP, oIndicators, _
-                Sub() VTLanguage80._modMain._PushObjects(enumVBAScriptType.enuTechnicalFormula, oDP, nStartRec, nEndRec, Nothing, oSignals, CType(0, enuSignals), -1, -1, 0, Nothing, Nothing), _
+                Sub() VTLanguage80._modMain._PushObjects(enumVBAScriptType.enuTechnicalFormula, oDP, nStartRec, nEndRec, Nothing, oSignals, enuSignals.enuSignalsNone, -1, -1, 0, Nothing, Nothing), _
                 Sub() bResult = delScript()) Then Return False
         Return bResult
     End Function

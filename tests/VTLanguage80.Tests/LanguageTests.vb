@@ -31,7 +31,7 @@ Public Class LanguageTests
         Dim oOuter As CScriptDP = Days("OUT", oWorld, 10, 11, 12, 13, 14)
         Dim oInner As CScriptDP = Days("IN", oWorld, 20, 21, 22)
 
-        _modMain._PushObjects(enumVBAScriptType.enuStop, oOuter, Nothing, Nothing, CType(0, enuSignals), 1, 3, 11.0F, New Short() {0, 2, 4, 0, 1}, New Short() {0, 0, 0, 3, 0})
+        _modMain._PushObjects(enumVBAScriptType.enuStop, oOuter, Nothing, Nothing, enuSignals.enuSignalsNone, 1, 3, 11.0F, New Short() {0, 2, 4, 0, 1}, New Short() {0, 0, 0, 3, 0})
         Assert.Same(oOuter, _modMain.SymbolData)
         Assert.Equal(1, Signal.EntryRecord)
         Assert.Equal(New Single() {0, 2, 4, 0, 1}, _modMain.LongAdvisor())
