@@ -1,5 +1,5 @@
 ''' <summary>
-''' File > Import and Test items joined here: the import of an OmniScans list (025 ctlOmniScans)
+''' File > Import and Test items handled here: the import of an OmniScans list (025 ctlOmniScans)
 ''' into the open profile; the Test menu's error handling tests, one library at a time or all of
 ''' them (the smoke and full tests), and the program's own runs (links, profiles, trade bar
 ''' offsets).

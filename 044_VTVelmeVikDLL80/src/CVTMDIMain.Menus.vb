@@ -1,11 +1,11 @@
 ''' <summary>
-''' The menus that the menus issue joins, area by area: each member names the part that holds its
-''' job and goes there once that part is in the program; until then it says so (NotJoined).
+''' The menus, area by area: each member names the part that holds its job and goes there; when
+''' that part is not in the program's folder, it says so (NotJoined).
 ''' </summary>
 Partial Public Class CVTMDIMain
 
     ''' <summary>
-    ''' Tells the user (and the log) that the menu's part is not in the program yet.
+    ''' Tells the user (and the log) that the menu's part is not in the program's folder.
     ''' </summary>
     Private Sub NotJoined(ByVal sMember As String, ByVal sPart As String)
         Log("[Info] {0}: {1} is not joined yet", sMember, sPart)
@@ -256,8 +256,7 @@ Partial Public Class CVTMDIMain
     Private moRTManager As Object
 
     ''' <summary>
-    ''' The Tools menu opens: its items follow the data feed's state (043 VTRTManager80) once that
-    ''' part is joined.
+    ''' The Tools menu opens: its items are left as they are.
     ''' </summary>
     Public Sub mnuToolsClick() Implements IVTMDIMain.mnuToolsClick
     End Sub

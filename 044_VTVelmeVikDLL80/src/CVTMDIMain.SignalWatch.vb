@@ -93,7 +93,7 @@ Partial Public Class CVTMDIMain
     End Function
 
     ''' <summary>
-    ''' For the members whose part is not in the program yet.
+    ''' For the members whose part is not in the program's folder.
     ''' </summary>
     Private Shared Function NotInProgram(ByVal sMember As String, ByVal sPart As String) As Exception
         Log("[Info] IOTSignalWatch.{0}: {1} is not in the program yet", sMember, sPart)

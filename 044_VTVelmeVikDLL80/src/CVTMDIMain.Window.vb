@@ -263,8 +263,8 @@ Partial Public Class CVTMDIMain
 
 #Region "Timers"
 
-    ' The render timer runs once a chart window has its chart (039 CChart); the other timers are
-    ' off until the parts that use them are joined: animation (039 CChart), symbol and command
+    ' The render timer runs once a chart window has its chart (039 CChart); the other timers'
+    ' ticks do nothing here: animation (039 CChart), symbol and command
     ' processing (020 VTProcess80), the end-of-day update (043 VTRTManager80) and the test runs
     ' (Test menu).
 
