@@ -141,7 +141,7 @@ Partial Public Class CVTMDIMain
     Private Function GroupsCall(ByVal sMember As String, ByVal ParamArray aoArgs() As Object) As Object
         Dim tList As Type = VTCoreFocusList()
         If tList Is Nothing OrElse msProfilePath.Length = 0 Then
-            If tList Is Nothing Then NotJoined(sMember, "039 VTCore80 CFocusList")
+            If tList Is Nothing Then TellNotInstalled(sMember, "039 VTCore80 CFocusList")
             Return Nothing
         End If
         Dim oResult As Object = tList.GetMethod(sMember).Invoke(Nothing, aoArgs)

@@ -1,24 +1,24 @@
 ''' <summary>
 ''' The menus, area by area: each member names the part that holds its job and goes there; when
-''' that part is not in the program's folder, it says so (NotJoined).
+''' that part is not in the program's folder, it says so (TellNotInstalled).
 ''' </summary>
 Partial Public Class CVTMDIMain
 
     ''' <summary>
     ''' Tells the user (and the log) that the menu's part is not in the program's folder.
     ''' </summary>
-    Private Sub NotJoined(ByVal sMember As String, ByVal sPart As String)
+    Private Sub TellNotInstalled(ByVal sMember As String, ByVal sPart As String)
         Log("[Info] {0}: {1} is not joined yet", sMember, sPart)
         MsgBox(TL("This command needs %1, which is not installed yet.", sPart), MsgBoxStyle.Information)
     End Sub
 
     ''' <summary>
     ''' A new object of a class of the chart core (039 VTCore80) when that part is in the program's
-    ''' folder; otherwise Nothing, and the user is told (NotJoined).
+    ''' folder; otherwise Nothing, and the user is told (TellNotInstalled).
     ''' </summary>
     Private Function CoreObject(ByVal sClass As String, ByVal sMember As String) As Object
         If FindProgIdType("VTCore80." & sClass) Is Nothing Then
-            NotJoined(sMember, "039 VTCore80 " & sClass)
+            TellNotInstalled(sMember, "039 VTCore80 " & sClass)
             Return Nothing
         End If
         Return CreateObject("VTCore80." & sClass)
@@ -144,7 +144,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
-        NotJoined("mnuEditMapOptionsClick", "039 VTCore80 frmEditMapProperties")
+        TellNotInstalled("mnuEditMapOptionsClick", "039 VTCore80 frmEditMapProperties")
     End Sub
 
     ''' <summary>
@@ -159,11 +159,11 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuEditNewLeadingIndicatorClick() Implements IVTMDIMain.mnuEditNewLeadingIndicatorClick
-        NotJoined("mnuEditNewLeadingIndicatorClick", "039 VTCore80 frmAddLeadingIndicator")
+        TellNotInstalled("mnuEditNewLeadingIndicatorClick", "039 VTCore80 frmAddLeadingIndicator")
     End Sub
 
     Public Sub mnuEditLeadingIndicatorClick() Implements IVTMDIMain.mnuEditLeadingIndicatorClick
-        NotJoined("mnuEditLeadingIndicatorClick", "039 VTCore80 frmEditClockOptions")
+        TellNotInstalled("mnuEditLeadingIndicatorClick", "039 VTCore80 frmEditClockOptions")
     End Sub
 
 #End Region
@@ -696,35 +696,35 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorPropertiesClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorPropertiesClick
-        NotJoined("mnuPopupLeadingIndicatorPropertiesClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorPropertiesClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorEnableClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableClick
-        NotJoined("mnuPopupLeadingIndicatorEnableClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorEnableClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorSilenceClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorSilenceClick
-        NotJoined("mnuPopupLeadingIndicatorSilenceClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorSilenceClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorEnableAllClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableAllClick
-        NotJoined("mnuPopupLeadingIndicatorEnableAllClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorEnableAllClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorSilenceAllClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorSilenceAllClick
-        NotJoined("mnuPopupLeadingIndicatorSilenceAllClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorSilenceAllClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorAddClockClick(ByVal sMap As String) Implements IVTMDIMain.mnuPopupLeadingIndicatorAddClockClick
-        NotJoined("mnuPopupLeadingIndicatorAddClockClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorAddClockClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorNewClockClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorNewClockClick
-        NotJoined("mnuPopupLeadingIndicatorNewClockClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorNewClockClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorRemoveClockClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorRemoveClockClick
-        NotJoined("mnuPopupLeadingIndicatorRemoveClockClick", "039 VTCore80 (leading indicator clocks)")
+        TellNotInstalled("mnuPopupLeadingIndicatorRemoveClockClick", "039 VTCore80 (leading indicator clocks)")
     End Sub
 
     Public Sub mnuPopupLeadingIndicatorEnableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableGeometryServerClick
