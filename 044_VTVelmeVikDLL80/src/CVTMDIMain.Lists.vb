@@ -78,11 +78,11 @@ Partial Public Class CVTMDIMain
         If ProfileFile(sProfile).Length = 0 Then Return 0
         Dim oIni As New CIni(ProfileFile(sProfile), INI_TABLE)
         Try
-            Dim nCount As Integer = CInt(oIni.LoadData("Timeframes", "NumTimeframes", 0))
+            Dim nCount As Integer = oIni.LoadData("Timeframes", "NumTimeframes", 0)
             ReDim anPeriodicity(nCount - 1), anCompression(nCount - 1), abAnalysis(nCount - 1)
             For i As Integer = 0 To nCount - 1
                 anPeriodicity(i) = CType(oIni.LoadData("Timeframes", "Periodicity_" & i, -100), enuPeriodicity)
-                anCompression(i) = CInt(oIni.LoadData("Timeframes", "Compression_" & i, 1))
+                anCompression(i) = oIni.LoadData("Timeframes", "Compression_" & i, 1)
                 abAnalysis(i) = oIni.LoadData("Timeframes", "Voting_" & i, False) OrElse oIni.LoadData("Timeframes", "Patterns_" & i, False)
             Next
             Return nCount

@@ -616,7 +616,7 @@ Partial Public Class CVTMDIMain
     End Sub
 
     Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
-        RunProfileTest(TL("User Interface Specific Random"), Sub(oTesting, sProfile, colFailed) TestUserInterfaceRandom(oTesting, CInt(goGlobals.goIni.LoadData(INI_SECT_TESTING, "Seed", 0)), colFailed))
+        RunProfileTest(TL("User Interface Specific Random"), Sub(oTesting, sProfile, colFailed) TestUserInterfaceRandom(oTesting, goGlobals.goIni.LoadData(INI_SECT_TESTING, "Seed", 0), colFailed))
     End Sub
 
     Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick

@@ -82,14 +82,14 @@ Partial Public Class CVTMDIMain
         Dim nCompression As Short
 
         goVote.ClearPeriods()
-        For i As Integer = 0 To CInt(goProfileIni.LoadData("Timeframes", "NumTimeframes", 0)) - 1
+        For i As Integer = 0 To goProfileIni.LoadData("Timeframes", "NumTimeframes", 0) - 1
             nPeriodicity = CType(goProfileIni.LoadData("Timeframes", "Periodicity_" & i, -100), enuPeriodicity)
             nCompression = CShort(goProfileIni.LoadData("Timeframes", "Compression_" & i, 1))
             If nPeriodicity = -100 OrElse nCompression < 1 Then Continue For
             oPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
             oPeriod.AnalyzeStrategies = goProfileIni.LoadData("Timeframes", "Voting_" & i, False)
             oPeriod.AnalyzePatterns = goProfileIni.LoadData("Timeframes", "Patterns_" & i, False)
-            oPeriod.MinRecs = Math.Min(2000, CInt(goProfileIni.LoadData("Timeframes", "BarsLoaded_" & i, 500)))
+            oPeriod.MinRecs = Math.Min(2000, goProfileIni.LoadData("Timeframes", "BarsLoaded_" & i, 500))
             goVote.AddPeriod(oPeriod)
             If oPeriod.Analyze AndAlso (oMain Is Nothing OrElse (nPeriodicity = goGlobals.MainPeriodicity AndAlso nCompression = goGlobals.MainCompression)) Then oMain = oPeriod
         Next

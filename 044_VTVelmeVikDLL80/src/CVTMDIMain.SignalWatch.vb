@@ -963,7 +963,7 @@ Partial Public Class CVTMDIMain
                 Log("[Info] FLList: no profile is open or no list is named {0}", sValue)
                 Exit Property
             End If
-            goProfileIni.SaveData("OmniScans", "ActiveList", CStr(oList.ListID))
+            goProfileIni.SaveData("OmniScans", "ActiveList", oList.ListID)
         End Set
     End Property
 

@@ -57,7 +57,7 @@ Public Class CMatrix
     ''' <summary>The coefficient as a score from 0 (the lowest of the matrix) to 100 (the highest).</summary>
     Public Function RescaleScore(ByVal fCoefficient As Single) As Single
         If mfMaxCoefficient <= mfMinCoefficient Then Return 50
-        Return CSng((fCoefficient - mfMinCoefficient) / (mfMaxCoefficient - mfMinCoefficient) * 100)
+        Return (fCoefficient - mfMinCoefficient) / (mfMaxCoefficient - mfMinCoefficient) * 100
     End Function
 
     ''' <summary>
