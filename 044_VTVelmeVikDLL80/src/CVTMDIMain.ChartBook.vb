@@ -129,8 +129,7 @@ Partial Public Class CVTMDIMain
         Dim asLayout() As String = sLayout.Split("|"c)
         txtSymbolKeyPress(asLayout(0))
         Dim oView As CChartView = moChartViews(CHARTS_WINDOW_ID)
-        Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
-        oView.Chart.Template = oTemplates.GetTemplateEx(asLayout(1), True)
+        oView.Chart.Template = CreateObject("VTCore80.CChartTemplateMgr").GetTemplateEx(asLayout(1), True)
         oView.Chart.NumRec = CInt(asLayout(2))
         Dim oSize As Size = oView.Window.ClientSize
         oView.Window.ClientSize = oImage.Size

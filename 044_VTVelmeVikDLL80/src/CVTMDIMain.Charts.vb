@@ -224,17 +224,14 @@ Partial Public Class CVTMDIMain
                 oTemplate.Save()
                 oTemplate.Refresh()
             Case "mnuTemplateApply"
-                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
-                oView.Chart.Template = oTemplates.GetTemplateEx(asKey(1), False)
+                oView.Chart.Template = CreateObject("VTCore80.CChartTemplateMgr").GetTemplateEx(asKey(1), False)
             Case "mnuTemplateSaveAs"
                 Dim sName As String = InputBox(TL("Name of the new template:"), TL("Save Template As"), CStr(oView.Chart.Template.Name)).Trim()
                 If sName.Length = 0 Then Exit Select
-                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
-                oView.Chart.Template = oTemplates.SaveTemplateAs(oView.Chart.Template, sName)
+                oView.Chart.Template = CreateObject("VTCore80.CChartTemplateMgr").SaveTemplateAs(oView.Chart.Template, sName)
                 Log("Chart template {0} saved", sName)
             Case "mnuTemplateManage"
-                Dim oTemplates As Object = CreateObject("VTCore80.CChartTemplateMgr")
-                oTemplates.EditChartOptions(CStr(oView.Chart.Template.Name), oView.Window)
+                CreateObject("VTCore80.CChartTemplateMgr").EditChartOptions(CStr(oView.Chart.Template.Name), oView.Window)
             Case "mnuColorChart"
                 oView.Chart.EditColorCharts(oView.Window)
             Case "mnuPaneInsert"

@@ -680,8 +680,7 @@ namespace VTNaneXX80
                 {
                   oSymbol.Invalid = true;
                   oSymbol.StatsPending = false;
-                  Symbol oInvalid = oSymbol;
-                  Notify(c => c.OnSymbolError(oInvalid.ClientId, enuErrorCode.enuErrorInvalidSymbol));
+                  Notify(c => c.OnSymbolError(oSymbol.ClientId, enuErrorCode.enuErrorInvalidSymbol));
                 }
               }
               break;
