@@ -81,7 +81,7 @@ Partial Public Class CVTMDIMain
             Dim nCount As Integer = oIni.LoadData("Timeframes", "NumTimeframes", 0)
             ReDim anPeriodicity(nCount - 1), anCompression(nCount - 1), abAnalysis(nCount - 1)
             For i As Integer = 0 To nCount - 1
-                anPeriodicity(i) = CType(oIni.LoadData("Timeframes", "Periodicity_" & i, -100), enuPeriodicity)
+                anPeriodicity(i) = CType(oIni.LoadData("Timeframes", "Periodicity_" & i, enuPeriodicity.enuPeriodInvalid), enuPeriodicity)
                 anCompression(i) = oIni.LoadData("Timeframes", "Compression_" & i, 1)
                 abAnalysis(i) = oIni.LoadData("Timeframes", "Voting_" & i, False) OrElse oIni.LoadData("Timeframes", "Patterns_" & i, False)
             Next

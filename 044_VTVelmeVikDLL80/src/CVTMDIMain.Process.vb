@@ -83,9 +83,9 @@ Partial Public Class CVTMDIMain
 
         goVote.ClearPeriods()
         For i As Integer = 0 To goProfileIni.LoadData("Timeframes", "NumTimeframes", 0) - 1
-            nPeriodicity = CType(goProfileIni.LoadData("Timeframes", "Periodicity_" & i, -100), enuPeriodicity)
+            nPeriodicity = CType(goProfileIni.LoadData("Timeframes", "Periodicity_" & i, enuPeriodicity.enuPeriodInvalid), enuPeriodicity)
             nCompression = CShort(goProfileIni.LoadData("Timeframes", "Compression_" & i, 1))
-            If nPeriodicity = -100 OrElse nCompression < 1 Then Continue For
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid OrElse nCompression < 1 Then Continue For
             oPeriod = CProfile.GetPeriod(nPeriodicity, nCompression)
             oPeriod.AnalyzeStrategies = goProfileIni.LoadData("Timeframes", "Voting_" & i, False)
             oPeriod.AnalyzePatterns = goProfileIni.LoadData("Timeframes", "Patterns_" & i, False)
