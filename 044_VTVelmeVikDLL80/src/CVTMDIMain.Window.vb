@@ -263,8 +263,8 @@ Partial Public Class CVTMDIMain
 
 #Region "Timers"
 
-    ' The render timer runs once a chart window has its chart (039 CChart); the other timers'
-    ' ticks do nothing here: animation (039 CChart), symbol and command
+    ' The render timer runs once a chart window has its chart (039 CChart); nothing enables the
+    ' other timers, and their ticks do nothing here: animation (039 CChart), symbol and command
     ' processing (020 VTProcess80), the end-of-day update (043 VTRTManager80) and the test runs
     ' (Test menu).
 
