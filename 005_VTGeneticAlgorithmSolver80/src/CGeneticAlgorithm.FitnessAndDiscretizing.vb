@@ -378,7 +378,7 @@ Partial Public Class CGeneticAlgorithm
 
             'Now take all those chromosomes that are not duplicated further down
             nStart = 0
-            For i = 0 To mnPopulationSize + mnNoOfRules - 2
+            For i = 0 To mnPopulationSize + mnNoOfRules - 1
                 bIsDuplicate = False
                 For j = i + 1 To mnPopulationSize + mnNoOfRules - 1
                     ' Here CompareTo returns True for equal chromosomes. Only the last copy of
@@ -400,6 +400,9 @@ Partial Public Class CGeneticAlgorithm
                 ' Slots past the unique chromosomes are refilled with random genes and reset.
                 For i = 0 To mnPopulationSize + mnNoOfRules - 1
                     If i > UBound(matTmpGoodRules) Then
+                        Dim vFreshChrome As New CChromosome()
+                        vFreshChrome.Initialize(matPopulation(i))
+                        matPopulation(i) = vFreshChrome
                         For j = 0 To nGenes - 1
                             Call RandomizeGene(i, j, bLong, nGenes)
                         Next
