@@ -301,12 +301,15 @@ Partial Public Class CGeneticAlgorithm
 
             oConn.Open()
 
-            oConn.ExecuteNonQuery(query)
+            Try
+                oConn.ExecuteNonQuery(query)
 
-            oConn.Close()
+            Finally
+                oConn.Close()
 
-            'Release object reference
-            oConn.Dispose()
+                'Release object reference
+                oConn.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 
@@ -422,6 +425,7 @@ Partial Public Class CGeneticAlgorithm
 
             oConn.Open()
 
+            Try
             ' Any previous rules table is dropped first, so rules saved earlier are lost.
             DeleteRulesTable(oConn, bLong)
 
@@ -461,10 +465,12 @@ Partial Public Class CGeneticAlgorithm
                 oConn.ExecuteNonQuery(query)
             End If
 
-            oConn.Close()
+            Finally
+                oConn.Close()
 
-            'Release object reference
-            oConn.Dispose()
+                'Release object reference
+                oConn.Dispose()
+            End Try
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 
@@ -503,6 +509,7 @@ Partial Public Class CGeneticAlgorithm
 
         oConn.Open()
 
+        Try
         ' The field list is spelled out, so sValues must follow this order, not the column order
         ' of CreateRulesTable, where WildersRisk comes before HitRate.
         sFields = "ID, Fitness, Hits, StDeviation, Profit, APR, SNR, HitRate, AvgBarsInTrade, Excursion, WildersRisk, NumActiveGenes"
@@ -545,11 +552,13 @@ Partial Public Class CGeneticAlgorithm
 
         Next n
 
-        oConn.Close()
+        Finally
+            oConn.Close()
 
-        'Release object reference
-        oConn.Dispose()
-        oConn = Nothing
+            'Release object reference
+            oConn.Dispose()
+            oConn = Nothing
+        End Try
 
     End Sub
 
@@ -568,7 +577,7 @@ Partial Public Class CGeneticAlgorithm
 
             oConn = New CADOConnection("Provider=""Microsoft.Jet.OLEDB.4.0"";Jet OLEDB:Engine Type=5;Jet OLEDB:Compact Without Replica Repair=False;Jet OLEDB:Create System Database=False;Jet OLEDB:Database Locking Mode=1;Jet OLEDB:Don't Copy Locale on Compact=False;Jet OLEDB:Encrypt Database=False;Jet OLEDB:Global Bulk Transactions=1;Jet OLEDB:Global Partial Bulk Ops=2;Jet OLEDB:Registry Path=;Jet OLEDB:SFP=False;Jet OLEDB:System database=;Extended Properties=;Mode=Share Deny None;Persist Security Info=False;Data Source=" & msPath)
 
-            sTableName = msName & IIf(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE)
+            sTableName = SQLFixup(msName) & IIf(bLong, LONG_GRID_TABLE, SHORT_GRID_TABLE)
 
             If bLong Then
                 ' Assigns the array reference; nothing is copied.
