@@ -48,7 +48,11 @@ Partial Public Class CGeneticAlgorithm
             sSQL = "SELECT * FROM [" & sTable & "]"
             oDataTable = oCN.GetDataTable(sSQL, sTable)
 
-            If (oDataTable Is Nothing) Then Exit Sub
+            If (oDataTable Is Nothing) Then
+                oCN.Close()
+                oCN.Dispose()
+                Exit Sub
+            End If
 
             i = 1
             For dx = 0 To (oDataTable.Rows.Count - 1)
@@ -120,7 +124,11 @@ Partial Public Class CGeneticAlgorithm
 
             oDataTable = oCN.GetDataTable(sSQL, sTable)
 
-            If (oDataTable Is Nothing) Then Exit Sub
+            If (oDataTable Is Nothing) Then
+                oCN.Close()
+                oCN.Dispose()
+                Exit Sub
+            End If
 
             For i = 0 To (oDataTable.Rows.Count - 1)
                 nGeneType = CInt(oDataTable.Rows(i).Item("Type"))
