@@ -345,7 +345,7 @@ Partial Public Class CGeneticAlgorithm
             ' Nothing.
             ReDim Preserve atRules(nCount - 1)
 
-            dt.Dispose()
+            If Not dt Is Nothing Then dt.Dispose()
             dt = Nothing
 
             cDBM.Close()
@@ -414,6 +414,8 @@ Partial Public Class CGeneticAlgorithm
             matGoodRules = Nothing
 
             If dt Is Nothing Then
+                cDBM.Close()
+                cDBM.Dispose()
                 Exit Sub
             End If
 
@@ -617,7 +619,9 @@ Partial Public Class CGeneticAlgorithm
             Next
 
             ' Remove the last AND from the string
-            sFilter = sFilter.Substring(0, sFilter.Length - 5)
+            If sFilter.EndsWith(" AND ") Then
+                sFilter = sFilter.Substring(0, sFilter.Length - 5)
+            End If
 
             ' Get the samples
             sFilter = "SELECT Symbol, [Date], BarsInTrade" & sRuleType & _
@@ -625,7 +629,7 @@ Partial Public Class CGeneticAlgorithm
              " As Profit, APR" & sRuleType & " As APR, Excursion" & _
              sRuleType & " As Excursion FROM [" & msName & _
              "_Data] WHERE ([SignalType] = 0 OR [SignalType] = " & _
-             CStr(IIf(bLong, 1, 2)) & ") AND " & sFilter
+             CStr(IIf(bLong, 1, 2)) & ")" & CStr(IIf(sFilter.Length > 0, " AND " & sFilter, ""))
 
             ' The per-side columns (ProfitLong, ProfitShort, ...) are aliased to common names, so
             ' the report sees the same columns for either side. Rows with SignalType 0 count for
