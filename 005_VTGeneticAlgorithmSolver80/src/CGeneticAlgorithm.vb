@@ -186,8 +186,8 @@ Partial Public Class CGeneticAlgorithm
 	  Protected Sub GetObjectData(ByVal oData As System.Runtime.Serialization.SerializationInfo, ByVal oContext As System.Runtime.Serialization.StreamingContext) Implements System.Runtime.Serialization.ISerializable.GetObjectData
 
 		oData.AddValue("mnNumGenes", mnNumGenes, GetType(Short))
-		oData.AddValue("mafGridLong", mafGridLong, GetType(Short(,)))
-		oData.AddValue("mafGridShort", mafGridShort, GetType(Short(,)))
+		oData.AddValue("mafGridLong", mafGridLong, GetType(Single(,)))
+		oData.AddValue("mafGridShort", mafGridShort, GetType(Single(,)))
 		oData.AddValue("manTypeLong", manTypeLong, GetType(enuGeneType()))
 		oData.AddValue("manTypeShort", manTypeShort, GetType(enuGeneType()))
 		oData.AddValue("mnDiscretization", mnDiscretization, GetType(Short))
@@ -588,7 +588,7 @@ Partial Public Class CGeneticAlgorithm
 			Next
 
 			' Handle mutation. '
-			For i As Integer = mnNoOfRules To mnPopulationSize - 1
+			For i As Integer = mnNoOfRules To mnPopulationSize + mnNoOfRules - 1
 
 				If (mnMutationRate > (Rnd() * 100)) Then
 
