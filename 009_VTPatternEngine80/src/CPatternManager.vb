@@ -502,7 +502,7 @@ Public Class CPatternManager
               If oPatternInfo(nRecIdx) Is Nothing Then
                 oPatternInfo(nRecIdx) = New CPatternInfo
               End If
-              oPatternInfo(nRecIdx).FinalPattern(nStrength) = atResults(nResultIndex).sPatternName
+              oPatternInfo(nRecIdx).FinalPattern(nStrength) = atResults(nResultIndex).sDescription
               oPatternInfo(nRecIdx).FinalShortName(nStrength) = CPatternUtils.PatternShortName(CStr(atResults(nResultIndex).sPatternName))
               oPatternInfo(nRecIdx).FinalStrength(nStrength) = atResults(nResultIndex).nStrength
               oPatternInfo(nRecIdx).FinalDirection(nStrength) = CPatternUtils.DetermineDirection(atResults(nResultIndex).nDirection)
