@@ -456,7 +456,9 @@ Partial Friend Class frmPatternsCPRM3
 
         End Select
 
-        nBarsToRun = CInt(txtBarsToRun.Text)
+        If IsNumeric(txtBarsToRun.Text) Then
+            nBarsToRun = CInt(txtBarsToRun.Text)
+        End If
         ' AndAlso keeps CInt from running on non-numeric text. An invalid value, or one below 1,
         ' leaves the caller's nRightEdge unchanged.
         If IsNumeric(txtRightEdge.Text) AndAlso CInt(txtRightEdge.Text) >= 1 Then
