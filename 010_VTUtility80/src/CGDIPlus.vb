@@ -268,6 +268,7 @@ Partial Public Class CGDIPlus
 			For Each oGraph As IOTGraph In mcolGraphs.Values
 				' Every graph receives the event, and at most one render follows the loop.
 				If oGraph.MouseDown(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+					bHandled = True
 					If oGraph.Type = enuGraphType.IGraphEx Then
 						bNeedRefresh = bNeedRefresh Or oGraph.Dirty
 					End If
@@ -297,6 +298,7 @@ Partial Public Class CGDIPlus
 			'Reverse z-order so that upper ones trap the messages first
 			For Each oGraph As IOTGraph In mcolGraphs.Values
 				If oGraph.MouseMove(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+					bHandled = True
 					If oGraph.Type = enuGraphType.IGraphEx Then
 						bNeedRefresh = bNeedRefresh Or oGraph.Dirty
 					End If
@@ -326,6 +328,7 @@ Partial Public Class CGDIPlus
 			'Reverse z-order so that upper ones trap the messages first
 			For Each oGraph As IOTGraph In mcolGraphs.Values
 				If oGraph.MouseUp(nButton, nShift, fX, fY, 0, 0, 0, 0) Then
+					bHandled = True
 					If oGraph.Type = enuGraphType.IGraphEx Then
 						bNeedRefresh = bNeedRefresh Or oGraph.Dirty
 					End If
@@ -715,7 +718,7 @@ Partial Public Class CGDIPlus
 		Dim oStringRect As New RectangleF
 
 		With matBuffers(nBuffer)
-			If .nDrawNumStrings <= 0 Then Exit Sub
+			If .nDrawNumStrings <= 0 Then oDrawFormat.Dispose() : Exit Sub
 
 			'Set up the defaults
 			oColor = .atStrings(.nDrawStartString).oColor
@@ -748,6 +751,7 @@ Partial Public Class CGDIPlus
 
 			oTextBrush.Dispose()
 		End With
+		oDrawFormat.Dispose()
 	End Sub
 
 	Private Sub DrawClippedText(ByVal nBuffer As Integer, ByVal oGraphics As Graphics)
@@ -761,7 +765,7 @@ Partial Public Class CGDIPlus
 		Dim hRgn As Region
 
 		With matBuffers(nBuffer)
-			If .nNumText <= 0 Then Exit Sub
+			If .nNumText <= 0 Then oDrawFormat.Dispose() : Exit Sub
 
 			'Set up the defaults
 			oColor = .atClipText(.nDrawStartString).oColor
@@ -797,6 +801,7 @@ Partial Public Class CGDIPlus
 
 			oTextBrush.Dispose()
 		End With
+		oDrawFormat.Dispose()
 	End Sub
 
 	Private Sub SetStringFormatFlags(ByVal oDrawFormat As StringFormat, ByVal nFormat As enuTextFormat)
@@ -835,7 +840,7 @@ Partial Public Class CGDIPlus
 		Dim oRect As Rectangle
 
 		With matBuffers(nBuffer)
-			If .nNumTextures <= 0 Then Exit Sub
+			If .nNumTextures <= 0 Then imgAttrbutes.Dispose() : Exit Sub
 
 			For nTexture = 0 To .nNumTextures - 1
 				'Get the bitmap for the texture index from our buffers
@@ -940,9 +945,10 @@ Partial Public Class CGDIPlus
 				End If
 
 				oPen = New Pen(.atArcs(nArc).oLineColor)
-				' The pen is disposed even if DrawArc throws.
+				' The pen is disposed even if DrawArc throws. fEndingAngle holds the sweep that
+				' IOTPicture.Arc takes.
 				Try
-					oGraphics.DrawArc(oPen, x1, y1, x2 - x1, y2 - y1, 0, 360)
+					oGraphics.DrawArc(oPen, x1, y1, x2 - x1, y2 - y1, .atArcs(nArc).fStartingAngle, .atArcs(nArc).fEndingAngle)
 				Finally
 					If oPen IsNot Nothing Then oPen.Dispose()
 				End Try
@@ -1036,9 +1042,9 @@ Partial Public Class CGDIPlus
 				nGraph = CInt(vGraph)
 
 				'Get the object
-				oGraph = CType(mcolGraphs.Item(nGraph), IOTGraph)
+				oGraph = CType(mcolGraphs.GetByIndex(nGraph), IOTGraph)
 				TerminateGraphObj(oGraph)
-				mcolGraphs.Remove(nGraph)
+				mcolGraphs.RemoveAt(nGraph)
 			Else
 				oGraph = CType(vGraph, IOTGraph)
 				' The graph is terminated before it is removed from the list.
@@ -1245,6 +1251,11 @@ Partial Public Class CGDIPlus
 
 		matBuffers(nHandle).nNumEllipses = 0
 		ReDim matBuffers(nHandle).atEllipses(0)
+
+		matBuffers(nHandle).nNumArcs = 0
+		matBuffers(nHandle).nDrawStartArc = 0
+		matBuffers(nHandle).nDrawNumArcs = 0
+		ReDim matBuffers(nHandle).atArcs(0)
 
 		For nTmp = 0 To matBuffers(nHandle).nNumText - 1
 			'Get rid of the font object
