@@ -1046,8 +1046,8 @@ Partial Public Class CPeriod
             Dim bRes As Boolean = False
 
             ' This letter table mirrors FieldPrefix, so the two must change together. The bRes
-            ' set here is replaced below, so the result depends only on where the underscore
-            ' sits. An unknown first letter leaves nPeriodicity as the caller passed it.
+            ' set here is combined below with where the underscore sits. An unknown first
+            ' letter yields False.
             Select Case LCase(Left(sFieldName, 1))
                 Case "y" : nPeriodicity = enuPeriodicity.Yearly : bRes = True
                 Case "q" : nPeriodicity = enuPeriodicity.Quarterly : bRes = True
@@ -1072,21 +1072,21 @@ Partial Public Class CPeriod
             If IsNumeric(Mid$(sFieldName, 2, 3)) Then
                 nCompression = CShort(Mid$(sFieldName, 2, 3))
                 sCleanFieldName = Right$(sFieldName, Len(sFieldName) - 5)
-                bRes = Mid$(sFieldName, 5, 1) = "_"
+                bRes = bRes AndAlso Mid$(sFieldName, 5, 1) = "_"
             ElseIf IsNumeric(Mid$(sFieldName, 2, 2)) Then
                 nCompression = CShort(Mid$(sFieldName, 2, 2))
                 sCleanFieldName = Right$(sFieldName, Len(sFieldName) - 4)
-                bRes = Mid$(sFieldName, 4, 1) = "_"
+                bRes = bRes AndAlso Mid$(sFieldName, 4, 1) = "_"
             ElseIf IsNumeric(Mid$(sFieldName, 2, 1)) Then
                 nCompression = CShort(Mid$(sFieldName, 2, 1))
                 sCleanFieldName = Right$(sFieldName, Len(sFieldName) - 3)
-                bRes = Mid$(sFieldName, 3, 1) = "_"
+                bRes = bRes AndAlso Mid$(sFieldName, 3, 1) = "_"
             Else
                 ' With no digit the prefix is just letter plus underscore, as in "d_Close",
                 ' and compression is 1.
                 nCompression = 1
                 sCleanFieldName = Right$(sFieldName, Len(sFieldName) - 2)
-                bRes = Mid$(sFieldName, 2, 1) = "_"
+                bRes = bRes AndAlso Mid$(sFieldName, 2, 1) = "_"
             End If
 
             ' On failure the outputs become Tick, compression 0 and the full unchanged name,
@@ -1146,11 +1146,10 @@ Partial Public Class CPeriod
         Try
             ' For non-negative codes, the arithmetic shift right by 13 leaves only the unit.
             nParamUnit = CType(nCompression >> 13, enuPriceUnit)
-            ' Shifting left by 3 drops the unit bits, and the arithmetic shift back
-            ' sign-extends bit 12. Only tenths 0 to 4095 (values 0.0 to 409.5) come back as
-            ' encoded; 4096 tenths decode as -409.6. Example: 8217 << 3 leaves 200 in a Short,
-            ' and 200 >> 3 = 25, so the value is 2.5.
-            fParamValue = CSng(CShort((nCompression << 3) >> 3) * 0.1)
+            ' Masking with &H1FFF drops the unit bits and keeps all 13 value bits, so tenths
+            ' 0 to 8191 come back as encoded. Example: 8217 And &H1FFF = 25, so the value is
+            ' 2.5.
+            fParamValue = CSng((CInt(nCompression) And &H1FFF) * 0.1)
             ' Returns True on every completed decode. False comes back only when an exception
             ' was accepted by the filter and logged.
             Return True
@@ -1174,7 +1173,7 @@ Partial Public Class CPeriod
         ' Shares, 0 and 0, so a two-token string ignores its second token.
         Dim sNativeInfo As String = String.Empty
         Try
-            sParams = sParams.Trim
+            If sParams IsNot Nothing Then sParams = sParams.Trim
             ' An empty or all-blank string raises ApplicationException. Whether it reaches the
             ' caller depends on FilterNativeException.
             If sParams Is Nothing OrElse sParams = String.Empty Then
