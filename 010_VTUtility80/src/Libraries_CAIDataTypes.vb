@@ -41,7 +41,7 @@ Public Class CAIResults
     Public Function Add(ByVal bSystem As Boolean, ByVal fValue As Single) As Integer
         Dim sNativeInfo As String = String.Empty
         Try
-            Add(New CAIResult(bSystem, fValue))
+            Return Add(New CAIResult(bSystem, fValue))
         Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -49,7 +49,7 @@ Public Class CAIResults
     Public Function Add(ByVal bSystem As Boolean, ByVal fValue As Single, ByVal bCondition As Boolean) As Integer
         Dim sNativeInfo As String = String.Empty
         Try
-            Add(New CAIResult(bSystem, fValue, bCondition))
+            Return Add(New CAIResult(bSystem, fValue, bCondition))
         Catch oEx As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
