@@ -285,7 +285,7 @@ Public Module modMathUtils
         Try
             ' The 8-step cap ends the loop for values with no finite binary form, such as 1/3,
             ' which returns 8.
-            Do While (i < 8 And Math.Abs(fNumber - CSng(Math.Floor(fNumber))) > 0.00000001)
+            Do While (i < 8 And Math.Abs(CSng(fNumber) - Math.Floor(CSng(fNumber))) > 0.00000001)
                 fNumber = fNumber * 10.0#
                 i = i + 1
             Loop
