@@ -815,7 +815,7 @@ Partial Public Module modOptionsUtils
 				Else
 					fPriceOfHighValue = fPriceMid
 				End If
-			Loop Until Math.Abs(fPriceOfHighValue - fPriceOfLowValue) < fSensitivity OrElse nCounter >= 20
+			Loop Until Math.Abs(fPriceOfHighValue - fPriceOfLowValue) < fSensitivity OrElse nCount >= 20
 			fPrice = fPriceMid
 			' True when the price giving the higher value lies above the one giving the lower
 			' value, so the position gains as the underlying rises through this price.
