@@ -648,10 +648,10 @@ Public Module modProfit
                 End If
 
                 fBinomialProductPartial = 1
-                ' This loop multiplies every integer from nTotalTrades down to nCritSuccess - 1.
+                ' This loop multiplies every integer from nTotalTrades down to nCritSuccess + 1.
                 ' The product is then divided by (nTotalTrades - nCritSuccess)! and by 2 ^
                 ' nTotalTrades.
-                For nLoop = nTotalTrades To nCritSuccess - 1 Step -1
+                For nLoop = nTotalTrades To nCritSuccess + 1 Step -1
                     fBinomialProductPartial = fBinomialProductPartial * nLoop
                 Next
 
