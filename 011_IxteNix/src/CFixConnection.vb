@@ -339,33 +339,21 @@ Public Class CFixConnection
     'For security reasons, we must remove any instances of these tags when they appear in the message custom string.
     Private Function RemoveAllCustomTags(ByVal sMessage As String) As String
         Dim saAllTags() As String = New String() {"9751", "9752", "9753", "9754", "9755", "9756", "9757"}
-        Dim nLastTagPosition As Integer = 1
         Dim nPosition As Integer
-        Dim bAtLeastOneTagFound As Boolean
+        Dim nEndPosition As Integer
 
         For nIndex As Integer = 0 To saAllTags.Length - 1
-            nPosition = InStr(nLastTagPosition + 1, sMessage, Chr(1) & saAllTags(nIndex) & "=", CompareMethod.Binary)
-
-            If nPosition > nLastTagPosition Then
-                nLastTagPosition = nPosition
-                bAtLeastOneTagFound = True
-            End If
+            nPosition = InStr(1, sMessage, Chr(1) & saAllTags(nIndex) & "=", CompareMethod.Binary)
 
             Do While nPosition > 0
-                nPosition = InStr(nLastTagPosition + 1, sMessage, Chr(1) & saAllTags(nIndex) & "=", CompareMethod.Binary)
-                If nPosition > nLastTagPosition Then
-                    nLastTagPosition = nPosition
-                    bAtLeastOneTagFound = True
-                End If
+                nEndPosition = InStr(nPosition + 1, sMessage, Chr(1), CompareMethod.Binary)
+                If nEndPosition = 0 Then nEndPosition = sMessage.Length
+                sMessage = sMessage.Remove(nPosition, nEndPosition - nPosition)
+                nPosition = InStr(1, sMessage, Chr(1) & saAllTags(nIndex) & "=", CompareMethod.Binary)
             Loop
         Next
 
-        If bAtLeastOneTagFound Then
-            nLastTagPosition = InStr(nLastTagPosition + 1, sMessage, Chr(1), CompareMethod.Binary)
-            Return sMessage.Substring(nLastTagPosition)
-        Else
-            Return sMessage
-        End If
+        Return sMessage
     End Function
 
     Private Function IsNexaConnection() As Boolean
