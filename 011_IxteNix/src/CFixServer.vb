@@ -979,7 +979,7 @@ CleanUp:
 
                 'what if the send sequence is only 1 below the SendSeqNumber
                 'this could happen if we increment the SendSeqNumber in CTalker for an order reject message.
-                If nEndSeq < oConnection.SendSeqNumber - 1 Then
+                If nEndSeq = oConnection.SendSeqNumber - 1 Then
                     nEndSeq = oConnection.SendSeqNumber
                 End If
 
@@ -1027,10 +1027,8 @@ CleanUp:
 
                 'sequence reset
             ElseIf TypeOf oMsg Is CMessage4_SequenceReset Then
-                ' Only a gap-fill reset moves the expected read number.
-                If DirectCast(oMsg, CMessage4_SequenceReset).GapFill Then
-                    oConnection.ReadSeqNumber = DirectCast(oMsg, CMessage4_SequenceReset).NewSeqNumber
-                End If
+                ' Both gap-fill and reset-mode resets move the expected read number.
+                oConnection.ReadSeqNumber = DirectCast(oMsg, CMessage4_SequenceReset).NewSeqNumber
 
                 'logout
             ElseIf TypeOf oMsg Is CMessage5_Logout Then
@@ -1386,6 +1384,7 @@ Connect_Exit:
                     If bSendLogout AndAlso .Connected Then
                         .SendMsg(New CMessage5_Logout(CMessage.enuSendTo.enuConnection, .ConnectionID, "", False))
                     End If
+                    SaveSeqNumbers(Connection)
                     .Disconnect()
                 End With
             End If
