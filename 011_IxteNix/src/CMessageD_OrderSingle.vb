@@ -463,9 +463,12 @@ Public Class CMessageD_OrderSingle
             Dim strNativeExceptionInfo As String = String.Empty
             Try
                 Dim strDate As String = Me.GetField("432")
-                ' Values that IsDate does not accept return the default below rather than
-                ' throwing.
-                If IsDate(strDate) Then
+                Dim dParsed As Date
+                ' Values that are neither yyyyMMdd nor accepted by IsDate return the default
+                ' below rather than throwing.
+                If Date.TryParseExact(strDate, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dParsed) Then
+                    GoodTillDate = dParsed
+                ElseIf IsDate(strDate) Then
                     GoodTillDate = CDate(strDate)
                 Else
                     GoodTillDate = #1/1/1970#
