@@ -27,6 +27,7 @@ Partial Public Module _modIndicators
 	
 	<Editor.COTLanguageFunctions(), Editor.CProperty("CSI", "VTIndi80.CCommoditySelectionIndex", "Indicator", "", "", "H,L,C", Editor.CProperty.enuLongsShorts.eLongsOnly)> _
 	Public Function CommoditySelectionIndex(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal nPeriods As Integer, ByVal fCommission As Single) As Single()
+		Dim oSym As INSSymbol = Nothing
 		
 		Dim sNativeStack As String = ""
 		
@@ -45,7 +46,6 @@ Partial Public Module _modIndicators
 			nEnd = afHigh.Length
 			
 			Dim oSymbolData As IOTDP
-			Dim oSym As INSSymbol
 			oSymbolData = SymbolData
 			oSym = oSymbolData.GetSymbolObject
 			' PriceFactor and Margin are copied into locals here because they are engine inputs.
@@ -90,6 +90,7 @@ Partial Public Module _modIndicators
 			' the filter and logged here. The result is never assigned on this path, so the caller
 			' gets Nothing, not a zero-filled series.
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeStack, False)
+			If oSym IsNot Nothing Then oSym.Dispose()
 		End Try
 	End Function
 	
