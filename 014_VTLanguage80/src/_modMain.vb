@@ -113,6 +113,7 @@ Public Module _modMain
       'Initialize the module
       moListener = oListener
       mcolDataArrays = New System.Collections.Generic.SortedList(Of String, SortedList(Of String, TypeDataArrays))
+      If moSig Is Nothing Then moSig = New Signal
 
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
