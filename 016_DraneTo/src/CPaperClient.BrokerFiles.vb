@@ -677,7 +677,7 @@ Partial Public Class CPaperClient
 
         'Check if we are at the last field
         If nDelimiter = 0 Then
-            GetNextField = sLine.Substring(1)
+            GetNextField = ""
         ElseIf nDelimiter <> -1 Then
             GetNextField = sLine.Substring(0, nDelimiter)
         Else
@@ -685,7 +685,7 @@ Partial Public Class CPaperClient
         End If
 
         'If end of line, return as is
-        If GetNextField.Length() = 0 Then
+        If nDelimiter = -1 AndAlso GetNextField.Length() = 0 Then
             Exit Function
         End If
 
@@ -727,7 +727,7 @@ Partial Public Class CPaperClient
         nQuoteStart = sLine.IndexOf("""")
         nQuoteEnd = sLine.IndexOf("""", nQuoteStart + 1)
         nSeparatorIdx = sLine.IndexOf(sSeparator)
-        If nQuoteStart <> -1 And nQuoteEnd <> -1 And nQuoteEnd < nSeparatorIdx Then
+        If nQuoteStart <> -1 And nQuoteEnd <> -1 And nQuoteStart < nSeparatorIdx And nSeparatorIdx < nQuoteEnd Then
             'We have a case with "" marks, and the comma or tab is inside
             Return sLine.IndexOf(sSeparator, nQuoteEnd + 1)
         Else
