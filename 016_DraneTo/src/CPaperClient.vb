@@ -525,10 +525,14 @@ Partial Public Class CPaperClient
                     ' loaded bar's session, not the wall clock.
                     If moOTUtility.SimMode() Then
                         oDP = moDataManager.GetDP(oPositionManager.Symbol, oPositionManager.Country, oPositionManager.Exchange, oPositionManager.SymbolType, oNewPosition.Periodicity, oNewPosition.Compression)
-                        Call moDataManager.GetLastBarInfo(oDP, True, nBar, dBarDate, dPrice)
-                        With oDP.TradePeriod(oNewPosition.Periodicity, oNewPosition.Compression)
-                            dNow = .SessionClose(dBarDate, .SessionNumber(dBarDate))
-                        End With
+                        If oDP Is Nothing Then
+                            dNow = Now()
+                        Else
+                            Call moDataManager.GetLastBarInfo(oDP, True, nBar, dBarDate, dPrice)
+                            With oDP.TradePeriod(oNewPosition.Periodicity, oNewPosition.Compression)
+                                dNow = .SessionClose(dBarDate, .SessionNumber(dBarDate))
+                            End With
+                        End If
                     Else
                         dNow = Now()
                     End If
