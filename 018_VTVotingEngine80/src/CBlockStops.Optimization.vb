@@ -715,13 +715,13 @@ Partial Public Class CBlockStops
                     ' The swing level is used only when it is flagged and lies within the high and
                     ' low of the signal bar. Otherwise the order falls back to that bar's close.
                     ' Either way the entry is placed on the signal record itself.
-                    If anSWLongFlag(nSigRec) = 1 And afSWLongLevel(nSigRec) <= oBaseDP.High(nBaseSigRec) And afSWLongLevel(nSigRec) >= oBaseDP.Low(nBaseSigRec) Then
-                        oOrder.fEntryValue = afSWLongLevel(nSigRec)
+                    If anSWLongFlag(nBaseSigRec) = 1 And afSWLongLevel(nBaseSigRec) <= oBaseDP.High(nBaseSigRec) And afSWLongLevel(nBaseSigRec) >= oBaseDP.Low(nBaseSigRec) Then
+                        oOrder.fEntryValue = afSWLongLevel(nBaseSigRec)
                     Else
                         oOrder.fEntryValue = oBaseDP.Close(nBaseSigRec)
                     End If
-                ElseIf anSWShortFlag(nSigRec) = 1 And afSWShortLevel(nSigRec) <= oBaseDP.High(nBaseSigRec) And afSWShortLevel(nSigRec) >= oBaseDP.Low(nBaseSigRec) Then
-                    oOrder.fEntryValue = afSWShortLevel(nSigRec)
+                ElseIf anSWShortFlag(nBaseSigRec) = 1 And afSWShortLevel(nBaseSigRec) <= oBaseDP.High(nBaseSigRec) And afSWShortLevel(nBaseSigRec) >= oBaseDP.Low(nBaseSigRec) Then
+                    oOrder.fEntryValue = afSWShortLevel(nBaseSigRec)
                 Else
                     oOrder.fEntryValue = oBaseDP.Close(nBaseSigRec)
                 End If
