@@ -432,7 +432,7 @@ Partial Public Class CBlockStops
             End Select
         End If
 
-        If nTradeNum <> nNumSig Then
+        If nTradeNum <> aoOrders.Length Then
             ReDim Preserve aoOrders(0 To nTradeNum - 1)
         End If
 
@@ -523,6 +523,7 @@ Partial Public Class CBlockStops
                     ' the short entry flag, and the loop stays in a trade.
                     If nState = enuSignalState.InShort Then
                         anSig(nTBOSignalLoop) = anSig(nTBOSignalLoop) Or enuSignal.EnterShort
+                        nEntryBar = nTBOSignalLoop
                     End If
                 ElseIf nState = enuSignalState.InShort Then
                     Cache_CalculateExit(nExitCache, tPSTD, oDP, False, nEntryBar, nEnd, oDP.Close(nEntryBar), anLongScore, anShortScore)
@@ -534,6 +535,7 @@ Partial Public Class CBlockStops
                     ' the long entry flag.
                     If nState = enuSignalState.InLong Then
                         anSig(nTBOSignalLoop) = anSig(nTBOSignalLoop) Or enuSignal.EnterLong
+                        nEntryBar = nTBOSignalLoop
 
                     End If
                 End If
