@@ -184,6 +184,7 @@ Partial Public Class CBlockTradePlans
                                                 tStop.afParamValues(nParam) = colStop.Item(tStop.asParamNames(nParam))
                                             End If
                                         Next nParam
+                                        oCondition.StopInfo = tStop
                                     End If
                                 End If
                             End If
@@ -259,22 +260,31 @@ Partial Public Class CBlockTradePlans
 			' Swap in the source block's ID so that LoadTemplateData and the CIni section read
 			' that block's settings. It is put back once ApplySettings has run.
 			sOrigStrategyUniqueID = msUniqueID
+			Try
 			msUniqueID = sUniqueID
 			oConnection.Open()
+			Try
 			moBaseTemplate = LoadTemplateData(moTradePlanMgr, sStrategy, msUniqueID, oConnection)
 			moTemplate = moTradePlanMgr.CloneTemplate(moBaseTemplate)
+			Finally
 			oConnection.Close()
 			oConnection.Dispose()
+			End Try
 			' The template counts as invalid when it failed to load or failed
 			' ValidateForStrategies. Analyze then clears the vote line, and Plot draws nothing.
 			mbTemplateValid = If(moBaseTemplate Is Nothing OrElse Not moBaseTemplate.ValidateForStrategies(nReason, sReasonMsg), False, True)
 
             oIni = New CIni(sStategyFilePath, msUniqueID, "", Nothing)
+            Try
             ApplySettings(oIni)
+            Finally
             oIni.Dispose()
+            End Try
+			Finally
 			' Restore our own ID before the optional save, so the settings are written under this
 			' block's ID rather than the source block's.
 			msUniqueID = sOrigStrategyUniqueID
+			End Try
 
             ' Settings go to the base strategy's file, not to the file the template was just
             ' loaded from. They are deleted first, so the saved set matches the current one
@@ -489,7 +499,7 @@ Partial Public Class CBlockTradePlans
                     End If
                     If moTemplate.Target = ITradePlanTemplate.enuTemplateTarget.eTargetPair Then
                         moTradePlanMgr.CreateSpreadPlan(oTradePlanData.oTradePlan, False)
-                        oTradePlanData.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oTradePlanData.nStartRec))
+                        oTradePlanData.oTradePlan.ApplySpreadRatio(oDP.PairWeight2(oOrderStrategy.nSigEntryRec))
                     End If
                     ' Each trace is drawn for a quantity of one.
                     oTradePlanData.oTradePlan.InitialQuantity = 1
@@ -504,7 +514,7 @@ Partial Public Class CBlockTradePlans
                     oTradePlanData.nEndRec = oOrderStrategy.nExitRec
                     oTradePlanData.anLongScore = anVotedLongScore
                     oTradePlanData.anShortScore = anVotedShortScore
-                    oTradePlanData.tCommissions = tCommissions
+                    oTradePlanData.tCommissions = tSettings.tCommissions
                     oTradePlanData.nNumBarsPerYear = oOTDP.TradePeriodPC.NumBarsPerYear
                     oTradePlanData.sStrategyName = sStrategyName
                     oTradePlanData.sUniqueID = sUniqueID
