@@ -142,9 +142,10 @@ Partial Public Class CBlockTradePlans
         Try
             Dim sTitle = $"Assistant for {msUniqueID}"
 
-            Dim frmAssistant As New FrmSystemAssistant(sTitle, Nothing, msUniqueID, String.Empty, String.Empty, String.Empty, String.Empty, False, enuSystemClass.TradePlan)
-            ' The call waits until the assistant window is closed.
-            frmAssistant.ShowDialog()
+            Using frmAssistant As New FrmSystemAssistant(sTitle, Nothing, msUniqueID, String.Empty, String.Empty, String.Empty, String.Empty, False, enuSystemClass.TradePlan)
+                ' The call waits until the assistant window is closed.
+                frmAssistant.ShowDialog()
+            End Using
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sErr)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sErr, False)
