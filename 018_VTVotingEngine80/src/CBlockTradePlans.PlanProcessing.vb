@@ -497,6 +497,8 @@ Partial Public Class CBlockTradePlans
 					oOption = CreateOptionContractInOrder(oOrder, oData.oDP, oData.nStartRec)
 					If oOption IsNot Nothing Then oData.colOptionData.Add(oOrder.LegID, oOption)
 				End If
+			Else
+				oOption = Nothing
 			End If
 			If oData.colPositions.ContainsKey(oOrder.LegID) Then
 				oPosition = oData.colPositions(oOrder.LegID)
@@ -597,11 +599,11 @@ Partial Public Class CBlockTradePlans
 			Else
 				ProcessExit(oData, oTPOrder, oOption, oPosition, nStartRec, nRec, fPositionAtEntry, fFinalPrice, dFinalDate)
 			End If
+			oTPOrder.OrderError = oTPOrder.OrderEvent = IOrder.enuOrderEvent.OrderEvent_Error
 			oTPOrder.OrderEvent = IOrder.enuOrderEvent.OrderEvent_Filled
 			oTPOrder.ExecutedPrice = fFinalPrice
 			oTPOrder.DateExecuted = dFinalDate
 			oTPOrder.OrderFilled = True
-			oTPOrder.OrderError = oTPOrder.OrderEvent = IOrder.enuOrderEvent.OrderEvent_Error
 			' Only the first fill on a leg sets its entry price and its underlying price at entry.
 			' For option legs, the fill is converted to the underlying price.
 			If oPosition.nNumOrders = 0 Then
