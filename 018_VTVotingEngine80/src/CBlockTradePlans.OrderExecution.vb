@@ -35,13 +35,13 @@ Partial Public Class CBlockTradePlans
         Else
             fTotalSize = -oTPOrder.Quantity
         End If
-        If oPosition.fClosableQuantity = 0 Then
+        If Math.Abs(oPosition.fClosableQuantity) <= MIN_QUANTITY Then
             'If its the start of entry, start from nRec. else do this later.
             oData.oStrategyOrder.sSource = oTPOrder.OrderNumber
             oData.oStrategyOrder.nEntryRec = nRec
         End If
 
-        If oPosition.fClosableQuantity <> 0 Then
+        If Math.Abs(oPosition.fClosableQuantity) > MIN_QUANTITY Then
             ' When adding to an open position, stats are booked against the previous fill first.
             ' This has to precede the updates to fLastOrderPrice and fClosableQuantity further
             ' down, because CalculateTradeStats reads both.
@@ -90,7 +90,6 @@ Partial Public Class CBlockTradePlans
         dFillPrice = GetOrderFillPrice(oTPOrder, oData.oDP, oOption, nStartRec, nRec, oPosition.nLastOrderRec, fLastOrderPrice, oPosition.fClosableQuantity, oData.bLossStop, oData.bPositionStop, oData.bDirection)
         'Confirm the order. Prepare for the next order.
         nBarsInTrade = oData.oOTDP.ArrTBO(nRec) - oData.oOTDP.ArrTBO(oPosition.nLastOrderRec)
-        oPosition.nLastOrderRec = nRec
         dCurrentDate = oData.oDP.Date(nRec)
 
         oTPOrder.OrderNumber = oData.oDP.Symbol & "-" & nRec & "-" & dFillPrice ''using OrderNumber as the Key to relate Entry ITradePlan Order and the Exit used
@@ -99,6 +98,7 @@ Partial Public Class CBlockTradePlans
         ' use the previous fill as the entry value, and the quantity before this exit for
         ' direction and amount invested.
         CalculateTradeStats(oPosition, oPosition.nLastOrderRec, nRec, oPosition.fLastOrderPrice, dFillPrice, oData.oOTDP.ArrTBO, oData.oDP.ProfitData, oData.tCommissions, nBarsInTrade, oData.nNumBarsPerYear)
+        oPosition.nLastOrderRec = nRec
 
         oPosition.fPrevOrderPrice = oPosition.fLastOrderPrice
         oPosition.fLastOrderPrice = dFillPrice
