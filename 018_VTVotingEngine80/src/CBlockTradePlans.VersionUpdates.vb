@@ -284,7 +284,7 @@ Partial Public Class CBlockTradePlans
                 'Reconstruct the plan data into the new style template and plan object.
                 oStream = New MemoryStream(abBinaryData)
                 oReader = New BinaryReader(oStream)
-                oTradePlan = moTradePlanMgr.TradePlanFromPriorBinary(oReader, "2007 PR3D")
+                oTradePlan = moTradePlanMgr.TradePlanFromPriorBinary(oReader, "2007 PR3A")
                 oTemplate = moTradePlanMgr.EmptyTemplate
                 oTemplate.TemplateName = sTemplateName
                 oTemplate.LongPlan = oTradePlan
