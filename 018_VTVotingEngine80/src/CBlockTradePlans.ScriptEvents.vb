@@ -184,6 +184,7 @@ Partial Public Class CBlockTradePlans
         Dim sNativeErr As String = String.Empty
 
         Try
+            If moTemplate Is Nothing Then Return False
             Return moTemplate.Target = VTBase80.ITradePlanTemplate.enuTemplateTarget.Opt
 
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeErr) = True
