@@ -121,7 +121,7 @@ Partial Public Class CDP
                     'vtrade creates empty bars of data??
                     While mlNumRec > lStartRec
 
-                        If madDate(0) = Nothing Then
+                        If madDate(lStartRec) = Nothing Then
                             For j = lStartRec To mlNumRec - 2
                                 madDate(j) = madDate(j + 1)
 
