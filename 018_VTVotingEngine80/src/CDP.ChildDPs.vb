@@ -666,8 +666,8 @@ Partial Public Class CDP
 
       If oAlignPeriod.BasePeriodicity = enuPeriodicity.PERIOD_TICK Then
         oRefPeriod = VTUtility80.modUtilityMain.goTradePeriodMgr.GetReferenceEx(oDP.Symbol, oDP.Country, oDP.Exchange, _
+                                                              oAlignPeriod.Periodicity, oAlignPeriod.Compression, _
                                                               enuPeriodicity.PERIOD_MINUTE, 1, _
-                                                              oAlignPeriod.BasePeriodicity, oAlignPeriod.BaseCompression, _
                                                               0, nOffset, _
                                                               oDP.Periodicity, True, Nothing)
       Else
