@@ -207,8 +207,8 @@ Partial Public Class CDP
     If fAvg = 0 Then
       Return
     End If
-    fMin = (fAvg * 0.05!)
-    fMax = (fAvg * 20)
+    fMin = System.Math.Min(fAvg * 0.05!, fAvg * 20)
+    fMax = System.Math.Max(fAvg * 0.05!, fAvg * 20)
 
     If fOpen < fMin Or fOpen > fMax Then fOpen = fAvg
     If fHigh < fMin Or fHigh > fMax Then fHigh = fAvg
@@ -318,6 +318,7 @@ Partial Public Class CDP
     ' lower of open, high, low, close
     If mlNumRec > 0 Then
       lIndex = mlNumRec - 1
+      bNuke = False
 
       fOriginalOpen = mafOpen(lIndex)
       fOriginalHigh = mafHigh(lIndex)
@@ -361,6 +362,7 @@ Partial Public Class CDP
     ' A removed record shifts the rest down; nIndex -= 1 followed by Continue For reprocesses the
     ' same index.
     For nIndex = nStartRec To mlNumRec - 1
+      If nIndex >= mlNumRec Then Exit For
       ' The basic data cleaning process follows the following steps. Any step may result
       ' in a record being deleted. In this case the process starts again at the same index
       ' (line up in the lines below)
