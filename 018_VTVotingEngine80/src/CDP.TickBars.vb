@@ -65,23 +65,18 @@ Partial Public Class CDP
 		If mlNumRec > 0 AndAlso mafVolume(mlNumRec - 1) < fCalcParam Then
 			Call UpdateExistingBar(dTime, fPrice, fVolume)
 		Else
-			If mlNumRec > 0 Then
-				' The new bar opens at the previous close, so bars join without a gap.
-				CreateNewBar(mafClose(mlNumRec - 1), fVolume, dTime, bProcessDP, nNumBarsAdded)
-			Else
-				CreateNewBar(fPrice, fVolume, dTime, bProcessDP, nNumBarsAdded)
-			End If
+			CreateNewBar(fPrice, fVolume, dTime, bProcessDP, nNumBarsAdded)
 			dTime = dTime.AddMilliseconds(1)
-			' Example: size 100 and a new bar of volume 250 gives bars of 100, 100 and 50.
-			While (mafVolume(mlNumRec - 1) > fCalcParam)
-				fVolume = mafVolume(mlNumRec - 1) - fCalcParam
-				mafVolume(mlNumRec - 1) = fCalcParam
-				' Split bars are created with bProcessDP False; they are processed together by the
-				' ProcessDP call below.
-				CreateNewBar(fPrice, fVolume, dTime, False, nNumBarsAdded)
-				dTime = dTime.AddMilliseconds(1)
-			End While
 		End If
+		' Example: size 100 and a bar of volume 250 gives bars of 100, 100 and 50.
+		While (mafVolume(mlNumRec - 1) > fCalcParam)
+			fVolume = mafVolume(mlNumRec - 1) - fCalcParam
+			mafVolume(mlNumRec - 1) = fCalcParam
+			' Split bars are created with bProcessDP False; they are processed together by the
+			' ProcessDP call below.
+			CreateNewBar(fPrice, fVolume, dTime, False, nNumBarsAdded)
+			dTime = dTime.AddMilliseconds(1)
+		End While
 		If (bProcessDP) Then
 			' nNumBarsBeforeUpdate is the first index to recalculate, so only new bars and the one
 			' before them are processed.
