@@ -243,6 +243,7 @@ Partial Public Class CDP
                 ' again afterwards.
                 Me.AdjustData(nNumBars, afOpen, afHigh, afLow, afClose, afVolume, adDate, alTBO)
                 If nNumBars <= 0 Then Return 0
+                adCloseDate = CType(adDate.Clone(), DateTime())
 
                 If mlNumRec <= 0 Then
                     bRewriteArrays = True
