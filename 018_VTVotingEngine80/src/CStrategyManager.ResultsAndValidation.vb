@@ -151,7 +151,7 @@ Partial Public Class CStrategyManager
                         atStrategyInfo(i).sName = Path.GetFileNameWithoutExtension(sStrategy)
 
                         'if no database just attempt to read info
-                        If goDBEngine Is Nothing Then Exit For
+                        If goDBEngine Is Nothing Then Continue For
                         ' Only strategies whose ini lacks strategy info are upgraded. The others
                         ' go straight to GetStrategyInfo with this ini.
                         oStrategyIni = New VCheck.CIni(sStrategy, "Ini")
@@ -178,11 +178,13 @@ Partial Public Class CStrategyManager
                             'save strategy
                             oOldStrategy.SaveSettings(sStrategy, False)
                             CType(oOldStrategy, CStrategyMain).Dispose()
+                            oOldStrategy = Nothing
                             'release database
                             oDB.Close()
                             oDB = Nothing
                             'flush ini
                             oStrategyIni.Dispose()
+                            oStrategyIni = Nothing
                             ' Reopened after the save so GetStrategyInfo below reads the upgraded
                             ' settings, not the state from before the upgrade.
                             oStrategyIni = New VCheck.CIni(sStrategy, "Ini")
@@ -190,11 +192,29 @@ Partial Public Class CStrategyManager
                         'load info from strategy
                         CStrategyMain.GetStrategyInfo(oStrategyIni, atStrategyInfo(i).bMechanicalExits, atStrategyInfo(i).bNonOptimized, atStrategyInfo(i).bDynOptimized, atStrategyInfo(i).bUsesOptions)
                         oStrategyIni.Dispose()
+                        oStrategyIni = Nothing
                         'update progress
                         oProgressForm.UpdateProgress(CInt((i + 1) / nNumStrategies * 100))
                     Catch ex As Exception
                         Call modOTError.Log("GetStrategiesInfo failure - Strategy: " & Path.GetFileNameWithoutExtension(sStrategy) & ", Error: " & ex.Message)
                         Call modOTError.SetErrorOccurred(True)
+                        'release whatever this strategy left open
+                        If Not oADOConn Is Nothing Then
+                            oADOConn.Dispose()
+                            oADOConn = Nothing
+                        End If
+                        If Not oOldStrategy Is Nothing Then
+                            CType(oOldStrategy, CStrategyMain).Dispose()
+                            oOldStrategy = Nothing
+                        End If
+                        If Not oDB Is Nothing Then
+                            oDB.Close()
+                            oDB = Nothing
+                        End If
+                        If Not oStrategyIni Is Nothing Then
+                            oStrategyIni.Dispose()
+                            oStrategyIni = Nothing
+                        End If
                     End Try
                 Next i
 
@@ -342,14 +362,17 @@ Partial Public Class CStrategyManager
 
             oOrders = New COrders
             Call oOrders.Initialize("", Nothing)
-            ' The default orders table is cleared first, then each strategy's table. Orders are
-            ' matched on symbol, country and type only, since no exchange is passed.
-            Call oOrders.DeleteSymbolOrders(sSymbol, sCountry, nSymbolType)
-            For Each oStrategy In mcolStrategies.Values
-                Call oOrders.ChangeOrdersTable(oStrategy.UniqueID)
+            Try
+                ' The default orders table is cleared first, then each strategy's table. Orders are
+                ' matched on symbol, country and type only, since no exchange is passed.
                 Call oOrders.DeleteSymbolOrders(sSymbol, sCountry, nSymbolType)
-            Next oStrategy
-            Call oOrders.Dispose()
+                For Each oStrategy In mcolStrategies.Values
+                    Call oOrders.ChangeOrdersTable(oStrategy.UniqueID)
+                    Call oOrders.DeleteSymbolOrders(sSymbol, sCountry, nSymbolType)
+                Next oStrategy
+            Finally
+                Call oOrders.Dispose()
+            End Try
 
             Exit Sub
 
@@ -512,33 +535,36 @@ Partial Public Class CStrategyManager
                 oDBConn.Open()
             End If
 
-            'verify systems - bug fix 8684 - verifying each individually will
-            'report all bad systems and save where the error occured
-            For Each oStrategy In sList.Values
-                sStrategy = oStrategy.UniqueID
-                bSystemOk = ValidateStrategy(sStrategy, oDBConn, bSilent)
-                'bug fix 9206 - make sure every strategy is validated - uglier code - must keep
-                bOk = bOk And bSystemOk
-                ' msBadSystemNames is read straight after each failing ValidateStrategy call and
-                ' appended here. After the loop the field is replaced by the full accumulated
-                ' list.
-                If Not bSystemOk Then sBadSystemNames = sBadSystemNames & msBadSystemNames
-            Next oStrategy
+            Try
+                'verify systems - bug fix 8684 - verifying each individually will
+                'report all bad systems and save where the error occured
+                For Each oStrategy In sList.Values
+                    sStrategy = oStrategy.UniqueID
+                    bSystemOk = ValidateStrategy(sStrategy, oDBConn, bSilent)
+                    'bug fix 9206 - make sure every strategy is validated - uglier code - must keep
+                    bOk = bOk And bSystemOk
+                    ' msBadSystemNames is read straight after each failing ValidateStrategy call and
+                    ' appended here. After the loop the field is replaced by the full accumulated
+                    ' list.
+                    If Not bSystemOk Then sBadSystemNames = sBadSystemNames & msBadSystemNames
+                Next oStrategy
 
-            'if any bad
-            If Not bOk Then
-                'FIX 5/17/2007 - force check of all info
-                StrategyManagerSettingsDate = Now
-            End If
-            ' When any system failed, the block above also rewrites ConfigDate through the
-            ' StrategyManagerSettingsDate setter. When every system passes, sBadSystemNames was
-            ' never assigned, so the field becomes Nothing rather than "".
-            msBadSystemNames = sBadSystemNames
+                'if any bad
+                If Not bOk Then
+                    'FIX 5/17/2007 - force check of all info
+                    StrategyManagerSettingsDate = Now
+                End If
+                ' When any system failed, the block above also rewrites ConfigDate through the
+                ' StrategyManagerSettingsDate setter. When every system passes, sBadSystemNames was
+                ' never assigned, so the field becomes Nothing rather than "".
+                msBadSystemNames = sBadSystemNames
 
-            'close connection
-            oDBConn.Close()
-            oDBConn.Dispose()
-            oDBConn = Nothing
+            Finally
+                'close connection
+                oDBConn.Close()
+                oDBConn.Dispose()
+                oDBConn = Nothing
+            End Try
             'release resources
             sList.Clear()
             sList = Nothing
