@@ -140,7 +140,7 @@ Partial Public Class CStrategyManager
             ' Always use BaseFolder
             If oDB Is Nothing Or oADOConn Is Nothing Then
                 ' The database is opened here when either handle is missing. It is closed
-                ' again below only when no oDB was passed in.
+                ' again below whenever it was opened here.
                 oDBMe = goDBEngine.OpenDatabase(msProfilePath)
                 oIni = New CIni(sProfilePath, msUniqueID, , oDBMe)
             Else
@@ -173,7 +173,7 @@ Partial Public Class CStrategyManager
             oIni = Nothing
 
             ' A database supplied by the caller is left open for the caller to close.
-            If oDB Is Nothing Then
+            If Not oDBMe Is oDB Then
                 oDBMe.Close()
                 oDBMe = Nothing
 
