@@ -139,15 +139,14 @@ Partial Public Class CStrategyManager
                                 nStopIndex = nCount
                                 ' Walk back from the matching record to the nearest signal with
                                 ' any bit of mask 496 set, and keep that signal as the stop word.
-                                ' lStops stays 0 if none is found. The test runs after the
-                                ' decrement, so index 0 is read only when it is the matching
-                                ' record itself.
+                                ' lStops stays 0 if none is found. The walk continues down to
+                                ' and including index 0.
                                 Do
                                     If (CLng(alSigs.GetValue(nStopIndex)) And 496L) <> 0 Then
                                         lStops = CLng(alSigs.GetValue(nStopIndex))
                                     End If
                                     nStopIndex = nStopIndex - 1
-                                Loop While nStopIndex > 0 And lStops = 0
+                                Loop While nStopIndex >= 0 And lStops = 0
                                 Exit For
                             End If
                         Next
