@@ -230,6 +230,7 @@ Partial Friend Class CVotingSignals
             nSystemCompression = .atTracks(nIndex).nCompression
             anSig = .atTracks(nIndex).anSig
             anRec = .atTracks(nIndex).anRec
+            lColor = .atTracks(nIndex).nColor
             ' Returns 0 when nIndex is past the flattened count. The arrays handed back are the
             ' stored ones, not copies.
             TrackSignals = .atTracks(nIndex).nNumSignals
@@ -1790,6 +1791,7 @@ Partial Friend Class CVotingSignals
       If nLenCopy <= 0 Then Exit Sub
       If tSourceSignals.asSources Is Nothing OrElse tSourceSignals.asSources.Length = 0 Then
         ReDim asSources(-1)
+        nNumSources = 0
         Exit Sub
       End If
 
@@ -1961,8 +1963,8 @@ Partial Friend Class CVotingSignals
               For nTransferRec = nPrevRec + 1 To nThisRec
                 anNewLongScore(nTransferRec) = anLongScore(nI)
               Next nTransferRec
+              nPrevRec = nThisRec
             End If
-            nPrevRec = nThisRec
           End If
         Next nI
       End If
@@ -1978,8 +1980,8 @@ Partial Friend Class CVotingSignals
               For nTransferRec = nPrevRec + 1 To nThisRec
                 anNewShortScore(nTransferRec) = anShortScore(nI)
               Next nTransferRec
+              nPrevRec = nThisRec
             End If
-            nPrevRec = nThisRec
           End If
         Next nI
       End If
@@ -2730,7 +2732,7 @@ Partial Friend Class CVotingSignals
 
       nNumSig = oSignals.TrackSignals(oPeriod.Periodicity, oPeriod.Compression, nIndex, sSysName, bPassed, bForced, nSysPeriodicity, nSysCompression, anSig, anRec, nColor)
       ' The dynamic stats are seeded with the one entry for dBTEndDate.
-      oSignals.TrackStatistics(nSysPeriodicity, nSysCompression, nIndex, dBTEndDate, tStats)
+      oSignals.TrackStatistics(oPeriod.Periodicity, oPeriod.Compression, nIndex, dBTEndDate, tStats)
       colDynamicStats = New Dictionary(Of Date, TypeSysStats)
       colDynamicStats.Add(dBTEndDate, tStats)
       Me.sSystem = sSysName
@@ -3280,13 +3282,13 @@ Partial Friend Class CVotingSignals
         End If
       End If
 
-      ' The arrays are trimmed to the number of slots used. nNumSignals is only rewritten when a
-      ' trim happens.
+      ' The arrays are trimmed to the number of slots used, and nNumSignals is set to that
+      ' count.
       If nActionDest <> anSignal.Length Then
         ReDim Preserve anSignal(nActionDest - 1)
         ReDim Preserve anRecord(nActionDest - 1)
-        Me.nNumSignals = nActionDest
       End If
+      Me.nNumSignals = nActionDest
       Me.anSig = anSignal
       Me.anRec = anRecord
     End Sub
@@ -3952,7 +3954,7 @@ Partial Friend Class CVotingSignals
                 End If
               End If
 
-              For nRecTrans = nPrevRecDest + 1 To nThisRecDest
+              For nRecTrans = nPrevRecDest + 1 To Math.Min(nThisRecDest, oDPTo.NumRec - 1)
                 abLongDst(nRecTrans) = abLongs(nI)
                 abShortDst(nRecTrans) = abShorts(nI)
               Next nRecTrans
@@ -3997,6 +3999,7 @@ Partial Friend Class CVotingSignals
       If tSourceFilter.nNumRec = 0 Then
         ReDim Preserve abLongs(-1)
         ReDim Preserve abShorts(-1)
+        nNumRec = 0
         Exit Sub
       End If
 
