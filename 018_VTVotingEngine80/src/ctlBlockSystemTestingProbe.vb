@@ -61,7 +61,7 @@ Partial Friend Class ctlBlockSystemTestingProbe
 
         If nLookBack <> 0 Then
             'add room for the extra column
-            tdbSystems.Splits(0).DisplayColumns(1).Width = 100
+            tdbSystems.Splits(0).DisplayColumns(2).Width = 100
         End If
 
     End Sub
@@ -75,12 +75,16 @@ Partial Friend Class ctlBlockSystemTestingProbe
         tdbSystems.Splits(0).DisplayColumns(1).OwnerDraw = True
 
         'load the icons from the resource dll
-        oStream = oResources.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource80.Long.ico")
-        ' The stream is left open because an Image read with FromStream needs its stream for as
-        ' long as the image is used.
-        moLongImage = Image.FromStream(oStream)
-        oStream = oResources.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource80.Short.ico")
-        moShortImage = Image.FromStream(oStream)
+        If moLongImage Is Nothing Then
+            oStream = oResources.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource80.Long.ico")
+            ' The stream is left open because an Image read with FromStream needs its stream for as
+            ' long as the image is used.
+            moLongImage = Image.FromStream(oStream)
+        End If
+        If moShortImage Is Nothing Then
+            oStream = oResources.GetType.Assembly.GetManifestResourceStream("VTVotingEngineResource80.Short.ico")
+            moShortImage = Image.FromStream(oStream)
+        End If
 
     End Sub
 
