@@ -222,8 +222,8 @@ Partial Friend Class ctlGAAccuracy
                 MsgBox(TL("The minimum hitrate needs to be a numeric value!"), MsgBoxStyle.Exclamation)
                 Exit Function
             Else
-                ' CInt rounds, so "100.4" passes as 100 while "100.6" becomes 101 and is rejected.
-                Dim nHitRate As Integer = CInt(Trim(txtHitRate.Text))
+                ' The value is rounded, so "100.4" passes as 100 while "100.6" becomes 101 and is rejected.
+                Dim nHitRate As Double = Math.Round(CDbl(Trim(txtHitRate.Text)))
                 ' Hit rate is the only field with an upper and lower bound; hits must only be
                 ' non-negative, and the other fields are only checked for being numeric.
                 If nHitRate < 0 Or nHitRate > 100 Then
@@ -245,9 +245,12 @@ Partial Friend Class ctlGAAccuracy
                 MsgBox(TL("The minimum number of hits needs to be a numeric value!"), MsgBoxStyle.Exclamation)
                 Exit Function
             Else
-                Dim m_nHits As Integer = CInt(Trim(txtHits.Text))
+                Dim m_nHits As Double = Math.Round(CDbl(Trim(txtHits.Text)))
                 If m_nHits < 0 Then
                     MsgBox(TL("The minimum number of hits cannot be negative!"), MsgBoxStyle.Exclamation)
+                    Exit Function
+                ElseIf m_nHits > Integer.MaxValue Then
+                    MsgBox(TL("The minimum number of hits is too large!"), MsgBoxStyle.Exclamation)
                     Exit Function
                 End If
             End If
