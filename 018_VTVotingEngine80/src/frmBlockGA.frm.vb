@@ -218,6 +218,7 @@ Partial Friend Class frmBlockGA
                                              bEnableDisableGenesTab)
             fc.ShowDialog()
             fc.GetValues(mcolGenes, mnCannedSetting, matCannedSettings)
+            fc.Dispose()
       ctlAIEditor1.Initialize(mcolGenes, IO.Path.GetFileNameWithoutExtension(msPath), msVBABaseName & "Gene", True, enuAIType.enuAutomatedStrategyFinder, False, True, False, Nothing)
       ' Push the values returned by the KB editor back into the accuracy control, so both stay in
       ' step.
@@ -366,10 +367,10 @@ Partial Friend Class frmBlockGA
 
         GetSymbolFilterValues(tSymbolFilter)
 
-        ' MaxLength 6 keeps the number within Integer range. IsNumeric accepts decimals and signs,
+        ' A number outside Integer range clears the filter. IsNumeric accepts decimals and signs,
         ' and CInt rounds, so "2.5" gives 2. An empty or non-numeric box clears the filter on
         ' every call.
-        If txtRuleFilter.Text.Trim.Length > 0 And IsNumeric(txtRuleFilter.Text.Trim()) Then
+        If txtRuleFilter.Text.Trim.Length > 0 AndAlso IsNumeric(txtRuleFilter.Text.Trim()) AndAlso Abs(CDbl(txtRuleFilter.Text.Trim())) <= Integer.MaxValue Then
             oGA.FilterRuleNumber = CInt(txtRuleFilter.Text.Trim)
             oGA.FilterRuleNumberEnabled = True
         Else
