@@ -259,7 +259,7 @@ Public Module modMathUtils
             ' The cap of 8 steps stops values with no short decimal form, such as binary
             ' fractions, from looping forever. The 1e-8 threshold absorbs small leftovers. 1.25
             ' gives 2 and 3 gives 0.
-            While nRes < 8 And Math.Abs(fNumber - CSng(Math.Floor(fNumber))) > 0.00000001
+            While nRes < 8 And Math.Abs(CSng(fNumber) - Math.Floor(CSng(fNumber))) > 0.00000001
                 fNumber *= 10
                 nRes += 1
             End While
