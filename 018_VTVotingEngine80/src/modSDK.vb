@@ -740,7 +740,9 @@ Public Module modSDK
 
                     gcolAllIndicators.Remove(oIndicator.Name)
                     gcolAllIndicatorsPath.Remove(asNames(nIndex))
+                    If gcolAllIndicatorObjects.ContainsKey(oIndicator.Name) Then gcolAllIndicatorObjects.Item(oIndicator.Name).Dispose()
                     gcolAllIndicatorObjects.Remove(oIndicator.Name)
+                    oIndicator.Dispose()
 
                 Next nIndex
             End If
