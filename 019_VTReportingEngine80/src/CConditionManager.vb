@@ -199,6 +199,7 @@ Friend Class CConditionManager
         If goDBResults Is Nothing Then Return 0
 
         oRS = goDBResults.OpenRecordset(CONDITION_INFO_TABLE, RecordsetTypeEnum.dbOpenTable, , )
+        Try
         ' The index used to find a condition by its text is "ConditionInfo_SEEK_CONDITIONS".
         oRS.Index = CONDITION_INFO_TABLE + INDEX_SEEK_INFO
         oRS.Seek("=", msCondition)
@@ -222,7 +223,9 @@ Friend Class CConditionManager
 
         End If
 
+        Finally
         oRS.Close()
+        End Try
 
     End Function
 End Class
