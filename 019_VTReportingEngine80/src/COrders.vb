@@ -544,6 +544,7 @@ Public Class COrders
                         End With
                     End If
                 Next
+                oOutStream.Close()
             End If
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, msADOErrDesc)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & msADOErrDesc, False)
@@ -2623,7 +2624,7 @@ Public Class COrders
             Return fHigh
         End If
         'option strategy, go through all bars and calculate total entry
-        fHigh = 0
+        fHigh = Single.MinValue
         For nBar = oOrder.nEntryRec To oOrder.nExitRec
             'calculate price of this bar
             fPriceHigh = 0
@@ -2633,7 +2634,7 @@ Public Class COrders
                 If oOptionLeg.Values(nLegIndex).bMainSymbol Then
                     fPriceHigh += (oDP.High(nBar) * oOptionLeg.Values(nLegIndex).fQuantity)
                 Else
-                    If oOptionContract Is Nothing Then oOptionContract = oDP.OptionData.GetHistOptionContract(oOptionLeg.Values(nLegIndex).oTradeOnSymbolX.sSymbol)
+                    oOptionContract = oDP.OptionData.GetHistOptionContract(oOptionLeg.Values(nLegIndex).oTradeOnSymbolX.sSymbol)
                     fPriceHigh += (oOptionContract.HistHigh(oDP, nBar) * oOptionLeg.Values(nLegIndex).fQuantity)
                 End If
             Next
@@ -2744,7 +2745,7 @@ Public Class COrders
                 If oOptionLeg.Values(nLegIndex).bMainSymbol Then
                     fLowPrice += (oDP.Low(nBar) * oOptionLeg.Values(nLegIndex).fQuantity)
                 Else
-                    If oOptionContract Is Nothing Then oOptionContract = oDP.OptionData.GetHistOptionContract(oOptionLeg.Values(nLegIndex).oTradeOnSymbolX.sSymbol)
+                    oOptionContract = oDP.OptionData.GetHistOptionContract(oOptionLeg.Values(nLegIndex).oTradeOnSymbolX.sSymbol)
                     fLowPrice += (oOptionContract.HistLow(oDP, nBar) * oOptionLeg.Values(nLegIndex).fQuantity)
                 End If
             Next
