@@ -194,8 +194,13 @@ Public Class CPerformanceSummary
         ' Fills the tables for all symbols and shows or prints the report, depending on
         ' bPrint.
         Dim oCrystal As CReportPerformanceSummary
+        Dim oTable As DataTable
 
         oCrystal = New CReportPerformanceSummary()
+
+        For Each oTable In moStats.Tables
+            oTable.Rows.Clear()
+        Next
 
         SetupStrategySummary()
 
@@ -239,6 +244,7 @@ Public Class CPerformanceSummary
 
         frmReport.Initialize(Me, sSymbolList)
         frmReport.ShowDialog()
+        frmReport.Dispose()
     End Sub
 
 
