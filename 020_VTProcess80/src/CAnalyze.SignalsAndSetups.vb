@@ -415,6 +415,7 @@ Partial Public Class CAnalyze
 						sDayOnly = "5"
 						sLowLight = ""
 						sHighLight = ""
+						nCellColorSort = 5
 					End If
 
 					sSetupData = sSetupData & oColumn.Ordinal & "/" & goEasySetupManager.CodeTimeframe(oPeriod.Periodicity, oPeriod.Compression) & "/" & sDayOnly & "/" & sLowLight & "/" & sHighLight & ":"
