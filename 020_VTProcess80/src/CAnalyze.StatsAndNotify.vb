@@ -66,6 +66,7 @@ Partial Public Class CAnalyze
                 ' signals are passed and these arrays stay unallocated.
                 ReDim lDatesGSig(0)
                 ReDim lDates(0)
+                ReDim nSignals(nNumRecs - 1)
                 ReDim nLegalGSigs(nNumRecs - 1)
                 lDatesGSig(0) = groupStats.lGSig
                 lDates(0) = CShort(nNumRecs - 1)
@@ -74,7 +75,7 @@ Partial Public Class CAnalyze
             Else
                 lVoteSignals = 0
             End If
-            oStrategySignals.SetVoteLine(oPeriod.Periodicity, oPeriod.Compression, nNumRecs, lVoteSignals, lDatesGSig, lDates, nSignals, nLegalSigs)
+            oStrategySignals.SetVoteLine(oPeriod.Periodicity, oPeriod.Compression, nNumRecs, lVoteSignals, lDatesGSig, lDates, nSignals, nLegalGSigs)
             oStrategySignals.SetVotedStatistics(oPeriod.Periodicity, oPeriod.Compression, groupStats)
         Else
             ' Without a vote line rebuild, only the group signal and its count are replaced and
@@ -366,9 +367,9 @@ Partial Public Class CAnalyze
             rs = goGlobals.gdbProfile.OpenRecordset(sSQL)
             If rs.EOF Then
                 rs.AddNew()
-                rs.Fields("Symbol").Value = SQLFixup(oDP.Symbol)
-                rs.Fields("Country").Value = SQLFixup(oDP.Country)
-                rs.Fields("Exchange").Value = SQLFixup(oDP.Exchange)
+                rs.Fields("Symbol").Value = oDP.Symbol
+                rs.Fields("Country").Value = oDP.Country
+                rs.Fields("Exchange").Value = oDP.Exchange
                 rs.Fields("SymbolType").Value = oDP.SymbolType
                 rs.Fields("Periodicity").Value = oDP.Periodicity
                 rs.Fields("Compression").Value = oDP.Compression
