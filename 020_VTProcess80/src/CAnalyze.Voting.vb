@@ -44,14 +44,14 @@ Partial Public Class CAnalyze
         ' These early returns happen before Busy is set, so Busy is left as it was.
         If Not goAnalyzeServer.Analyze Or goAnalyzeServer.AnalyzeDisabled Then Return
 
+        Dim oPC As CDP = Nothing
         Try
             '7/10/06 sync analyze, keep it from stupid multithreading messing up the operation.
             goAnalyzeServer.Busy = True
 
-            Dim oPC As CDP
             Dim oDP As CDP
             oDP = moData.DPObject(nPeriodicity, nCompression)
-            ' Every later step reads this copy; it is disposed at DisposeCopy.
+            ' Every later step reads this copy; it is disposed at DisposeCopy, or in Finally on an early exit.
             oPC = oDP.Copy
 
             If bUseOffset = False Then
@@ -82,8 +82,10 @@ UpdateGeometry:
 DisposeCopy:
             ' 7/10/06 sync analyze, keep it from stupid multithreading messing up the operation.  v6.7.40
             oPC.Dispose()
+            oPC = Nothing
 
         Finally
+            If Not oPC Is Nothing Then oPC.Dispose()
             '7/10/06 sync analyze, keep it from stupid multithreading messing up the operation.
             If Not goAnalyzeServer Is Nothing Then goAnalyzeServer.Busy = False
         End Try
@@ -678,6 +680,7 @@ DisposeCopy:
         Try
             ' The previous data reference is freed before a new one is taken.
             If Not (moData Is Nothing) Then goDataServer.FreeReference(moData, Nothing)
+            moData = Nothing
             moData = goDataServer.GetReferenceVT(msSymbol, "", msCountry, msExchange, sGroup, mnSymbolType, False, False, Nothing)
 
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, nativeExceptionInfo)
