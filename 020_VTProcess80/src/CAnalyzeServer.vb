@@ -966,6 +966,7 @@ Partial Public Class CAnalyzeServer
         tVoteInfo = New TypeVoteInformation
 
         oThis = GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
+        Try
 
         oScan = oServerScans.GetReference(sList, sSymbol, "", sCountry, sExchange, sGroup, nSymbolType)
         ' The offset comes from goTransform at run time, not from the request.
@@ -980,9 +981,11 @@ Partial Public Class CAnalyzeServer
             Next
         End If
 		
-		Call oServerScans.FreeReference(oScan)
+        Finally
+		If Not (oScan Is Nothing) Then Call oServerScans.FreeReference(oScan)
 		
         Call goAnalyzeServer.FreeReference(oThis, Nothing)
+        End Try
 	End Sub
 	
 	''' <summary>
@@ -1006,7 +1009,7 @@ Partial Public Class CAnalyzeServer
                 ThreadPaused = True
                 Call moVoteLock.AcquireWriterLock(TIMEOUT)
                 Try
-                    bMatch = (msKeyCurrentAnalysis = CProcessUtils.Key(typVoteInfo.sSymbol, typVoteInfo.sCountry, typVoteInfo.sExchange, typVoteInfo.nSymbolType))
+                    bMatch = bExcuteOnNewThreadIfNecessary AndAlso (msKeyCurrentAnalysis = CProcessUtils.Key(sSymbol, sCountry, sExchange, nSymbolType))
                 Finally
                     Call moVoteLock.ReleaseWriterLock()
                 End Try
@@ -1056,19 +1059,22 @@ Partial Public Class CAnalyzeServer
                     If (oData Is Nothing) Then
                         Exit Sub
                     Else
+                        Try
                         oAnalyze = goAnalyzeServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, Nothing)
 
                         oScan = oServerScans.GetReference(sList, sSymbol, "", sCountry, sExchange, sGroup, nSymbolType)
 
                         Call oAnalyze.RefreshSignals(goVote, oData, oScan, nPeriodicity, nCompression, nPatternPower, bUseOffset, dOffset, bRunPatterns, bRunStrategies)
 
+                        Finally
                         ' References are released in reverse order of acquisition: scan, then
                         ' analysis, then data.
-                        Call oServerScans.FreeReference(oScan)
+                        If Not (oScan Is Nothing) Then Call oServerScans.FreeReference(oScan)
 
-                        Call goAnalyzeServer.FreeReference(oAnalyze, Nothing)
+                        If Not (oAnalyze Is Nothing) Then Call goAnalyzeServer.FreeReference(oAnalyze, Nothing)
 
                         Call goDataServer.FreeReference(oData, Nothing)
+                        End Try
 
                     End If
                 End If
