@@ -80,9 +80,9 @@ Public Class CDPMgr
         ' back as Nothing.
         Dim oTmp As CRTData = Nothing
 
-        ' bKeepReference is False here, so on the paths that take a data-server reference, GetDP
-        ' frees that reference before returning.
-        oRet = GetDP(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, nPeriodicity, nCompression, bUselDP, False, oTmp)
+        ' bKeepReference is True here, so the data-server reference stays with the caller, who
+        ' frees it through FreeDataReference.
+        oRet = GetDP(sSymbol, sCountry, sExchange, nSymbolType, tDPSymbol, nPeriodicity, nCompression, bUselDP, True, oTmp)
         If oTmp Is Nothing Then
             oData = Nothing
         Else
@@ -448,7 +448,7 @@ EXIT_FUNCTION:
             ' reference, the live DP is returned.
             If bKeepReference = False Then
                 'Return a copy and free reference
-                GetDP = oData.DPObject(nPeriodicity, nCompression).Copy
+                If GetDP IsNot Nothing Then GetDP = GetDP.Copy
                 goDataServer.FreeReferenceEx(oData)
             Else
                 GetDP = oData.DPObject(nPeriodicity, nCompression)
