@@ -172,7 +172,7 @@ Partial Public Class CRTData
 
            Try
                i = GetPCIndex(nPeriodicity, nCompression)
-               RequestIntradayDataByIndex(i)
+               If i >= 0 Then RequestIntradayDataByIndex(i)
 
            Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeError)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & _
