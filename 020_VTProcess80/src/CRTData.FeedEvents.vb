@@ -335,6 +335,7 @@ Partial Public Class CRTData
             sMsg = sMsg & ", Original Value - " & fOrigValue.ToString
             sMsg = sMsg & ", Streamed Timestamp - " & dTimestamp.ToString
             sMsg = sMsg & ", Streamed Value - " & fNewValue.ToString
+            modOTError.Log(sMsg)
             Return True
         End If
 
@@ -359,6 +360,8 @@ Partial Public Class CRTData
         Dim bTimeChanged As Boolean
         Dim bSizeValid As Boolean
         Dim fPrevLast As Double
+        Dim dPrevTradeTime As Date
+        Dim dNewTradeTime As Date
         Dim fStart As Single
         Dim nMask As Integer
         Dim bNewTrade As Boolean
@@ -431,6 +434,7 @@ Partial Public Class CRTData
                 Case enuField.otdfldAskExchange
                     msFieldAskExchange = CStr(varrValues(nIndex))
                 Case enuField.otdfldTradeTime
+                    dPrevTradeTime = mdFieldTradeTime
                     mdFieldTradeTime = CDate(varrValues(nIndex))
                     bTimeChanged = True
                 Case enuField.otdfldBidIndicator
@@ -450,7 +454,10 @@ Partial Public Class CRTData
             If modMain.gtsDebugRealTime.TraceInfo AndAlso fPrevLast <> 0 Then
                 ' This check runs only with real-time tracing on and a nonzero previous price; its
                 ' result does not affect how the trade is stored.
-                IsBadTick(mdFieldTradeTime, mfFieldLast, fPrevLast, enuField.otdfldLast)
+                dNewTradeTime = mdFieldTradeTime
+                mdFieldTradeTime = dPrevTradeTime
+                IsBadTick(dNewTradeTime, fPrevLast, mfFieldLast, enuField.otdfldLast)
+                mdFieldTradeTime = dNewTradeTime
             End If
             AddTrades()
         End If
