@@ -520,9 +520,10 @@ Partial Public Class CRTData
       If oDpD.SymbolType = enuSymbolType.Currency OrElse oDpD.SymbolType = enuSymbolType.Equity Then
 
          oDP1D = oDpD.PairDP1
+         oDP2D = oDpD.PairDP2
+         If (oDP1D Is Nothing) OrElse (oDP2D Is Nothing) Then Exit Sub
          oDataSvr = goDataServer.GetReference(oDP1D.Symbol, oDP1D.Country, oDP1D.Exchange, oDP1D.SymbolType, Nothing)
          oDP1W = oDataSvr.DPObject(oDPW.Periodicity, oDPW.Compression)
-         oDP2D = oDpD.PairDP2
          ' The reference is released right after the weekly DP is taken from it.
          goDataServer.FreeReference(oDataSvr, Nothing)
 
