@@ -39,7 +39,7 @@ Partial Public Class CRTData
 		Dim bLoadPending As Boolean
 		Dim bNotifyForming As Boolean
 		Dim bNotifyForming2 As Boolean
-		Dim bDataSaved As Boolean
+		Dim bDataSaved As Boolean = True
 		Dim j As Integer
 		Dim lNumRecOrig As Integer
 
@@ -60,6 +60,9 @@ Partial Public Class CRTData
 				' The record count is taken before ticks are applied so a new bar can be told
 				' apart from an update to the forming bar.
 				lNumRecOrig = maryPCS(i).oDP.NumRec
+				j = -1
+				bNotifyForming = False
+				bNotifyForming2 = False
 
 				'*****************************************************************************
 				'Write any new ticks to data array
@@ -615,6 +618,7 @@ Partial Public Class CRTData
 					If maryPCS(i).bDataSavedUpToDate = False Then
 						If maryPCS(i).nTicks > 0 Then
 							lReturn = maryPCS(i).oDP.ProcessTicks(maryPCS(i).adTimes, maryPCS(i).afPrices, maryPCS(i).afVolume, maryPCS(i).nTicks)
+							maryPCS(i).nTicks = 0
 						End If
 
 						If maryPCS(i).oDP.NumRec > 0 Then
