@@ -480,11 +480,11 @@ Partial Public Class CRTData
 
 			If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.PromptCurrentStockPrice Then
 				If bReversed Then
-					fOpen = oRd1.Open(nDate1) * fP1 / oRd2.Open(nDate2) * fP2
-					fClose = oRd1.Close(nDate1) * fP1 / oRd2.Close(nDate2) * fP2
+					fOpen = oRd1.Open(nDate1) * fP1 / (oRd2.Open(nDate2) * fP2)
+					fClose = oRd1.Close(nDate1) * fP1 / (oRd2.Close(nDate2) * fP2)
 				Else
-					fOpen = oRd2.Open(nDate2) * fP2 / oRd1.Open(nDate1) * fP1
-					fClose = oRd2.Close(nDate2) * fP2 / oRd1.Close(nDate1) * fP1
+					fOpen = oRd2.Open(nDate2) * fP2 / (oRd1.Open(nDate1) * fP1)
+					fClose = oRd2.Close(nDate2) * fP2 / (oRd1.Close(nDate1) * fP1)
 				End If
 			Else
 				If mtRatioSettings.UseDetrend OrElse (mtRatioSettings.RatioType = enuPairRatioDateType.SetDateManually) Then
