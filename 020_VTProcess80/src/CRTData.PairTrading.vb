@@ -172,11 +172,11 @@ Partial Public Class CRTData
                     If bEODFutures Then
                         If oDP1.Date(lIndex1).Date <> oDP2.Date(lIndex2).Date Then
                             If oDP1.Date(lIndex1).Date < oDP2.Date(lIndex2).Date Then
-                                While oDP1.Date(lIndex1).Date < oDP2.Date(lIndex2).Date AndAlso lIndex1 <= lEndRecord1
+                                While lIndex1 <= lEndRecord1 AndAlso oDP1.Date(lIndex1).Date < oDP2.Date(lIndex2).Date
                                     lIndex1 += 1
                                 End While
                             Else
-                                While oDP1.Date(lIndex1).Date > oDP2.Date(lIndex2).Date AndAlso lIndex2 <= lEndRecord2
+                                While lIndex2 <= lEndRecord2 AndAlso oDP1.Date(lIndex1).Date > oDP2.Date(lIndex2).Date
                                     lIndex2 += 1
                                 End While
                             End If
@@ -184,15 +184,22 @@ Partial Public Class CRTData
                     Else
                         If oDP1.Date(lIndex1) <> oDP2.Date(lIndex2) Then
                             If oDP1.Date(lIndex1) < oDP2.Date(lIndex2) Then
-                                While oDP1.Date(lIndex1) < oDP2.Date(lIndex2) AndAlso lIndex1 <= lEndRecord1
+                                While lIndex1 <= lEndRecord1 AndAlso oDP1.Date(lIndex1) < oDP2.Date(lIndex2)
                                     lIndex1 += 1
                                 End While
                             Else
-                                While oDP1.Date(lIndex1) > oDP2.Date(lIndex2) AndAlso lIndex2 <= lEndRecord2
+                                While lIndex2 <= lEndRecord2 AndAlso oDP1.Date(lIndex1) > oDP2.Date(lIndex2)
                                     lIndex2 += 1
                                 End While
                             End If
                         End If
+                    End If
+
+                    If lIndex1 > lEndRecord1 OrElse lIndex2 > lEndRecord2 Then Exit Do
+                    If bEODFutures Then
+                        If oDP1.Date(lIndex1).Date <> oDP2.Date(lIndex2).Date Then Continue Do
+                    ElseIf oDP1.Date(lIndex1) <> oDP2.Date(lIndex2) Then
+                        Continue Do
                     End If
 
                     If lDataIndex < oDPRef.NumRec Then
@@ -200,11 +207,11 @@ Partial Public Class CRTData
                             adCalDate(lDataIndex) = oDP1.Date(lIndex1)
 
                             If bIsSymTrade1 Then
-                                afMainOpen(lDataIndex) = oDP1.Open(lIndex1) * fPriceFactor1 / oDP2.Open(lIndex2) * fPriceFactor2
-                                afMainClose(lDataIndex) = oDP1.Close(lIndex1) * fPriceFactor1 / oDP2.Close(lIndex2) * fPriceFactor2
+                                afMainOpen(lDataIndex) = oDP1.Open(lIndex1) * fPriceFactor1 / (oDP2.Open(lIndex2) * fPriceFactor2)
+                                afMainClose(lDataIndex) = oDP1.Close(lIndex1) * fPriceFactor1 / (oDP2.Close(lIndex2) * fPriceFactor2)
                             Else
-                                afMainOpen(lDataIndex) = oDP2.Open(lIndex2) * fPriceFactor2 / oDP1.Open(lIndex1) * fPriceFactor1
-                                afMainClose(lDataIndex) = oDP2.Close(lIndex2) * fPriceFactor2 / oDP1.Close(lIndex1) * fPriceFactor1
+                                afMainOpen(lDataIndex) = oDP2.Open(lIndex2) * fPriceFactor2 / (oDP1.Open(lIndex1) * fPriceFactor1)
+                                afMainClose(lDataIndex) = oDP2.Close(lIndex2) * fPriceFactor2 / (oDP1.Close(lIndex1) * fPriceFactor1)
                             End If
                             ' A derived bar has only an open and a close; high and low are just
                             ' the larger and smaller of those two.
@@ -351,8 +358,9 @@ Partial Public Class CRTData
                 ReDim afRatio(nDpSize - 1)
             End If
 
-            ' The detrend and dynamic ratio calculation runs only for the dynamic ratio type.
-            If tRatioSettings.RatioType = enuPairRatioDateType.Dynamic Then
+            ' The detrend and dynamic ratio calculation runs for the dynamic ratio type or when
+            ' detrend is on.
+            If tRatioSettings.RatioType = enuPairRatioDateType.Dynamic OrElse tRatioSettings.UseDetrend = True Then
                 DetrendOrDynamicCalculation(oDp1, oDP2, oDpRef, dStartDate, dEndDate, tRatioSettings.RatioLookbackPeriod, tRatioSettings.DetrendPeriod, _
                     tRatioSettings.RatioMethod, tRatioSettings.RatioType, fRatio, tRatioSettings.UseDetrend, afRatio)
             End If
