@@ -237,6 +237,7 @@ Imports VTBase80
                             nSymbolType = manSymbolTypes(i)
                         End If
                         LookupDBSymbol = True
+                        rs.Close()
                         Exit Function
                     Else
                         rs.Close()
@@ -467,8 +468,9 @@ Imports VTBase80
                 If mbInDatabase Or mbInFocusList Then
                     If (manSymbolTypes(i) = enuSymbolType.FuturesRT) Or (manSymbolTypes(i) = enuSymbolType.Forex) Then
                         ' For futures and forex, the type found is replaced by the stored
-                        ' FutureSubType.
+                        ' FutureSubType. A null FutureSubType keeps the table's own type.
                         mnSymbolType = GetDBFieldShort("FutureSubType")
+                        If mnSymbolType = 0 Then mnSymbolType = manSymbolTypes(i)
                     End If
                     FindSymbol = True
                     Exit Function
@@ -1455,7 +1457,7 @@ Imports VTBase80
             End If
             If mdCurrencyRate = 0 Then
                 'Try the other way around...
-                sXRate = sCommodity.Substring(0, 3) & sGlobalCurrency
+                sXRate = sCommodity.Substring(3, 3) & sGlobalCurrency
                 If goWorld.FindSymbolEx(sXRate, sMainExchange, sExchange, sCountry, sTable, sExchangeAll, nSymbolType) Then
                     tpc = CType(goDataServer.GetReferenceVT(sXRate, _
                                                             sExchange, _
@@ -1599,6 +1601,10 @@ Imports VTBase80
             msExchange = sExchange
             mnSymbolType = nSymbolType
             mbInDatabase = False
+            If mrsDatabase IsNot Nothing Then
+                mrsDatabase.Close()
+                mrsDatabase = Nothing
+            End If
 
             ' Custom groups are never looked up, so mbInDatabase stays False for them.
             If nSymbolType <> enuSymbolType.CustomGroup Then
