@@ -302,6 +302,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Else
                   mafEquity = CType(CopyArray(afData), Single())
                End If
+               mnNumRec = mafEquity.Length
             Case 2
                If afData Is Nothing Then
                   ReDim mafPercentInvested(-1)
@@ -586,6 +587,7 @@ Public NotInheritable Class CCalc_EquityCurve
                Else
                   madDateRange = CType(CopyArray(adData), Date())
                End If
+               mnNumRec = madDateRange.Length
             Case Else : Err.Raise(-2147467263)
          End Select
 
