@@ -696,7 +696,7 @@ Public NotInheritable Class CCalc_SeasonalityModule
             Next nYear
 
             'and for the current year
-            ReDim mafSeasonalityYear(afScale.Length - 1)
+            ReDim mafSeasonalityYear(nYearMax - 1)
             ' The typical year starts again from 1. It holds one value per bar position, so its
             ' length is the bar count of the longest year, not the length of the data.
             fVal = 1
