@@ -69,7 +69,7 @@ Partial Public Class mdiMain
                 ' Each non-empty row must itself be a whole description|pattern pair, for the same
                 ' reason.
                 CommonDialog1Open.Filter = CommonDialog1Open.Filter & "|" & sFilterRow
-                CommonDialog1Save.Filter = CommonDialog1Open.Filter & "|" & sFilterRow
+                CommonDialog1Save.Filter = CommonDialog1Save.Filter & "|" & sFilterRow
             Next
 
             ' FilterIndex counts from 1, so 2 selects the second pair built above, the
