@@ -640,6 +640,8 @@ Partial Public Class mdiMain
         sProfiles = IO.Directory.GetFiles(AppPath & "\PROFILES", "*.vtp", IO.SearchOption.TopDirectoryOnly)
         If sProfiles Is Nothing OrElse sProfiles.Length = 0 Then
             mnuPopupLeadingIndicatorAddClocks.Enabled = False
+        Else
+            mnuPopupLeadingIndicatorAddClocks.Enabled = True
         End If
         For nCount = 0 To sProfiles.Length - 1
             oItem = mnuPopupLeadingIndicatorAddClocks.DropDownItems.Add(System.IO.Path.GetFileNameWithoutExtension(sProfiles(nCount)))
