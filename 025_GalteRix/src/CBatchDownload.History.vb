@@ -199,6 +199,8 @@ Partial Public Class CBatchDownload
 		Dim oConn As CGatewayConn
 		Dim bAnySuccess As Boolean
 		Dim oDistribConn As CDistributionConn
+		Dim bGatewayConnected As Boolean
+		Dim bDistribOpen As Boolean
 		Dim dFileDate() As Double
 		Dim oLoadResult As CGatewayConn.CLoginResult
 
@@ -340,6 +342,7 @@ Partial Public Class CBatchDownload
 
 			'Connect
 			oConn.Connect(enuDataMode.enuEODBatch, sUserID, sPassWord, TimeSpan.FromSeconds(nTimeOut), oLoadResult)
+			bGatewayConnected = True
 
 			goDBCD.InitializeStatus(AddressOf OnFileStatus, AddressOf OnFileProgress, AddressOf ProcessIsCancelled)
 
@@ -368,6 +371,7 @@ Partial Public Class CBatchDownload
 			' When msDebugSymbol is set, no symbol type is downloaded and the distribution
 			' connection is not disconnected.
 			If msDebugSymbol.Length = 0 Then
+				bDistribOpen = True
 				For nTemp = 0 To mnNumSymbolTypes - 1
 					modOTError.Log("DownloadBatch: Start Symbol Type " & CStr(manSymbolType(nTemp)))
 					If manSymbolType(nTemp) <> -1 Then
@@ -454,6 +458,7 @@ Partial Public Class CBatchDownload
 				modOTError.TraceInfo("Disconnecting from the distribution server...")
 
 				oDistribConn.Disconnect(True)
+				bDistribOpen = False
 				modOTError.TraceInfo("Disconnect from the distribution server completed.")
 
 			End If
@@ -461,6 +466,7 @@ Partial Public Class CBatchDownload
 			modOTError.TraceInfo("Disconnecting from the gateway server...")
 
 			oConn.Disconnect()
+			bGatewayConnected = False
 			modOTError.TraceInfo("Disconnect from the gateway server completed.")
 
 			' A not-entitled failure keeps its CNSException type so callers can tell it apart from
@@ -537,6 +543,12 @@ Partial Public Class CBatchDownload
 		Finally
 			If Not oMutex Is Nothing Then
 				oMutex.ReleaseMutex()
+			End If
+			If bDistribOpen Then
+				oDistribConn.Disconnect(True)
+			End If
+			If bGatewayConnected Then
+				oConn.Disconnect()
 			End If
 		End Try
 
