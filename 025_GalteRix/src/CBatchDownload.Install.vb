@@ -302,7 +302,7 @@ Partial Public Class CBatchDownload
             oInet.Dispose()
         End Try
 
-        Return Not mbUserAbort
+        Return Not mbUserAbort AndAlso oStatus.Complete AndAlso Not oStatus.Canceled
     End Function
     Private Sub DownloadProgress(ByVal sender As Object, ByVal e As System.Net.DownloadProgressChangedEventArgs)
         Dim sNativeEx As String = String.Empty
@@ -319,8 +319,8 @@ Partial Public Class CBatchDownload
         Dim sNativeEx As String = String.Empty
         Try
             Dim oStatus As CDownloadStatus = CType(e.UserState, CDownloadStatus)
+            oStatus.Canceled = e.Cancelled OrElse e.Error IsNot Nothing
             oStatus.Complete = True
-            oStatus.Canceled = e.Cancelled
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeEx)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeEx, True)
         End Try
