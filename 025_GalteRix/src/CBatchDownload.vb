@@ -296,10 +296,10 @@ ehExit:
 
 		oProxySettings.Load(oIni, INISECTIONPROXY)
 		oProxySettings.EditSettings(oIni, INISECTIONPROXY)
-		oIni.Dispose()
 
 
 ExitProc:
+		If oIni IsNot Nothing Then oIni.Dispose()
 		Exit Sub
 
 ehExit:
