@@ -48,8 +48,7 @@ Public Class CCustomGroup
 
     End Sub
     ''' <summary>
-    ''' Only the file name is stored; msPath keeps whatever it held before, and Rename combines with
-    ''' that value.
+    ''' The file name is stored and msPath is taken from its directory, which Rename combines with.
     ''' </summary>
     Public Sub Initialize(ByVal sFileName As String)
         Const sPROC As String = "Initialize()"
@@ -58,6 +57,7 @@ Public Class CCustomGroup
         Try
 
             msFileName = sFileName
+            msPath = Path.GetDirectoryName(sFileName)
             ' The result of ParseFileName is not checked; if it throws, msSymbol and msName keep
             ' their previous values.
             CCustomGroup.ParseFileName(sFileName, msSymbol, msName)
