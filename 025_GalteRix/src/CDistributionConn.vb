@@ -88,7 +88,13 @@ Public Class CDistributionConn
 
 		moConnection.Connect()
 
-		Login()
+		Try
+			Login()
+		Catch
+			moConnection.Disconnect()
+			moConnection = Nothing
+			Throw
+		End Try
 
 		Return True
 
@@ -97,7 +103,13 @@ Public Class CDistributionConn
 	Public Sub Disconnect(ByVal bAbort As Boolean)
 
 		SyncLock (moConnectSemaphore)
-			If mbConnected = False Then Exit Sub
+			If mbConnected = False Then
+				If Not moConnection Is Nothing Then
+					moConnection.Disconnect()
+					moConnection = Nothing
+				End If
+				Exit Sub
+			End If
 		End SyncLock
 
 		If bAbort = True AndAlso Not AbortConnect() Then
@@ -1013,7 +1025,7 @@ Public Class CDistributionConn
 		moConnection.QueueOutput(oOutput)
 		moConnection.FlushOutput()
 
-		GetInput(moConnection, mnTimeout, moHistThread, oInput)
+		GetInput(moConnection, mnTimeout, moOptionableHistThread, oInput)
 
 		If oInput.Type = 1 Then
 
@@ -1287,11 +1299,7 @@ Public Class CDistributionConn
 
 	Private Function GetException(ByVal e As Exception) As Exception
 
-		If TypeOf e Is CNSException Then
-			Return New Exception(msHost & ": " & e.Message, e)
-		Else
-			Return New CNSException(msHost & ": " & e.Message, e)
-		End If
+		Return New CNSException(msHost & ": " & e.Message, e)
 
 	End Function
 
