@@ -129,6 +129,7 @@ Partial Public Class COmniScans
 
             ' Terminate acts only after a successful Initialize.
             If Not mbInitialized Then Exit Sub
+            mbInitialized = False
             modDataGlobal.TerminateOmniScans()
 
         Catch e As Exception When FilterNativeException(IntPtr.Zero, sAddlInfo)
