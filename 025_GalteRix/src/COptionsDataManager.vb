@@ -77,7 +77,9 @@ Partial Public Class COptionsDataManager
             Else
                 'options
                 Dim oDb As CClientDatabase = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOptions)
-                If oDb.DatabaseVersion < moDbVersionRequired Then
+                If oDb Is Nothing Then
+                    modOTError.Log("Options database not installed")
+                ElseIf oDb.DatabaseVersion < moDbVersionRequired Then
                     modOTError.Log("Incorrent version for options database: installed={0}, required={1}", oDb.DatabaseVersion.ToString, moDbVersionRequired.ToString)
                 End If
             End If
@@ -186,7 +188,12 @@ Partial Public Class COptionsDataManager
 
             'add to cache
             SyncLock maoOptionData
-                maoOptionData.Add(sSymbol, oRet)
+                Dim oCached As COptionable = Nothing
+                If maoOptionData.TryGetValue(sSymbol, oCached) Then
+                    oRet = oCached
+                Else
+                    maoOptionData.Add(sSymbol, oRet)
+                End If
             End SyncLock
 
             'return success
@@ -366,7 +373,7 @@ Partial Public Class COptionsDataManager
             Dim oDB As CClientDatabase
 
             If goSecurity.AuthorizedOptionsModule2 Then
-                oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuSymbolTypeOptionableV2)
+                oDB = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOptionableV2)
                 If oDB Is Nothing OrElse oDB.DatabaseVersion < moDbVersionUnderlying Then
                     oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuSymbolTypeOptions)
                 End If
