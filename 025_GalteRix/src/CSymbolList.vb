@@ -1283,8 +1283,8 @@ Partial Public Class CSymbolList
     ' --------------------------------------------------------------------------------------------------------------
     Public Function Compile(ByRef sErrors As String, ByVal nCurrentRuleIndex As Integer, ByRef bCurrentRuleFailed As Boolean, ByRef bSortRuleFailed As Boolean) As Boolean
         ' Writes one formula file per technical or quote-based rule, plus one for a technical sort
-        ' rule. It parses the other rules as script, then compiles the formula files. Success is
-        ' judged only by sErrors being empty after ReformatErrors.
+        ' rule. It parses the other rules as script, then compiles the formula files. Success
+        ' needs every script parse to pass and sErrors to be empty after ReformatErrors.
         Dim sReturn As String = String.Empty
         Try
             Dim bOK As Boolean = True
@@ -1364,7 +1364,7 @@ Partial Public Class CSymbolList
                 End If
             End If
 
-            Compile = (sErrors Is Nothing OrElse sErrors.Length = 0)
+            Compile = bOK AndAlso (sErrors Is Nothing OrElse sErrors.Length = 0)
         Catch ex As Exception When FilterNativeException(IntPtr.Zero, sReturn) : LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sReturn, False)
 
         End Try
