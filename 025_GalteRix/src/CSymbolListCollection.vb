@@ -80,6 +80,7 @@ Inherits CollectionBase
       Dim sNativeInfo As String = String.Empty
       Try
          List.Insert(index, oSymbolList)
+         Insert = True
       Catch ex As Exception When VTBase80.modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
          VTBase80.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
