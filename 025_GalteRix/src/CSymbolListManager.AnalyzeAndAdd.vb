@@ -43,7 +43,7 @@ Partial Public Class CSymbolListManager
             End If
 
             If Not oCustomGroup Is Nothing Then
-                sSQL = oSourceList.SQLText & " AND NOT ([FocusList].[StaticLists]" & _
+                sSQL = "(" & oSourceList.SQLText & ") AND NOT ([FocusList].[StaticLists]" & _
                     " LIKE '*|" & oDestList.ListID & "|*')"
 
                 ' Custom-group symbols are gathered before the UPDATE below. Once the destination
@@ -363,7 +363,7 @@ Partial Public Class CSymbolListManager
 
             ' ListId is written unquoted, so it must be numeric text. The date goes through
             ' DateFormatToUS because Jet reads dates in SQL text in US order.
-            sSQL = String.Format("UPDATE [Lists] SET [LastCalculated]='{0}' WHERE [ListId]={1}", DateFormatToUS(dLastCalculated), oList.ListID)
+            sSQL = String.Format("UPDATE [Lists] SET [LastCalculated]=#{0}# WHERE [ListId]={1}", DateFormatToUS(dLastCalculated), oList.ListID)
             DAOSystemLists.Execute(sSQL)
 
         Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNative)
