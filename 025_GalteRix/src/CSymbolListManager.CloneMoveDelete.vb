@@ -125,16 +125,15 @@ Partial Public Class CSymbolListManager
                 .ParentListID = .ListID
                 LoadOmniScript(.Script, oNewList, False)
 
-                oFolder.Lists.AddList(oNewList)
-
                 ' The -1 values are Jet's True and match the flags set above. TotalCount takes the
                 ' source list's count.
                 sSQL = String.Format("INSERT INTO {0} ([ListID],[FolderID],[FolderLookupID],[ParentListID],[ListName],[Description],[IsEditable],[IsViewable],[IsDeletable],[IsAnalyzed],[IsAlwaysAnalyzed],[IsQueryBased],[BasedOn],[TotalCount],[Periodicity],[Compression],[LastEdited],[SQLText],[Script]) VALUES ({1},{2},0,{1},'{3}','{3}',-1,-1,-1,-1,0,{4},'{5}',{6},{7},{8},#{9}#,'{10}','{11}')",
                             msSQLSymbolListTable, .ListID, .FolderID, VTUtility80.modDBUtils.SQLFixup(.ListName), .IsQueryBased, .BasedOn, .Count, CInt(.Periodicity), .Compression, VTUtility80.modDBUtils.DateFormatToUS(Now), VTUtility80.modDBUtils.SQLFixup(.SQLText), VTUtility80.modDBUtils.SQLFixup(.Script))
             End With
 
-            ' The target database is chosen by the source list's type, not by nNewListType.
-            If UpdateDBWithListInfo(sSQL, oSymbolList.ListType) Then
+            ' The target database is chosen by the clone's type, nNewListType.
+            If UpdateDBWithListInfo(sSQL, nNewListType) Then
+                oFolder.Lists.AddList(oNewList)
                 AddListDBField(oNewList, True)
                 ' AddListDBField runs first because this UPDATE writes into the clone's own column
                 ' in the Symbols table, so that column has to be in place.
@@ -178,10 +177,9 @@ Partial Public Class CSymbolListManager
                 Return False
             End If
 
-            If oOriFolder.Lists.Contains(oSymbolList) Then oOriFolder.Lists.Remove(oSymbolList)
-            If Not oNewFolder.Lists.Contains(oSymbolList) Then oNewFolder.Lists.AddList(oSymbolList)
-
             If UpdateDBWithListInfo(sSQL, oSymbolList.ListType) Then
+                If oOriFolder.Lists.Contains(oSymbolList) Then oOriFolder.Lists.Remove(oSymbolList)
+                If Not oNewFolder.Lists.Contains(oSymbolList) Then oNewFolder.Lists.AddList(oSymbolList)
                 ' FolderID changes only after the database row has been updated.
                 oSymbolList.FolderID = sNewFolderID
                 Return True
@@ -275,11 +273,15 @@ Partial Public Class CSymbolListManager
             For Each oFolder In Folders
                 ' Custom folders have negative IDs. CInt throws if a FolderID is not numeric.
                 If CInt(oFolder.FolderID) < 0 Then
+                    Dim oToDelete As New List(Of CSymbolList)
                     For Each oList In oFolder.Lists
                         If oList.ListType = enuListType.enuCustomList Then
-                            ' This is the prompting overload, so the user confirms each list.
-                            DeleteList(oList)
+                            oToDelete.Add(oList)
                         End If
+                    Next
+                    For Each oList In oToDelete
+                        ' This is the silent overload, so no prompt is shown per list.
+                        DeleteList(oList, True)
                     Next
                 End If
             Next
