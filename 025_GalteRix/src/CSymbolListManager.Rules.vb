@@ -332,6 +332,7 @@ Partial Public Class CSymbolListManager
 		Dim sNativeExceptionInfo As String = String.Empty
 		Try
 			oSymbolList.CriteriaRules.Add(oCriteriaRule)
+			Return UpdateOmniScript(oSymbolList)
 		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeExceptionInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeExceptionInfo, False)
 		End Try
@@ -383,7 +384,9 @@ Partial Public Class CSymbolListManager
 					oRule = oSymbolList.CriteriaRules.Item(nIndex)
 					oSymbolList.CriteriaRules.RemoveAt(nIndex)
 					oSymbolList.CriteriaRules.Insert(nIndex - 1, oRule)
-					Return UpdateOmniScript(oSymbolList)
+					If UpdateOmniScript(oSymbolList) Then Return True
+					oSymbolList.CriteriaRules.RemoveAt(nIndex - 1)
+					oSymbolList.CriteriaRules.Insert(nIndex, oRule)
 				End If
 			End If
 
@@ -405,7 +408,9 @@ Partial Public Class CSymbolListManager
 					oRule = oSymbolList.CriteriaRules.Item(nIndex)
 					oSymbolList.CriteriaRules.RemoveAt(nIndex)
 					oSymbolList.CriteriaRules.Insert(nIndex + 1, oRule)
-					Return UpdateOmniScript(oSymbolList)
+					If UpdateOmniScript(oSymbolList) Then Return True
+					oSymbolList.CriteriaRules.RemoveAt(nIndex + 1)
+					oSymbolList.CriteriaRules.Insert(nIndex, oRule)
 				End If
 			End If
 
