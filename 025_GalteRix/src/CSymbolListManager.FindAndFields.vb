@@ -487,16 +487,16 @@ End Function
 
         Try
 
-            ' Fix truncates toward zero, so 2.25 gives point 2 and fraction 0.25. Both values are
-            ' taken from decValue before the 0 to 100 bounds below are applied.
-            iPoint = Fix(decValue)
-            decFraction = decValue - Fix(decValue)
-
             If decValue < 0 Then
                 decValue = 0
             ElseIf decValue > 100 Then
                 decValue = 100
             End If
+
+            ' Fix truncates toward zero, so 2.25 gives point 2 and fraction 0.25. Both values are
+            ' taken from decValue after the 0 to 100 bounds above are applied.
+            iPoint = Fix(decValue)
+            decFraction = decValue - Fix(decValue)
 
             ' A fractional position reads adDataPoints(iPoint + 1), so the array must hold one
             ' point past the truncated index.
@@ -506,7 +506,7 @@ End Function
                 ' The result moves from the base point toward the next point by the fraction. For
                 ' example, points(2) = 10 and points(3) = 14 with value 2.25 give 10 + 4 * 0.25 =
                 ' 11.
-                dblBaseValue = dblBaseValue + (Math.Abs(dBlendedValue - dblBaseValue) * decFraction)
+                dblBaseValue = dblBaseValue + ((dBlendedValue - dblBaseValue) * decFraction)
                 GetDataPointValue = Math.Round(dblBaseValue, 3)
             Else
                 GetDataPointValue = Math.Round(adDataPoints(iPoint), 3)
