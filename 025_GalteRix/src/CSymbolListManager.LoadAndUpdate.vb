@@ -252,7 +252,7 @@ Partial Public Class CSymbolListManager
 	End Function
 	Private Function GetNewID(ByVal bForList As Boolean, ByVal nListType As enuListType) As Integer
 
-		Dim rs As DAO.Recordset
+		Dim rs As DAO.Recordset = Nothing
 		Dim db As DAO.Database
 		Dim sSQLString As String
 
@@ -270,6 +270,7 @@ Partial Public Class CSymbolListManager
 											CStr(IIf(bForList, "ListID", "FolderID")), _
 											CStr(IIf(bForList, msSQLSymbolListTable, msSQLSymbolFolderTable)))
 
+		Try
 		Select Case nListType
 			Case enuListType.enuCustomList, enuListType.enuPairTrader
 				' for custom lists, service & pair trader lists, get the minimum ListID
@@ -329,6 +330,9 @@ Partial Public Class CSymbolListManager
 
 				End If
 		End Select
+		Finally
+			If Not rs Is Nothing Then rs.Close()
+		End Try
 
 	End Function
 	Private Function GetNewID_DAO(ByVal bForList As Boolean, ByVal nListType As enuListType) As Integer
