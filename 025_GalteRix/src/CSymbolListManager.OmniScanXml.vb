@@ -477,9 +477,9 @@ Partial Public Class CSymbolListManager
 
 		Dim oFolder As New CSymbolListFolder(FindNewFolderName(Folders, GetXMLValue(oFolderNode, "@folderName")))
 
-		oFolder.IsViewable = If(GetXMLValue(oFolderNode, "isViewable") = "0", False, True)
-		oFolder.IsEditable = If(GetXMLValue(oFolderNode, "isEditable") = "0", False, True)
-		oFolder.IsDeletable = If(GetXMLValue(oFolderNode, "isDeletable") = "0", False, True)
+		oFolder.IsViewable = If(GetXMLValue(oFolderNode, "@isViewable") = "0", False, True)
+		oFolder.IsEditable = If(GetXMLValue(oFolderNode, "@isEditable") = "0", False, True)
+		oFolder.IsDeletable = If(GetXMLValue(oFolderNode, "@isDeletable") = "0", False, True)
 
 		Return oFolder
 	End Function
@@ -505,9 +505,9 @@ Partial Public Class CSymbolListManager
 		sVal = GetXMLValue(xmlSymbolListNode, "@compression")
 		If IsNumeric(sVal) Then oSymbolList.Compression = CInt(sVal)
 
-		oSymbolList.IsViewable = If(GetXMLValue(xmlSymbolListNode, "isViewable") = "0", False, True)
-		oSymbolList.IsEditable = If(GetXMLValue(xmlSymbolListNode, "isEditable") = "0", False, True)
-		oSymbolList.IsDeletable = If(GetXMLValue(xmlSymbolListNode, "isDeletable") = "0", False, True)
+		oSymbolList.IsViewable = If(GetXMLValue(xmlSymbolListNode, "@isViewable") = "0", False, True)
+		oSymbolList.IsEditable = If(GetXMLValue(xmlSymbolListNode, "@isEditable") = "0", False, True)
+		oSymbolList.IsDeletable = If(GetXMLValue(xmlSymbolListNode, "@isDeletable") = "0", False, True)
 		oSymbolList.IsAnalyzed = True
 		oSymbolList.IsAlwaysAnalyzed = False
 
@@ -540,8 +540,10 @@ Partial Public Class CSymbolListManager
 			Dim oCriteriaRule As New CCriteriaRule("")
 
 			oCriteriaRule = CreateCriteriaRuleFromXML(oCriteriaRuleElement, True)
-			oCriteriaRule.SymbolCount = 0
-			oSymbolList.CriteriaRules.Add(oCriteriaRule)
+			If oCriteriaRule IsNot Nothing Then
+				oCriteriaRule.SymbolCount = 0
+				oSymbolList.CriteriaRules.Add(oCriteriaRule)
+			End If
 		Next
 
 		'NOTE: We only store the SortCriteria as part of the ListSortCriteria table, so it
