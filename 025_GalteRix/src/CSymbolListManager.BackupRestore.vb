@@ -53,7 +53,7 @@ Partial Public Class CSymbolListManager
         xmlText = New XmlTextWriter(ms, System.Text.Encoding.UTF8)
 
         With xmlText
-            CreateXMLOmniScanNode(xmlText)
+            If Not CreateXMLOmniScanNode(xmlText) Then Return False
             For Each oSymbolList In oSymbolLists
                 CreateXMLSymbolListNode(xmlText, oSymbolList, True, True)
             Next
@@ -87,9 +87,9 @@ Partial Public Class CSymbolListManager
         xmlText = New XmlTextWriter(ms, System.Text.Encoding.UTF8)
 
         With xmlText
-            CreateXMLOmniScanNode(xmlText)
+            If Not CreateXMLOmniScanNode(xmlText) Then Return False
             For Each oFolder In oFolderColl
-                CreateXMLFolderNode(xmlText, oFolder, True, True)
+                If Not CreateXMLFolderNode(xmlText, oFolder, True, True) Then Return False
             Next
             .WriteEndDocument()
         End With
@@ -409,8 +409,11 @@ Partial Public Class CSymbolListManager
 
         If File.Exists(sFilePath) Then
             sr = New StreamReader(sFilePath)
-            sXMLDef = sr.ReadToEnd
-            sr.Close()
+            Try
+                sXMLDef = sr.ReadToEnd
+            Finally
+                sr.Close()
+            End Try
             sr = Nothing
 
             ' Validation also supplies the root node that object creation starts from.
