@@ -571,6 +571,11 @@ Partial Public Class CSymbolListManager
             Dim xmlCriteriaRuleElement As XmlElement
             Dim oCriteriaRule As CCriteriaRule
 
+            ' A script without CriteriaRules yields an empty rule set.
+            If xmlCriteriaRulesNode Is Nothing Then
+                Return True
+            End If
+
             ' Loading stops at the first rule that cannot be built and returns False. Rules added
             ' before that point stay on the list.
             For Each xmlCriteriaRuleElement In xmlCriteriaRulesNode.SelectNodes("CriteriaRule[@type]")
