@@ -63,10 +63,9 @@ Public Module modPrimateUtils
             ' parse the Primate symbol into root, month code and year
             ParseFutureContract(sSymbol, sRoot, sMonthCode, sYear)
 
-            ' Only the second character of the year is kept. If parsing yields root "BO", month
-            ' "M" and year "05", the result is "BOM5". A year shorter than two characters throws
-            ' here.
-            FutureContractPrimateToDalriza = sRoot & sMonthCode & sYear.Chars(1)
+            ' The full year is kept behind a leading dot. If parsing yields root "BO", month
+            ' "Q" and year "05", the result is ".BOQ05".
+            FutureContractPrimateToDalriza = "." & sRoot & sMonthCode & sYear
 
             Exit Function
 
