@@ -115,7 +115,7 @@ Friend Module modSplitUtils
 
         If atBarData Is Nothing OrElse atBarData.Length = 0 Then
                 Return 0
-        ElseIf fSplitRatio = 0 Then
+        ElseIf fSplitRatio = 0 OrElse nNumRec = 0 Then
             Return 0
         End If
 
@@ -139,7 +139,11 @@ Friend Module modSplitUtils
         End If
 
         ' Is this split already applied?
-        If IsSplitApplied(atBarData2, dSplitDate, bDividends, fSplitRatio) > 0 Then
+        If bReverse Then
+            If Not bDividends AndAlso IsSplitApplied(atBarData2, dSplitDate, bDividends, 1 / fSplitRatio) < 0 Then
+                Return 1
+            End If
+        ElseIf IsSplitApplied(atBarData2, dSplitDate, bDividends, fSplitRatio) > 0 Then
             Return 1
         End If
 
@@ -276,7 +280,7 @@ Friend Module modSplitUtils
         For i = atBarData.Length - 1 To 1 Step -1
             ' A zero close here would make the ratio below divide by zero, so such bars are
             ' skipped.
-            If atBarData(i).tQuote.fClose = 0 Then
+            If atBarData(i).tQuote.fClose = 0 OrElse atBarData(i - 1).tQuote.fClose = 0 Then
                 ' Do Nothing
             ElseIf IsSplitApplied(atBarData(i - 1).tQuote.fOpen, _
                             atBarData(i).tQuote.fOpen, bDividend, 1, fErrorMargin) > 0 _
