@@ -17,7 +17,7 @@ Module modMain
     Friend Const CPatternCandleClassId As String = "A6824F40-FC41-4F7E-8C50-E3B583C2D0CA"
     Friend Const CPatternCandleInterfaceId As String = "625D7CFA-7FE2-43AE-B58D-86A388A15377"
     Friend Const CPatternFibonacciClassId As String = "E12F327C-173B-4D19-AB73-954EA9B5A9B8"
-    Friend Const CPatternFibonacciInterfaceId As String = "{924CC85C-A590-4AF4-8553-5FCFCFF797A6"
+    Friend Const CPatternFibonacciInterfaceId As String = "924CC85C-A590-4AF4-8553-5FCFCFF797A6"
     Friend Const CPatternGapClassId As String = "B2926639-0BF2-4199-ADBC-DEFAFE36825E"
     Friend Const CPatternGapInterfaceId As String = "C4DA1C6F-B7AA-473D-8CE8-C12FCF9FF58F"
     Friend Const CPatternSaucerClassId As String = "817223BA-1065-4A09-9D30-A423EFCC72D8"
