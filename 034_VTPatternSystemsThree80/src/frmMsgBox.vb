@@ -111,7 +111,7 @@ Public Class frmMsgBox
                 End If
 
                 ' update the form's size
-                Me.Width = lblMessage.Left + lblMessage.Width
+                Me.ClientSize = New System.Drawing.Size(lblMessage.Left + lblMessage.Width, Me.ClientSize.Height)
 
                 ' Centres the button after the form width is final.
                 cmdOK.Left = CInt(((Me.ClientRectangle.Width - cmdOK.Width) / 2))
@@ -124,6 +124,7 @@ Public Class frmMsgBox
                 ' Places the countdown at the bottom right, sized for three digits.
                 lblElapsed.Left = CInt(Me.ClientRectangle.Width - Size.Width)
                 lblElapsed.Top = CInt(Me.ClientRectangle.Height - Size.Height)
+                gr.Dispose()
 
                 ' Who wants to wait for a timeout?
                 mnTimeoutNumSec = nTimeout
@@ -134,6 +135,7 @@ Public Class frmMsgBox
                 Me.TopMost = True
                 ' Returns when cmdOK or the timer closes the form. The pointer is then restored.
                 Me.ShowDialog()
+                tmrElapsed.Enabled = False
                 If Not (goMouse Is Nothing) Then goMouse.Done()
 
             Catch ex As Exception
@@ -188,7 +190,8 @@ Public Class frmMsgBox
 
                     ' The Windows Forms Timer ticks every 100 ms by default, and no Interval is
                     ' set.
-                    fElapse = Math.Abs(DateAndTime.Timer - mfTimer)
+                    fElapse = DateAndTime.Timer - mfTimer
+                    If fElapse < 0 Then fElapse = fElapse + 86400
 
                     ' With nTimeout 5 the label counts 5 down to 0, and the form closes once more
                     ' than 5 seconds have passed.
