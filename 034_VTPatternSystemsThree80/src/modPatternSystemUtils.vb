@@ -134,7 +134,7 @@ Friend Module modPatternSystemUtils
             For nPatternCount = 0 To UBound(atResults)
                 nSignal = CInt(IIf(atResults(nPatternCount).nDirection = enuSignalSign.Bullish, enuSignals.BuySignal, enuSignals.SellSignal))
                 nRec = oDP.FindRecordByDate(atResults(nPatternCount).dEndDate)
-                If nRec <= nEndRec + 1 Then
+                If nRec >= 0 And nRec <= nEndRec + 1 Then
                     afMeasurements(nRec) = atResults(nPatternCount).afMeasurements(nIndex)
                 End If
             Next nPatternCount
