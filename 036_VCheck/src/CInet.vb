@@ -405,8 +405,8 @@ Public Class CInet
             Dim asyncRead As IAsyncResult = responseStream.BeginRead(oState.ReadBuffer, oState.Offset, oState.BufferSize, New AsyncCallback(AddressOf ReadResponseCallback), oState)
             Return
          Else
-            ' A body of 0 or 1 characters is returned as "".
-            If oState.RequestData.Length > 1 Then
+            ' An empty body is returned as "".
+            If oState.RequestData.Length > 0 Then
                msResponse = oState.RequestData.ToString()
             Else
                msResponse = ""      'Flag the request as complete.
