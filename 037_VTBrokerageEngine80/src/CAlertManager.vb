@@ -351,6 +351,7 @@ Public Class CAlertManager
         Dim oRS As dao.Recordset = oDB.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenForwardOnly)
         Dim oSymbol As VTBase80.INSSymbol
 
+        Try
         Do While Not oRS.EOF
             oAlert = New CVTAlert
 
@@ -372,7 +373,7 @@ Public Class CAlertManager
                         .SymbolType = oSymbol.SymbolType
                     End If
 
-                    .DirectionBelow = CBool(ScreenForNull(oRS.Fields("Direction_Below").Value, ""))
+                    .DirectionBelow = CBool(ScreenForNull(oRS.Fields("Direction_Below").Value, False))
                     .RTField = CType(ScreenForNull(oRS.Fields("RTField").Value, 0), VTBase80.IAlertManager.enuAlertType)
                     .Status = CType(ScreenForNull(oRS.Fields("Status").Value, 0), VTBase80.IAlertManager.enuAlertStatus)
                     .GTC = CBool(ScreenForNull(oRS.Fields("GTC").Value, False))
@@ -407,8 +408,10 @@ Public Class CAlertManager
             oRS.MoveNext()
         Loop
 
+        Finally
         oRS.Close()
         oDB.Close()
+        End Try
 
         oRS = Nothing
         oDB = Nothing
@@ -773,8 +776,8 @@ Public Class CAlertManager
 
 
     ''' <summary>
-    ''' Scans every cached alert, not one key's list. Pattern alerts must match the incoming symbol.
-    ''' PatternProbability alerts fire for any symbol. Nothing is checked while pattern power is
+    ''' Scans every cached alert, not one key's list. Pattern alerts must match the incoming symbol
+    ''' unless they are for all symbols. PatternProbability alerts fire for any symbol. Nothing is checked while pattern power is
     ''' disabled.
     ''' </summary>
     Private Sub ProcessAlertsForPatterns(ByVal oData As VTBase80.IOTRTData, ByVal tSymbolInfo As VTBase80.tSymbol, ByVal atPatternInfo() As VTBase80.TypePatternInfo, ByVal nPeriod As VTBase80.enuPeriodicity, ByVal nCompression As Short)
@@ -821,7 +824,7 @@ Public Class CAlertManager
             'for a Pattern alert, if the symbol is ALL, look for patterns for all symbols. Otherwise, match the
             'symbol in the alert with the incoming symbol.
             If oAlert.RTField = VTBase80.IAlertManager.enuAlertType.Pattern Then
-                If StrComp(oAlert.Symbol, tSymbolInfo.sSymbol, CompareMethod.Text) <> 0 Then
+                If StrComp(oAlert.Symbol, CAlertUtil.AllSymbols, CompareMethod.Text) <> 0 AndAlso StrComp(oAlert.Symbol, tSymbolInfo.sSymbol, CompareMethod.Text) <> 0 Then
                     Continue For
                 End If
             End If
@@ -880,6 +883,7 @@ Public Class CAlertManager
             ' trigger level as bars pass.
             If CalcTrendlineLimit(oData, oAlert.Periodicity, oAlert.Compression, dtHitTimeStamp, oAlert.TrendlineDate1, oAlert.TrendlinePrice1, oAlert.TrendlineDate2, oAlert.TrendlinePrice2, oAlert.Limit) = False Then
                 oAlert.Limit = fRTData
+                fRTData = 0.0F
             End If
         End If
 
