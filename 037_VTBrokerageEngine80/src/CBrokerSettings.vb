@@ -89,6 +89,7 @@ Public Class CBrokerSettings
         End If
 
         ' Clean Up
+        frmEdit.Dispose()
         oIni.Dispose()
 
         ' Returns True whether the dialog was accepted or cancelled.
@@ -245,22 +246,25 @@ Public Class CBrokerSettings
         sSQL = "Select * From [Brokers] Where [Name] = '" & SQLFixup(sName) & "'"
         oRS = moBrokerageDB.GetDataReaderEx(sSQL)
 
-        If oRS.HasRows Then
-            Call oRS.Read()
-            ' UserID and Password are stored as Base64 text of TripleDES ciphertext.
-            ' Convert.FromBase64String throws a FormatException if a stored value is not valid
-            ' Base64.
-            sUserID = DecryptTripleDES(Convert.FromBase64String(CStr(oRS("UserID"))))
-            sPassword = DecryptTripleDES(Convert.FromBase64String(CStr(oRS("Password"))))
-            nTimeout = CInt(oRS("Timeout"))
-            sHost = CStr(oRS("Host"))
-            nPort = CInt(oRS("Port"))
-            nClientID = CInt(oRS("ClientID"))
-            fMaxLeverage = CSng(oRS("MaxLeverage"))
-            sForexSpotCode = CStr(oRS("ForexSpotCode"))
-            sForexContributor = CStr(oRS("ForexContributor"))
-        End If
-        oRS.Close()
+        Try
+            If oRS.HasRows Then
+                Call oRS.Read()
+                ' UserID and Password are stored as Base64 text of TripleDES ciphertext.
+                ' Convert.FromBase64String throws a FormatException if a stored value is not valid
+                ' Base64.
+                sUserID = DecryptTripleDES(Convert.FromBase64String(CStr(oRS("UserID"))))
+                sPassword = DecryptTripleDES(Convert.FromBase64String(CStr(oRS("Password"))))
+                nTimeout = CInt(oRS("Timeout"))
+                sHost = CStr(oRS("Host"))
+                nPort = CInt(oRS("Port"))
+                nClientID = CInt(oRS("ClientID"))
+                fMaxLeverage = CSng(oRS("MaxLeverage"))
+                sForexSpotCode = CStr(oRS("ForexSpotCode"))
+                sForexContributor = CStr(oRS("ForexContributor"))
+            End If
+        Finally
+            oRS.Close()
+        End Try
 
         ' A missing or non-positive timeout falls back to 60. This also applies when no row
         ' matched and the caller passed zero in.
@@ -318,19 +322,21 @@ Public Class CBrokerSettings
         ' Open our own connection
         oDB.Open(moBrokerageDB.Connection.ConnectionString)
 
-        ' Delete all existing records
-        sSQL = "Delete From [Brokers]"
-        ' The table is rewritten in full from dtBrokers, so rows removed in the dialog are
-        ' dropped.
-        oDB.ExecuteNonQuery(sSQL)
+        Try
+            ' Delete all existing records
+            sSQL = "Delete From [Brokers]"
+            ' The table is rewritten in full from dtBrokers, so rows removed in the dialog are
+            ' dropped.
+            oDB.ExecuteNonQuery(sSQL)
 
-        ' Then insert all the New records
-        sSQL = "Select * From [Brokers]"
-        oDB.Update(CADOConnection.CopyAdd(dtBrokers), sSQL)
-
-        ' Clean up
-        oDB.Close()
-        oDB.Dispose()
+            ' Then insert all the New records
+            sSQL = "Select * From [Brokers]"
+            oDB.Update(CADOConnection.CopyAdd(dtBrokers), sSQL)
+        Finally
+            ' Clean up
+            oDB.Close()
+            oDB.Dispose()
+        End Try
     End Sub
 
 End Class
