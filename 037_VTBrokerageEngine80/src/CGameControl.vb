@@ -255,9 +255,9 @@ Friend Class CGameControl
 
         oAccount = moPaperClient.AccountCollection.Account(VTBrokerageUtility80.CAccountDatabase.GameModeAccountName)
         dCashAtEnd = oAccount.CurrentCash
-        ' The gain is measured against starting capital only, so deposits made through MakeDeposit
-        ' count as gain. Example: 10000 start, 2000 deposited, 12500 at end gives 2500.
-        dCashGain = dCashAtEnd - mdStartBalance
+        ' The gain is measured against starting capital plus deposits made through MakeDeposit,
+        ' so deposits do not count as gain. Example: 10000 start, 2000 deposited, 12500 at end gives 500.
+        dCashGain = dCashAtEnd - mdStartBalance - mdBorrowed
 
         ' Any earlier results form is closed first, so this control keeps at most one open.
         If Not moGameResults Is Nothing Then
