@@ -65,7 +65,7 @@ Friend Class CLabControl
             .CommissionFunds = 0
             .CommissionTypeFunds = VTBase80.enuCalculationMethod.cmCalcFlatAmount
             .CommissionFutures = 2
-            .CommissionTypeFunds = VTBase80.enuCalculationMethod.cmCalcFlatAmount
+            .CommissionTypeFutures = VTBase80.enuCalculationMethod.cmCalcFlatAmount
             .CommissionReferenceFutures = VTBase80.enuCommissionReference.cmRefShares
 
             .CommissionOptionsPerContract = 0.05
