@@ -206,6 +206,7 @@ Imports VTBrokerageUI80
                 End If
             End While
             oRS.Close()
+            If Not oOtherRS Is oRS Then oOtherRS.Close()
 
             ' Outdated alerts are removed one row at a time by AlertId.
             For nIdx = 0 To lDeleteCount - 1
@@ -231,6 +232,7 @@ Imports VTBrokerageUI80
                 End If
                 oRS.MoveNext()
             End While
+            oRS.Close()
 
             RaiseEvent AlertsChanged(mcolAlerts)
             RaiseEvent WatchListChanged(mcolWatchList)
@@ -450,6 +452,7 @@ Imports VTBrokerageUI80
                                          CInt(tSymbolInfo.nSymbolType))
                         goGlobals.gdbProfile.Execute(sSQL)
                 End If
+                oRS.Close()
                 RaiseEvent WatchListChanged(mcolWatchList)
             End If
             AddWatchListItem = True
@@ -474,6 +477,7 @@ Imports VTBrokerageUI80
                 sSQL = "DELETE FROM [WatchList] WHERE Symbol='" & SQLFixup(sSymbol) & "' AND Country='" & SQLFixup(sCountry) & "' AND Exchange='" & SQLFixup(sExchange) & "' AND Type=" & nSymbolType
                 goGlobals.gdbProfile.Execute(sSQL)
                 RaiseEvent WatchListChanged(mcolWatchList)
+                RemoveWatchListItem = True
             End If
        Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sHandler)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
