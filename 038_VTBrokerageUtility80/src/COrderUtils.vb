@@ -351,7 +351,7 @@ Public Class COrderUtils
 				Case IOrder.enuOrderType.ORDTYP_RD : Return TL("RD")
 				Case IOrder.enuOrderType.ORDTYP_RP : Return TL("RP")
 				Case IOrder.enuOrderType.ORDTYP_RESERVETTO : Return TL("RT")
-				Case IOrder.enuOrderType.ORDTYP_STOPLIMIT : Return TL("LI")
+				Case IOrder.enuOrderType.ORDTYP_STOPLIMIT : Return TL("SL")
 				Case IOrder.enuOrderType.ORDTYP_STOPMARKET : Return TL("SM")
 				Case IOrder.enuOrderType.ORDTYP_STOPTRAIL : Return TL("SR")
 				Case IOrder.enuOrderType.ORDTYP_STOPTTO : Return TL("ST")
