@@ -478,7 +478,7 @@ Partial Public Class CChart
         SetChartScale(CChart.enuChartArea.enuChartAreaFullPlot, True, False, lStartTBO - 0.5, -1, _
                       lEndTBO - lStartTBO + 1, 2)
 
-        SetChartScale(CChart.enuChartArea.enuChartAreaFullPlotScale, False, True, 0, -1, _
+        SetChartScale(CChart.enuChartArea.enuChartAreaFullPlotScale, True, False, 0, -1, _
                       1, 2)
 
         ' Set up the title bar control buttons. All share the same setting. They share Logical XMIN YMIN SizeWidth SizeHeight.
