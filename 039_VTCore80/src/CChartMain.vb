@@ -246,6 +246,7 @@ Partial Public Class CChart
             If matScales(area).tDevScale.fWidth > 0 And mbShowBidAsk Then
                 lCurrentX = matScales(area).tDevScale.fOriginX
                 lCurrentY = matScales(area).tDevScale.fOriginY + matScales(area).tDevScale.fHeight
+                sText = ""
 
                 For j = 0 To mnNumRTFields - 1
                     ' Measured with the long forms (False) to decide whether short labels are
