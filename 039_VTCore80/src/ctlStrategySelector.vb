@@ -42,9 +42,9 @@ Friend Class ctlStrategySelector
 
             ' Add any initialization after the InitializeComponent() call.
             moStrategyTable = New DataTable
-            moStrategyTable.Columns.Add(TL("Enabled"), Type.GetType("System.Boolean"))
-            moStrategyTable.Columns.Add(TL("Strategy"), Type.GetType("System.String"))
-            moStrategyTable.Columns.Add(TL("Timeframe"), Type.GetType("System.String"))
+            moStrategyTable.Columns.Add("Enabled", Type.GetType("System.Boolean")).Caption = TL("Enabled")
+            moStrategyTable.Columns.Add("Strategy", Type.GetType("System.String")).Caption = TL("Strategy")
+            moStrategyTable.Columns.Add("Timeframe", Type.GetType("System.String")).Caption = TL("Timeframe")
             
             ' Columns are removed from the highest index down, so each RemoveAt leaves the lower
             ' indices unchanged; the grid keeps columns 0 to 2, which the code reads by position
