@@ -118,6 +118,7 @@ Partial Public Class frmPlottableSettings
 
             Dim eDR As DialogResult = Me.ShowDialog()
 
+            If Not moCopy Is Nothing Then moCopy.Dispose()
             ShowSettingsForm = (eDR = Windows.Forms.DialogResult.OK)
 
         Catch excep As System.Exception When FilterNativeException(IntPtr.Zero, sPointer)
