@@ -78,9 +78,9 @@ Friend Class frmSeasonalitySettings
 		lblColorDownBelow.BackColor = ooAnother.ColorDownBelow
 
 		' Thresholds are stored as fractions and shown as percentages, e.g. 0.025 shows as "2.5".
-		' The directional value is shown with no decimals.
+		' The directional value is shown with up to four decimals.
 		txtThresholdAvg.Text = Format(ooAnother.ThresholdAvg * 100, "0.0")
-		txtThresholdDirectional.Text = Format(ooAnother.ThresholdDirectional * 100, "0")
+		txtThresholdDirectional.Text = Format(ooAnother.ThresholdDirectional * 100, "0.####")
 		goGlobals.goIni.LoadColorDialogCustomColors(ColorDialog1)
 
 		chkStats.Checked = ooAnother.ShowStats
