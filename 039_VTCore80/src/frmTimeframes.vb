@@ -9,6 +9,7 @@ Public Class frmTimeframes
     Private mdtData As DataTable
     Private moGrid As VTUtility80.CGrid
     Private mbValidated As Boolean
+    Private mbRowsRemoved As Boolean
 
     ''' <summary>
     ''' The combined state of the Strategies and Patterns check boxes for one row.
@@ -96,6 +97,8 @@ Public Class frmTimeframes
                 mdtData.Rows.Add(enuPeriodicity, iCompression, sDesc, bStrategies, bPatterns, nBarsLoaded)
             End If
         Next i
+        mdtData.AcceptChanges()
+        mbRowsRemoved = False
 
         moGrid = New VTUtility80.CGrid(tdbTimeframes, VTUtility80.CGrid.enuMultiSelect.Simple, False)
         ' The view sorts by Periodicity and then Compression, so the order of rows in the grid can
@@ -125,9 +128,13 @@ Public Class frmTimeframes
 
         Dim i As Integer
 
-        ' GetChanges returns Nothing when no row was added, changed or deleted. In that case the
-        ' file is left untouched and the caller is not marked dirty.
-        If mdtData.GetChanges Is Nothing OrElse mdtData.GetChanges.Rows.Count = 0 Then
+        ' An edit the grid still holds is committed first, so that GetChanges sees it.
+        Me.BindingContext(tdbTimeframes.DataSource).EndCurrentEdit()
+
+        ' GetChanges returns Nothing when no row was added or changed, and mbRowsRemoved records
+        ' removed rows. When neither applies the file is left untouched and the caller is not
+        ' marked dirty.
+        If Not mbRowsRemoved AndAlso (mdtData.GetChanges Is Nothing OrElse mdtData.GetChanges.Rows.Count = 0) Then
             Return False
         End If
 
@@ -273,7 +280,8 @@ Public Class frmTimeframes
             iCompression = CInt(tdbTimeframes.Splits(0).DisplayColumns("Compression").DataColumn.CellValue(nPtr))
             For nPtr = 0 To mdtData.Rows.Count - 1
                 If CInt(mdtData.Rows(nPtr).Item("Periodicity")) = enuPeriodicity AndAlso CInt(mdtData.Rows(nPtr).Item("Compression")) = iCompression Then
-                    mdtData.Rows(nPtr).Delete()
+                    mdtData.Rows.RemoveAt(nPtr)
+                    mbRowsRemoved = True
                     Exit For
                 End If
             Next nPtr
