@@ -118,8 +118,9 @@ Imports VTVotingEngine80
         mbDirtySettings = False
         ctlStrategySelector.Initialize(msProfilePath, msProfileName, moVote)
         ctlTestSettings.Initialize(moVote, oTradePeriodPC, nNumBarsLoaded, bEOD)
-        ' Each Initialize call attaches the handler, so a tab switch saves dirty settings only
+        ' Each Initialize call attaches the handler once, so a tab switch saves dirty settings only
         ' after both controls are initialized.
+        RemoveHandler tabMain.SelectedIndexChanged, AddressOf tabMain_SelectedIndexChanged
         AddHandler tabMain.SelectedIndexChanged, AddressOf tabMain_SelectedIndexChanged
     End Sub
     ''' <summary>
