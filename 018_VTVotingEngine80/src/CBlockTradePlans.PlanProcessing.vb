@@ -593,7 +593,7 @@ Partial Public Class CBlockTradePlans
 			' Buy or short orders, and any order on a flat leg, open a position. Other orders
 			' close part or all of it.
 			If oTPOrder.OrderAction = IOrder.enuOrderAction.enuOrderAction_BUY OrElse oTPOrder.OrderAction = IOrder.enuOrderAction.enuOrderAction_SHRT OrElse
-					oPosition.fClosableQuantity = 0 Then
+					Math.Abs(oPosition.fClosableQuantity) <= MIN_QUANTITY Then
 				'Process a new entry
 				ProcessEntry(oData, oTPOrder, oOption, oPosition, nStartRec, nRec, fPositionAtEntry, fFinalPrice, dFinalDate)
 			Else
