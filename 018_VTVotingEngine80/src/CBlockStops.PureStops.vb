@@ -606,9 +606,9 @@ Partial Public Class CBlockStops
                        "Time Limit".PadRight(nNumLen + 10) & anParams.GetValue(2) & ControlChars.CrLf
             End If
 
-            With New FrmSystemAssistant(sTitle, Nothing, sHelp, "", "", sDetails, "", False, enuSystemClass.enuStopsClass)
-                .ShowDialog()
-            End With
+            Using frmAssistant As New FrmSystemAssistant(sTitle, Nothing, sHelp, "", "", sDetails, "", False, enuSystemClass.enuStopsClass)
+                frmAssistant.ShowDialog()
+            End Using
         Catch ex As Exception
             Dim sNativeEx As String = String.Empty
             If modOTError.FilterNativeException(IntPtr.Zero, sNativeEx) Then
