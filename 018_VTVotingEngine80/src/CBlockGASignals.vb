@@ -2455,6 +2455,7 @@ Partial Public Class CBlockGASignals
 
         oFrm = New frmBlockGASignalsAssistant(msStrategyPath, msUniqueID)
         oFrm.ShowDialog()
+        oFrm.Dispose()
 
     End Sub
 
