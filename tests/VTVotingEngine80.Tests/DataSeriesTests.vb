@@ -1,0 +1,33 @@
+''' <summary>
+''' A symbol's bars as the data series cleans them.
+''' </summary>
+Public Class DataSeriesTests
+
+    ''' With the 2008 bad-tick filter, a last bar whose prices are all zero is removed, and the
+    ''' cleaning ends with the bars before it as they were.
+    <Fact>
+    Public Sub ZeroPricedLastBarIsRemoved()
+        Using New CEngineFolder(False)
+            If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+            Dim nFilter As enuBadTicksFilter = modUtilityMain.goGlobals.BadTicksFilter
+            modUtilityMain.goGlobals.BadTicksFilter = enuBadTicksFilter.enuOT2008
+            Try
+                Dim oDP As CDP = CEngineFolder.NewDP("ABC", 10, Function(n) 100 + n)
+                Dim afOpen(9), afHigh(9), afLow(9), afClose(9), afVolume(9), afOpenInt(9) As Single
+                Dim adDate(9) As Date
+                For n As Integer = 0 To 9
+                    adDate(n) = oDP.Date(n)
+                    If n < 9 Then afOpen(n) = oDP.Open(n) : afHigh(n) = oDP.High(n) : afLow(n) = oDP.Low(n) : afClose(n) = oDP.Close(n) : afVolume(n) = 1000
+                Next
+                oDP.SetPriceArr(10, afOpen, afHigh, afLow, afClose, afVolume, adDate, afOpenInt)
+                Dim oCleaning As Task = Task.Run(Sub() oDP.ProcessDP(True, True, 0, False))
+                Assert.True(oCleaning.Wait(30000), "the cleaning never ended")
+                Assert.Equal(9, oDP.NumRec)
+                Assert.Equal(108.0!, oDP.Close(8))
+            Finally
+                modUtilityMain.goGlobals.BadTicksFilter = nFilter
+            End Try
+        End Using
+    End Sub
+
+End Class
