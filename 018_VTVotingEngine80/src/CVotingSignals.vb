@@ -271,6 +271,7 @@ Partial Friend Class CVotingSignals
             bForced = .atTracks(nIndex).bForced
             nSystemPeriodicity = .atTracks(nIndex).nPeriodicity
             nSystemCompression = .atTracks(nIndex).nCompression
+            lColor = .atTracks(nIndex).nColor
             ' Same flattened index as TrackSignals. Returns 0 when nIndex is out of range.
             Return tSignalsOfInterest.atTracks(nIndex).GetSignalsRange(nStartRec, nNumRec, anSig)
           End With
