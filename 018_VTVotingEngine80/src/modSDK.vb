@@ -769,7 +769,9 @@ Public Module modSDK
                     ' Systems are removed by ShortName, the key they were added under.
                     gcolAllSystems.Remove(oSystem.ShortName)
                     gcolAllSystemsPath.Remove(asNames(nIndex))
+                    If gcolAllSystemObjects.ContainsKey(oSystem.ShortName) Then gcolAllSystemObjects.Item(oSystem.ShortName).Dispose()
                     gcolAllSystemObjects.Remove(oSystem.ShortName)
+                    oSystem.Dispose()
 
 
                 Next nIndex
