@@ -37,4 +37,36 @@ Public Class VotingSignalsTests
         End Using
     End Sub
 
+    ''' A vote line carried to another symbol's shorter data keeps one signal a bar there and
+    ''' counts just the signals it kept.
+    <Fact>
+    Public Sub ConvertedVoteLineCountsTheSignalsItKept()
+        Dim anSig(39) As Integer, anRec(39) As Integer
+        For i As Integer = 0 To 39
+            anSig(i) = If(i Mod 2 = 0, 1, 2)
+            anRec(i) = i
+        Next
+        Dim oSignals As CVotingSignals = VoteLine("Trend", anSig, anRec)
+        Dim tCommissions As New TypeTradeCommissions
+        oSignals.ConvertVoteLine(enuPeriodicity.enuPeriodDaily, 1, CEngineFolder.NewDP("ABC", 40, AddressOf AnalysisTests.Wave),
+                                 CEngineFolder.NewDP("XYZ", 10, AddressOf AnalysisTests.Wave), Nothing, tCommissions, False, False, 0, 0)
+        Dim anS() As Integer = Nothing, anR() As Integer = Nothing, anL() As Short = Nothing, anSh() As Short = Nothing
+        Assert.Equal(10, oSignals.VotedSignals(enuPeriodicity.enuPeriodDaily, 1, anS, anR, anL, anSh))
+        Assert.Equal(Enumerable.Range(0, 10).ToArray, anR)
+    End Sub
+
+    ''' A filter moved to the next bar of another symbol's shorter data is on from the bar after
+    ''' the source turned it on, up to the last bar.
+    <Fact>
+    Public Sub FilterMovedToTheNextBarEndsOnTheLastBar()
+        Dim abLongs(11) As Boolean, abShorts(11) As Boolean
+        For i As Integer = 5 To 11
+            abLongs(i) = True
+        Next
+        Dim abLongDst() As Boolean = Nothing, abShortDst() As Boolean = Nothing
+        CVotingSignals.TypeFilter.Convert(CEngineFolder.NewDP("ABC", 12, AddressOf AnalysisTests.Wave), CEngineFolder.NewDP("XYZ", 10, AddressOf AnalysisTests.Wave),
+                                          12, abLongs, abShorts, abLongDst, abShortDst, False, True)
+        Assert.Equal(Enumerable.Range(0, 10).Select(Function(i) i >= 6).ToArray, abLongDst)
+    End Sub
+
 End Class
