@@ -205,7 +205,11 @@ Friend Module modSplitUtils
         End If
 
         ' Is this split already applied?
-        If IsSplitApplied(adDate, afClose, dSplitDate, bDividends, fSplitRatio, RATIO_ERROR_MARGIN) > 0 Then
+        If bReverse Then
+            If Not bDividends AndAlso IsSplitApplied(adDate, afClose, dSplitDate, bDividends, 1 / fSplitRatio, RATIO_ERROR_MARGIN) < 0 Then
+                Return 1
+            End If
+        ElseIf IsSplitApplied(adDate, afClose, dSplitDate, bDividends, fSplitRatio, RATIO_ERROR_MARGIN) > 0 Then
             Return 1
         End If
 
