@@ -104,7 +104,13 @@ Public Class CGatewayConn
         End With
         moConnection.QueueOutput(oOutput)
 
-        Dim oInput As CBinaryData = WaitForReply(nTimeout)
+        Dim oInput As CBinaryData
+        Try
+            oInput = WaitForReply(nTimeout)
+        Catch
+            Disconnect()
+            Throw
+        End Try
         Dim nError As enuNSError = CType(oInput.GetByte(20), enuNSError)
         If nError <> enuNSError.enuNoError Then
             Dim sText As String = CNSException.ErrorCodeToString(nError)
