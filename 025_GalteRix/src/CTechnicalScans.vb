@@ -55,8 +55,9 @@ Public Class CTechnicalScans
         Dim sNativeStack As String = String.Empty
 
         Try
-            ' Does nothing unless Initialize completed. It does not clear mbInitialized.
+            ' Does nothing unless Initialize completed.
             If Not mbInitialized Then Exit Sub
+            mbInitialized = False
 
             If Not gbServerScans Then
                 goOneHistoryFile.Terminate()
