@@ -337,8 +337,11 @@ Partial Public Class CSymbolListManager
 			If Not GetOpenFileName(sFileName, GetOmniScanApplicationDataPath()) = True Then Return Nothing
 
 			srRead = New StreamReader(sFileName)
-			sBackupContent = srRead.ReadToEnd()
-			srRead.Close()
+			Try
+				sBackupContent = srRead.ReadToEnd()
+			Finally
+				srRead.Close()
+			End Try
 			srRead = Nothing
 
 			If Not IsValidOmniScanXML(sBackupContent, oOmniScanNode) Then
