@@ -114,6 +114,35 @@ Public Class SymbolListTests
         End Using
     End Sub
 
+    ''' A custom group read from its file, as OmniScans opens it, is renamed in its folder too.
+    <Fact>
+    Public Sub CustomGroupLoadedFromItsFileIsRenamed()
+        Dim sGroups As String = Path.Combine(moFixture.Folder.AppFolder, "My Groups")
+        Using oControl As New ctlOmniScans
+            oControl.Reload()
+            Assert.NotNull(oControl.NewGroup("CHIP", "Chips"))
+            Assert.True(oControl.AddSymbols(New String() {"AAA"}))
+            modNSDataMain.goGroupsManager.Initialize(sGroups)
+            Assert.True(oControl.SelectItem("Chips (CHIP)"))
+            Assert.True(oControl.RenameSelected("Semis"))
+            Assert.True(File.Exists(Path.Combine(sGroups, "Semis(CHIP).TXT")))
+            Assert.True(oControl.SelectItem("Semis (CHIP)"))
+            Assert.True(oControl.DeleteSelected(True))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ScanWhoseRuleNamesAnUnknownFieldDoesNotCompile()
+        Using oControl As New ctlOmniScans
+            oControl.Reload()
+            oControl.NewFolder("Unknown Field")
+            Dim oScan As CSymbolList = oControl.NewList("No Such Field")
+            oControl.AddRule("[NOSUCH] < 3")
+            Assert.False(oScan.Compile(""))
+            Assert.True(oControl.DeleteSelected(True))
+        End Using
+    End Sub
+
     ''' A technical formula rule is built by the script IDE as the list's project and run on each
     ''' symbol's bars: only the symbols whose last close passes it stay.
     <Fact>
