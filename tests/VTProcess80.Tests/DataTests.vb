@@ -136,6 +136,27 @@ Public Class DataTests
         Assert.Same(oChart1, oData.DP(enuPeriodicity.Daily, 1))
     End Sub
 
+    ''' <summary>
+    ''' A reference taken through GetDataReference is released once, by FreeDataReference, as the
+    ''' brokerage's data manager does; the chart that holds the same symbol keeps its bars.
+    ''' </summary>
+    <Fact>
+    Public Sub DataTakenAndFreedThroughTheManagerLeavesTheChartsBars()
+        ProcessEnv.WriteBars("ORCL", enuPeriodicity.Daily, 1, 10)
+        Dim oMgr As IOTDPMgr = New CDPMgr
+        Dim tDPSymbol As tSymbol
+        tDPSymbol.sExchange = ProcessEnv.EXCHANGE
+        Dim oChart As IOTDP = oMgr.GetDPExEx("ORCL", "US", ProcessEnv.EXCHANGE, enuSymbolType.Stock, tDPSymbol, enuPeriodicity.Daily, 1, False, True)
+        Dim oData As IOTRTData = Nothing
+        Try
+            oMgr.GetDataReference("ORCL", "US", ProcessEnv.EXCHANGE, enuSymbolType.Stock, tDPSymbol, enuPeriodicity.Daily, 1, False, oData)
+            oMgr.FreeDataReference(oData)
+            Assert.Equal(10, oChart.NumRec)
+        Finally
+            goDataServer.FreeReference(oData, Nothing)
+        End Try
+    End Sub
+
 End Class
 
 ''' <summary>
