@@ -470,7 +470,10 @@ Public Class CMessageG_OrderCancelReplace : Inherits CMessage
 
 				' An unparseable or empty expire date gives the fixed sentinel value rather than
 				' Nothing. Callers must compare against that value to detect "no date".
-				If IsDate(sGTD) Then
+				Dim dParsed As Date
+				If Date.TryParseExact(sGTD, "yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, dParsed) Then
+					Return dParsed
+				ElseIf IsDate(sGTD) Then
 					Return CDate(sGTD)
 				Else
 					Return #1/1/1970#
