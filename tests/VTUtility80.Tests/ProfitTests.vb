@@ -49,6 +49,14 @@ Public Class ProfitTests
 
     ''' A forex trade: the spread is the commission, the margin is the capital and profit is in
     ''' the account currency.
+    ''' 3 wins in 4 trades: 5 of the 16 outcomes have 3 or more wins, so the rating is 68.75; with
+    ''' 1 win it is the chance of 3 or more losses.
+    <Fact>
+    Public Sub SignificanceRatingIsTheBinomialTail()
+        Assert.Equal(68.75, TypeProfitStats.SignificanceRating(4, 3), 2)
+        Assert.Equal(31.25, TypeProfitStats.SignificanceRating(4, 1), 2)
+    End Sub
+
     <Fact>
     Public Sub ForexCommissionsAndProfit()
         Dim oData As CProfitData = NewProfitData(enuSymbolType.Forex, 100000, 1000)
