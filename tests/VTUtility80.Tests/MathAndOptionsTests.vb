@@ -19,6 +19,7 @@ Public Class MathAndOptionsTests
         Assert.Equal(2, NumDecimals(1.25))
         Assert.Equal(0, NumDecimals(3.0))
         Assert.Equal(8, NumDecimals(1.0 / 3.0))
+        Assert.Equal(4, NumDecimals(5000.1234))
         Dim oCheap As CSeriesDP = Bar(1.5F, 1.75F, 1.25F, 1.5F)
         Dim oMid As CSeriesDP = Bar(5.5F, 6.0F, 5.0F, 5.5F)
         Dim oDear As CSeriesDP = Bar(50.0F, 51.125F, 49.5F, 50.5F)
