@@ -28,6 +28,9 @@ Public Class CPeriodTests
         Assert.True(CPeriod.DecodeCompression(nCode, nUnit, fValue))
         Assert.Equal(enuPriceUnit.enuPriceUnitATR, nUnit)
         Assert.Equal(2.5F, fValue, 3)
+        ' All 13 value bits come back: 500 is 5000 tenths.
+        Assert.True(CPeriod.DecodeCompression(CPeriod.CodeCompression(enuPriceUnit.enuPriceUnitATR, 500), nUnit, fValue))
+        Assert.Equal(500.0F, fValue, 3)
 
         Dim nATR As Integer
         Dim fUser As Single
