@@ -47,4 +47,30 @@ Public Class CGDIPlusTests
         End Using
     End Sub
 
+    ''' An arc of the circle (20,20)-(80,80) from 90 degrees sweeping 90 (its lower left quarter).
+    <Fact>
+    Public Sub ArcDrawnFromItsStartOverItsSweep()
+        modOTError.InitError(NewTempDir(), "Test.Log")
+        Using oSurface As New Panel, oBitmap As New Bitmap(100, 100)
+            oSurface.Size = New Size(100, 100)
+            Dim oGDI As New CGDIPlus
+            oGDI.Initialize(oSurface)
+            Using oGraphics As Graphics = Graphics.FromImage(oBitmap)
+                oGraphics.Clear(Color.White)
+                oGDI.GraphicsObject = oGraphics
+                Dim oPicture As IOTPicture = oGDI
+                Dim nBuffer As Integer = oPicture.CreateBuffer(Nothing, enuZOrder.Charts, "arc")
+                oPicture.EnableBuffer(nBuffer, True, 0)
+                oPicture.Arc(20, 20, 80, 80, 90, 90, &HFF, 1, 1, 0)
+                oPicture.DrawBuffer(nBuffer)
+                oGDI.RenderBuffer(nBuffer)
+            End Using
+            Dim fnDrawn = Function(x As Integer, y As Integer) Enumerable.Range(-1, 3).Any(Function(dx) Enumerable.Range(-1, 3).Any(Function(dy) oBitmap.GetPixel(x + dx, y + dy).ToArgb <> Color.White.ToArgb))
+            Assert.True(fnDrawn(29, 71))
+            Assert.False(fnDrawn(50, 20))
+            Assert.False(fnDrawn(71, 71))
+            oGDI.Terminate()
+        End Using
+    End Sub
+
 End Class
