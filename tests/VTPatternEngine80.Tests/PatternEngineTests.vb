@@ -37,7 +37,7 @@ Public Class PatternEngineTests
         Dim aoAll() As CPatternInfo = Nothing
         oMgr.GetAllPatterns(oDP, aoAll)
         Assert.Null(aoAll(29))
-        Assert.Equal("Gap", aoAll(33).FinalPattern(enuPatternPower.enuPatternPower3))
+        Assert.Equal("Gap Up", aoAll(33).FinalPattern(enuPatternPower.enuPatternPower3))
         Assert.Equal(enuPatternDirection.enuLongCurrent, aoAll(33).FinalDirection(enuPatternPower.enuPatternPower3))
         Assert.Equal(oDP.Date(36), aoAll(39).FinalDate(enuPatternPower.enuPatternPower3))
         Assert.True(String.IsNullOrEmpty(aoAll(33).FinalPattern(enuPatternPower.enuPatternPower4)))
