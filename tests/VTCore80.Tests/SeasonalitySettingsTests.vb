@@ -67,6 +67,19 @@ Public Class SeasonalitySettingsTests
         frm.Dispose()
     End Sub
 
+    ''' A directional threshold of a fractional percent comes back unchanged when OK is pressed
+    ''' without an edit.
+    <Fact>
+    Public Sub OKKeepsAFractionalDirectionalThreshold()
+        moModule.ThresholdDirectional = 0.625!
+        Dim frm As New frmSeasonalitySettings
+        Dim oDriver As New CDialogDriver(Sub() frm.cmdOK.PerformClick())
+        Dim bReload As Boolean
+        oDriver.Run(frm, Sub() frm.ShowUI(bReload))
+        Assert.Equal(0.625!, moModule.ThresholdDirectional)
+        frm.Dispose()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         moSettings.Dispose()
     End Sub

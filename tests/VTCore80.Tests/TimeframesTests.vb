@@ -82,6 +82,16 @@ Public Class TimeframesTests
         frm.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub OKWithoutEditsLeavesTheProfileClean()
+        Dim frm As New frmTimeframes
+        Dim oDriver As New CDialogDriver(Sub() frm.cmdOK.PerformClick())
+        Dim bDirty As Boolean
+        oDriver.Run(frm, Sub() frm.ShowMe(msProfile, bDirty))
+        Assert.False(bDirty)
+        frm.Dispose()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         moSettings.Dispose()
     End Sub
