@@ -147,7 +147,7 @@ Public Class LabGameTests
         oGame.GetAccountValues(dCash, dLongs, dShorts, dMargin, dEquity)
         Assert.Equal(New Double() {12000, 2050, 30, 1500, 10000}, New Double() {dCash, dLongs, dShorts, dMargin, dEquity})
 
-        ' Three of four closed trades won (breaking even counts); the deposit counts as gain.
+        ' Three of four closed trades won (breaking even counts); the deposit is no gain.
         With CType(oClient.Answers("get_HistPositionCollection"), IPositionHistCollection)
             For Each dRealized As Double In {120, 0, -40, 75}
                 .AddPosition(NewPosition(CAccountDatabase.GameModeAccountName, "IBM", enuSymbolType.enuSymbolTypeStock, CSng(dRealized), 20, dRealized, 0))
@@ -162,7 +162,7 @@ Public Class LabGameTests
         Assert.Contains(oClient.Calls, Function(s) s.StartsWith("CloseEntirePosition(Game Mode,IBM,"))
         Dim oResults As Form = Application.OpenForms.OfType(Of VTBrokerageUI80.frmGameEnd)().Single()
         Dim asShown As String() = oResults.Controls.OfType(Of Label)().Select(Function(o) o.Text).ToArray()
-        Assert.Equal({"IBM", (10000).ToString("N2"), (12000).ToString("N2"), (2000).ToString("N2"), "75%"}, asShown.Where(Function(s, i) i Mod 2 = 1).ToArray())
+        Assert.Equal({"IBM", (10000).ToString("N2"), (12000).ToString("N2"), (0).ToString("N2"), "75%"}, asShown.Where(Function(s, i) i Mod 2 = 1).ToArray())
 
         oGame.Dispose()
         Assert.Empty(Application.OpenForms.OfType(Of VTBrokerageUI80.frmGameEnd)())
