@@ -89,4 +89,21 @@ Public Class StatementImportTests
         Assert.Equal("Incorrect format on line 2", sBoxTitle)
     End Sub
 
+    ''' A comma-separated MB Trading statement: a quoted name holding a comma is one field, and an
+    ''' empty field is read as empty, not as the rest of the row.
+    <Fact>
+    Public Sub MBTradingStatementWithQuotedAndEmptyFields()
+        Dim nOpen, nHist As Integer
+        Dim sError As String = Nothing
+        Dim oWorld As CPaperWorld = NewWorld()
+        Assert.True(Import(oWorld, "LoadMBTradingFile", "TRADEDATE,EXECUTIONTIME,CUSIPSYMBOL,BUYSELLCODE,QUANTITY,PRICE,NETAMOUNT,SHORTDESCRIPTION" & vbLf & _
+            "2020-03-02,0930,ABC,B,100,10,-1000,""Abc, Inc""", nOpen, nHist, sError))
+        Assert.Equal("Abc, Inc", oWorld.Client.OpenPositionCollection.SubPositionsByAccount("Acct")(0).Memo)
+
+        oWorld = NewWorld()
+        Assert.True(Import(oWorld, "LoadMBTradingFile", "TRADEDATE,EXECUTIONTIME,CUSIPSYMBOL,SHORTDESCRIPTION,BUYSELLCODE,QUANTITY,PRICE,NETAMOUNT" & vbLf & _
+            "2020-03-02,0930,ABC,,B,100,10,-1000", nOpen, nHist, sError))
+        Assert.True(String.IsNullOrEmpty(oWorld.Client.OpenPositionCollection.SubPositionsByAccount("Acct")(0).Memo))
+    End Sub
+
 End Class
