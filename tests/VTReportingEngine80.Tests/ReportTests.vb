@@ -78,6 +78,10 @@ Public Class ReportTests
         Assert.Equal(New String() {"Trend", "1", "0", N2(0), N2(-12.5), N2(-12.5), N2(3), "0", "0", N2(0), N2(0), N2(0), N2(0)}, _
                      Cells(LineAfter(asLines, "Short Trades", "Trend")))
         Assert.Equal("3", Cells(LineAfter(asLines, "Best Strategy: All Trades", "Trend"))(1))
+        ' The same summary made again shows the same rows, not each row twice.
+        PrintedFile("Performance Summary Report")
+        oSummary.GenerateReport(True, enuReportTypes.enuStrategyPerformanceSummary)
+        Assert.Equal(asLines, File.ReadAllLines(sFile))
         Assert.False(modOTError.ErrorOccurred())
     End Sub
 
