@@ -69,14 +69,14 @@ Partial Public Class CStrategyManager
 
         Try
 
-            'delete symbol results from each strategy - bug fix 10029
+            'delete symbol results from each strategy
             For Each oStrategy In mcolStrategies.Values
                 ' Strategies are cleaned before the results manager check below, so they are
                 ' cleared even when there is no results manager.
                 Call oStrategy.DeleteSymbolResults(sSymbol, sCountry, sExchange, nSymbolType)
             Next oStrategy
 
-            'bug fix 10236
+            'without a results manager there are no stored results to delete
             If moResultsMgr Is Nothing Then Exit Sub
 
             'call results manager to kill symbol from database
@@ -458,7 +458,7 @@ Partial Public Class CStrategyManager
     End Property
 
     Public Function ValidateStrategySystems(ByVal sStrategyPath As String, ByVal sStrategyPassWord As String) As Boolean
-        'bug fix 10229 - pass password
+        'the strategy's password is passed on to open its database
         Dim sCatchDetails As String = String.Empty
 
         Try
@@ -530,7 +530,7 @@ Partial Public Class CStrategyManager
             End If
 
             ' A supplied connection may already be open, so it is opened only when closed.
-            If oDBConn.State = ConnectionState.Closed Then 'bug fix 10360
+            If oDBConn.State = ConnectionState.Closed Then
                 'open connection
                 oDBConn.Open()
             End If
@@ -584,7 +584,6 @@ Partial Public Class CStrategyManager
 
         Try
 
-            'bug fix 9224
             If mbValidateStrategySystemsCalled Then
                 ' Returns "" until a validation has run at least once.
                 GetBadSystemNames = msBadSystemNames
