@@ -806,7 +806,7 @@ Partial Friend Class CVotingSignals
       tStats = tVoteSignals.tStats
       '... strategy available
       If Not (tStrategy Is Nothing) Then
-        If goGlobals.Mode = CType(3, enuMode) Then
+        If goGlobals.Mode = enuMode.GAME_MODE Then
           goProcess.ProcessMajor = TL("Saving orders for symbol.")
         Else
           goProcess.ProcessMajor = TL("Saving orders for: %1", msSymbol)
@@ -2273,7 +2273,7 @@ Partial Friend Class CVotingSignals
       nOrder = FindOrder(tVoteLine.anRec(nI), nRec)
 
       'Figure out if the signal is under elimination
-      If (goGlobals.Mode = CType(3, enuMode) Or goGlobals.Mode = CType(2, enuMode)) AndAlso _
+      If (goGlobals.Mode = enuMode.GAME_MODE Or goGlobals.Mode = enuMode.LAB_MODE) AndAlso _
           nOrder >= 0 AndAlso Not aoOrders(nOrder).bMechanical Then
 
         ' A signal counts as the last one when its order is the final order, or when the next
@@ -2287,7 +2287,7 @@ Partial Friend Class CVotingSignals
         If bLastSignal Then
           ' The pivot type is chosen from the order direction. If the pivot record is at or
           ' after the order's signal exit, the signal is no longer the last one.
-          nSigRec = oDP.GetPivotPointForDate(oDP.Date(nRec), CType(IIf(aoOrders(nOrder).bLong, CType(0, enuPivotPointType), CType(1, enuPivotPointType)), enuPivotPointType))
+          nSigRec = oDP.GetPivotPointForDate(oDP.Date(nRec), CType(IIf(aoOrders(nOrder).bLong, enuPivotPointType.PIVOT_TOP, enuPivotPointType.PIVOT_BOTTOM), enuPivotPointType))
           If nSigRec >= aoOrders(nOrder).nSigExitRec Then
             bLastSignal = False
           End If
@@ -2383,50 +2383,50 @@ Partial Friend Class CVotingSignals
         oOrders = oOrg.ConvertOrders(oDP, aoOrders, tStats, tAnalyzeSettings)
 
         oOrg.AddOrderData(oOrders)
-        tStats.bthr = CInt(oOrg.AverageHitRate("", True, CType(3, enuTradeTypes)))
-        tStats.btapr = (oOrg.AverageAPR("", True, CType(3, enuTradeTypes)))
-        tStats.btnp = (oOrg.AverageNetProfitPctSymbol("", True, CType(3, enuTradeTypes)))
-        tStats.fBTAvgPerTrade = (oOrg.AverageNetProfitPct("", True, CType(3, enuTradeTypes)))
+        tStats.bthr = CInt(oOrg.AverageHitRate("", True, enuTradeTypes.enuBoth))
+        tStats.btapr = (oOrg.AverageAPR("", True, enuTradeTypes.enuBoth))
+        tStats.btnp = (oOrg.AverageNetProfitPctSymbol("", True, enuTradeTypes.enuBoth))
+        tStats.fBTAvgPerTrade = (oOrg.AverageNetProfitPct("", True, enuTradeTypes.enuBoth))
 
-        tStats.btnl = CShort(oOrg.NumberofTrades("", True, CType(2, enuTradeTypes)))
-        tStats.btns = CShort(oOrg.NumberofTrades("", True, CType(1, enuTradeTypes)))
+        tStats.btnl = CShort(oOrg.NumberofTrades("", True, enuTradeTypes.enuLongs))
+        tStats.btns = CShort(oOrg.NumberofTrades("", True, enuTradeTypes.enuShorts))
         tStats.btnt = CShort(tStats.btnl + tStats.btns)
 
-        tStats.btpl = CShort(oOrg.ProfitableTrades("", True, CType(2, enuTradeTypes)))
-        tStats.btps = CShort(oOrg.ProfitableTrades("", True, CType(1, enuTradeTypes)))
+        tStats.btpl = CShort(oOrg.ProfitableTrades("", True, enuTradeTypes.enuLongs))
+        tStats.btps = CShort(oOrg.ProfitableTrades("", True, enuTradeTypes.enuShorts))
         tStats.btpt = CShort(tStats.btpl + tStats.btps)
 
-        ' Totals are the sums of the type-2 and type-1 counts. CShort overflows above 32767
+        ' Totals are the sums of the long and short counts. CShort overflows above 32767
         ' trades.
         tStats.btsr = CSng(TypeProfitStats.SignificanceRating(CInt(tStats.btnt), CInt(tStats.btpt)))
 
-        tStats.bttdays = CShort(oOrg.NumberOfBarsInTrade("", True, CType(3, enuTradeTypes)))
+        tStats.bttdays = CShort(oOrg.NumberOfBarsInTrade("", True, enuTradeTypes.enuBoth))
 
-        fStdDev = oOrg.StandardDeviation("", True, CType(3, enuTradeTypes))
+        fStdDev = oOrg.StandardDeviation("", True, enuTradeTypes.enuBoth)
         If Not fStdDev = 0 Then
           ' z-score = average per trade / standard deviation × √trades. Example: 0.5 / 2 × √16 =
           ' 1.0. It stays 0 when the deviation is 0.
           tStats.btzs = CSng(tStats.fBTAvgPerTrade / fStdDev * Math.Sqrt(tStats.btnt))
         End If
 
-        tStats.fthr = CInt(oOrg.AverageHitRate("", False, CType(3, enuTradeTypes)))
-        tStats.ftapr = (oOrg.AverageAPR("", False, CType(3, enuTradeTypes)))
-        tStats.ftnp = (oOrg.AverageNetProfitPctSymbol("", False, CType(3, enuTradeTypes)))
-        tStats.fFTAvgPerTrade = (oOrg.AverageNetProfitPct("", False, CType(3, enuTradeTypes)))
+        tStats.fthr = CInt(oOrg.AverageHitRate("", False, enuTradeTypes.enuBoth))
+        tStats.ftapr = (oOrg.AverageAPR("", False, enuTradeTypes.enuBoth))
+        tStats.ftnp = (oOrg.AverageNetProfitPctSymbol("", False, enuTradeTypes.enuBoth))
+        tStats.fFTAvgPerTrade = (oOrg.AverageNetProfitPct("", False, enuTradeTypes.enuBoth))
 
-        tStats.ftnl = CShort(oOrg.NumberofTrades("", False, CType(2, enuTradeTypes)))
-        tStats.ftns = CShort(oOrg.NumberofTrades("", False, CType(1, enuTradeTypes)))
+        tStats.ftnl = CShort(oOrg.NumberofTrades("", False, enuTradeTypes.enuLongs))
+        tStats.ftns = CShort(oOrg.NumberofTrades("", False, enuTradeTypes.enuShorts))
         tStats.ftnt = CShort(tStats.ftnl + tStats.ftns)
 
-        tStats.ftpl = CShort(oOrg.ProfitableTrades("", False, CType(2, enuTradeTypes)))
-        tStats.ftps = CShort(oOrg.ProfitableTrades("", False, CType(1, enuTradeTypes)))
+        tStats.ftpl = CShort(oOrg.ProfitableTrades("", False, enuTradeTypes.enuLongs))
+        tStats.ftps = CShort(oOrg.ProfitableTrades("", False, enuTradeTypes.enuShorts))
         tStats.ftpt = CShort(tStats.ftpl + tStats.ftps)
 
         tStats.ftsr = CSng(TypeProfitStats.SignificanceRating(CInt(tStats.ftnt), CInt(tStats.ftpt)))
 
-        tStats.fttdays = CShort(oOrg.NumberOfBarsInTrade("", False, CType(3, enuTradeTypes)))
+        tStats.fttdays = CShort(oOrg.NumberOfBarsInTrade("", False, enuTradeTypes.enuBoth))
 
-        fStdDevOOS = oOrg.StandardDeviation("", False, CType(3, enuTradeTypes))
+        fStdDevOOS = oOrg.StandardDeviation("", False, enuTradeTypes.enuBoth)
         If Not fStdDevOOS = 0 Then
           tStats.ftzs = CSng(tStats.fFTAvgPerTrade / fStdDevOOS * Math.Sqrt(tStats.ftnt))
         End If
@@ -2889,7 +2889,7 @@ Partial Friend Class CVotingSignals
         End If
 
         'Locate the signal that is starting the section and remove it from the destinantion
-        If anRec(nI) >= nStartRec AndAlso PureSigSign(anSig(nI)) <> CType(0, enuSigSign) Then
+        If anRec(nI) >= nStartRec AndAlso PureSigSign(anSig(nI)) <> enuSigSign.enuNone Then
           ' The splice signal is the first one at or after nStartRec with a non-zero pure sign.
           ' If it carries 496 bits, they are masked off, the splice moves one slot later and the
           ' following signal is zeroed. Otherwise the splice is at the signal itself.
@@ -2911,7 +2911,7 @@ Partial Friend Class CVotingSignals
       ' Finds where the source tail starts. It must be signed, be at or after nStartRec and,
       ' when a destination exit exists, not be before nPreviousExit.
       For nI = 0 To tSourceTrack.nNumSignals - 1
-        If tSourceTrack.anRec(nI) >= nStartRec AndAlso PureSigSign(tSourceTrack.anSig(nI)) <> CType(0, enuSigSign) Then
+        If tSourceTrack.anRec(nI) >= nStartRec AndAlso PureSigSign(tSourceTrack.anSig(nI)) <> enuSigSign.enuNone Then
           ' VB evaluates And before OrElse, so this reads (nIndexLastDst <= 0 And nPreviousExit
           ' < 0) OrElse record >= nPreviousExit.
           If nIndexLastDst <= 0 And nPreviousExit < 0 OrElse tSourceTrack.anRec(nI) >= nPreviousExit Then
@@ -3219,8 +3219,8 @@ Partial Friend Class CVotingSignals
             ' non-zero sign becomes 2.
             If bSignalsOnly Then
               nSig = SigSign(Me.anSig(nI))
-              If nSig <> CType(0, enuSigSign) Then
-                SetSignal(anSignal, anRecord, TIIf(nSig = CType(1, enuSigSign), 1, 2), nActionRec, nActionDest, 1, bNextBar)
+              If nSig <> enuSigSign.enuNone Then
+                SetSignal(anSignal, anRecord, TIIf(nSig = enuSigSign.enuLong, 1, 2), nActionRec, nActionDest, 1, bNextBar)
               End If
             Else
               ' On an exact timeframe and symbol match, or when no order bits were found,
@@ -3546,7 +3546,7 @@ Partial Friend Class CVotingSignals
       ' Example: that signal on record 40 and nDPRec 47 give 7.
       If tStats.SigType <> 0 Then
         For nI = nSigRec To 0 Step -1
-          If PureSigSign(anSig(nI)) <> CType(0, enuSigSign) Then
+          If PureSigSign(anSig(nI)) <> enuSigSign.enuNone Then
             tStats.DaysInSig = CShort(nDPRec - anRec(nI))
             Exit For
           End If
@@ -3590,10 +3590,10 @@ Partial Friend Class CVotingSignals
           If anRec(nI) = nRec Then
             Return SigSign(anSig(nI))
           ElseIf anRec(nI) > nRec Then
-            Return CType(0, enuSigSign)
+            Return enuSigSign.enuNone
           End If
         Next nI
-        Return CType(0, enuSigSign)
+        Return enuSigSign.enuNone
       End Get
     End Property
 
