@@ -416,7 +416,7 @@ Partial Friend Class frmPatternsCPRM3
             Case chkPivotsLT.Checked = True
                 nPivotTerm = enuTerm.enuTermLong
             Case Else
-                nPivotTerm = CType(-1, enuTerm)
+                nPivotTerm = enuTerm.enuTermNone
         End Select
 
         Select Case True

@@ -187,7 +187,7 @@ Public Module _modMain
     Try
       PushStackData(oDP, 0, oDP.NumRec - 1, False)
       PushPlotObject(Nothing, Nothing)
-      Signal.PushSignalObject(nScriptType, Nothing, CType(0, enuSignals), -1, -1, 0, Nothing, Nothing)
+      Signal.PushSignalObject(nScriptType, Nothing, enuSignals.enuSignalsNone, -1, -1, 0, Nothing, Nothing)
     Catch ex As Exception When modOTError.FilterNativeException(IntPtr.Zero, sStack)
       modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack)
     End Try

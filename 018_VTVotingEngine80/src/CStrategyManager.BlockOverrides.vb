@@ -21,10 +21,10 @@ Partial Public Class CStrategyManager
             Dim sNativeStack As String = String.Empty
             Try
                 Dim enu As enuAITrain
-                Dim nTrained As enuAITrain = CType(0, enuAITrain)
+                Dim nTrained As enuAITrain = enuAITrain.enuAITrainNone
                 ' Any GA_NN strategy decides the result at once. Otherwise LGDS_Dynamic wins
                 ' if any strategy reports it. With no such strategy, or an empty collection,
-                ' the result is enum value 0.
+                ' the result is enuAITrainNone.
                 For Each oStrategy As CStrategyMain In mcolStrategies.Values
                     If oStrategy.Trainable = enuAITrain.GA_NN Then
                         Return enuAITrain.GA_NN
@@ -403,7 +403,7 @@ Partial Public Class CStrategyManager
             ' untouched.
             If oPlot.PlotType = enuPlotType.TradeSystemPlot Then
                 ' tSettings is refreshed before either branch uses it.
-                goWorld.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, tSettings)
+                goWorld.GetAnalyzeSettings(Nothing, enuPeriodicity.enuPeriodInvalid, 0, tSettings)
                 If Len(sUniqueID) = 0 Then
                     'User has selected to plot whole system (all strategies) - plot resulting orders
                     PlotOrders(sUniqueID, sName, oDP, nPeriodicity, nCompression, nStartRec, nNumRec, oSymbol, oResult, oSignals, oPlot, oDisplaySettings, tSettings)

@@ -339,7 +339,7 @@ Partial Public Class CStrategyManager
 
         Try
             If nForwardTest < 0 Then
-                modUtilityMain.goProfile.GetAnalyzeSettings(Nothing, CType(-100, enuPeriodicity), 0, tSettings)
+                modUtilityMain.goProfile.GetAnalyzeSettings(Nothing, enuPeriodicity.enuPeriodInvalid, 0, tSettings)
                 If (tSettings.bFloatingBacktest = False) OrElse (tSettings.nLenFT <= 0) Then
                     HasDynamicOptimizationSetings = False
                     Exit Function

@@ -2209,9 +2209,9 @@ SkipSubList:
         Try
             Dim nIndex As Integer, oMinTF As New VTUtility80.CPeriod
 
-            ' -100 marks that no rule has been seen yet; with no rules it is what the caller gets
+            ' enuPeriodInvalid marks that no rule has been seen yet; with no rules it is what the caller gets
             ' back. Ties keep the earlier rule.
-            oMinTF.Periodicity = CType(-100, VTBase80.enuPeriodicity)
+            oMinTF.Periodicity = VTBase80.enuPeriodicity.enuPeriodInvalid
             For nIndex = 0 To CriteriaRules.Count - 1
                 Dim oRule As CCriteriaRule
                 oRule = CriteriaRules.Item(nIndex)

@@ -677,7 +677,7 @@ ERROR_HANDLER:
 		Dim nPlotCntr As CChart.enuChartArea
 		
 		'** Loop to find the first empty plot. (Priority is on the smallest plot.)
-		nPlotArea = CType(-1, VTBase80.enuPCDChartZone)
+		nPlotArea = VTBase80.enuPCDChartZone.enuChartZoneNone
 		For nPlotCntr = CChart.enuChartArea.enuChartAreaPlot1 To CChart.enuChartArea.enuChartAreaFullPlot
 			If matPlotInfo(nPlotCntr).nNumPlots = 0 Then
 				' The enuChartArea counter is cast straight to enuPCDChartZone, so both enums must
@@ -687,7 +687,7 @@ ERROR_HANDLER:
 			End If
 		Next nPlotCntr
 		
-		If nPlotArea = CType(-1, VTBase80.enuPCDChartZone) Then
+		If nPlotArea = VTBase80.enuPCDChartZone.enuChartZoneNone Then
 			nPlotArea = VTBase80.enuPCDChartZone.enuChartZoneAdditionalPlots8
 		End If
 		
