@@ -208,52 +208,52 @@ Partial Public Class CChart
 
         ' ----Calculate Control button widths----
         Dim fXCB As Single : fXCB = fX + fWidth
-        Dim fButtonLength As Integer
+        Dim nButtonLength As Integer
 
         ' This section is only here so we can get a default value for chartbutton length
         If moPicture Is Nothing Then Exit Sub
 
         ' Last Job, set the Control button scales
         'LOCK
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  S", "  Scale")) + 17 * mfOnePixelSizeX ' add 8
+        nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  S", "  Scale")) + 17 * mfOnePixelSizeX ' add 8
 
         If mbLockAutoScaleVisible Then
-            fXCB = fXCB - fButtonLength - 2
+            fXCB = fXCB - nButtonLength - 2
         Else
-            fButtonLength = 0 ' making length 0 will hide chartbutton once done with SetChartScale Sub
+            nButtonLength = 0 ' making length 0 will hide chartbutton once done with SetChartScale Sub
         End If
         ' Lock buttons are placed right to left from the right edge. Each visible one moves fXCB
         ' left by its width plus a gap. A hidden one gets width 0 at the current position and
         ' leaves fXCB unchanged.
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockAutoScale, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(fButtonLength), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockAutoScale, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength), -nPixelHeightTitleDateArea)
 
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL("G", New System.Object() {}), VCheck.modLocalize.TL("Group", New System.Object() {}))) + 15 * mfOnePixelSizeX
+        nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL("G", New System.Object() {}), VCheck.modLocalize.TL("Group", New System.Object() {}))) + 15 * mfOnePixelSizeX
         If mbLockGroupVisible Then
-            fXCB = fXCB - fButtonLength - 5
+            fXCB = fXCB - nButtonLength - 5
         Else
-            fButtonLength = 0
+            nButtonLength = 0
         End If
         ' Unlike autoscale, zoom and trade, this button reuses the Y origin already stored for its
         ' own area rather than one computed from the title height.
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockGroup, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockGroup).tDevScale.fOriginY, fButtonLength, -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockGroup, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockGroup).tDevScale.fOriginY, nButtonLength, -nPixelHeightTitleDateArea)
 
-        fButtonLength = moPicture.TextWidth(" 0 ")
+        nButtonLength = moPicture.TextWidth(" 0 ")
         If mbLockSynchVisible Then
             ' The gap after the synchronization button is 24 with long labels and 2 with short
             ' ones.
-            fXCB = fXCB - fButtonLength - CInt(IIf(blnShortButtons, 2, 24)) ' blank area on right side
+            fXCB = fXCB - nButtonLength - CInt(IIf(blnShortButtons, 2, 24)) ' blank area on right side
         Else
-            fButtonLength = 0
+            nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockSynchronization, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockSynchronization).tDevScale.fOriginY, fButtonLength, -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockSynchronization, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockSynchronization).tDevScale.fOriginY, nButtonLength, -nPixelHeightTitleDateArea)
 
-        fButtonLength = CInt(moPicture.TextWidth("  " & LockSymbolText(blnShortButtons))) + 24 - 7
+        nButtonLength = CInt(moPicture.TextWidth("  " & LockSymbolText(blnShortButtons))) + 24 - 7
         If mbLockSymbolVisible Then
-            fXCB = fXCB - fButtonLength - 2
+            fXCB = fXCB - nButtonLength - 2
         Else
-            fButtonLength = 0
+            nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockSymbol, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockSymbol).tDevScale.fOriginY, fButtonLength, -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockSymbol, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockSymbol).tDevScale.fOriginY, nButtonLength, -nPixelHeightTitleDateArea)
 
         ' Determine the TEXT pixel Width in order to increase the chart button area length
         Dim lButtonTextWidth As Integer
@@ -270,31 +270,31 @@ Partial Public Class CChart
         nLockAreaWidth = CInt(moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  P", "  Period")))
         ' An unlocked timeframe button is sized to the Period label and a locked one to the
         ' current period's description. Its area is set 6 narrower than the step taken.
-        fButtonLength = IIf(Not mbLockTimeFrame, nLockAreaWidth, lButtonTextWidth) + 24
+        nButtonLength = IIf(Not mbLockTimeFrame, nLockAreaWidth, lButtonTextWidth) + 24
         If mbLockTimeframeVisible Then
             ' No gap is subtracted here, unlike the other buttons.
-            fXCB = fXCB - fButtonLength
+            fXCB = fXCB - nButtonLength
         Else
-            fButtonLength = 0
+            nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockTimeFrame, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockSynchronization).tDevScale.fOriginY, fButtonLength - 6, -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockTimeFrame, False, False, fXCB, matScales(CChart.enuChartArea.enuChartAreaLockSynchronization).tDevScale.fOriginY, nButtonLength - 6, -nPixelHeightTitleDateArea)
 
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  Z", "  Zoom")) + 17 * mfOnePixelSizeX ' a little longer with fonts
+        nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  Z", "  Zoom")) + 17 * mfOnePixelSizeX ' a little longer with fonts
         If mbLockZoomVisible Then
-            fXCB = fXCB - fButtonLength - 2
+            fXCB = fXCB - nButtonLength - 2
         Else
-            fButtonLength = 0
+            nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockZoom, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(fButtonLength), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockZoom, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength), -nPixelHeightTitleDateArea)
 
 
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  T", "  Trade")) + 17 * mfOnePixelSizeX 'created a new control button
+        nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  T", "  Trade")) + 17 * mfOnePixelSizeX 'created a new control button
         If mbLockTradeVisible Then
-            fXCB = fXCB - fButtonLength - 2
+            fXCB = fXCB - nButtonLength - 2
         Else
-            fButtonLength = 0
+            nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockTrade, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(fButtonLength), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockTrade, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength), -nPixelHeightTitleDateArea)
 
 
         ' Template is moved to the upper left to provide more room.  With multiple braker support it needs
@@ -307,10 +307,10 @@ Partial Public Class CChart
         Else
             sTemplate = moTemplate.Name
         End If
-        fButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL(" T: ", New System.Object() {}), VCheck.modLocalize.TL("  Template: ", New System.Object() {})) & sTemplate)
+        nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL(" T: ", New System.Object() {}), VCheck.modLocalize.TL("  Template: ", New System.Object() {})) & sTemplate)
         ' The template label starts at the left edge and is 20 wider than its text. The bid/ask
         ' area begins right after it.
-        SetChartScale(CChart.enuChartArea.enuChartAreaTemplate, False, False, fX, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(fButtonLength + 24 - 4), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaTemplate, False, False, fX, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength + 24 - 4), -nPixelHeightTitleDateArea)
 
         'BidAsk
         Dim fBidAskLength As Single
@@ -329,14 +329,14 @@ Partial Public Class CChart
         If mbLockZoomVisible Then enumSetLeftMargin = enuChartArea.enuChartAreaLockZoom
         If mbLockTradeVisible Then enumSetLeftMargin = enuChartArea.enuChartAreaLockTrade
 
-        ' fButtonLength still holds the template text width here, so this step must stay right
+        ' nButtonLength still holds the template text width here, so this step must stay right
         ' after the template. Example: fX 0, leftmost button at 500 and a template text 120 wide
         ' give 500 - 0 - 15 - 120 = 365.
-        fBidAskLength = matScales(enumSetLeftMargin).tDevScale.fOriginX - fX - 15 - fButtonLength
+        fBidAskLength = matScales(enumSetLeftMargin).tDevScale.fOriginX - fX - 15 - nButtonLength
 
         ' Any width below 1, fractions included, becomes -1.
         If fBidAskLength < 1 Then fBidAskLength = -1
-        SetChartScale(CChart.enuChartArea.enuChartAreaBidAsk, False, False, fX + fButtonLength + 24 - 4, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, fBidAskLength, -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaBidAsk, False, False, fX + nButtonLength + 24 - 4, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, fBidAskLength, -nPixelHeightTitleDateArea)
 
         ' ----Calulate Vertical regions----
         mfTotalUsableHeight = (fHeight - nPixelHeightTitleOnly - nPixelHeightTitleDateArea) - nPixelHeightDateArea - nPixelHeightSignalArea
