@@ -881,7 +881,7 @@ Partial Public Class CBlockTradePlans
         'Save all the trade plan scripts into a vbp for compilation
         If bVBAExists Then
             'Compile the project, we can delete the project after building it.
-            GetInstance.Compile(enuVBACompileProject.vbcTradePlan, CStr(sVBAKey), False, False, False, False, Nothing, sException)
+            GetInstance.Compile(enuVBACompileProject.vbcTradePlan, sVBAKey, False, False, False, False, Nothing, sException)
             ' Any non-blank exception text counts as a failed build.
             If sException IsNot Nothing AndAlso sException.Trim.Length > 0 Then
                 'get a list of the methods that failed to compile
@@ -925,7 +925,7 @@ Partial Public Class CBlockTradePlans
         Dim sVBAKey As String
 
         sVBAKey = VBAKey(sStrategyName, sBlockID)
-        sVBA = AppPath() & "\VBA" & GetScriptDirectory(enumVBAScriptType.TradePlans, CStr(sVBAKey))
+        sVBA = AppPath() & "\VBA" & GetScriptDirectory(enumVBAScriptType.TradePlans, sVBAKey)
 
         oDir = New IO.DirectoryInfo(sVBA)
         If oDir.Exists Then

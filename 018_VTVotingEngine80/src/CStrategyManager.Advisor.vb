@@ -208,7 +208,7 @@ Partial Public Class CStrategyManager
                     ' An extra date line appears only when the signal bar and the fill bar differ.
                     If oExOrder.nSigEntryRec <> oExOrder.nEntryRec Then
                         sLongMsg = sLongMsg & "Signaled Entry Date:" & vbCrLf
-                        sLongSigSymbol = sLongSigSymbol & CStr(Format(oDP.Date(oExOrder.nSigEntryRec), sDateFormat)) & vbCrLf
+                        sLongSigSymbol = sLongSigSymbol & Format(oDP.Date(oExOrder.nSigEntryRec), sDateFormat) & vbCrLf
                     End If
 
                     ' Entry date and price lines are added only when the exit bar is not before
@@ -220,9 +220,9 @@ Partial Public Class CStrategyManager
                             sLongMsg = sLongMsg & "Signal Date:" & vbCrLf
                         End If
                         If bIsWhenCondition = True Then
-                            sLongSigSymbol = sLongSigSymbol & CStr(Format(oDP.Date(oExOrder.nSigEntryRec), sDateFormat)) & vbCrLf
+                            sLongSigSymbol = sLongSigSymbol & Format(oDP.Date(oExOrder.nSigEntryRec), sDateFormat) & vbCrLf
                         Else
-                            sLongSigSymbol = sLongSigSymbol & CStr(Format(oDP.Date(oExOrder.nEntryRec), sDateFormat)) & vbCrLf
+                            sLongSigSymbol = sLongSigSymbol & Format(oDP.Date(oExOrder.nEntryRec), sDateFormat) & vbCrLf
                         End If
 
                         If bDoOrders = True AndAlso bIsTradePlan = True Then
@@ -274,13 +274,13 @@ Partial Public Class CStrategyManager
                         sExitSigSymbol = sExitSigSymbol & sExitSource & vbCrLf
                         If oExSig.nSigEntryRec <> oExSig.nEntryRec Then
                             sExitMsg = sExitMsg & "Signal Date:" & vbCrLf
-                            sExitSigSymbol = sExitSigSymbol & CStr(Format(oDP.Date(oExSig.nSigEntryRec), sDateFormat)) & vbCrLf
+                            sExitSigSymbol = sExitSigSymbol & Format(oDP.Date(oExSig.nSigEntryRec), sDateFormat) & vbCrLf
                         End If
                         sExitMsg = sExitMsg & "Entry Date:" & vbCrLf
                         If bIsWhenCondition = True Then
-                            sExitSigSymbol = sExitSigSymbol & CStr(Format(oDP.Date(oExSig.nSigEntryRec), sDateFormat)) & vbCrLf
+                            sExitSigSymbol = sExitSigSymbol & Format(oDP.Date(oExSig.nSigEntryRec), sDateFormat) & vbCrLf
                         Else
-                            sExitSigSymbol = sExitSigSymbol & CStr(Format(oDP.Date(oExSig.nEntryRec), sDateFormat)) & vbCrLf
+                            sExitSigSymbol = sExitSigSymbol & Format(oDP.Date(oExSig.nEntryRec), sDateFormat) & vbCrLf
                         End If
 
                         If bIsTradePlan = True Then
@@ -392,7 +392,7 @@ Partial Public Class CStrategyManager
                         sTotalExitTitle = sExitSigSymbol
                     End If
 
-                    Dim sTitle As String = "Advisor for " & CStr(Format(oDP.Date(lRec), sDateFormat))
+                    Dim sTitle As String = "Advisor for " & Format(oDP.Date(lRec), sDateFormat)
                     Dim fAdvisorForm As frmVotingAdvisor
                     ' nSigSign is set only by the long section. With an exit-only view it keeps
                     ' its default value.

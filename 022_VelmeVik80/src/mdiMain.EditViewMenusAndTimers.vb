@@ -48,7 +48,7 @@ Partial Public Class mdiMain
         Try
 
             'save our current position in the registry
-            goGlobals.goIni.SaveFormPosition(CType(Me, Form))
+            goGlobals.goIni.SaveFormPosition(Me)
 
             ' The window position is saved before the engine runs its exit handling, so it is
             ' recorded even if that call closes the form or throws.

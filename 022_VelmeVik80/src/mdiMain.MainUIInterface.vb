@@ -484,7 +484,7 @@ Partial Public Class mdiMain
                     mnuItem = New ToolStripMenuItem("&" & CStr(nCurrentMRUFiles) & " " & sFile)
                     ' Only the top item can be checked, and only when it is the new path itself.
                     ' If sProfilePath was rejected above, nothing is checked.
-                    mnuItem.Checked = (nCurrentMRUFiles = 1) And (CStr(sFile) = sProfilePath)
+                    mnuItem.Checked = (nCurrentMRUFiles = 1) And (sFile = sProfilePath)
                     AddHandler mnuItem.Click, AddressOf mnuFileOpenProfile_Click
                     ' Inserting at nMenuStart + count keeps the entries in list order directly
                     ' under the leading separator.

@@ -2468,27 +2468,27 @@ Partial Public Class CIni
     End Function
 
     Private Function INSDisplaySettings_LineWidth(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineWidth As System.Int16) As System.Int16 Implements INSDisplaySettings.LineWidth
-        Return LoadData(sSection, sItem, CShort(nDefaultLineWidth))
+        Return LoadData(sSection, sItem, nDefaultLineWidth)
     End Function
 
     Private Function INSINI_LoadBoolean(ByVal sSection As String, ByVal sItem As String, ByVal bDefaultData As Boolean) As Boolean Implements INSINI.LoadBoolean
-        Return LoadData(sSection, sItem, CBool(bDefaultData))
+        Return LoadData(sSection, sItem, bDefaultData)
     End Function
 
     Private Function INSINI_LoadDate(ByVal sSection As String, ByVal sItem As String, ByVal dDefaultData As Date) As Date Implements INSINI.LoadDate
-        Return LoadData(sSection, sItem, CDate(dDefaultData))
+        Return LoadData(sSection, sItem, dDefaultData)
     End Function
 
     Private Function INSINI_LoadLong(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultData As Int32) As Int32 Implements INSINI.LoadLong
-        Return LoadData(sSection, sItem, CInt(nDefaultData))
+        Return LoadData(sSection, sItem, nDefaultData)
     End Function
 
     Private Function INSINI_LoadSingle(ByVal sSection As String, ByVal sItem As String, ByVal fDefaultData As Single) As Single Implements INSINI.LoadSingle
-        Return LoadData(sSection, sItem, CSng(fDefaultData))
+        Return LoadData(sSection, sItem, fDefaultData)
     End Function
 
     Private Function INSINI_LoadString(ByVal sSection As String, ByVal sItem As String, ByVal sDefaultData As String) As String Implements INSINI.LoadString
-        Return LoadData(sSection, sItem, CStr(sDefaultData))
+        Return LoadData(sSection, sItem, sDefaultData)
     End Function
 
     Private Function INSINI_LoadBlob(ByVal sSection As String, ByVal sItem As String, ByVal oDefaultBlob As Object) As Object Implements INSINI.LoadBlob
@@ -2496,23 +2496,23 @@ Partial Public Class CIni
     End Function
 
     Private Sub INSINI_SaveBoolean(ByVal sSection As String, ByVal sItem As String, ByVal bData As Boolean) Implements INSINI.SaveBoolean
-        SaveData(sSection, sItem, CBool(bData))
+        SaveData(sSection, sItem, bData)
     End Sub
 
     Private Sub INSINI_SaveDate(ByVal sSection As String, ByVal sItem As String, ByVal dData As Date) Implements INSINI.SaveDate
-        SaveData(sSection, sItem, CDate(dData))
+        SaveData(sSection, sItem, dData)
     End Sub
 
     Private Sub INSINI_SaveLong(ByVal sSection As String, ByVal sItem As String, ByVal nData As Int32) Implements INSINI.SaveLong
-        SaveData(sSection, sItem, CInt(nData))
+        SaveData(sSection, sItem, nData)
     End Sub
 
     Private Sub INSINI_SaveSingle(ByVal sSection As String, ByVal sItem As String, ByVal fData As Single) Implements INSINI.SaveSingle
-        SaveData(sSection, sItem, CSng(fData))
+        SaveData(sSection, sItem, fData)
     End Sub
 
     Private Sub INSINI_SaveString(ByVal sSection As String, ByVal sItem As String, ByVal sData As String) Implements INSINI.SaveString
-        SaveData(sSection, sItem, CStr(sData))
+        SaveData(sSection, sItem, sData)
     End Sub
 
     Private Sub INSINI_SaveBlob(ByVal sSection As String, ByVal sItem As String, ByVal oBlob As Object) Implements INSINI.SaveBlob

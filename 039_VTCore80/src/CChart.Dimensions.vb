@@ -225,7 +225,7 @@ Partial Public Class CChart
         ' Lock buttons are placed right to left from the right edge. Each visible one moves fXCB
         ' left by its width plus a gap. A hidden one gets width 0 at the current position and
         ' leaves fXCB unchanged.
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockAutoScale, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockAutoScale, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, nButtonLength, -nPixelHeightTitleDateArea)
 
         nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL("G", New System.Object() {}), VCheck.modLocalize.TL("Group", New System.Object() {}))) + 15 * mfOnePixelSizeX
         If mbLockGroupVisible Then
@@ -285,7 +285,7 @@ Partial Public Class CChart
         Else
             nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockZoom, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockZoom, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, nButtonLength, -nPixelHeightTitleDateArea)
 
 
         nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, "  T", "  Trade")) + 17 * mfOnePixelSizeX 'created a new control button
@@ -294,7 +294,7 @@ Partial Public Class CChart
         Else
             nButtonLength = 0
         End If
-        SetChartScale(CChart.enuChartArea.enuChartAreaLockTrade, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaLockTrade, False, False, fXCB, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, nButtonLength, -nPixelHeightTitleDateArea)
 
 
         ' Template is moved to the upper left to provide more room.  With multiple braker support it needs
@@ -310,7 +310,7 @@ Partial Public Class CChart
         nButtonLength = moPicture.TextWidth(modUtility.TIIf(blnShortButtons, VCheck.modLocalize.TL(" T: ", New System.Object() {}), VCheck.modLocalize.TL("  Template: ", New System.Object() {})) & sTemplate)
         ' The template label starts at the left edge and is 20 wider than its text. The bid/ask
         ' area begins right after it.
-        SetChartScale(CChart.enuChartArea.enuChartAreaTemplate, False, False, fX, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, CInt(nButtonLength + 24 - 4), -nPixelHeightTitleDateArea)
+        SetChartScale(CChart.enuChartArea.enuChartAreaTemplate, False, False, fX, fY + nPixelHeightTitleOnly + nPixelHeightTitleDateArea, nButtonLength + 24 - 4, -nPixelHeightTitleDateArea)
 
         'BidAsk
         Dim fBidAskLength As Single

@@ -88,7 +88,7 @@ Public Class frmTimeframes
 
                 bStrategies = oIni.LoadData("Timeframes", "Voting_" & i, False)
                 bPatterns = oIni.LoadData("Timeframes", "Patterns_" & i, False)
-                nBarsLoaded = oIni.LoadData("Timeframes", "BarsLoaded_" & i, CInt(500))
+                nBarsLoaded = oIni.LoadData("Timeframes", "BarsLoaded_" & i, 500)
                 ' Stored bar counts above 2000 are capped when loaded. 2000 is also the upper
                 ' limit used when neither box is ticked.
                 If nBarsLoaded > 2000 Then
