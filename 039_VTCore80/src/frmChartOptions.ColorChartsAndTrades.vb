@@ -178,10 +178,10 @@ Partial Friend Class frmChartOptions
         Dim sText As String
         Dim oBrush As SolidBrush
         Dim oFont As Font
-        Dim b1stColumn As Boolean
+        Dim bAreaTitleRow As Boolean
         Dim bTitleRow As Boolean
         Dim oPen As Pen
-        Dim nHiglightColor As SolidBrush
+        Dim oTextBrush As SolidBrush
         Dim nIndent As Integer
         Dim sLastError As String = String.Empty
         Try
@@ -193,16 +193,15 @@ Partial Friend Class frmChartOptions
             Dim oSplt As C1.Win.C1TrueDBGrid.Split = tdbPanes.Splits(e.Split)
             'determine if this is the pane title row
             bTitleRow = (tdbPanes.Columns("Row Type").CellText(e.Row) = ROW_TYPE_PANE_TITLE)
-            ' Despite its name, b1stColumn marks an Area Title row. Any Row Type other than the
-            ' two title constants is drawn as a rule row.
-            b1stColumn = (tdbPanes.Columns("Row Type").CellText(e.Row) = ROW_TYPE_AREA_TITLE)
+            ' Any Row Type other than the two title constants is drawn as a rule row.
+            bAreaTitleRow = (tdbPanes.Columns("Row Type").CellText(e.Row) = ROW_TYPE_AREA_TITLE)
 
             'get the highlight colors
             For i = 0 To tdbPanes.SelectedRows.Count - 1
                 If tdbPanes.SelectedRows(i) = e.Row Then
                     'get highlight background and forecolor
                     oBrush = New SolidBrush(oSplt.SelectedStyle.BackColor)
-                    nHiglightColor = New SolidBrush(oSplt.SelectedStyle.ForeColor)
+                    oTextBrush = New SolidBrush(oSplt.SelectedStyle.ForeColor)
                     'get the font for the selected items in this column
                     oFont = oSplt.SelectedStyle.Font
                     'exit for
@@ -214,7 +213,7 @@ Partial Friend Class frmChartOptions
             If oBrush Is Nothing Then
                 'no, so get the base background and forecolors
                 oBrush = New SolidBrush(oSplt.Style.BackColor)
-                nHiglightColor = New SolidBrush(oSplt.Style.ForeColor)
+                oTextBrush = New SolidBrush(oSplt.Style.ForeColor)
                 oFont = oSplt.Style.Font
             End If
 
@@ -223,7 +222,7 @@ Partial Friend Class frmChartOptions
                 'set the width and get the text
                 sText = tdbPanes.Columns("Pane").CellText(e.Row)
                 nIndent = 0
-            ElseIf b1stColumn Then
+            ElseIf bAreaTitleRow Then
                 'set the text and width
                 sText = tdbPanes.Columns("Area").CellText(e.Row)
                 nIndent = e.CellRect.Height
@@ -240,13 +239,13 @@ Partial Friend Class frmChartOptions
                     'color the back ground
                     e.Graphics.FillRectangle(oBrush, e.CellRect.Left + nIndent, e.CellRect.Top, e.CellRect.Width, e.CellRect.Height)
                     'write the value
-                    If Not bTitleRow And Not b1stColumn Then
-                        e.Graphics.DrawString(sText, oFont, nHiglightColor, e.CellRect.Left + nIndent, e.CellRect.Y)
+                    If Not bTitleRow And Not bAreaTitleRow Then
+                        e.Graphics.DrawString(sText, oFont, oTextBrush, e.CellRect.Left + nIndent, e.CellRect.Y)
                     Else
                         ' Title text is drawn at an absolute x of nIndent rather than relative to
                         ' the cell. Titles then line up from the grid's left edge whatever column
                         ' they fall in.
-                        e.Graphics.DrawString(sText, oFont, nHiglightColor, nIndent, e.CellRect.Y)
+                        e.Graphics.DrawString(sText, oFont, oTextBrush, nIndent, e.CellRect.Y)
                     End If
                     'draw the line
                     e.Graphics.DrawLine(oPen, e.CellRect.Left + nIndent, e.CellRect.Bottom - 1, e.CellRect.Right + nIndent, e.CellRect.Bottom - 1)
@@ -254,12 +253,12 @@ Partial Friend Class frmChartOptions
                 Case "Criteria Rule"
 
                     e.Graphics.FillRectangle(oBrush, e.CellRect.Left, e.CellRect.Top, e.CellRect.Width, e.CellRect.Height)
-                    If bTitleRow = True Or b1stColumn Then
+                    If bTitleRow = True Or bAreaTitleRow Then
                         'write the value
-                        e.Graphics.DrawString(sText, oFont, nHiglightColor, nIndent, e.CellRect.Y)
+                        e.Graphics.DrawString(sText, oFont, oTextBrush, nIndent, e.CellRect.Y)
                     Else
                         'write the value
-                        e.Graphics.DrawString(sText, oFont, nHiglightColor, e.CellRect.Left, e.CellRect.Y)
+                        e.Graphics.DrawString(sText, oFont, oTextBrush, e.CellRect.Left, e.CellRect.Y)
                         'draw the line
                         e.Graphics.DrawLine(oPen, e.CellRect.Left, e.CellRect.Top, e.CellRect.Left, e.CellRect.Bottom - 1)
                     End If
@@ -268,14 +267,14 @@ Partial Friend Class frmChartOptions
 
                 Case Else
                     'draw the next line if not color column or indented
-                    If (bTitleRow = True Or b1stColumn) Then
+                    If (bTitleRow = True Or bAreaTitleRow) Then
                         e.Graphics.FillRectangle(oBrush, e.CellRect)
                     Else
                         'draw the back color
                         If e.Column.Name = "Symbol" Then
                             e.Graphics.FillRectangle(oBrush, e.CellRect.Left, e.CellRect.Top, e.CellRect.Width, e.CellRect.Height)
                             'write the value
-                            e.Graphics.DrawString(sText, oFont, nHiglightColor, e.CellRect.Left, e.CellRect.Top)
+                            e.Graphics.DrawString(sText, oFont, oTextBrush, e.CellRect.Left, e.CellRect.Top)
                         Else
                             'draw the actual color
                             Dim oColorBrush As SolidBrush
@@ -296,7 +295,7 @@ Partial Friend Class frmChartOptions
 
             End Select
             'dispose of the color brushes
-            nHiglightColor.Dispose()
+            oTextBrush.Dispose()
             oBrush.Dispose()
             oPen.Dispose()
             ' Marks the cell as fully drawn so the grid does not paint its default content over
