@@ -1624,10 +1624,10 @@ Partial Public Class CSymbolList
                     Dim symbols As SortedList = New SortedList(5000) ' stores symbols passing the rules (key='Symbol', value=TypeSymbol)
                     Dim oSymbolsFailed As SortedList = New SortedList(5000) ' stores symbols failing a rule (key='Symbol', value=TypeSymbol)
                     Dim symbolsFailedNotPassed As SortedList = New SortedList(2000)
-                    ' Despite its name, this table caches the per-anchor results of the current
+                    ' This table caches the per-anchor results of the current
                     ' rule, both passes and failures. It is cleared at the start of every
                     ' technical rule, because results differ between formulas.
-                    Dim listSymbolsFailed As SortedList = New SortedList(300) ' stores anchor symbols and their rule results (key='anchor symbol', value=true/false)
+                    Dim listAnchorResults As SortedList = New SortedList(300) ' stores anchor symbols and their rule results (key='anchor symbol', value=true/false)
                     oStrings = New Specialized.StringCollection
                     ' find the set of symbols evaluated by the SQL and copy them in Lists
                     For Each oList In StartLists
@@ -1680,7 +1680,7 @@ Partial Public Class CSymbolList
                             ' clear qualified rule key list for current rule
                             oStrings.Clear()
                             ' clear list of checked/removed qualified rule keys
-                            listSymbolsFailed.Clear()
+                            listAnchorResults.Clear()
 
                             ' loop thru all the symbols that need to be tested for the technical formula
                             For Each oSymbol In symbols.Values
@@ -1699,7 +1699,7 @@ Partial Public Class CSymbolList
                                     ' an exchange it does not map.
                                     If Not ResolveSpecialSymbol(oSymbolAnchor, oSymbol, oSymbolAnchor) Then
                                         ' try to use the result of the previous checked symbol with the same anchor symbol:
-                                        If Not listSymbolsFailed.Contains(oSymbolAnchor.sSymbol) Then
+                                        If Not listAnchorResults.Contains(oSymbolAnchor.sSymbol) Then
                                             ' ResolveSymbol sets oSymbolAnchor to the scanned
                                             ' symbol before it tries. On failure, only the blanked
                                             ' name below marks the fallback to evaluating the
@@ -1724,12 +1724,12 @@ Partial Public Class CSymbolList
                                         ' Example: 200 scanned symbols whose $SECTOR anchor
                                         ' resolves to 10 sector symbols cost 10 formula
                                         ' evaluations instead of 200.
-                                        If listSymbolsFailed.Contains(oSymbolAnchor.sSymbol) Then
+                                        If listAnchorResults.Contains(oSymbolAnchor.sSymbol) Then
                                             ' previous (equal-anchored) symbol was evaluated -> use the result
-                                            bSymbolResult = DirectCast(listSymbolsFailed(oSymbolAnchor.sSymbol), Boolean)
+                                            bSymbolResult = DirectCast(listAnchorResults(oSymbolAnchor.sSymbol), Boolean)
                                         Else
                                             bSymbolResult = goTechnicalScans.Evaluate(oSymbolAnchor, oTechnical)
-                                            listSymbolsFailed.Add(oSymbolAnchor.sSymbol, bSymbolResult)
+                                            listAnchorResults.Add(oSymbolAnchor.sSymbol, bSymbolResult)
                                         End If
                                     Else
                                         ' no symbol anchor -> try to test the symbol with no anchor = evaluate it's content directly

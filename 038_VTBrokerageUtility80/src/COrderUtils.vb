@@ -1287,20 +1287,20 @@ ContinueAfterOCLookup:
 					Else
 						If fCloseableQuantity <> 0 Then
 							bIsLongOrder = fCloseableQuantity > 0
-							Dim bIsOptionOrder As Boolean
-							' Despite its name this flag is True for the Equity and CallOption
-							' classes. It is False for puts, spreads and any other class.
-							bIsOptionOrder = (nOrderClass = IOrder.enuOrderClass.Equity Or nOrderClass = IOrder.enuOrderClass.CallOption)
+							Dim bEquityOrCall As Boolean
+							' True for the Equity and CallOption classes, False for puts, spreads
+							' and any other class.
+							bEquityOrCall = (nOrderClass = IOrder.enuOrderClass.Equity Or nOrderClass = IOrder.enuOrderClass.CallOption)
 							If bPositionStop Then
 								' The eight alternatives hold exactly when an even number of
-								' bIsLongOrder, bDirection, bLossStop and bIsOptionOrder are
+								' bIsLongOrder, bDirection, bLossStop and bEquityOrCall are
 								' True, that is, when their Xor is False. In that case the
 								' loss-stop price rule below is used, otherwise the
 								' profit-stop rule. Example: a long position with bDirection
 								' True, a loss stop and Equity class has four Trues and takes
 								' the loss rule. A put in the same setup has three Trues and
 								' takes the profit rule.
-								If (bIsLongOrder = True AndAlso bDirection = True AndAlso bLossStop = True AndAlso bIsOptionOrder = True) OrElse (bIsLongOrder = True AndAlso bDirection = True AndAlso bLossStop = False AndAlso bIsOptionOrder = False) OrElse (bIsLongOrder = True AndAlso bDirection = False AndAlso bLossStop = True AndAlso bIsOptionOrder = False) OrElse (bIsLongOrder = True AndAlso bDirection = False AndAlso bLossStop = False AndAlso bIsOptionOrder = True) OrElse (bIsLongOrder = False AndAlso bDirection = True AndAlso bLossStop = True AndAlso bIsOptionOrder = False) OrElse (bIsLongOrder = False AndAlso bDirection = True AndAlso bLossStop = False AndAlso bIsOptionOrder = True) OrElse (bIsLongOrder = False AndAlso bDirection = False AndAlso bLossStop = True AndAlso bIsOptionOrder = True) OrElse (bIsLongOrder = False AndAlso bDirection = False AndAlso bLossStop = False AndAlso bIsOptionOrder = False) Then
+								If (bIsLongOrder = True AndAlso bDirection = True AndAlso bLossStop = True AndAlso bEquityOrCall = True) OrElse (bIsLongOrder = True AndAlso bDirection = True AndAlso bLossStop = False AndAlso bEquityOrCall = False) OrElse (bIsLongOrder = True AndAlso bDirection = False AndAlso bLossStop = True AndAlso bEquityOrCall = False) OrElse (bIsLongOrder = True AndAlso bDirection = False AndAlso bLossStop = False AndAlso bEquityOrCall = True) OrElse (bIsLongOrder = False AndAlso bDirection = True AndAlso bLossStop = True AndAlso bEquityOrCall = False) OrElse (bIsLongOrder = False AndAlso bDirection = True AndAlso bLossStop = False AndAlso bEquityOrCall = True) OrElse (bIsLongOrder = False AndAlso bDirection = False AndAlso bLossStop = True AndAlso bEquityOrCall = True) OrElse (bIsLongOrder = False AndAlso bDirection = False AndAlso bLossStop = False AndAlso bEquityOrCall = False) Then
 									If CompareDoubles(dOpenPrice, dStopPrice, 0.00001) <= 0 And CompareDoubles(dHighPrice, dStopPrice, 0.00001) >= 0 And Not bIsLongOrder Then
 										dFillPrice = dStopPrice
 									ElseIf CompareDoubles(dOpenPrice, dStopPrice, 0.00001) >= 0 And CompareDoubles(dLowPrice, dStopPrice, 0.00001) <= 0 And bIsLongOrder Then
