@@ -1596,26 +1596,26 @@ Public Class CGlobals
                             'a daily profile is midnight of the last bar date but if it's intraday it's the last bar for the given date.
                             'so even if the system happens to run on the current date it constantly follows last bar of data
                             'until we reach real time in the middle of the market when live starts.
-                            Dim nToday As Date
-                            nToday = modUtilityMain.goProfile.MarketDate
+                            Dim dToday As Date
+                            dToday = modUtilityMain.goProfile.MarketDate
                             ' A MarketDate with no time part (ticks since midnight equal to 0) is
                             ' treated as "the whole day". Moving it to 23:59 makes the trade
                             ' period resolve to the last bar of that date rather than its first.
                             ' For example, a date at 00:00 becomes 23:59 on the same date. A value
                             ' with any time part, even one second past midnight, is passed on
                             ' unchanged.
-                            If nToday.TimeOfDay.Ticks = 0 Then
+                            If dToday.TimeOfDay.Ticks = 0 Then
                                 ' 1439 minutes is 23 hours 59 minutes, one minute short of the
                                 ' next day. So the date part is unchanged and MakeTradeDate still
                                 ' sees the same calendar day.
-                                nToday = nToday.AddMinutes(1439)
+                                dToday = dToday.AddMinutes(1439)
                             End If
                             ' The trade period comes from the shared MainPeriodicity and
                             ' MainCompression, not from the profile. If those two are changed, the
                             ' value returned here changes for the same profile date. Exit Function
                             ' skips the VB.Now assignment below. Without it, the fixed date would
                             ' be overwritten by the wall clock.
-                            OT_Now = CProfile.GetDefaultTP(modUtilityMain.goGlobals.MainPeriodicity, modUtilityMain.goGlobals.MainCompression).MakeTradeDate(nToday)
+                            OT_Now = CProfile.GetDefaultTP(modUtilityMain.goGlobals.MainPeriodicity, modUtilityMain.goGlobals.MainCompression).MakeTradeDate(dToday)
                             Exit Function
                         End If
 

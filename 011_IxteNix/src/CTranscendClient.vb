@@ -1059,7 +1059,7 @@ Public Class CTranscendClient
     ''' </summary>
     Private Function ReplaceOrder(ByVal sOrderNumber As String, ByVal tOrderDetails As VTBase80.IBrokerClient.TypePlaceOrderDetails, ByRef sError As String) As Boolean Implements VTBase80.IBrokerClient.ReplaceOrder
         Dim dCall As Boolean
-        Dim bAllorNone As String
+        Dim sAllOrNone As String
 
         Dim dStrikePrice As Double
         Dim dExpiration As DateTime
@@ -1142,9 +1142,9 @@ Public Class CTranscendClient
         If COrderUtils.IsLimitOrder(oOriginalOrder.OrderType) Then oOriginalOrder.LimitPrice = dLimitPrice
 
         If tOrderDetails.bAllOrNone Then
-            bAllorNone = "G"
+            sAllOrNone = "G"
         Else
-            bAllorNone = ""
+            sAllOrNone = ""
         End If
 
 
@@ -1163,7 +1163,7 @@ Public Class CTranscendClient
         oOrderReplaceMessage = New CMessageG_OrderCancelReplace(CMessage.enuSendTo.enuConnection, moFixServer.Connection.ConnectionID, sAccountName,
                                                                 sNewOrderNumber, sPriorOrderNumber, sUnderlyer, sCountry, sExchange, sSymbolType, dExpiration,
                                                                 dCall, dStrikePrice, nQuantity, CTranscendUtils.OrderActionToString(nSymbolAction), cOrdType, cTif,
-                                                                Now.AddDays(2), dLimitPrice, dStopPrice, sRoute, bAllorNone, False, Now.ToUniversalTime())
+                                                                Now.AddDays(2), dLimitPrice, dStopPrice, sRoute, sAllOrNone, False, Now.ToUniversalTime())
         moFixServer.Connection.AddMsgToSend(oOrderReplaceMessage)
         Return True
     End Function

@@ -2164,8 +2164,8 @@ Partial Public Class CBlockGASignals
         Dim bxShort(,) As Integer = Nothing
         Dim anVotedRec() As Integer = Nothing
         Dim anVotedSig() As Integer = Nothing
-        Dim bSignalLong1() As Short = Nothing
-        Dim bSignalShort1() As Short = Nothing
+        Dim anLongScore() As Short = Nothing
+        Dim anShortScore() As Short = Nothing
 
         If goSecurity.AuthorizedARM3(oDP.SymbolType) = False Then
             Exit Sub
@@ -2217,8 +2217,8 @@ Partial Public Class CBlockGASignals
             End If
         End If
 
-        SearchMatches(oDP, nStartRec, nNumRec, oSignals, afData, bxLong, nPeriodicity, nCompression, True, nGenesL, anLongSig, anLongRec, bSignalLong1, oGAProbeLong)
-        SearchMatches(oDP, nStartRec, nNumRec, oSignals, afData, bxShort, nPeriodicity, nCompression, False, nGenesS, anShortSig, anShortRec, bSignalShort1, oGAProbeShort)
+        SearchMatches(oDP, nStartRec, nNumRec, oSignals, afData, bxLong, nPeriodicity, nCompression, True, nGenesL, anLongSig, anLongRec, anLongScore, oGAProbeLong)
+        SearchMatches(oDP, nStartRec, nNumRec, oSignals, afData, bxShort, nPeriodicity, nCompression, False, nGenesS, anShortSig, anShortRec, anShortScore, oGAProbeShort)
 
         'Sort the signals
         ReDim anScore(nStartRec + nNumRec - 1)
@@ -2279,9 +2279,9 @@ Partial Public Class CBlockGASignals
             If bSignalLong Then
                 anRec(nNumSig) = CType(anLongRec.GetValue(nMatchL - 1), Short)
                 anSig(nNumSig) = CType(anLongSig.GetValue(nMatchL - 1), Integer)
-                ' bSignalLong1 and bSignalShort1 are the per-bar score arrays filled by
+                ' anLongScore and anShortScore are the per-bar score arrays filled by
                 ' SearchMatches, indexed by absolute record.
-                anScore(anRec(nNumSig)) = bSignalLong1(anRec(nNumSig))
+                anScore(anRec(nNumSig)) = anLongScore(anRec(nNumSig))
                 If Not oGAProbeLong Is Nothing AndAlso anRec(nNumSig) = oGAProbeLong.Rec Then
                     oGAProbe = oGAProbeLong
                     bProbeFound = True
@@ -2290,7 +2290,7 @@ Partial Public Class CBlockGASignals
             Else
                 anRec(nNumSig) = CType(anShortRec.GetValue(nMatchS - 1), Short)
                 anSig(nNumSig) = CType(anShortSig.GetValue(nMatchS - 1), Integer)
-                anScore(anRec(nNumSig)) = bSignalShort1(anRec(nNumSig))
+                anScore(anRec(nNumSig)) = anShortScore(anRec(nNumSig))
                 If Not oGAProbeShort Is Nothing AndAlso anRec(nNumSig) = oGAProbeShort.Rec Then
                     oGAProbe = oGAProbeShort
                     bProbeFound = True

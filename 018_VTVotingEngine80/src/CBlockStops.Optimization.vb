@@ -22,13 +22,13 @@ Partial Public Class CBlockStops
     Private Sub InitReEntryExecution(ByVal oIni As CIni)
         Dim i As Integer
         ' V6.2.0  Adding default indentify values to Optimizer tables.
-        Dim lDefaultOptimze As enuCalculationType = oIni.LoadData("General", "OptimizeBy", enuCalculationType.enuDetrendedMarketTimingPerformance) ' V6.2.5
+        Dim nDefaultOptimizeBy As enuCalculationType = oIni.LoadData("General", "OptimizeBy", enuCalculationType.enuDetrendedMarketTimingPerformance) ' V6.2.5
 
 
         ' When the ini has no OptimizeReEntryBy entry, this falls back to the general OptimizeBy
         ' value read above.
         mtReEntryExecution.mnExecution = oIni.LoadData("Execution", "ReEntryExecution", enumReEntryExecution.enuNone)
-        mtReEntryExecution.mnOptimizeBy = oIni.LoadData("Execution", "OptimizeReEntryBy", lDefaultOptimze) ' V6.2.5
+        mtReEntryExecution.mnOptimizeBy = oIni.LoadData("Execution", "OptimizeReEntryBy", nDefaultOptimizeBy) ' V6.2.5
         mtReEntryExecution.msName = "ReEntry_" & (mtReEntryExecution.mnExecution).ToString  ' V5.4.1  ' V6.0.0
 
         ' One parameter per table row. An empty table gives zero-length arrays and leaves

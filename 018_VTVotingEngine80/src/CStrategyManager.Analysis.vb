@@ -485,7 +485,7 @@ ExitProcedure:
         Dim aoStrategyOrders()() As VTBase80.COrderStrategy
         Dim oStrategy() As CStrategyMain
         Dim sSources() As String
-        Dim oSource() As String
+        Dim asSource() As String
         Dim asOrders() As String
         Dim bApply As Boolean
         Dim nTotCount As Integer
@@ -575,17 +575,17 @@ ExitProcedure:
             ' Each source is a "|"-separated list. Field 1 is the strategy unique ID and each
             ' later field adds one to the "(+n)" suffix, so "x|A|B|C" shows as "A (+2)". Entries
             ' with fewer than two fields are skipped.
-            oSource = sSources(i).Split("|"c)
+            asSource = sSources(i).Split("|"c)
 
-            If oSource.Length > 1 Then
+            If asSource.Length > 1 Then
 
-                sSource = oSource(1)
+                sSource = asSource(1)
 
                 ' An ID that is not in aoOTOrderMap yields Nothing, which converts to slot 0.
                 hSource = aoOTOrderMap(sSource)
 
-                If oSource.Length - 2 > 0 Then
-                    sSource = sSource & " (+" & oSource.Length - 2 & ")"
+                If asSource.Length - 2 > 0 Then
+                    sSource = sSource & " (+" & asSource.Length - 2 & ")"
                 End If
 
                 ' The scan runs from this source's first record to the end of the range. For
@@ -662,7 +662,7 @@ ExitProcedure:
                             aoExecutedOrders(nTotCount) = oOrder
                             ' The order keeps only the bare strategy ID, while asOrders gets the
                             ' text with the "(+n)" suffix.
-                            aoExecutedOrders(nTotCount).sSource = oSource(1)
+                            aoExecutedOrders(nTotCount).sSource = asSource(1)
                             nTotCount = nTotCount + 1
 
                             lSignalsExitRec = oOrder.nExitRec 'We are leaving our WIP initialization in, so that the template that is generated has more complete information

@@ -1178,7 +1178,7 @@ Partial Public Class CMBClient
         Dim dblLimitPrice As Double
         Dim dblTrailOffset As Double
         Dim dblLastPrice As Double
-        Dim bTimeTrigger As Date
+        Dim dTimeTrigger As Date
         Dim nOrderAction As Integer
         Dim nOrderType As Integer
         Dim nOrderTIF As Integer
@@ -1312,7 +1312,7 @@ Partial Public Class CMBClient
                                           dblTrailOffset,
                                           dblLastPrice,
                                           tOrderDetails.dTriggerTime,
-                                          bTimeTrigger,
+                                          dTimeTrigger,
                                           0,
                                           0,
                                           0.0#,
@@ -1346,7 +1346,7 @@ Partial Public Class CMBClient
         Dim oOrder As IOrder
         Dim nOrderTif As Integer
         Dim bSuccess As Boolean
-        Dim sOrderType As Integer
+        Dim nMBOrderType As Integer
         Dim dblStopValue As Double
         Dim sMBSymbol As String
 
@@ -1374,7 +1374,7 @@ Partial Public Class CMBClient
             nOrderTif = CMBUtils.GetMBTimeInForce(tOrderDetails.nOrderTIF)
 
             'Set order type
-            sOrderType = CMBUtils.GetMBOrderType(tOrderDetails.nOrderType)
+            nMBOrderType = CMBUtils.GetMBOrderType(tOrderDetails.nOrderType)
 
             If COrderUtils.IsTrailingOrder(tOrderDetails.nOrderType) Then
                 ' For trailing types the stop slot carries the trail offset instead of a stop
@@ -1388,7 +1388,7 @@ Partial Public Class CMBClient
             CLogUtils.LogIt(String.Format("{0}, {1}: MB Trading replacing order (Order Type: {2}).", oOrder.Symbol, oOrder.Exchange, COrderUtils.OrderTypeToString(tOrderDetails.nOrderType)))
             goProcess.ProcessMajor = TL("Replacing '%1' order for '%2'.", COrderUtils.OrderTypeToString(tOrderDetails.nOrderType), tOrderDetails.sSymbol)
 
-            bSuccess = moMBOrderClient.Replace(sOrderNumber, CInt(oOrder.Quantity), 0, sOrderType, nOrderTif, dblLimitPrice, dblStopValue, dblTrailOffset, dblLastPrice, -1, 0, True, sError)
+            bSuccess = moMBOrderClient.Replace(sOrderNumber, CInt(oOrder.Quantity), 0, nMBOrderType, nOrderTif, dblLimitPrice, dblStopValue, dblTrailOffset, dblLastPrice, -1, 0, True, sError)
 
             goProcess.ProcessMajor = TL("")
 
