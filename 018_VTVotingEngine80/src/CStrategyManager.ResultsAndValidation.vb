@@ -536,12 +536,12 @@ Partial Public Class CStrategyManager
             End If
 
             Try
-                'verify systems - bug fix 8684 - verifying each individually will
+                'verify systems - verifying each individually will
                 'report all bad systems and save where the error occured
                 For Each oStrategy In sList.Values
                     sStrategy = oStrategy.UniqueID
                     bSystemOk = ValidateStrategy(sStrategy, oDBConn, bSilent)
-                    'bug fix 9206 - make sure every strategy is validated - uglier code - must keep
+                    'every strategy is validated, also after one fails
                     bOk = bOk And bSystemOk
                     ' msBadSystemNames is read straight after each failing ValidateStrategy call and
                     ' appended here. After the loop the field is replaced by the full accumulated
@@ -551,7 +551,7 @@ Partial Public Class CStrategyManager
 
                 'if any bad
                 If Not bOk Then
-                    'FIX 5/17/2007 - force check of all info
+                    'force check of all info
                     StrategyManagerSettingsDate = Now
                 End If
                 ' When any system failed, the block above also rewrites ConfigDate through the
