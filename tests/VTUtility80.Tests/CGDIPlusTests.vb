@@ -4,7 +4,8 @@ Imports System.Windows.Forms
 Public Class CGDIPlusTests
 
     ''' A chart picture drawn through IOTPicture into a buffer and rendered into a bitmap: a red
-    ''' line, a filled blue box, a green-bordered yellow triangle and a scaled line.
+    ''' line, a filled blue box, a green-bordered yellow triangle, the lower left quarter of the
+    ''' circle (20,65)-(50,95) (an arc from 90 degrees sweeping 90) and a scaled line.
     <Fact>
     Public Sub ChartPictureRenderedIntoBitmap()
         modOTError.InitError(NewTempDir(), "Test.Log")
@@ -24,6 +25,7 @@ Public Class CGDIPlusTests
                 oPicture.Line(0, 0, 10, 199, 10, &HFF)
                 oPicture.Line(enuLineFlags.FillRect, 20, 20, 60, 60, &HFF0000)
                 oPicture.Triangle(100, 90, 140, 90, 120, 50, &HFF00, &HFFFF)
+                oPicture.Arc(20, 65, 50, 95, 90, 90, &HFF, 1, 1, 0)
                 oPicture.DrawBuffer(nBuffer)
                 oGDI.RenderBuffer(nBuffer)
 
@@ -43,32 +45,10 @@ Public Class CGDIPlusTests
             Assert.Equal(Color.White.ToArgb, oBitmap.GetPixel(105, 55).ToArgb)
             Assert.Equal(Color.Red.ToArgb, oBitmap.GetPixel(170, 50).ToArgb)
             Assert.Equal(Color.White.ToArgb, oBitmap.GetPixel(170, 30).ToArgb)
-            oGDI.Terminate()
-        End Using
-    End Sub
-
-    ''' An arc of the circle (20,20)-(80,80) from 90 degrees sweeping 90 (its lower left quarter).
-    <Fact>
-    Public Sub ArcDrawnFromItsStartOverItsSweep()
-        modOTError.InitError(NewTempDir(), "Test.Log")
-        Using oSurface As New Panel, oBitmap As New Bitmap(100, 100)
-            oSurface.Size = New Size(100, 100)
-            Dim oGDI As New CGDIPlus
-            oGDI.Initialize(oSurface)
-            Using oGraphics As Graphics = Graphics.FromImage(oBitmap)
-                oGraphics.Clear(Color.White)
-                oGDI.GraphicsObject = oGraphics
-                Dim oPicture As IOTPicture = oGDI
-                Dim nBuffer As Integer = oPicture.CreateBuffer(Nothing, enuZOrder.Charts, "arc")
-                oPicture.EnableBuffer(nBuffer, True, 0)
-                oPicture.Arc(20, 20, 80, 80, 90, 90, &HFF, 1, 1, 0)
-                oPicture.DrawBuffer(nBuffer)
-                oGDI.RenderBuffer(nBuffer)
-            End Using
             Dim fnDrawn = Function(x As Integer, y As Integer) Enumerable.Range(-1, 3).Any(Function(dx) Enumerable.Range(-1, 3).Any(Function(dy) oBitmap.GetPixel(x + dx, y + dy).ToArgb <> Color.White.ToArgb))
-            Assert.True(fnDrawn(29, 71))
-            Assert.False(fnDrawn(50, 20))
-            Assert.False(fnDrawn(71, 71))
+            Assert.True(fnDrawn(24, 91))
+            Assert.False(fnDrawn(35, 65))
+            Assert.False(fnDrawn(46, 91))
             oGDI.Terminate()
         End Using
     End Sub
