@@ -586,7 +586,7 @@ Public NotInheritable Class CCalc_DPMedian
             ' The count passed is the number of bars from the start to the end of the series: with
             ' 120 bars and a start of 87 that is 33. Smoothing runs only when the median step
             ' returns True. On False, mafMAMedian keeps its values from the previous call.
-            If oIndiLib.indMedianPrice(nStartRec, oDP.NumRec - nStartRec, oDP.ArrOpen, oDP.ArrClose, mafMedian) Then
+            If oIndiLib.indMedianPrice(nStartRec, oDP.NumRec - nStartRec, oDP.ArrHigh, oDP.ArrLow, mafMedian) Then
                 'Smooth the median
                 Call oIndiLib.indSimpleMovAvg(nStartRec, oDP.NumRec - nStartRec, mafMedian, mnNumPeriods, mafMAMedian)
             Else

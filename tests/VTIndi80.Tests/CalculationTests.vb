@@ -5,15 +5,15 @@ Imports VTIndi80
 Public Class CalculationTests
 
     <Fact>
-    Public Sub MedianMovAvgSmoothsTheOpenCloseMedian()
-        ' Medians of open and close (not high and low): 11, 13, 12, 14, 16; their 3-bar average from bar 2: 12, 13, 14.
+    Public Sub MedianMovAvgSmoothsTheHighLowMedian()
+        ' Medians of high and low (not open and close): 14.5, 15.5, 15, 16, 17; their 3-bar average from bar 2: 15, 15.5, 16.
         Dim oDP As COTDPBase = MakeDP({#1/2/2024#, #1/3/2024#, #1/4/2024#, #1/5/2024#, #1/8/2024#},
                                       {10, 12, 11, 13, 15}, {20, 20, 20, 20, 20}, {9, 11, 10, 12, 14}, {12, 14, 13, 15, 17})
         Dim oCalc As New CCalc_DPMedian
         oCalc.ParameterValue(0) = 3
         oCalc.Calculate(oDP, 0)
         Assert.Equal(5, oCalc.ArrayNumRec(0))
-        AssertSeries({0, 0, 12, 13, 14}, oCalc.ArraySingleData(0))
+        AssertSeries({0, 0, 15, 15.5, 16}, oCalc.ArraySingleData(0))
     End Sub
 
     <Fact>
