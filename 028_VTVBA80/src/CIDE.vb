@@ -874,7 +874,7 @@ Public Class CIDE
                     asDirectories = IO.Directory.GetDirectories(AppPath() & VBA_DIRECTORY & VBA_STRATEGIES)
                     For i = 0 To asDirectories.Length - 1
                         sProject = System.IO.Path.GetFileNameWithoutExtension(asDirectories(i))
-                        bCompileSucceeds = bCompileSucceeds And CompileDLL(sProject, sProject, GetScriptFilesForProject(enuVBACompileProject.enuStrategyTemplate, sProject), enuVBACompileProject.enuStrategyTemplate, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
+                        bCompileSucceeds = bCompileSucceeds And CompileDLL("Strategies" & sProject, "Strategies - " & sProject, GetScriptFilesForProject(enuVBACompileProject.enuStrategyTemplate, sProject), enuVBACompileProject.enuStrategyTemplate, True, True, bDebug, bStrict, bAllowPartialCompile, False, dKnownModified, bForce, sErrorLog)
                     Next i
                 End If
 

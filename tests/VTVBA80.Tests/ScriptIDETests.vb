@@ -131,6 +131,21 @@ Public Class ScriptIDETests
         Assert.Empty(Directory.GetFiles(Path.Combine(msAppPath, "VBA", "Temp"), "*.dll"))
     End Sub
 
+    ''' Building everything builds a strategy apart from the custom project of the same name: the
+    ''' project's own function is still found afterwards.
+    <Fact>
+    Public Sub BuildAllKeepsACustomProjectBesideItsNamesakeStrategy()
+        Dim sErrors As String = Nothing
+        Directory.CreateDirectory(Path.Combine(msAppPath, "VBA", "Alpha"))
+        File.WriteAllText(Path.Combine(msAppPath, "VBA", "Alpha", "Tools.vb"), String.Join(vbCrLf, "'#NATIVE", "Public Module Tools", "Public Function Twice(ByVal x As Double) As Double", "Return 2 * x", "End Function", "End Module"))
+        CIDE.SaveScript(enumVBAScriptType.enuStrategyBool, "Alpha", "Rising", String.Join(vbCrLf, "#Boolean", "Return Close > Open"), True)
+        Assert.True(moIDE.Compile(enuVBACompileProject.enuAllTemplates, "", False, False, False, False, Nothing, sErrors), sErrors)
+
+        Dim fTwice = CType(moIDE.GetDelegate("Tools", "Twice", GetType(Func(Of Double, Double)), {GetType(Double)}, GetType(Double)), Func(Of Double, Double))
+        Assert.NotNull(fTwice)
+        Assert.Equal(6.0, fTwice(3))
+    End Sub
+
     ''' The IDE opens on the first script, read-only without the Pro licence; a script deleted in it
     ''' is gone from disk and from its list, and the script listeners are told its ProgID.
     <Fact>
