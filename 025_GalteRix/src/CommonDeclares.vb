@@ -45,7 +45,7 @@ Module modGUIDs
     Friend Const COS_SymbolListMgrEventID As String = "7C22EA52-CD1A-4680-BCC3-55ABFAEC7ABE"
     Friend Const COS_SymbolListClassId As String = "EA70ADCE-7FE2-46E0-93E2-F71A1F5A7544"
     Friend Const COS_SymbolListInterfaceId As String = "7F1DA88A-D582-41AE-B1BB-990E524B14D3"
-    Friend Const COS_SymbolListEventID As String = "E2837842-7ECC-402C-9D9B-26B6A94A7233"
+    Friend Const COS_SymbolListEventID As String = "8D85900A-6005-474D-A5CA-1DBF1F266B29"
     Friend Const COS_SymbolListFolderClassId As String = "E2837842-7ECC-402C-9D9B-26B6A94A7233"
     Friend Const COS_SymbolListFolderInterfaceId As String = "5C6D1087-292E-4B16-8088-B0EFFF24414E"
     Friend Const COS_SymbolListFolderEventID As String = "72743A8D-4201-4025-BA39-E7D8B251EC1E"
