@@ -62,6 +62,10 @@ Public Class GeneticAlgorithmTests
         For nIter As Integer = nFirst To nLast
             oGA.CalculateFitness(afData, afProfit, afProfit, anBars, afZero, afZero, afZero, afZero, RECORDS, GENES)
             Dim fFitness As Single = oGA.OrderByFitness(nRules, True, GENES, fHighest)
+            ' 50 members of 24 gene combinations always hold duplicates; once they are dropped, each
+            ' slot still holds a chromosome of its own, so refilling one changes no kept member.
+            Dim aoPopulation() As CChromosome = CType(GetType(CGeneticAlgorithm).GetField("matPopulation", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(oGA), CChromosome())
+            Assert.Equal(aoPopulation.Length, aoPopulation.Distinct().Count())
             oGA.SaveInfo(True, nIter, fFitness, nRules, New Integer(GENES) {})
             oGA.Evolve(True, GENES)
         Next
