@@ -80,12 +80,16 @@ Public Class PatternsCPRM3Tests
         Dim nPivotTerm As enuTerm
         Dim bForming, bFibST, bFibMT, bFibLT, bFilterAll As Boolean
         Dim fMinPPT, fMinHR, fMinAPR, fMaxADD As Single
+        ' An emptied bars-to-run box leaves the caller's value.
+        frmEdit3.txtBarsToRun.Text = ""
+        nBars = 250
         frmEdit3.GetDisplaySettings(nAssistantVisibility, nPatternVisibility, nBars, nRightEdge, nPivotTerm, bForming, nColor, bFibST, bFibMT, bFibLT, nMinPatterns, fMinPPT, fMinHR, fMinAPR, fMaxADD, bFilterAll)
 
         Assert.Equal(New String() {"frmPatternsCPRM3", "frmPlottable", "frmStrengthDefinition", "MessageBoxForm"}, asForms.ToArray())
         Assert.Equal(New Boolean() {False, False, False}, abShown.ToArray())
         Assert.Equal(New String() {"The right edge tolerance needs to be a positive value!"}, asMessages.ToArray())
         Assert.Equal(7, nRightEdge)
+        Assert.Equal(250, nBars)
         Assert.Equal(CPatternPlotManager.enuPatternVisibility.enuPatternVisibilityAll, nPatternVisibility)
         Assert.Equal(enuTerm.enuTermShort, nPivotTerm)
         Dim oGap3 As CPatternSettings = atPatterns.Single(Function(o) o.Pattern.UniqueID = "Gap3")
