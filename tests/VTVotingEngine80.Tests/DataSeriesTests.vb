@@ -30,4 +30,24 @@ Public Class DataSeriesTests
         End Using
     End Sub
 
+    ''' Bars of a tick period that come after the last stored bar are appended, each with its
+    ''' date as its close date.
+    <Fact>
+    Public Sub LaterBarsAreAppendedToATickSeries()
+        Using New CEngineFolder(False)
+            If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+            Dim oDP As New CDP
+            oDP.Initialize("ABC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, New CPeriod(enuPeriodicity.enuPeriodTicks, 1), New CWeekdayTradePeriod, Nothing, Nothing, Nothing, False)
+            For n As Integer = 0 To 1
+                Dim adDate() As Date = {New Date(2023, 1, 2 + 2 * n), New Date(2023, 1, 3 + 2 * n)}
+                Dim afOpen() As Single = {100 + 2 * n, 101 + 2 * n}, afClose() As Single = {100 + 2 * n, 101 + 2 * n}
+                Dim afHigh() As Single = {104, 104}, afLow() As Single = {99, 99}, afVolume() As Single = {1000, 1000}, afOpenInt(1) As Single
+                Assert.Equal(2, oDP.AddBarsToDP(2, afOpen, afHigh, afLow, afClose, afVolume, adDate, afOpenInt))
+            Next
+            Assert.Equal(4, oDP.NumRec)
+            Assert.Equal(103.0!, oDP.Close(3))
+            Assert.Equal(New Date(2023, 1, 5), oDP.CloseDate(3))
+        End Using
+    End Sub
+
 End Class
