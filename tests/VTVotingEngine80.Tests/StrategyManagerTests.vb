@@ -28,6 +28,17 @@ Public Class StrategyManagerTests
             Assert.Equal("Trend", oManager.Strategy(0))
             Assert.False(oManager.IsStrategyEnabled("Swing"))
 
+            ' Without a database engine every strategy file is still listed by name.
+            Dim oDBEngine As dao.DBEngine = VCheck.modGlobals.goDBEngine
+            Dim atInfo() As TypeStrategyRecord = Nothing
+            VCheck.modGlobals.goDBEngine = Nothing
+            Try
+                Assert.Equal(2, oManager.GetStrategiesInfo(atInfo))
+            Finally
+                VCheck.modGlobals.goDBEngine = oDBEngine
+            End Try
+            Assert.Equal({"Swing", "Trend"}, atInfo.Select(Function(t) t.sName).OrderBy(Function(s) s).ToArray)
+
             oManager.EnableStrategy("Swing")
             oManager.LoadStrategies(sProfile, enuProfileMode.enuEOD, Nothing, False)
             Assert.Equal(2, oManager.NumStrategies)
