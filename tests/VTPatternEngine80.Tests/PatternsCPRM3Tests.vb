@@ -63,13 +63,15 @@ Public Class PatternsCPRM3Tests
                                             Case "MessageBoxForm"
                                                 asMessages.Add(CStr(oForm.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(oForm)))
                                                 oForm.Close()
-                                                bRefused = True
                                         End Select
                                     Catch ex As Exception
                                         oError = ex
                                         oForm.Close()
                                     End Try
                                 End Sub
+        ' A refused close is taken up again only once the form's Closing handler (and the message box
+        ' it showed) has returned.
+        AddHandler frmEdit3.FormClosing, Sub(o, a) bRefused = a.Cancel
         oTimer.Start()
         frmEdit3.ShowDialog()
         oTimer.Dispose()
