@@ -100,6 +100,13 @@ Public NotInheritable Class CTranscendHarness
         Next
     End Sub
 
+    ''' The message loop thread of the client's FIX session.
+    Public Function SessionLoop() As Threading.Thread
+        Const nPrivate As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim oSession As Object = Client.GetType().GetField("moFixServer", nPrivate).GetValue(Client)
+        Return CType(GetType(CFixServer).GetField("moThread", nPrivate).GetValue(oSession), Threading.Thread)
+    End Function
+
     ''' Lets the client's messages run on this (its UI) thread until bDone, at most nSeconds.
     Public Function Pump(ByVal fnDone As Func(Of Boolean), Optional ByVal nSeconds As Integer = 15) As Boolean
         Dim dEnd As Date = Now.AddSeconds(nSeconds)

@@ -14,7 +14,7 @@ Public Class TranscendClientTests
             ' The first gateway of the list doesn't answer: the client asks the next one.
             File.WriteAllText(oHarness.Folder & "\web.ini", String.Join(vbCrLf, "[FIXServer]", "ServerAddress=127.0.0.1", "Port=" & ClosedPort(), "GatewayAddress_0=127.0.0.1",
                                                                        "GatewayPort_0=" & ClosedPort(), "GatewayAddress_1=127.0.0.1", "GatewayPort_1=" & oHarness.Server.GatewayPort))
-            Assert.True(oHarness.Connect("trader", "secret", sError, 5), sError)
+            Assert.True(oHarness.Connect("trader", "secret", sError, 10), sError)
             With oHarness.Client
                 Assert.True(.Connected)
                 Assert.Equal({"ACC1", "ACC2"}, .AccountCollection.Accounts.Select(Function(o) o.AccountName).OrderBy(Function(s) s))
@@ -24,8 +24,12 @@ Public Class TranscendClientTests
             End With
             Assert.Contains("RelayBrokerConnection(True)", oHarness.OTUtility.Calls)
 
+            ' The session's message loop saves the numbers once more as it ends: the file is read
+            ' once it has (a read while the program writes it empties it under Mono).
+            Dim oLoop As Threading.Thread = oHarness.SessionLoop()
             Assert.True(oHarness.Client.Disconnect())
             Assert.False(oHarness.Client.Connected)
+            Assert.True(oHarness.Pump(Function() Not oLoop.IsAlive), "session ended")
             ' Saved on the way out: the next number the client sends is the next the server expects.
             Assert.True(oHarness.Pump(Function() oHarness.Server.SequenceNumbers.ContainsKey("trader") AndAlso File.Exists(sDatabase) AndAlso
                                           File.ReadAllText(sDatabase).Split("|"c)(0) = oHarness.Server.SequenceNumbers("trader").Split("|"c)(1)), "numbers saved")
