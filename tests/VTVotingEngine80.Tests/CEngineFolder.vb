@@ -207,6 +207,9 @@ Public Class CEngineFolder
 
     Public Sub Dispose() Implements IDisposable.Dispose
         VCheck.modGlobals.gsAppPath = Nothing
+        ' The log goes back to the test's output folder: a test without a folder of its own may
+        ' log after this one's is deleted.
+        modOTError.InitError("", "")
         If modUtilityMain.goProfileIni IsNot Nothing Then modUtilityMain.goProfileIni.Dispose()
         modUtilityMain.goProfileIni = Nothing
         If modUtilityMain.goGlobals IsNot Nothing AndAlso modUtilityMain.goGlobals.gdbProfile IsNot Nothing Then
