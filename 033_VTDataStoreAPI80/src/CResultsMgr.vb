@@ -442,7 +442,8 @@ Public Class CResultsMgr
                          "[parSymbolType] Int, [parPeriodicity] Int, [parCompression] Int, [parDate] Date, [parItem] Text; " & _
                          "Delete From [" & sTableName & "] Where [UniqueID] = [parUniqueID] " & _
                          "And [Symbol] = [parSymbol] AND [Country] = [parCountry] AND [Exchange] = [parExchange] " & _
-                         "AND [SymbolType] = [parSymbolType] AND [Item] = [parItem];"
+                         "AND [SymbolType] = [parSymbolType] AND [Periodicity] = [parPeriodicity] AND [Compression] = [parCompression] " & _
+                         "AND [Date] = [parDate] AND [Item] = [parItem];"
 
         'open database and create a querydef if it doesn't exist
         i = 6

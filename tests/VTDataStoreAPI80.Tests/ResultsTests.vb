@@ -48,6 +48,36 @@ Public Class ResultsTests
     End Sub
 
     <Fact>
+    Public Sub DeleteItemQueryRemovesOnlyThatTimeFrameAndDate()
+        Dim sPath As String = NewResultsPath()
+        Dim dDate As New Date(2024, 3, 15)
+        Dim oResult As CVotingResultBase = New CResultsMgr(sPath, "Trend").GetResult("Trend", "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
+        oResult.SaveBinary(enuPeriodicity.enuPeriodDaily, 1, dDate, "_VoteLine", New Byte() {1})
+        oResult.SaveBinary(enuPeriodicity.enuPeriodWeekly, 1, dDate, "_VoteLine", New Byte() {2})
+        oResult.SaveBinary(enuPeriodicity.enuPeriodDaily, 1, dDate.AddDays(1), "_VoteLine", New Byte() {3})
+        oResult.Dispose()
+
+        Dim oQuery As DAO.QueryDef = goDBResults().QueryDefs("Results_Trend_DELETE_ITEM_RESULTS")
+        oQuery.Parameters("parUniqueID").Value = "Trend"
+        oQuery.Parameters("parSymbol").Value = "MSFT"
+        oQuery.Parameters("parCountry").Value = "US"
+        oQuery.Parameters("parExchange").Value = "NASDAQ"
+        oQuery.Parameters("parSymbolType").Value = enuSymbolType.enuSymbolTypeStock
+        oQuery.Parameters("parPeriodicity").Value = enuPeriodicity.enuPeriodDaily
+        oQuery.Parameters("parCompression").Value = 1
+        oQuery.Parameters("parDate").Value = dDate
+        oQuery.Parameters("parItem").Value = "_VoteLine"
+        oQuery.Execute()
+
+        oResult = New CResultsMgr(sPath, "Trend").GetResult("Trend", "MSFT", "US", "NASDAQ", enuSymbolType.enuSymbolTypeStock)
+        Assert.Null(oResult.LoadBinary(enuPeriodicity.enuPeriodDaily, 1, dDate, "_VoteLine"))
+        Assert.Equal(New Byte() {2}, oResult.LoadBinary(enuPeriodicity.enuPeriodWeekly, 1, dDate, "_VoteLine"))
+        Assert.Equal(New Byte() {3}, oResult.LoadBinary(enuPeriodicity.enuPeriodDaily, 1, dDate.AddDays(1), "_VoteLine"))
+        oResult.Dispose()
+        Assert.False(modOTError.ErrorOccurred())
+    End Sub
+
+    <Fact>
     Public Sub EachSymbolAndTimeFrameKeepsOneIndex()
         Dim sPath As String = NewResultsPath()
         Dim oMgr As New CResultsMgr(sPath, "Trend")
