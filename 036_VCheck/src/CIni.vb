@@ -1119,7 +1119,6 @@ Partial Public Class CIni
 
             oFont.Size = LoadData(sSection, sItem & "_FontHeight", oDefaultFont.Size)
             oFont.Name = LoadData(sSection, sItem & "_FontName", oDefaultFont.Name)
-            oFont.Size = LoadData(sSection, sItem & "_FontHeight", 8D)
             oFont.Bold = LoadData(sSection, sItem & "_FontBold", oDefaultFont.Bold)
             oFont.Italic = LoadData(sSection, sItem & "_FontItalic", oDefaultFont.Italic)
 
@@ -2586,8 +2585,6 @@ Partial Public Class CIni
             End If
 
             dbDest.Execute("DROP TABLE LinkedTable")
-
-            bSuccess = True
 
             Return bSuccess
 

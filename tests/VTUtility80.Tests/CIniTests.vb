@@ -51,6 +51,12 @@ Public Class CIniTests
         Assert.False(oDest.IsExistData("Copy", "Stale"))
         Assert.False(oDest.IsExistSection("Other"))
         oDest.Dispose()
+
+        ' Copying a section the source lacks copies no rows, and is told as a failure.
+        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(IO.Path.Combine(sDir, "Dest.mdb"))
+        Assert.True(oDest.CopyTableDataFromExternalDB(oDB, "INI", IO.Path.Combine(sDir, "Source.mdb"), "Strategy"))
+        Assert.False(oDest.CopyTableDataFromExternalDB(oDB, "INI", IO.Path.Combine(sDir, "Source.mdb"), "Missing"))
+        oDB.Close()
     End Sub
 
     ''' The shared .ini file calls read and write like kernel32's profile functions.
