@@ -241,7 +241,7 @@ Partial Public Class CDP
                 ReDim alTBO(nNumBars - 1)
                 ' This can lower nNumBars by merging or dropping bars, so the count is checked
                 ' again afterwards.
-                Me.AdjustData(nNumBars, afOpen, afHigh, afLow, afClose, afVolume, adDate, alTBO)
+                Me.AdjustData(nNumBars, afOpen, afHigh, afLow, afClose, afVolume, adDate, alTBO, afOpenInt)
                 If nNumBars <= 0 Then Return 0
                 adCloseDate = CType(adDate.Clone(), DateTime())
 
@@ -330,7 +330,7 @@ Partial Public Class CDP
     ''' index never passes the read index, so no input is overwritten before it is read. alTBO must
     ''' hold at least nNumBars entries.
     ''' </summary>
-    Public Sub AdjustData(ByRef nNumBars As Integer, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef adDate() As DateTime, ByRef alTBO() As Integer)
+    Public Sub AdjustData(ByRef nNumBars As Integer, ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByRef afVolume() As Single, ByRef adDate() As DateTime, ByRef alTBO() As Integer, ByRef afOpenInt() As Single)
         Dim oInsTradePeriod As VTBase80.INSTradePeriodPC
         Dim dNewDate As DateTime, dSavedDate As DateTime
         Dim nBarNum As Integer, nNewBarNum As Integer
@@ -377,8 +377,8 @@ Partial Public Class CDP
                     Else
                         If nNewBarNum > 0 Then
                             ' The same bar number as the last kept bar merges into it. Open is
-                            ' kept, high and low widen, volume adds up and close takes the later
-                            ' value.
+                            ' kept, high and low widen, volume adds up and close and open interest
+                            ' take the later value.
                             If nBarNum = alTBO(nNewBarNum - 1) Then
                                 ' We want to accumulate the ticks. The tick date is the
                                 ' same as the last date of the earlier group of ticks.
@@ -392,6 +392,7 @@ Partial Public Class CDP
                                 End If
                                 afVolume(nNewBarNum - 1) += afVolume(nArrayPos)
                                 afClose(nNewBarNum - 1) = afClose(nArrayPos)
+                                afOpenInt(nNewBarNum - 1) = afOpenInt(nArrayPos)
                                 bValid = False
                             ElseIf nBarNum <= alTBO(nNewBarNum - 1) Then
                                 ' The date is already being represented in the new data.
@@ -409,6 +410,7 @@ Partial Public Class CDP
                             afLow(nNewBarNum) = afLow(nArrayPos)
                             afClose(nNewBarNum) = afClose(nArrayPos)
                             afVolume(nNewBarNum) = afVolume(nArrayPos)
+                            afOpenInt(nNewBarNum) = afOpenInt(nArrayPos)
 
                             nNewBarNum += 1
                         End If

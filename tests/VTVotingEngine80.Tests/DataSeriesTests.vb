@@ -50,4 +50,39 @@ Public Class DataSeriesTests
         End Using
     End Sub
 
+    ''' A Saturday bar is dropped and two bars of one Monday merge into one, and each kept bar
+    ''' has the open interest of its own day (the merged one that of its later bar).
+    <Fact>
+    Public Sub DroppedAndMergedBarsKeepTheirOpenInterest()
+        Using New CEngineFolder(False)
+            If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+            Dim oDP As New CDP
+            oDP.Initialize("ABC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, New CPeriod(enuPeriodicity.enuPeriodDaily, 1), New CWeekdayTradePeriod, Nothing, Nothing, Nothing, False)
+            Dim adDate() As Date = {New Date(2023, 1, 6), New Date(2023, 1, 7), New Date(2023, 1, 9, 10, 0, 0), New Date(2023, 1, 9, 15, 0, 0)}
+            Dim afOpen() As Single = {100, 101, 102, 103}, afHigh() As Single = {104, 104, 104, 104}, afLow() As Single = {99, 99, 99, 99}
+            Dim afClose() As Single = {100, 101, 102, 103}, afVolume() As Single = {1000, 1000, 1000, 1000}, afOpenInt() As Single = {10, 20, 30, 40}
+            Assert.Equal(2, oDP.AddBarsToDP(4, afOpen, afHigh, afLow, afClose, afVolume, adDate, afOpenInt))
+            Assert.Equal(103.0!, oDP.Close(1))
+            Assert.Equal(10.0!, oDP.OpenInt(0))
+            Assert.Equal(40.0!, oDP.OpenInt(1))
+        End Using
+    End Sub
+
+    ''' In bars of 100 shares, a tick of 200 shares on a bar of 50 fills it and two more bars:
+    ''' 100, 100 and 50.
+    <Fact>
+    Public Sub VolumeOverTheSizeIsSplitIntoFurtherBars()
+        Using New CEngineFolder(False)
+            If modUtilityMain.goGlobals Is Nothing Then modUtilityMain.goGlobals = New CGlobals
+            Dim oDP As New CDP
+            Dim oPeriod As New CPeriod(enuPeriodicity.Shares, 1, enuPeriodicity.Tick, 1, CPeriod.BuildPeriodParamsString(100, enuPriceUnit.puPoints, 0, 0))
+            oDP.Initialize("ABC", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, oPeriod, New CWeekdayTradePeriod, Nothing, Nothing, Nothing, False)
+            Dim adTimes() As Date = {New Date(2023, 1, 4, 10, 0, 0), New Date(2023, 1, 4, 10, 1, 0)}
+            Dim afPrices() As Single = {100, 101}, afVolume() As Single = {50, 200}
+            oDP.ProcessTicks(adTimes, afPrices, afVolume, 2)
+            Assert.Equal(3, oDP.NumRec)
+            Assert.Equal({100.0!, 100.0!, 50.0!}, {oDP.Volume(0), oDP.Volume(1), oDP.Volume(2)})
+        End Using
+    End Sub
+
 End Class
