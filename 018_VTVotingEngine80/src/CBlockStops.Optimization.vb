@@ -733,9 +733,9 @@ Partial Public Class CBlockStops
                 Return False
         End Select
 
-        'Enter at the close of the last record when not executed.
-        If Not bExecuted And nRec >= nEnd Then
-            nEntryRec = nEnd
+        'Enter at the close of the last record, or of the record a range order expired on, when not executed.
+        If Not bExecuted And (nRec >= nEnd Or bExpired) Then
+            nEntryRec = nRec
             nExecution = &HF000000
             oOrder.fEntryValue = oBaseDP.Close(nBaseRec)
             oOrder.fEntryPairPrice1 = oBaseDP.PairPrice1(enuPrice.enuClose, oBaseDP.[Date](nBaseRec))

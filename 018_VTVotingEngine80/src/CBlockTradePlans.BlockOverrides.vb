@@ -166,6 +166,7 @@ Partial Public Class CBlockTradePlans
                                         colOrder = colCond.Item("Order " & CStr(nOrder + 1))
                                         ' Any key that is absent leaves the current value in
                                         ' place, so a partial tree can be applied.
+                                        If colOrder.Contains("QuantityPercent") Then oOrder.QuantityPercent = CSng(colOrder.Item("QuantityPercent"))
                                         If colOrder.Contains("StopLevel") Then oOrder.StopOffset = CSng(colOrder.Item("StopLevel"))
                                         If colOrder.Contains("LimitLevel") Then oOrder.LimitOffset = CSng(colOrder.Item("LimitLevel"))
                                         If colOrder.Contains("TimeLimit") Then oOrder.TimeLimit = colOrder.Item("TimeLimit")

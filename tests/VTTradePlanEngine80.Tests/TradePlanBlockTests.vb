@@ -78,4 +78,46 @@ Public Class TradePlanBlockTests
         Return colTrades
     End Function
 
+    ''' <summary>
+    ''' The part of the position an order trades, set through the block's parameters as the
+    ''' parameter editor sets it ("QuantityPercent" of Step 2's stop order): at 50 %, each stop
+    ''' exit before the data's end sells half of what the trade's entry bought.
+    ''' </summary>
+    <Fact>
+    Public Sub OrderQuantityPercentSetAsAParameterIsTraded()
+        Using oFolder As New CEngineFolder(False)
+            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+            Dim oManager As New CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+            VTVotingEngine80.modMain.goTradePlanManager = oManager
+            Dim sError As String = ""
+            Assert.True(CType(oManager, ITradePlanManager).SaveTemplate(TradePlanTemplates.StopTemplate(oManager, "Stop"), sError), sError)
+            Dim sProfile As String = oFolder.NewProfile("Test")
+            Dim sPlans As String = oFolder.NewStrategy("Plans", "MA Crossover", New CBlockTradePlans)
+            CEngineFolder.SetBlockSetting(sPlans, "Orders", "TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.clEnterBoth)
+            Dim oStrategies As New CStrategyManager
+            oStrategies.AddPeriod(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+            oStrategies.EnableStrategy("Plans")
+            oStrategies.LoadStrategies(sProfile, enuProfileMode.enuEOD, Nothing, False)
+            Dim colStep As New SortedList From {{"Condition 1", New SortedList From {{"Order 1", New SortedList From {{"QuantityPercent", 50.0!}}}}}}
+            oStrategies.SetParameters(New SortedList From {{"Plans", New SortedList From {{"Orders", New SortedList From {{"Both", New SortedList From {{"Step 2", colStep}}}}}}}})
+
+            Dim oDP As CDP = CEngineFolder.NewDP("ABC", 300, Function(n) CSng(100 + 10 * Math.Sin(n / 8.0)))
+            Dim tSettings As New TypeAnalyzeSettings With {.nAnalyzedStrategies = 1, .bFloatingBacktest = True, .nLenBT = oDP.NumRec, .bStatsAtLastBar = True}
+            Dim oSignals As CVotingSignalsBase = Nothing
+            oStrategies.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, Nothing, Nothing, oSignals)
+            Dim aoOrders() As COrderStrategy = Nothing
+            Dim nOrders As Integer = oSignals.GetSignals("Plans").GetOrders(enuPeriodicity.enuPeriodDaily, 1, aoOrders)
+            Dim nStopExits As Integer
+            For n As Integer = 0 To nOrders - 1
+                Dim oEntry As COrderTradePlan = aoOrders(n).aoOrderTradePlan(0), oExit As COrderTradePlan = aoOrders(n).aoOrderTradePlan(1)
+                If oExit.dDate < oDP.Date(oDP.NumRec - 1) Then
+                    nStopExits += 1
+                    Assert.Equal(-0.5! * oEntry.fQuantity, oExit.fQuantity)
+                End If
+            Next
+            Assert.True(nStopExits >= 2)
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
 End Class

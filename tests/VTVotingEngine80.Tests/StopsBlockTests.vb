@@ -62,4 +62,41 @@ Public Class StopsBlockTests
         End Using
     End Sub
 
+    ''' A Market Range entry (a stop at the 50-bar highest high for a long, lowest low for a short)
+    ''' that the price does not reach within its time limit (5 bars) expires on the 5th bar: it is
+    ''' reported as not executed, priced at that bar's close.
+    <Fact>
+    Public Sub RangeEntryNotReachedInItsTimeLimitExpiresAtThatBarsClose()
+        Using oFolder As New CEngineFolder(False)
+            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+            Dim sProfile As String = oFolder.NewProfile("Test")
+            Dim sTrend As String = oFolder.NewStrategy("Trend", "MA Crossover", "Fixed Loss")
+            CEngineFolder.SetBlockSetting(sTrend, "Orders", "Execution", "EnterTrades", 2) ' both sides
+            CEngineFolder.SetBlockSetting(sTrend, "Orders", "Execution", "EntryExecution", 3) ' market range
+            CEngineFolder.SetBlockParameter(sTrend, "Orders_EntryParameters", "Periods", 50)
+            Dim oManager As New CStrategyManager
+            oManager.AddPeriod(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+            oManager.EnableStrategy("Trend")
+            oManager.LoadStrategies(sProfile, enuProfileMode.enuEOD, Nothing, False)
+            Dim oDP As CDP = CEngineFolder.NewDP("ABC", 300, AddressOf AnalysisTests.Wave)
+            Dim oSignals As CVotingSignalsBase = Nothing
+            oManager.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, AnalysisTests.Settings(oDP), Nothing, Nothing, oSignals)
+
+            Dim aoOrders() As COrderStrategy = Nothing
+            Dim nOrders As Integer = oSignals.GetSignals("Trend").GetOrders(enuPeriodicity.enuPeriodDaily, 1, aoOrders)
+            Dim nExpired As Integer
+            For n As Integer = 0 To nOrders - 1
+                Dim oOrder As COrderStrategy = aoOrders(n)
+                ' Not filled: closed on the bar it was entered, before the data's end.
+                If oOrder.nExitRec = oOrder.nEntryRec AndAlso oOrder.nEntryRec < oDP.NumRec - 1 Then
+                    nExpired += 1
+                    Assert.Equal({&HF000000, oOrder.nSigEntryRec + 5}, {oOrder.nEntryExecution, oOrder.nEntryRec})
+                    Assert.Equal(oDP.Close(oOrder.nEntryRec), oOrder.fEntryValue)
+                End If
+            Next
+            Assert.True(nExpired >= 2)
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
 End Class
