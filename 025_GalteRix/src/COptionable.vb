@@ -635,8 +635,8 @@ Partial Public Class COptionable
 
 			SyncLock moHistCallChain
 				If moHistCallChain.Count > 0 Then
-					' The historical snapshot is rebuilt only when the counts differ. It is always
-					' in date/strike order, whatever SortField says.
+					' The historical snapshot is rebuilt only when ClearHistChain has dropped it or
+					' the counts differ. It is always in date/strike order, whatever SortField says.
 					If moHistSortedCall Is Nothing OrElse moHistSortedCall.Length = 0 OrElse moHistSortedCall.Length <> moHistCallChain.Count Then
 						ReDim moHistSortedCall(moHistCallChain.Count - 1)
 						i = 0
@@ -943,9 +943,15 @@ Partial Public Class COptionable
 	Public Sub ClearHistChain() Implements VTBase80.IOptionable.ClearHistChain
 		Dim sNativeInfo As String = String.Empty
 		Try
-			moHistCallChain.Clear()
-			moHistPutChain.Clear()
-			mcolContracts = Nothing
+			SyncLock moHistCallChain
+				moHistCallChain.Clear()
+				moHistPutChain.Clear()
+				moHistSortedCall = Nothing
+				moHistSortedPut = Nothing
+			End SyncLock
+			SyncLock moCallChain
+				mcolContracts = Nothing
+			End SyncLock
 		Catch ex As Exception When FilterNativeException(IntPtr.Zero, sNativeInfo)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 		End Try

@@ -63,4 +63,18 @@ Public Class OptionsTests
         End Try
     End Sub
 
+    ''' <summary>A historical chain cleared groups nothing; loaded again with as many contracts, it groups the new one.</summary>
+    <Fact>
+    Public Sub ClearedHistoricalChainGroupsOnlyWhatIsLoadedAfterIt()
+        Dim oOptionable As New COptionable("AAA", "US", "NYSE")
+        oOptionable.BuildHistContractFromOptionSymbol(BuildOptionSymbolDalriza(True, "AAA", #3/20/2026#, 50))
+        Assert.Equal(#3/20/2026#, oOptionable.GetSortedHistChainGroupedByDate(True).Keys(0))
+        oOptionable.ClearHistChain()
+        Assert.Null(oOptionable.GetSortedHistChainGroupedByDate(True))
+        oOptionable.BuildHistContractFromOptionSymbol(BuildOptionSymbolDalriza(True, "AAA", #4/17/2026#, 55))
+        Dim colGroups As SortedList(Of Date, IOptionContract()) = oOptionable.GetSortedHistChainGroupedByDate(True)
+        Assert.Equal(#4/17/2026#, colGroups.Keys(0))
+        Assert.Equal(55.0F, colGroups.Values(0)(0).Contract.StrikePrice)
+    End Sub
+
 End Class
