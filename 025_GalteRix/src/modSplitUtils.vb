@@ -381,9 +381,9 @@ Friend Module modSplitUtils
     End Function
 
     ''' <summary>
-    ''' Windows are tested in order and the first match wins, so reordering the branches changes
-    ''' results. Values at or below about 0.1, or at or above about 1.06, fall through to the plain
-    ''' number.
+    ''' Each value takes the nearest ratio of the table, so 0.25 gives "4:1" and 0.375 gives "8:3".
+    ''' The bounds are the midpoints between neighbouring ratios. Values at or below about 0.1, or at
+    ''' or above about 1.06, fall through to the plain number.
     ''' </summary>
     Public Function RatioToString(fRatio As Single) As String
     ' Given a split ratio in decimal form (0.5, 0.3333), return the
@@ -391,21 +391,23 @@ Friend Module modSplitUtils
     '
     ' Margin of error (for non-standard ratios included in DJIA index)
 
-        If Math.Abs(fRatio - 0.5) < 0.1 Then
-            Return "2:1"
-        ElseIf Math.Abs(fRatio - 0.333) < 0.1 Then
-            Return "3:1"
-        ElseIf Math.Abs(fRatio - 0.666) < 0.1 Then
-            Return "3:2"
-        ElseIf Math.Abs(fRatio - 0.8) < 0.1 Then
-            Return "5:4"
-        ElseIf Math.Abs(fRatio - 0.25) < 0.15 Then
+        If fRatio <= 0.1 Then
+            Return CStr(fRatio)
+        ElseIf fRatio < 0.2915 Then
             Return "4:1"
-        ElseIf Math.Abs(fRatio - 0.6) < 0.15 Then
-            Return "5:3"
-        ElseIf Math.Abs(fRatio - 0.375) < 0.15 Then
+        ElseIf fRatio < 0.354 Then
+            Return "3:1"
+        ElseIf fRatio < 0.4375 Then
             Return "8:3"
-        ElseIf Math.Abs(fRatio - 0.909) < 0.15 Then
+        ElseIf fRatio < 0.55 Then
+            Return "2:1"
+        ElseIf fRatio < 0.633 Then
+            Return "5:3"
+        ElseIf fRatio < 0.733 Then
+            Return "3:2"
+        ElseIf fRatio < 0.8545 Then
+            Return "5:4"
+        ElseIf fRatio < 1.059 Then
             Return "11:10"
         Else
             Return CStr(fRatio)

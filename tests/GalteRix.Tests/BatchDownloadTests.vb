@@ -81,4 +81,12 @@ Public Class BatchDownloadTests
         Assert.Contains(colStatus, Function(s) s.StartsWith("enuError: ") AndAlso s.Contains("is not available"))
     End Sub
 
+    ''' <summary>A split ratio read back as text: each of the table's ratios gives its own text.</summary>
+    <Fact>
+    Public Sub SplitRatiosGiveTheirOwnText()
+        For Each sRatio As String In {"2:1", "3:1", "3:2", "5:4", "4:1", "5:3", "8:3", "11:10"}
+            Assert.Equal(sRatio, RatioToString(ParseRatio(sRatio)))
+        Next
+    End Sub
+
 End Class
