@@ -179,6 +179,17 @@ Public Class CPatternSettings
             ' Maak een kopie van mijzelf.
             oClone = CType(MyBase.MemberwiseClone, CPatternSettings)
 
+            ' The strength arrays and the plot template get copies of their own, so editing the
+            ' clone leaves these settings as they are. The plottable itself stays shared.
+            oClone.anMinHits = CType(anMinHits.Clone, Integer())
+            oClone.anMinHitsAuto = CType(anMinHitsAuto.Clone, Integer())
+            oClone.afMinProfit = CType(afMinProfit.Clone, Single())
+            oClone.afMinProfitAuto = CType(afMinProfitAuto.Clone, Single())
+            oClone.oPlotInfo = New VTUtility80.CPlotTemplate(oPlotInfo.Type)
+            oClone.oPlotInfo.ProgID = oPlotInfo.ProgID
+            oClone.oPlotInfo.Plottable = oPlotInfo.Plottable
+            oClone.oPlotInfo.PlotArea = oPlotInfo.PlotArea
+
             ' Clone subitems
             oClone.colSubPatterns = New SortedList(Of String, CSubPatternSettings)(StringComparer.CurrentCultureIgnoreCase)
 

@@ -110,6 +110,28 @@ Public Class PatternEngineTests
         oMgr.Dispose()
     End Sub
 
+    ''' A copy of a finder's settings edited in its custom strength and its plot template leaves
+    ''' the settings it was copied from as they were, and compares as changed.
+    <Fact>
+    Public Sub EditedCopyOfSettingsLeavesTheOriginal()
+        Dim oApp As New CPatternApp
+        Dim oMgr As CPatternManager = oApp.NewManager()
+        Dim oGap As CPatternSettings = oMgr.GetPatternInfo().Single(Function(o) o.Pattern.UniqueID = "Gap")
+        oGap.bCustomStrength = True
+        Dim nHits As Integer = oGap.anMinHits(0), fProfit As Single = oGap.afMinProfit(1)
+        Dim oCopy As CPatternSettings = CType(oGap.Clone(), CPatternSettings)
+        oCopy.anMinHits(0) = nHits + 1
+        oCopy.afMinProfit(1) = fProfit + 1
+        Assert.Equal(nHits, oGap.anMinHits(0))
+        Assert.Equal(fProfit, oGap.afMinProfit(1))
+        Assert.NotEqual(0, oCopy.CompareTo(oGap))
+        oCopy = CType(oGap.Clone(), CPatternSettings)
+        oCopy.oPlotInfo.PlotArea = enuPCDChartZone.enuChartZoneVolumePlot
+        Assert.NotEqual(enuPCDChartZone.enuChartZoneVolumePlot, oGap.oPlotInfo.PlotArea)
+        Assert.NotEqual(0, oCopy.CompareTo(oGap))
+        oMgr.Dispose()
+    End Sub
+
     ''' PlotPatterns adds the pattern assistant to the chart's plot; drawn over the chart's bars it
     ''' draws the pattern within the right edge with the finder's bearish line and tags it with the
     ''' finder's short name in the tag colour; the older gap up is left out.
