@@ -8,6 +8,10 @@ Imports System.IO
 ''' </summary>
 Public Class DataTests
 
+    ' The last bar of tests whose trades run up to ten minutes after it, and the game's market date
+    ' that they take for now, so that they hold at any hour.
+    Private Shared ReadOnly LAST_BAR As New Date(2026, 1, 14, 12, 0, 0)
+
     Public Sub New()
         ProcessEnv.Start()
     End Sub
@@ -113,6 +117,32 @@ Public Class DataTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A quote of the day's volume alone, with no open, high, low and close yet, changes no bar, so
+    ''' the net change is taken from the daily bars that the trade before it moved.
+    ''' </summary>
+    <Fact>
+    Public Sub AQuoteThatChangesNoBarTakesTheNetChangeFromTheDailyBars()
+        ProcessEnv.WriteBars("CSCO", enuPeriodicity.Minute, 5, 10, LAST_BAR)
+        ProcessEnv.WriteBars("CSCO", enuPeriodicity.Daily, 1, 5, LAST_BAR)
+        Dim oData As CRTData = Data("CSCO")
+        Dim nMode As enuMode = goGlobals.Mode
+        goGlobals.GameMarketDate = LAST_BAR
+        goGlobals.Mode = enuMode.ModeGame
+        Try
+            oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Minute, 5))
+            oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
+            oData.LoadData("", 0)
+            oData.OnFieldChange(3, {enuField.otdfldLast, enuField.otdfldTradeTime, enuField.otdfldTradeSize}, New Object() {104.5, LAST_BAR, 10.0}, False)
+            oData.OnFieldChange(1, {enuField.otdfldVolume}, New Object() {5000.0}, False)
+            Assert.Equal(104.5!, oData.DPObject(enuPeriodicity.Daily, 1).Close(4))
+            Assert.Equal(1.5, oData.GetRTFieldDouble(enuField.enuFieldNet))
+        Finally
+            goGlobals.Mode = nMode
+            goDataServer.FreeReference(oData, Nothing)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ChartsShareTheDataPackOfASymbolAndPeriod()
         ProcessEnv.WriteBars("MSFT", enuPeriodicity.Daily, 1, 10)
@@ -134,6 +164,37 @@ Public Class DataTests
         Dim oData As IOTRTData = Nothing
         oMgr.GetDataReference("MSFT", "US", ProcessEnv.EXCHANGE, enuSymbolType.Stock, tDPSymbol, enuPeriodicity.Daily, 1, False, oData)
         Assert.Same(oChart1, oData.DP(enuPeriodicity.Daily, 1))
+    End Sub
+
+    ''' <summary>
+    ''' With notices of a bar about to complete turned on, the daily bar's notice on a trade that
+    ''' starts a 5-minute bar is the daily bar's alone: the 5-minute bar's own notice still comes
+    ''' when a trade falls within SecondsPriorBarCompletion of its end.
+    ''' </summary>
+    <Fact>
+    Public Sub EachTimeFrameGetsItsOwnNoticeOfABarAboutToComplete()
+        ProcessEnv.WriteBars("INTC", enuPeriodicity.Daily, 1, 5, LAST_BAR)
+        ProcessEnv.WriteBars("INTC", enuPeriodicity.Minute, 5, 10, LAST_BAR)
+        Dim oNotices As New BarNotices
+        Dim oData As CRTData = goDataServer.GetReference("INTC", "US", ProcessEnv.EXCHANGE, enuSymbolType.Stock, oNotices)
+        goProfile.AnalyzePriorBarCompletion = True
+        Dim nMode As enuMode = goGlobals.Mode
+        goGlobals.GameMarketDate = LAST_BAR
+        goGlobals.Mode = enuMode.ModeGame
+        Try
+            oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Daily, 1))
+            oData.AddPCToLoad(CProfile.GetPeriod(enuPeriodicity.Minute, 5))
+            oData.LoadData("", 0)
+            Dim dBar As Date = oData.DPObject(enuPeriodicity.Minute, 5).Date(9)
+            For Each dTrade As Date In {dBar.AddSeconds(1), dBar.AddMinutes(5), dBar.AddMinutes(10).AddSeconds(-5)}
+                oData.OnFieldChange(3, {enuField.otdfldLast, enuField.otdfldTradeTime, enuField.otdfldTradeSize}, New Object() {104.5, dTrade, 10.0}, False)
+            Next
+            Assert.Equal({enuPeriodicity.Daily, enuPeriodicity.Minute, enuPeriodicity.Minute}, oNotices.Periods.ToArray())
+        Finally
+            goGlobals.Mode = nMode
+            goProfile.AnalyzePriorBarCompletion = False
+            goDataServer.FreeReference(oData, oNotices)
+        End Try
     End Sub
 
     ''' <summary>
@@ -192,5 +253,36 @@ Friend NotInheritable Class UIThread
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         moControl.Invoke(New MethodInvoker(AddressOf Application.ExitThread))
+    End Sub
+End Class
+
+''' <summary>
+''' The time frames of the bar notices a symbol's data sends, in their order.
+''' </summary>
+Friend NotInheritable Class BarNotices
+    Implements IOTDataNotify
+
+    Public ReadOnly Periods As New List(Of enuPeriodicity)
+
+    Public ReadOnly Property Name() As String Implements IOTDataNotify.Name
+        Get
+            Return "BarNotices"
+        End Get
+    End Property
+
+    Public ReadOnly Property IsChart() As Boolean Implements IOTDataNotify.IsChart
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Sub NotifyBars(ByVal oRTData As IOTRTData, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nNumBars As Integer) Implements IOTDataNotify.NotifyBars
+        Periods.Add(nPeriodicity)
+    End Sub
+
+    Public Sub NotifyTick(ByVal oRTData As IOTRTData, ByVal bTrade As Boolean, ByVal bLastTick As Boolean) Implements IOTDataNotify.NotifyTick
+    End Sub
+
+    Public Sub NotifyChange(ByVal oRTData As IOTRTData, ByVal nMessage As enuDataChangedType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTDataNotify.NotifyChange
     End Sub
 End Class

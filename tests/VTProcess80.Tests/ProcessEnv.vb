@@ -3,7 +3,7 @@ Imports System.IO
 ''' <summary>
 ''' The process library as the program's start joins it (044 CVTMDIMain.StartProcessLibrary), on a
 ''' temp folder for the program's folder: trade periods (the symbols trade on exchange TEST, every
-''' day from 00:00 to 23:59, so that a tick is in session whenever the tests run), the program's own
+''' day from 00:00 to 23:59:59, so that a tick is in session whenever the tests run), the program's own
 ''' data store, the program's process callback, the analysis server, an open real-time profile, and
 ''' CProcessLib.Init. Once for all tests.
 ''' </summary>
@@ -28,7 +28,7 @@ Friend NotInheritable Class ProcessEnv
             Dim oExchanges As New VTExchangeMgr80.CExchangeMgr("")
             Dim oExchange As VTExchangeMgr80.CExchange = oExchanges.Add(EXCHANGE)
             oExchange.SessionOpen = TimeSpan.Zero
-            oExchange.SessionClose = New TimeSpan(23, 59, 0)
+            oExchange.SessionClose = New TimeSpan(23, 59, 59)
             oExchange.TradingDays = &H7F
             goTradePeriodMgr = New CTradePeriodMgr(oExchanges)
             goGlobals.goLoadSave = New CLSDalriza(DataDir)
@@ -78,14 +78,15 @@ Friend NotInheritable Class ProcessEnv
     End Property
 
     ''' <summary>
-    ''' nBars bars of a time frame ending with the bar of now, in the store's file: closes 100, 101,
-    ''' ... (open close - 0.5, high close + 1, low close - 1, volume 1000).
+    ''' nBars bars of a time frame ending with the bar of dLast (of now when it is not given), in the
+    ''' store's file: closes 100, 101, ... (open close - 0.5, high close + 1, low close - 1, volume 1000).
     ''' </summary>
-    Public Shared Sub WriteBars(ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nBars As Integer)
+    Public Shared Sub WriteBars(ByVal sSymbol As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nBars As Integer, Optional ByVal dLast As Date = Nothing)
+        If dLast = Nothing Then dLast = Now
         Dim oTP As INSTradePeriodPC = goTradePeriodMgr.GetReference(sSymbol, "US", EXCHANGE, nPeriodicity, nCompression)
         Dim adDate(nBars - 1) As Date, afOpen(nBars - 1), afHigh(nBars - 1), afLow(nBars - 1), afClose(nBars - 1), afVolume(nBars - 1), afOI(nBars - 1) As Single
         For i As Integer = 0 To nBars - 1
-            adDate(i) = oTP.DateBarsAfter(Now, i - nBars + 1)
+            adDate(i) = oTP.DateBarsAfter(dLast, i - nBars + 1)
             afClose(i) = 100 + i
             afOpen(i) = afClose(i) - 0.5!
             afHigh(i) = afClose(i) + 1
