@@ -91,6 +91,15 @@ Namespace Global.VTUtility80
             Close()
         End Sub
 
+        ''' <summary>Begins a transaction of the open database; Close rolls back one not committed.</summary>
+        Public Sub BeginTrans()
+            moDB.BeginTrans()
+        End Sub
+
+        Public Sub CommitTrans()
+            moDB.CommitTrans()
+        End Sub
+
         ''' <summary>True when the open database has a table (or linked table) of that name.</summary>
         Public Function TableExists(ByVal sTableName As String) As Boolean
             Return modDBUtils.DAOTableExists(moDB, sTableName)

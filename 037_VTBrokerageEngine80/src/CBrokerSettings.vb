@@ -323,6 +323,10 @@ Public Class CBrokerSettings
         oDB.Open(moBrokerageDB.Connection.ConnectionString)
 
         Try
+            ' The delete and the inserts are one transaction: when an insert fails, Close below
+            ' rolls it back and the stored rows stay.
+            oDB.BeginTrans()
+
             ' Delete all existing records
             sSQL = "Delete From [Brokers]"
             ' The table is rewritten in full from dtBrokers, so rows removed in the dialog are
@@ -332,6 +336,7 @@ Public Class CBrokerSettings
             ' Then insert all the New records
             sSQL = "Select * From [Brokers]"
             oDB.Update(CADOConnection.CopyAdd(dtBrokers), sSQL)
+            oDB.CommitTrans()
         Finally
             ' Clean up
             oDB.Close()

@@ -190,6 +190,22 @@ namespace DAO
             return new Recordset(this, Name);
         }
 
+        // DAO begins and commits a transaction on its Workspace. Each database of the stand-in has
+        // a connection of its own, so the transaction here is this database's; Close rolls back one
+        // not committed.
+        public void BeginTrans() => Transaction("BEGIN");
+
+        public void CommitTrans() => Transaction("COMMIT");
+
+        private void Transaction(string sStatement)
+        {
+            using (var oCmd = Connection.CreateCommand())
+            {
+                oCmd.CommandText = sStatement;
+                oCmd.ExecuteNonQuery();
+            }
+        }
+
         public TableDef CreateTableDef(string Name = null, object Attributes = null, object SourceTableName = null, object Connect = null)
         {
             var oDef = new TableDef(this, Name ?? "");

@@ -66,6 +66,46 @@ Public Class CProgramFolder
         Return asResult.ToArray()
     End Function
 
+    ''' Broker Settings: the first of two stored connections renamed as the second; the save is
+    ''' refused (one name twice) and the stored names are read back.
+    Public Function RenameOntoAnotherConnection() As String
+        Dim oSettings As New CBrokerSettings(CDBUtils.BrokerageDBPath)
+        Dim oDB As dao.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(CDBUtils.BrokerageDBPath)
+        Dim asResult As New List(Of String)
+
+        UpdateDB(oDB, Nothing)
+        For Each sName As String In {"My IB", "Second"}
+            oDB.Execute("INSERT INTO [Brokers] ([Name], [Broker], [UserID], [Password], [Default]) VALUES ('" & sName & "', 'Interactive Brokers', '', '', 0)")
+        Next
+        AddHandler Application.Idle, AddressOf RenameFirstConnection
+        Try
+            oSettings.EditSettings(New CBrokerClientCollection, New SortedList, New SortedList)
+        Catch ex As Runtime.InteropServices.COMException
+            asResult.Add("refused")
+        End Try
+        Dim oRS As dao.Recordset = oDB.OpenRecordset("SELECT [Name] FROM [Brokers] ORDER BY [Name]")
+        Do While Not oRS.EOF
+            asResult.Add(CStr(oRS.Fields("Name").Value))
+            oRS.MoveNext()
+        Loop
+        oRS.Close()
+        oDB.Close()
+        oSettings.Dispose()
+        Return String.Join(",", asResult)
+    End Function
+
+    Private Sub RenameFirstConnection(ByVal sender As Object, ByVal e As EventArgs)
+        Dim oForm As Form = Nothing
+        For Each oOpen As Form In Application.OpenForms
+            If TypeOf oOpen Is VTBrokerageUI80.frmBrokerageSettings AndAlso oOpen.Visible Then oForm = oOpen
+        Next
+        If oForm Is Nothing Then Exit Sub
+        RemoveHandler Application.Idle, AddressOf RenameFirstConnection
+
+        FieldAfter(oForm, "Connection name:").Text = "Second"
+        CType(oForm.AcceptButton, Button).PerformClick()
+    End Sub
+
     ''' Fills the Broker Settings dialog as a user would once it shows, and accepts it.
     Private Sub FillSettingsDialog(ByVal sender As Object, ByVal e As EventArgs)
         Dim oForm As Form = Nothing

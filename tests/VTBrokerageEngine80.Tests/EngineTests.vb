@@ -18,6 +18,13 @@ Public Class EngineTests
         Assert.True(File.Exists(Path.Combine(sFolder, "Brokerage", "Brokerage.otd")))
     End Sub
 
+    ''' A save that the database refuses (a connection renamed as another) keeps every stored connection.
+    <Fact>
+    Public Sub RefusedBrokerSettingsSaveKeepsTheStoredConnections()
+        Dim sFolder As String = Nothing
+        Assert.Equal("refused,My IB,Second", CProgramFolder.Create(sFolder).RenameOntoAnotherConnection())
+    End Sub
+
     ''' The licence stays in force: the stand-in licence server refuses every check, so the brokerage modules stay off, and the log says why.
     <Fact>
     Public Sub LicensedFeaturesStayOff()
