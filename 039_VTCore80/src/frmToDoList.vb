@@ -54,8 +54,8 @@ Imports VTVotingEngine80
             mdDateSignals = dDateSignals
             mbDisplayToDoListWhenDone = False
             ' The index counts only the tabs left after removal. In EOD mode the tabs are Actions,
-            ' Strategies and Test Settings, so nTab = 3 or -1 falls back to 0. In RT mode both
-            ' Actions tabs are gone, so 0 is Strategies and 1 is Test Settings.
+            ' Strategies and Test Settings, so nTab = 3 or -1 falls back to 0. In RT mode the
+            ' tabs are its own Actions, Strategies and Test Settings.
             tabMain.SelectedIndex = IIf(nTab < 0 Or nTab >= tabMain.TabCount, 0, nTab)
             ' This blocks until an action handler or OK closes the form. Only then are results
             ' copied out. If a filtered exception is logged, the ByRef arguments keep the caller's
@@ -85,9 +85,9 @@ Imports VTVotingEngine80
 
             Initialize(sProfilePath, sProfileName, oVote, oTradePeriodPC, nNumBarsLoaded, False)
             tabMain.TabPages.Remove(tabEODActions)
-            ' RT mode shows only Strategies and Test Settings. ctlRTActions is still initialized
-            ' below.
-            tabMain.TabPages.Remove(tabRTActions)
+            ' A prior ShowEOD on this instance removes this tab. Add appends it, so it then sits
+            ' after Test Settings rather than first.
+            If Not (tabMain.TabPages.Contains(tabRTActions)) Then tabMain.TabPages.Add(tabRTActions)
 
             mbTrain = False
             ctlRTActions.Initialize(sTitle, sStatusLeft, sStatusRight, Trainable(), moVote.TrainingDate())

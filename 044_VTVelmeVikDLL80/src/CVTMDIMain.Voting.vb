@@ -11,8 +11,8 @@ Partial Public Class CVTMDIMain
     Private Const TODO_SECTION As String = "ToDoList"
 
     ''' <summary>
-    ''' The list of an end-of-day profile opens on its Strategies tab (nTab 1), and on its Actions
-    ''' (nTab 0) when it shows again after a task; a real-time profile's has no Actions.
+    ''' The list opens on its Strategies tab (nTab 1); an end-of-day profile's on its Actions
+    ''' (nTab 0) when it shows again after a task.
     ''' </summary>
     Private Sub EditStrategies(Optional ByVal nTab As Integer = 1)
         If ProfilePath.Length = 0 Then Exit Sub
@@ -27,7 +27,7 @@ Partial Public Class CVTMDIMain
             EditStrategiesEOD(frm, nNumBarsLoaded, nTab)
             Exit Sub
         End If
-        frm.ShowRT(ProfilePath, IO.Path.GetFileNameWithoutExtension(ProfilePath), 0, goVote, TL("Strategies"), nNumBarsLoaded, "", "", Nothing, bRunSignals, bTrain, bDirtySettings)
+        frm.ShowRT(ProfilePath, IO.Path.GetFileNameWithoutExtension(ProfilePath), nTab, goVote, TL("Strategies"), nNumBarsLoaded, "", "", Nothing, bRunSignals, bTrain, bDirtySettings)
         frm.Dispose()
         StrategiesEdited(bRunSignals, bTrain, bDirtySettings)
     End Sub

@@ -68,6 +68,21 @@ Public Class ToDoListTests
         Assert.False(bDirty)
     End Sub
 
+    ''' <summary>The real-time list has its Actions tab, where its Train button stands.</summary>
+    <Fact>
+    Public Sub TheRealTimeListHasItsActions()
+        Dim frm As New frmToDoList
+        Dim bActions As Boolean
+        Dim oDriver As New CDialogDriver(
+            Sub()
+                bActions = frm.Controls.Find("tabRTActions", True).Length = 1
+                Find(Of Button)(frm, "cmdOK").PerformClick()
+            End Sub)
+        Dim bRunSignals, bTrain, bDirty As Boolean
+        oDriver.Run(frm, Sub() frm.ShowRT(msProfile, "Profile", 1, New VTVotingEngine80.CStrategyManager, "Strategies", 500, "", "", Nothing, bRunSignals, bTrain, bDirty))
+        Assert.True(bActions)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         VTUtility80.modUtilityMain.goProfileIni.Dispose()
         VCheck.modGlobals.gsAppPath = msOldAppPath
