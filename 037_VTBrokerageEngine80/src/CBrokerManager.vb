@@ -1265,7 +1265,7 @@ Public Class CBrokerManager
 
     Private Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite
 
-        UpdateEliteConnection(True)
+        Return UpdateEliteConnection(True)
 
     End Function
 
