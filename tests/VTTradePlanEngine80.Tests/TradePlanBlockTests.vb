@@ -15,14 +15,8 @@ Public Class TradePlanBlockTests
     <Fact>
     Public Sub TradePlanBlockEntersAndExitsByItsTemplatesStop()
         Using oFolder As New CEngineFolder(False)
-            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
-            Dim oManager As New CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            VTVotingEngine80.modMain.goTradePlanManager = oManager
-            Dim sError As String = ""
-            Assert.True(CType(oManager, ITradePlanManager).SaveTemplate(TradePlanTemplates.StopTemplate(oManager, "Stop"), sError), sError)
-            Dim sProfile As String = oFolder.NewProfile("Test")
-            Dim sPlans As String = oFolder.NewStrategy("Plans", "MA Crossover", New CBlockTradePlans)
-            CEngineFolder.SetBlockSetting(sPlans, "Orders", "TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.clEnterBoth)
+            Dim oManager As CTradePlanManager = Nothing
+            Dim sProfile As String = PlansProfile(oFolder, oManager)
             Dim aoDP() As CDP = {CEngineFolder.NewDP("ABC", 300, Function(n) CSng(100 + 10 * Math.Sin(n / 8.0))),
                                  CEngineFolder.NewDP("XYZ", 300, Function(n) CSng(50 + 6 * Math.Sin(n / 5.0) + 2 * (n Mod 3)))}
 
@@ -37,6 +31,22 @@ Public Class TradePlanBlockTests
             Assert.DoesNotContain("ERROR", oFolder.LogText())
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A profile with the strategy "Plans": MA crossover votes to a trade plans block that enters
+    ''' both sides by the trade plan manager's template "Stop".
+    ''' </summary>
+    Private Shared Function PlansProfile(ByVal oFolder As CEngineFolder, ByRef oManager As CTradePlanManager) As String
+        CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
+        oManager = New CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        VTVotingEngine80.modMain.goTradePlanManager = oManager
+        Dim sError As String = ""
+        Assert.True(CType(oManager, ITradePlanManager).SaveTemplate(TradePlanTemplates.StopTemplate(oManager, "Stop"), sError), sError)
+        Dim sProfile As String = oFolder.NewProfile("Test")
+        Dim sPlans As String = oFolder.NewStrategy("Plans", "MA Crossover", New CBlockTradePlans)
+        CEngineFolder.SetBlockSetting(sPlans, "Orders", "TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.clEnterBoth)
+        Return sProfile
+    End Function
 
     ''' <summary>The trades of the strategy "Plans" on each symbol, each checked by hand.</summary>
     Private Shared Function Trades(ByVal sProfile As String, ByVal aoDP() As CDP) As List(Of String)
@@ -86,14 +96,7 @@ Public Class TradePlanBlockTests
     <Fact>
     Public Sub OrderQuantityPercentSetAsAParameterIsTraded()
         Using oFolder As New CEngineFolder(False)
-            CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
-            Dim oManager As New CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-            VTVotingEngine80.modMain.goTradePlanManager = oManager
-            Dim sError As String = ""
-            Assert.True(CType(oManager, ITradePlanManager).SaveTemplate(TradePlanTemplates.StopTemplate(oManager, "Stop"), sError), sError)
-            Dim sProfile As String = oFolder.NewProfile("Test")
-            Dim sPlans As String = oFolder.NewStrategy("Plans", "MA Crossover", New CBlockTradePlans)
-            CEngineFolder.SetBlockSetting(sPlans, "Orders", "TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.clEnterBoth)
+            Dim sProfile As String = PlansProfile(oFolder, Nothing)
             Dim oStrategies As New CStrategyManager
             oStrategies.AddPeriod(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
             oStrategies.EnableStrategy("Plans")
