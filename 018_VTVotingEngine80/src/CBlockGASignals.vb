@@ -2277,7 +2277,7 @@ Partial Public Class CBlockGASignals
             ReDim Preserve anRec(nNumSig)
 
             If bSignalLong Then
-                anRec(nNumSig) = CType(anLongRec.GetValue(nMatchL - 1), Short)
+                anRec(nNumSig) = CType(anLongRec.GetValue(nMatchL - 1), Integer)
                 anSig(nNumSig) = CType(anLongSig.GetValue(nMatchL - 1), Integer)
                 ' anLongScore and anShortScore are the per-bar score arrays filled by
                 ' SearchMatches, indexed by absolute record.
@@ -2288,7 +2288,7 @@ Partial Public Class CBlockGASignals
                 End If
 
             Else
-                anRec(nNumSig) = CType(anShortRec.GetValue(nMatchS - 1), Short)
+                anRec(nNumSig) = CType(anShortRec.GetValue(nMatchS - 1), Integer)
                 anSig(nNumSig) = CType(anShortSig.GetValue(nMatchS - 1), Integer)
                 anScore(anRec(nNumSig)) = anShortScore(anRec(nNumSig))
                 If Not oGAProbeShort Is Nothing AndAlso anRec(nNumSig) = oGAProbeShort.Rec Then
