@@ -224,6 +224,11 @@ Partial Public Class CIni
 
             Loop Until nReturn < (nLen - 2)
 
+            ' A missing or empty section gives no names and an empty list.
+            If nReturn = 0 Then
+                Return oList
+            End If
+
             ' The count includes the null after the last key name, and dropping it keeps Split
             ' from producing an empty final entry. Example: keys "A" and "BC" fill "A", null,
             ' "BC", null, giving 5; the first 4 characters split into two names.
@@ -613,7 +618,10 @@ Partial Public Class CIni
         End If
 
         If Not (moDB Is Nothing) Then
-            moDB.Close()
+            ' An external database is left open for its owner.
+            If Me.mbExternalDatabase = False Then
+                moDB.Close()
+            End If
             moDB = Nothing
         End If
 
@@ -805,6 +813,7 @@ Partial Public Class CIni
     Public Sub Reload()
         Const sPROC_NAME As String = "CIni.Reload"
 
+        Dim oDB As dao.Database
         Dim sNativeInfo As String = String.Empty
 
         Try
@@ -818,13 +827,15 @@ Partial Public Class CIni
                 Exit Sub
             End If
 
-            ' Dispose drops the cache; Initialize then rebuilds it from the table.
+            ' Dispose drops the cache and the database object, which is kept here for an external
+            ' database; Initialize then rebuilds the cache from the table.
+            oDB = moDB
             Dispose()
 
             If Not mbExternalDatabase Then
-                Initialize(msDatabasePath, msTable)
+                Initialize(msDatabasePath, msTable, msPassword)
             Else
-                Initialize(msDatabasePath, msTable, vbNullString, moDB, goDBEngine)
+                Initialize(msDatabasePath, msTable, msPassword, oDB, goDBEngine)
             End If
 
             Exit Sub
@@ -945,8 +956,9 @@ Partial Public Class CIni
                 SaveData(sSection, sItemCountrySymbolsDB, sSymbolsDBCountry)
             End If
 
-            ' Reopens this instance's database and reloads the cache from the table.
-            Initialize(Me.msDatabasePath, Me.msTable, Nothing, Nothing, goDBEngine)
+            ' Reopens this instance's database (an external one is kept) and reloads the cache from
+            ' the table.
+            Initialize(Me.msDatabasePath, Me.msTable, msPassword, If(mbExternalDatabase, moDB, Nothing), goDBEngine)
 
             Exit Sub
         Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
@@ -1727,6 +1739,7 @@ Partial Public Class CIni
             Dim nIT As Integer
             Dim sSectionWord As String
             Dim bMatch As Boolean
+            Dim bFound As Boolean
 
             asList = mcolData.GetKeyList
 
@@ -1736,6 +1749,7 @@ Partial Public Class CIni
                 bMatch = sSectionWord.StartsWith(sSearch.ToUpper)
                 If bMatch Then
                     'STARTS WITH SEARCH
+                    bFound = True
                     oSectionSource = CType(mcolData.Item(sSection), SortedList)
                     ' A section added whole is the cache's own list, so later merges into it also
                     ' change the cache.
@@ -1760,7 +1774,7 @@ Partial Public Class CIni
 
             Next nIT
 
-            Return bMatch
+            Return bFound
 
         Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)
             modOTError.LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -2184,8 +2198,9 @@ Partial Public Class CIni
 
             oIni.Dispose()
             oIni = Nothing
-            ' The copy does not update the cache, so the cache is rebuilt from the table here.
-            Initialize(Me.msDatabasePath, Me.msTable, Nothing, Nothing, goDBEngine)
+            ' The copy does not update the cache, so the cache is rebuilt from the table here; an
+            ' external database is kept.
+            Initialize(Me.msDatabasePath, Me.msTable, msPassword, If(mbExternalDatabase, moDB, Nothing), goDBEngine)
 
             Exit Sub
         Catch oExcept As Exception When modOTError.FilterNativeException(IntPtr.Zero, sNativeInfo)

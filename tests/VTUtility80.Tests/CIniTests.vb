@@ -59,6 +59,46 @@ Public Class CIniTests
         oDB.Close()
     End Sub
 
+    ''' A store on the caller's open database (as the voting blocks hand in their protected
+    ''' strategy file) stays on that database through Reload and a section copied from another file,
+    ''' and leaves it open for its owner.
+    <Fact>
+    Public Sub CallersDatabaseKeptThroughReloadAndCopy()
+        Dim sDir As String = NewTempDir()
+        Dim oSource As New CIni(IO.Path.Combine(sDir, "Source.mdb"), "INI")
+        oSource.SaveData("Strategy", "Length", 14)
+        oSource.Dispose()
+        Dim sPath As String = IO.Path.Combine(sDir, "Strategy.mdb")
+        Dim oIni As New CIni(sPath, "Block", "secret")
+        oIni.SaveData("Block", "Bars", 250)
+        oIni.Dispose()
+
+        Dim oDB As DAO.Database = VCheck.modGlobals.goDBEngine.OpenDatabase(sPath, False, False, ";pwd=secret")
+        oIni = New CIni(sPath, "Block", "secret", oDB)
+        oIni.Reload()
+        oIni.CopySection(IO.Path.Combine(sDir, "Source.mdb"), "Strategy", "Copy")
+        Assert.Equal(14, oIni.LoadData("Copy", "Length", 0))
+
+        ' A store on the caller's database ignores SwitchToMemory, so this save reaches that
+        ' database, which is still open after the store is disposed.
+        oIni.SwitchToMemory()
+        oIni.SaveData("Block", "Bars", 300)
+        oIni.Dispose()
+        Dim oAgain As New CIni(sPath, "Block", "secret", oDB)
+        Assert.Equal(300, oAgain.LoadData("Block", "Bars", 0))
+        oDB.Close()
+    End Sub
+
+    ''' Finding sections by the start of their names answers True when any matched, whatever
+    ''' section comes last.
+    <Fact>
+    Public Sub SectionsStartingWithSearchFound()
+        Dim oIni As New CIni()
+        oIni.SaveData("Order 1", "Qty", 10)
+        oIni.SaveData("Stops", "Qty", 30)
+        Assert.True(oIni.GetItemListSectionStartWith("order", New SortedList()))
+    End Sub
+
     ''' The shared .ini file calls read and write like kernel32's profile functions.
     <Fact>
     Public Sub IniFileSettingsWrittenAndReadBack()
@@ -78,6 +118,8 @@ Public Class CIniTests
 
         Dim oSection As SortedList = CIni.LoadSectionFromIni(sPath, "Paths", "")
         Assert.Equal(New String() {"Data", "Logs"}, oSection.Keys.Cast(Of String).ToArray())
+        ' A section the file lacks has no keys.
+        Assert.Empty(CIni.LoadSectionFromIni(sPath, "Missing", ""))
 
         ' A long value needs the buffer to grow past its first 50 characters.
         Dim sLong As String = New String("z"c, 120)
