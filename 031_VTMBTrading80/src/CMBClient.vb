@@ -250,6 +250,9 @@ Partial Public Class CMBClient
                     Disconnect()
                 End If
             Else
+                ' The desktop logs the previous instance off when it reports it; start over, past the
+                ' re-entry guard, which would otherwise return False at once.
+                bInside = False
                 Return Connect(sUserID, sPassword, sAccountName, sHost, nPort, nClientID, nTimeout, fMaxLeverage, sForexSpotCode, sForexContributor, sError)
             End If
 
@@ -3095,7 +3098,7 @@ Partial Public Class CMBClient
                 'Return if we aren't connected anymore...
                 Select Case nServer
                     Case TelleRo.enumServerIndex.MIROLIA_ORD_SERVER
-                        If mbOrdersLoggedIn = False Then Exit Sub
+                        If mbConnected = False Then Exit Sub
 
                     Case TelleRo.enumServerIndex.MIROLIA_QUOTE_SERVER
                         If mbQuotesLoggedIn = False Then Exit Sub

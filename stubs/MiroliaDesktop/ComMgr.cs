@@ -29,11 +29,17 @@ namespace MiroliaDesktop
         public MiroliaQuotes Quotes { get { return moQuotes; } }
         public MiroliaPrefs Prefs { get { throw new NotSupportedException("The desktop stand-in keeps no preferences."); } }
 
+        /// <summary>
+        /// True when another manager holds the user's session; the desktop then logs that previous
+        /// instance off, so the caller can start its logon over.
+        /// </summary>
         public bool IsPreviousInstanceDetected(string bstrUserID)
         {
             lock (Desktop.Lock)
             {
-                return Desktop.Session != null && Desktop.Session != this && string.Equals(Desktop.Session.msUserID, bstrUserID, StringComparison.OrdinalIgnoreCase);
+                bool bDetected = Desktop.Session != null && Desktop.Session != this && string.Equals(Desktop.Session.msUserID, bstrUserID, StringComparison.OrdinalIgnoreCase);
+                if (bDetected) Desktop.Session.Logoff();
+                return bDetected;
             }
         }
 

@@ -27,6 +27,18 @@ Public Class MBClientTests
         Assert.False(oWorld.Client.Connected)
     End Sub
 
+    ''' A previous session of the same user, found at connect, is logged off and the client logs on.
+    <Fact>
+    Public Sub ConnectOverPreviousSession()
+        Dim oWorld As New CDesktopWorld
+        Dim oPrevious As New MiroliaDesktop.ComMgr
+        Dim sError As String = Nothing
+
+        Assert.True(oPrevious.DoLogin(1027, "trader", "pa55", ""))
+        Assert.True(oWorld.Client.Connect("trader", "pa55", "My MB", "", 0, 0, 5, 0, "", "", sError), sError)
+        oWorld.Client.Disconnect()
+    End Sub
+
     ''' Submit, replace and cancel go to the desktop; its acknowledge, execute and reject events
     ''' move the client's open orders and positions, and closing the position sells what is held.
     <Fact>
