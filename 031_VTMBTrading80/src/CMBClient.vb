@@ -2176,7 +2176,8 @@ Partial Public Class CMBClient
     End Sub
 
     ''' <summary>
-    ''' The mbConnected guard skips this when already disconnected. Unlike a quote close, it clears
+    ''' The mbOrdersLoggedIn guard skips this when the order server is already closed or Disconnect
+    ''' ran; it still runs after a quote close has cleared mbConnected. Unlike a quote close, it clears
     ''' all collections through TerminateGlobals, so later order and position handlers find Nothing
     ''' until the next order logon rebuilds them. The monitor timer keeps running.
     ''' </summary>
@@ -2184,7 +2185,7 @@ Partial Public Class CMBClient
         Dim sNativeError As String = String.Empty
         Try
             'Dont attempt to disconnect twice...
-            If mbConnected = False Then Exit Sub
+            If mbOrdersLoggedIn = False Then Exit Sub
 
             'Set the flags...
             mbConnected = False
@@ -3098,7 +3099,7 @@ Partial Public Class CMBClient
                 'Return if we aren't connected anymore...
                 Select Case nServer
                     Case TelleRo.enumServerIndex.MIROLIA_ORD_SERVER
-                        If mbConnected = False Then Exit Sub
+                        If mbOrdersLoggedIn = False Then Exit Sub
 
                     Case TelleRo.enumServerIndex.MIROLIA_QUOTE_SERVER
                         If mbQuotesLoggedIn = False Then Exit Sub

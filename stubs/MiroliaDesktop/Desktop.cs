@@ -55,6 +55,19 @@ namespace MiroliaDesktop
             }
         }
 
+        /// <summary>
+        /// Drops one server of the session, as a lost link does: that server reports its close
+        /// alone and the other stays logged on.
+        /// </summary>
+        public static void DropServer(TelleRo.enumServerIndex nServer)
+        {
+            lock (Lock)
+            {
+                if (Session == null) return;
+                if (nServer == TelleRo.enumServerIndex.siQuotes) Session.moQuotes.LogOff(); else Session.moOrderClient.LogOff();
+            }
+        }
+
         internal static double LastPrice(string sSymbol)
         {
             double dLast;

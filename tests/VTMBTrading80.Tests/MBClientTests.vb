@@ -39,6 +39,22 @@ Public Class MBClientTests
         oWorld.Client.Disconnect()
     End Sub
 
+    ''' The order server closing after the quote server still ends the order session: the client's
+    ''' open orders go.
+    <Fact>
+    Public Sub OrderServerCloseAfterQuoteServerClose()
+        Dim oWorld As New CDesktopWorld
+        Dim oClient As IBrokerClient = oWorld.Client
+        Dim sError As String = Nothing
+
+        Assert.True(oClient.Connect("trader", "pa55", "My MB", "", 0, 0, 5, 0, "", "", sError), sError)
+        MiroliaDesktop.Desktop.DropServer(TelleRo.enumServerIndex.siQuotes)
+        Assert.True(CDesktopWorld.Pump(Function() Not oClient.Connected))
+        MiroliaDesktop.Desktop.DropServer(TelleRo.enumServerIndex.siOrders)
+        Assert.True(CDesktopWorld.Pump(Function() oClient.OpenOrderCollection Is Nothing))
+        oClient.Disconnect()
+    End Sub
+
     ''' Submit, replace and cancel go to the desktop; its acknowledge, execute and reject events
     ''' move the client's open orders and positions, and closing the position sells what is held.
     <Fact>
