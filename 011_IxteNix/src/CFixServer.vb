@@ -1592,11 +1592,13 @@ Connect_Exit:
                             ' underscore, and the day as yyyyMMdd.
                             AppendToFile(sPath, msLogDir.Replace("\", "") & "_" & Format(dNow, "yyyyMMdd"), oMsg.Message)
                         ElseIf mnLogType = enuLogType.enuClient Then
-                            'Client only process msgs intimately related to this Client
+                            'Client writes an account's msgs marked for the main file to that account's log, and every msg without an account (session msgs, exceptions, sequence resets) to GENERAL
                             If oMsg.Account IsNot Nothing AndAlso oMsg.Account.Length > 0 Then
                                 If oMsg.LogInMainFile Then
                                     AppendToFile(sPath, oMsg.Account, oMsg.Message)
                                 End If
+                            Else
+                                AppendToFile(sPath, "GENERAL", oMsg.Message)
                             End If
                         End If
                     Loop

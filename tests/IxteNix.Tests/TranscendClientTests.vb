@@ -45,6 +45,11 @@ Public Class TranscendClientTests
             Finally
                 oSession.Shutdown(False)
             End Try
+
+            ' The first gateway's refusal is logged, an exception without an account, in the client's
+            ' GENERAL log (Brokerage\Transcend\yyyy\MM\dd\ of the day it was written).
+            Assert.True(oHarness.Pump(Function() Directory.GetFiles(oHarness.Folder & "\Brokerage\Transcend", "GENERAL.log", SearchOption.AllDirectories).Any(
+                                          Function(s) File.ReadAllText(s).Contains("|EXCEPTION||||System.Net.Sockets.SocketException"))), "refusal logged")
         End Using
     End Sub
 
