@@ -1286,12 +1286,13 @@ Public Class CBrokerManager
     End Property
 
     ''' <summary>
-    ''' CurrentTradePlanManager(True) returns Nothing when no connected client is available in
-    ''' normal mode.
+    ''' The fulcrum manager of CurrentTradePlanManager(True): Nothing when no connected client is
+    ''' available in normal mode.
     ''' </summary>
     Private ReadOnly Property GlobalFulcrumManager() As IFulcrumManager Implements IBrokerManager.GlobalFulcrumManager
         Get
-            Return CurrentTradePlanManager(True).FulcrumManager
+            Dim oTPLMgr As ITradePlanManager = CurrentTradePlanManager(True)
+            If oTPLMgr IsNot Nothing Then Return oTPLMgr.FulcrumManager
         End Get
     End Property
 

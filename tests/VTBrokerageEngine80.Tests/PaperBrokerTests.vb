@@ -4,7 +4,8 @@ Public Class PaperBrokerTests
 
     ''' The engine started as the program starts it makes the paper client its default broker,
     ''' connected; an order placed with it fills at the symbol's last price, and the broker window
-    ''' (View > Brokerage) shows the paper account.
+    ''' (View > Brokerage) shows the paper account. The global fulcrum manager is the paper client's,
+    ''' and none once the client is disconnected.
     <Fact>
     Public Sub EngineTradesOnPaper()
         Dim sFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
@@ -16,7 +17,7 @@ Public Class PaperBrokerTests
         oDomain.SetData("TestBin", Path.GetDirectoryName(sAssembly))
         Dim oProgram As CPaperProgram = CType(oDomain.CreateInstanceFromAndUnwrap(sAssembly, GetType(CPaperProgram).FullName), CPaperProgram)
 
-        Assert.Equal(New String() {"Paper True", "Filled 50 5000", "Acct"}, oProgram.StartAndTrade())
+        Assert.Equal(New String() {"Paper True", "Filled 50 5000", "Acct", "True", "True"}, oProgram.StartAndTrade())
     End Sub
 
 End Class
@@ -79,6 +80,9 @@ Public Class CPaperProgram
         For Each oForm As Form In Application.OpenForms
             If TypeOf oForm Is VTBrokerageUI80.frmBrokerManager AndAlso oForm.Visible Then asResult.Add(CStr(AccountList(oForm).SelectedItem))
         Next
+        asResult.Add(CStr(oManager.GlobalFulcrumManager Is oPaper.TradePlanManager.FulcrumManager))
+        oPaper.Disconnect()
+        asResult.Add(CStr(oManager.GlobalFulcrumManager Is Nothing))
         oManager.Shutdown()
         Return asResult.ToArray()
     End Function
