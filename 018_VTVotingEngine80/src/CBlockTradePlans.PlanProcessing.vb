@@ -81,10 +81,10 @@ Partial Public Class CBlockTradePlans
 				End If
 				For Each oPosition As CTradePlanPosition In oData.colPositions.Values
 					' The holding length passed is the TBO difference between the exit bar and the
-					' step's start bar.
-					CalculateTradeStats(oPosition, oData.nStartRec, oData.oStrategyOrder.nExitRec, oPosition.fLastOrderPrice,
+					' position's last filled order, the bar of its entry value fLastOrderPrice.
+					CalculateTradeStats(oPosition, oPosition.nLastOrderRec, oData.oStrategyOrder.nExitRec, oPosition.fLastOrderPrice,
 						GetPositionValue(oPosition, oData.oDP, oData.nEndRec, oData.colOptionData), oData.oOTDP.ArrTBO, oData.oDP.ProfitData,
-						oData.tCommissions, oData.oOTDP.ArrTBO(oData.oStrategyOrder.nExitRec) - oData.oOTDP.ArrTBO(oData.nStartRec), oData.nNumBarsPerYear)
+						oData.tCommissions, oData.oOTDP.ArrTBO(oData.oStrategyOrder.nExitRec) - oData.oOTDP.ArrTBO(oPosition.nLastOrderRec), oData.nNumBarsPerYear)
 				Next
 			ElseIf oData.bCancelledEntry Then
 				' A cancelled entry puts entry, exit and final exit all on the timeout bar.

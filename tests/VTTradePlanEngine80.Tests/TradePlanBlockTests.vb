@@ -36,12 +36,12 @@ Public Class TradePlanBlockTests
     ''' A profile with the strategy "Plans": MA crossover votes to a trade plans block that enters
     ''' both sides by the trade plan manager's template "Stop".
     ''' </summary>
-    Private Shared Function PlansProfile(ByVal oFolder As CEngineFolder, ByRef oManager As CTradePlanManager) As String
+    Private Shared Function PlansProfile(ByVal oFolder As CEngineFolder, ByRef oManager As CTradePlanManager, Optional ByVal fFirstLoss As Single = 0) As String
         CVotingEngineLib.Initialize(oFolder.AppPath, "VotingEngine.Log", New SortedList)
         oManager = New CTradePlanManager(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         VTVotingEngine80.modMain.goTradePlanManager = oManager
         Dim sError As String = ""
-        Assert.True(CType(oManager, ITradePlanManager).SaveTemplate(TradePlanTemplates.StopTemplate(oManager, "Stop"), sError), sError)
+        Assert.True(CType(oManager, ITradePlanManager).SaveTemplate(TradePlanTemplates.StopTemplate(oManager, "Stop", fFirstLoss:=fFirstLoss), sError), sError)
         Dim sProfile As String = oFolder.NewProfile("Test")
         Dim sPlans As String = oFolder.NewStrategy("Plans", "MA Crossover", New CBlockTradePlans)
         CEngineFolder.SetBlockSetting(sPlans, "Orders", "TradePlanExecution", "EnterTrades", ITradePlan.enuEntryType.clEnterBoth)
@@ -119,6 +119,34 @@ Public Class TradePlanBlockTests
                 End If
             Next
             Assert.True(nStopExits >= 2)
+            Assert.DoesNotContain("ERROR", oFolder.LogText())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A plan with a step between the entry and the stop (a 0.2 % loss that places no order), whose
+    ''' last trade is still open at the data's end after that step: the trade's result is its move
+    ''' from the entry (bar 247) to the last close, though the middle step triggered only at bar 282.
+    ''' </summary>
+    <Fact>
+    Public Sub TradeOpenAtTheEndAfterALaterStepIsMeasuredFromItsEntry()
+        Using oFolder As New CEngineFolder(False)
+            Dim sProfile As String = PlansProfile(oFolder, Nothing, 0.2!)
+            Dim oStrategies As New CStrategyManager
+            oStrategies.AddPeriod(New CPeriod(enuPeriodicity.enuPeriodDaily, 1))
+            oStrategies.EnableStrategy("Plans")
+            oStrategies.LoadStrategies(sProfile, enuProfileMode.enuEOD, Nothing, False)
+            Dim oDP As CDP = CEngineFolder.NewDP("ABC", 284, Function(n) CSng(1000 + 100 * Math.Sin(n / 8.0)))
+            oDP.ProfitData.PriceFactor = 1
+            Dim tSettings As New TypeAnalyzeSettings With {.nAnalyzedStrategies = 1, .bFloatingBacktest = True, .nLenBT = oDP.NumRec, .bStatsAtLastBar = True}
+            Dim oSignals As CVotingSignalsBase = Nothing
+            oStrategies.Analyze(oDP, enuPeriodicity.enuPeriodDaily, 1, 0, oDP.NumRec, False, tSettings, Nothing, Nothing, oSignals)
+            Dim aoOrders() As COrderStrategy = Nothing
+            Dim nOrders As Integer = oSignals.GetSignals("Plans").GetOrders(enuPeriodicity.enuPeriodDaily, 1, aoOrders)
+            Dim oOrder As COrderStrategy = aoOrders(nOrders - 1)
+            Dim oEntry As COrderTradePlan = oOrder.aoOrderTradePlan.First, oExit As COrderTradePlan = oOrder.aoOrderTradePlan.Last
+            Assert.Equal({247, oDP.NumRec - 1, 2}, {oOrder.nEntryRec, oOrder.nExitRec, CInt(oExit.nStep)})
+            Assert.Equal(100 * (oDP.Close(oDP.NumRec - 1) / oEntry.fPrice - 1), oOrder.fProfitPctNet, 3)
             Assert.DoesNotContain("ERROR", oFolder.LogText())
         End Using
     End Sub
