@@ -81,10 +81,12 @@ Partial Public Class CBlockTradePlans
 				End If
 				For Each oPosition As CTradePlanPosition In oData.colPositions.Values
 					' The holding length passed is the TBO difference between the exit bar and the
-					' position's last filled order, the bar of its entry value fLastOrderPrice.
-					CalculateTradeStats(oPosition, oPosition.nLastOrderRec, oData.oStrategyOrder.nExitRec, oPosition.fLastOrderPrice,
+					' position's last filled order, the bar of its entry value fLastOrderPrice; a leg
+					' with no fill yet (nLastOrderRec -1) keeps the step's start bar.
+					Dim nEntryRec As Integer = If(oPosition.nLastOrderRec < 0, oData.nStartRec, oPosition.nLastOrderRec)
+					CalculateTradeStats(oPosition, nEntryRec, oData.oStrategyOrder.nExitRec, oPosition.fLastOrderPrice,
 						GetPositionValue(oPosition, oData.oDP, oData.nEndRec, oData.colOptionData), oData.oOTDP.ArrTBO, oData.oDP.ProfitData,
-						oData.tCommissions, oData.oOTDP.ArrTBO(oData.oStrategyOrder.nExitRec) - oData.oOTDP.ArrTBO(oPosition.nLastOrderRec), oData.nNumBarsPerYear)
+						oData.tCommissions, oData.oOTDP.ArrTBO(oData.oStrategyOrder.nExitRec) - oData.oOTDP.ArrTBO(nEntryRec), oData.nNumBarsPerYear)
 				Next
 			ElseIf oData.bCancelledEntry Then
 				' A cancelled entry puts entry, exit and final exit all on the timeout bar.
