@@ -1592,7 +1592,8 @@ Connect_Exit:
                             ' underscore, and the day as yyyyMMdd.
                             AppendToFile(sPath, msLogDir.Replace("\", "") & "_" & Format(dNow, "yyyyMMdd"), oMsg.Message)
                         ElseIf mnLogType = enuLogType.enuClient Then
-                            'Client writes an account's msgs marked for the main file to that account's log, and every msg without an account (session msgs, exceptions, sequence resets) to GENERAL
+                            'Client writes an account's msgs marked for the main file to that account's log, and
+                            'every msg without an account (session msgs, exceptions, sequence resets) to GENERAL
                             If oMsg.Account IsNot Nothing AndAlso oMsg.Account.Length > 0 Then
                                 If oMsg.LogInMainFile Then
                                     AppendToFile(sPath, oMsg.Account, oMsg.Message)
