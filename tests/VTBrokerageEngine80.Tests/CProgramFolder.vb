@@ -94,11 +94,16 @@ Public Class CProgramFolder
         Return String.Join(",", asResult)
     End Function
 
-    Private Sub RenameFirstConnection(ByVal sender As Object, ByVal e As EventArgs)
-        Dim oForm As Form = Nothing
+    ''' The Broker Settings dialog once it shows, else Nothing.
+    Private Shared Function ShownSettingsDialog() As Form
         For Each oOpen As Form In Application.OpenForms
-            If TypeOf oOpen Is VTBrokerageUI80.frmBrokerageSettings AndAlso oOpen.Visible Then oForm = oOpen
+            If TypeOf oOpen Is VTBrokerageUI80.frmBrokerageSettings AndAlso oOpen.Visible Then Return oOpen
         Next
+        Return Nothing
+    End Function
+
+    Private Sub RenameFirstConnection(ByVal sender As Object, ByVal e As EventArgs)
+        Dim oForm As Form = ShownSettingsDialog()
         If oForm Is Nothing Then Exit Sub
         RemoveHandler Application.Idle, AddressOf RenameFirstConnection
 
@@ -108,10 +113,7 @@ Public Class CProgramFolder
 
     ''' Fills the Broker Settings dialog as a user would once it shows, and accepts it.
     Private Sub FillSettingsDialog(ByVal sender As Object, ByVal e As EventArgs)
-        Dim oForm As Form = Nothing
-        For Each oOpen As Form In Application.OpenForms
-            If TypeOf oOpen Is VTBrokerageUI80.frmBrokerageSettings AndAlso oOpen.Visible Then oForm = oOpen
-        Next
+        Dim oForm As Form = ShownSettingsDialog()
         If oForm Is Nothing Then Exit Sub
         RemoveHandler Application.Idle, AddressOf FillSettingsDialog
 
